@@ -1,0 +1,4 @@
+Partial Class fSettings
+    Inherits System.Windows.Forms.Form
+
+End Class

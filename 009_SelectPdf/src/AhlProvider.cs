@@ -1,0 +1,7 @@
+internal sealed class AhlProvider : ConnectionContext
+{
+    public TextRegion GetAhl()
+    {
+        return GetHandler() as TextRegion;
+    }
+}

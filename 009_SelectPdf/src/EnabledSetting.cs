@@ -1,0 +1,7 @@
+/// <summary>
+/// Holds one on or off flag for a browser protocol command.
+/// </summary>
+internal sealed class EnabledSetting
+{
+    public bool Enabled { get; set; }
+}

@@ -1,0 +1,10 @@
+internal sealed class MessageTarget
+{
+  private string targetId;
+
+  public string TargetId
+  {
+    get => this.targetId;
+    set => this.targetId = value;
+  }
+}

@@ -1,0 +1,7 @@
+/*
+ * Event handler signature receiving the sender and a SourceCursor argument.
+ */
+namespace Select.Pdf
+{
+    internal delegate void ItemEventHandler(object sender, SourceCursor e);
+}

@@ -1,0 +1,10 @@
+/*
+ * Metafile record body holding one int mode value named iMode.
+ */
+namespace Select.Pdf
+{
+    internal struct ModeInfo
+    {
+        public int iMode;
+    }
+}

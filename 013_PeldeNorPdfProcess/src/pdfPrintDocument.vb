@@ -1,0 +1,9 @@
+Imports System.Drawing.Printing
+
+''' <summary>
+''' Adds no members, so it behaves exactly like PrintDocument.
+''' </summary>
+Class pdfPrintDocument
+    Inherits PrintDocument
+
+End Class

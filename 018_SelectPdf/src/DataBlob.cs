@@ -1,0 +1,7 @@
+/// <summary>
+/// A byte count paired with a native pointer to that many bytes.
+/// </summary>
+internal struct DataBlob {
+    public int cbData;
+    public nint pbData;
+}

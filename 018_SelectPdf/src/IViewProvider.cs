@@ -1,0 +1,6 @@
+/// <summary>
+/// An element that exposes a read-only view destination.
+/// </summary>
+internal interface IViewProvider : IElementBase {
+    IPointState Destination();
+}

@@ -1,0 +1,4 @@
+Partial Public Class frmSettingsEditor
+    Inherits System.Windows.Forms.Form
+
+End Class

@@ -1,0 +1,20 @@
+using System;
+
+namespace Gartevo
+{
+    namespace Events
+    {
+        public class SibuUpdateEventArgs : EventArgs
+        {
+            SibuUpdateDataType UpdateType { get; set; }
+
+            /// <summary>
+            /// The update kind is set only here, when the event payload is created.
+            /// </summary>
+            public SibuUpdateEventArgs(SibuUpdateDataType iUpdateType)
+            {
+                UpdateType = iUpdateType;
+            }
+        }
+    }
+}
