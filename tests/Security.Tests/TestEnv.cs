@@ -1,0 +1,49 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+
+namespace Security.Tests
+{
+    /// <summary>Where the checkout, the shared output folder and a fresh scratch folder lie, and how a built program is run.</summary>
+    public static class TestEnv
+    {
+        public static readonly string Root = FindRoot();
+        public static string Bin => Path.Combine(Root, "bin");
+
+        static string FindRoot()
+        {
+            var dir = AppDomain.CurrentDomain.BaseDirectory;
+            while (dir != null && !File.Exists(Path.Combine(dir, "Security.sln")))
+                dir = Path.GetDirectoryName(dir.TrimEnd('/'));
+            return dir ?? throw new InvalidOperationException("Security.sln not found above the test assembly");
+        }
+
+        public static string NewTempDir()
+        {
+            var dir = Path.Combine(Path.GetTempPath(), "security-tests", Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            return dir;
+        }
+
+        /// <summary>Runs a program of bin/ (an .exe under Mono, anything else as it is) and returns its exit code and output.</summary>
+        public static (int ExitCode, string Output) Run(string program, string arguments, int timeoutMs = 120000, string workDir = null)
+        {
+            var exe = program.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) ? Path.Combine(Bin, program) : program;
+            var psi = new ProcessStartInfo(exe.EndsWith(".exe") ? "mono" : exe, exe.EndsWith(".exe") ? "\"" + exe + "\" " + arguments : arguments)
+            {
+                UseShellExecute = false,
+                RedirectStandardOutput = true,
+                RedirectStandardError = true,
+                WorkingDirectory = workDir ?? Bin,
+            };
+            psi.EnvironmentVariables["MONO_IOMAP"] = "all";
+            using (var p = Process.Start(psi))
+            {
+                var err = p.StandardError.ReadToEndAsync();
+                var output = p.StandardOutput.ReadToEnd();
+                if (!p.WaitForExit(timeoutMs)) { p.Kill(); throw new TimeoutException(program + " " + arguments); }
+                return (p.ExitCode, output + err.Result);
+            }
+        }
+    }
+}

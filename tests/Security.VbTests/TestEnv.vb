@@ -1,0 +1,40 @@
+''' <summary>Where the checkout, the shared output folder and a fresh scratch folder lie, and how a built program is run.</summary>
+Public Module TestEnv
+    Public ReadOnly Root As String = FindRoot()
+
+    Public ReadOnly Property Bin As String
+        Get
+            Return IO.Path.Combine(Root, "bin")
+        End Get
+    End Property
+
+    Private Function FindRoot() As String
+        Dim dir = AppDomain.CurrentDomain.BaseDirectory
+        Do While dir IsNot Nothing AndAlso Not IO.File.Exists(IO.Path.Combine(dir, "Security.sln"))
+            dir = IO.Path.GetDirectoryName(dir.TrimEnd("/"c))
+        Loop
+        If dir Is Nothing Then Throw New InvalidOperationException("Security.sln not found above the test assembly")
+        Return dir
+    End Function
+
+    Public Function NewTempDir() As String
+        Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "security-tests", Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    ''' <summary>Runs a program of bin/ under Mono and returns its exit code and output.</summary>
+    Public Function Run(program As String, arguments As String, Optional timeoutMs As Integer = 120000, Optional workDir As String = Nothing) As Tuple(Of Integer, String)
+        Dim exe = IO.Path.Combine(Bin, program)
+        Dim psi As New ProcessStartInfo("mono", """" & exe & """ " & arguments) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True,
+            .WorkingDirectory = If(workDir, Bin)}
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using p = Process.Start(psi)
+            Dim err = p.StandardError.ReadToEndAsync()
+            Dim output = p.StandardOutput.ReadToEnd()
+            If Not p.WaitForExit(timeoutMs) Then p.Kill() : Throw New TimeoutException(program & " " & arguments)
+            Return Tuple.Create(p.ExitCode, output & err.Result)
+        End Using
+    End Function
+End Module
