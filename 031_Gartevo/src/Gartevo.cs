@@ -1,11 +1,8 @@
 using System;
 using System.Collections;
-using System.Web.Mvc;
 using System.Security.Cryptography;
 using System.Device.Location;
 using System.Windows.Forms;
-using Select.HtmlToPdf;
-using iTextSharp.text;
 
 namespace Gartevo
 {

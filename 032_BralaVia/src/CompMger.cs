@@ -3,7 +3,7 @@ using System.Collections.Generic;
 
 namespace BralaVia
 {
-    class CompMger
+    public class CompMger
     {
 
 //tabla de componentes
