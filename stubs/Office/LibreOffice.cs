@@ -13,9 +13,10 @@ namespace OfficeStandIn
     {
         /// <summary>
         /// Converts the file at input into outputPath. format is soffice's --convert-to argument:
-        /// an extension, optionally followed by ":filter" and ":filter options".
+        /// an extension, optionally followed by ":filter" and ":filter options"; inputFilter names the
+        /// import filter where the file's type alone does not choose it.
         /// </summary>
-        public static void Convert(string input, string outputPath, string format)
+        public static void Convert(string input, string outputPath, string format, string inputFilter = null)
         {
             string work = Path.Combine(Path.GetTempPath(), "OfficeStandIn-" + Guid.NewGuid().ToString("N"));
             string inFolder = Path.Combine(work, "in");
@@ -38,6 +39,7 @@ namespace OfficeStandIn
                     RedirectStandardError = true,
                     Arguments = "--headless --norestore --nologo --nolockcheck " +
                                 Quote("-env:UserInstallation=file://" + Path.Combine(work, "profile")) +
+                                (inputFilter == null ? "" : " " + Quote("--infilter=" + inputFilter)) +
                                 " --convert-to " + Quote(format) + " --outdir " + Quote(outFolder) + " " + Quote(source)
                 };
                 using (var process = Process.Start(start))
