@@ -44,7 +44,7 @@ namespace OfficeStandIn
         /// <summary>A free file name in folder for a new mail, from its subject.</summary>
         public static string NewFileName(string folder, string subject, string extension)
         {
-            string name = new string((subject ?? "").Select(c => Path.GetInvalidFileNameChars().Contains(c) || c == '\\' ? '_' : c).ToArray()).Trim();
+            string name = new string((subject ?? "").Select(c => "\\/:*?\"<>|".Contains(c) || char.IsControl(c) ? '_' : c).ToArray()).Trim();
             name = DateTime.Now.ToString("yyyyMMdd-HHmmss") + " " + (name.Length > 60 ? name.Substring(0, 60) : name);
             string path = Path.Combine(folder, name.Trim() + extension);
             for (int i = 2; File.Exists(path); i++) path = Path.Combine(folder, name.Trim() + " (" + i + ")" + extension);

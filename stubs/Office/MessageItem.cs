@@ -138,13 +138,15 @@ namespace OfficeStandIn
             MailStore.Save(Build(), FilePath);
         }
 
-        /// <summary>Moves the mail to Deleted Items, or removes it from there.</summary>
+        /// <summary>A mail of the store moves to Deleted Items; one there, or a file outside the
+        /// store, is removed.</summary>
         public void Delete()
         {
             if (FilePath == null || !File.Exists(FilePath)) return;
-            string deleted = Directory.CreateDirectory(Path.Combine(MailStore.Root, "Deleted Items")).FullName;
-            if (Path.GetDirectoryName(Path.GetFullPath(FilePath)) == deleted) File.Delete(FilePath);
-            else File.Move(FilePath, Path.Combine(deleted, Path.GetFileName(FilePath)));
+            string full = Path.GetFullPath(FilePath.Replace('\\', '/'));
+            string deleted = Path.Combine(MailStore.Root, "Deleted Items");
+            if (!full.StartsWith(MailStore.Root) || Path.GetDirectoryName(full) == deleted) File.Delete(FilePath);
+            else File.Move(FilePath, Path.Combine(Directory.CreateDirectory(deleted).FullName, Path.GetFileName(full)));
             FilePath = null;
         }
 
@@ -180,7 +182,8 @@ namespace OfficeStandIn
             Message.Cc.Clear();
             Message.Bcc.Clear();
             foreach (Recipient recipient in RecipientList)
-                (recipient.Type == 2 ? Message.Cc : recipient.Type == 3 ? Message.Bcc : Message.To).Add(new MailboxAddress(recipient.Name, recipient.Address));
+                (recipient.Type == 2 ? Message.Cc : recipient.Type == 3 ? Message.Bcc : Message.To).Add(
+                    new MailboxAddress(recipient.Name == recipient.Address ? "" : recipient.Name, recipient.Address));
             if (Message.Date == DateTimeOffset.MinValue) Message.Date = DateTimeOffset.Now;
             var body = new BodyBuilder { TextBody = Body };
             if (BodyFormat == OlBodyFormat.olFormatHTML) body.HtmlBody = HTMLBody;
