@@ -107,6 +107,7 @@ namespace Microsoft.Office.Interop.Excel
         public void Close(object SaveChanges = null, object Filename = null, object RouteWorkbook = null)
         {
             application.Workbooks.List.Remove(this);
+            if (inputFilter != null) try { Directory.Delete(Path.GetDirectoryName(source), true); } catch (IOException) { }
         }
 
         private void Export(string path, string format)
@@ -118,7 +119,7 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The pasted HTML becomes the workbook's content.</summary>
         internal void Paste(string html)
         {
-            source = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "OfficeStandIn-" + Guid.NewGuid().ToString("N"))).FullName, Name + ".html");
+            source = Path.Combine(LibreOffice.NewFolder(), Name + ".html");
             File.WriteAllText(source, html);
             inputFilter = "HTML (StarCalc)";
             Saved = false;

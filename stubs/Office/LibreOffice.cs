@@ -18,7 +18,7 @@ namespace OfficeStandIn
         /// </summary>
         public static void Convert(string input, string outputPath, string format, string inputFilter = null)
         {
-            string work = Path.Combine(Path.GetTempPath(), "OfficeStandIn-" + Guid.NewGuid().ToString("N"));
+            string work = NewFolder();
             string inFolder = Path.Combine(work, "in");
             string outFolder = Path.Combine(work, "out");
             Directory.CreateDirectory(inFolder);
@@ -63,6 +63,10 @@ namespace OfficeStandIn
                 try { Directory.Delete(work, true); } catch (IOException) { }
             }
         }
+
+        /// <summary>A new folder for temporary files.</summary>
+        public static string NewFolder() =>
+            Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "OfficeStandIn-" + Guid.NewGuid().ToString("N"))).FullName;
 
         /// <summary>PDF export with the PDF/A-1 option when asked for.</summary>
         public static string PdfFormat(string filter, bool pdfA) =>

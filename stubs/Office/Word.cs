@@ -87,7 +87,7 @@ namespace Microsoft.Office.Interop.Word
                 if (text == null)
                 {
                     if (source == null) throw new COMException("The document is empty.");
-                    work = work ?? Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "OfficeStandIn-" + Guid.NewGuid().ToString("N"))).FullName;
+                    work = work ?? LibreOffice.NewFolder();
                     // Two folders down, as in LibreOffice's own output folder, so that the relative
                     // links it writes to pictures resolve the same way.
                     string copy = Path.Combine(Directory.CreateDirectory(Path.Combine(work, "copy")).FullName, "document.odt");
@@ -167,7 +167,7 @@ namespace Microsoft.Office.Interop.Word
         /// Documents folder of the stand-in.</summary>
         internal void Paste(string html)
         {
-            work = work ?? Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "OfficeStandIn-" + Guid.NewGuid().ToString("N"))).FullName;
+            work = work ?? LibreOffice.NewFolder();
             source = Path.Combine(work, Name + ".html");
             File.WriteAllText(source, html);
             text = null;
@@ -309,29 +309,20 @@ namespace Microsoft.Office.Interop.Word
 
         public bool LockAspectRatio { get; set; }
 
-        public float Width
-        {
-            get => OpenDocumentText.ToPoints((string)frame.Attribute(OpenDocumentText.Svg + "width"));
-            set
-            {
-                float height = Height * (Width == 0 ? 1 : value / Width);
-                Set("width", value);
-                if (LockAspectRatio) Set("height", height);
-            }
-        }
-
-        public float Height
-        {
-            get => OpenDocumentText.ToPoints((string)frame.Attribute(OpenDocumentText.Svg + "height"));
-            set
-            {
-                float width = Width * (Height == 0 ? 1 : value / Height);
-                Set("height", value);
-                if (LockAspectRatio) Set("width", width);
-            }
-        }
+        public float Width { get => Get("width"); set => Resize("width", "height", value); }
+        public float Height { get => Get("height"); set => Resize("height", "width", value); }
 
         public Range Range => new Range(null, frame, text);
+
+        private float Get(string name) => OpenDocumentText.ToPoints((string)frame.Attribute(OpenDocumentText.Svg + name));
+
+        /// <summary>With the aspect ratio locked, the other side follows in proportion.</summary>
+        private void Resize(string name, string other, float value)
+        {
+            float before = Get(name), follow = Get(other) * (before == 0 ? 1 : value / before);
+            Set(name, value);
+            if (LockAspectRatio) Set(other, follow);
+        }
 
         private void Set(string name, float points)
         {
