@@ -86,7 +86,7 @@ namespace QuavaLix
             string password = @"YOUR_PASSWORD";
 
             //Base URL 
-            string baseUrlAPI = @"https://api.company-service.example";
+            string baseUrlAPI = System.Configuration.ConfigurationManager.AppSettings["CompanyServiceUrl"] ?? @"https://api.company-service.example";
             string apiRequest = "api/comp";
 
             //Goi Webservice

@@ -92,7 +92,7 @@ Public Class Loading2
 
     Public Sub ExtractZipFile(InputFileZipFullName As String, Optional password As String = "")
 
-        Dim FileName As String = InputFileZipFullName.Split("\")(InputFileZipFullName.Split("\").Length - 1)
+        Dim FileName As String = Path.GetFileName(InputFileZipFullName)
         Dim OutputDir As String = InputFileZipFullName.Replace(FileName, "")
 
         Using zip As Ionic.Zip.ZipFile = New Ionic.Zip.ZipFile(InputFileZipFullName)
@@ -300,6 +300,7 @@ Public Class Loading2
         Dim isOk As Boolean = False
         Try
             System.Diagnostics.Process.Start(mainAppFile)
+            isOk = True
             Application.Exit()
         Catch ex As Exception
             lblDownloadFileStatus.Text = "Đang tải: " & _defaultAppMain
