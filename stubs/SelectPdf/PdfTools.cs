@@ -1,0 +1,175 @@
+// Stand-in for SelectPdf's PDF tools: page images through poppler's pdftoppm, text through PdfPig.
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Text;
+using UglyToad.PdfPig;
+using UglyToad.PdfPig.Content;
+
+namespace SelectPdf
+{
+    public class PdfTool
+    {
+        internal byte[] Bytes;
+        internal string Password;
+
+        /// <summary>First page of the range, from 1.</summary>
+        public int StartPageNumber { get; set; } = 1;
+
+        /// <summary>Last page of the range; 0 is the last page of the document.</summary>
+        public int EndPageNumber { get; set; }
+
+        public void Load(string fileName) => Load(File.ReadAllBytes(fileName), null);
+
+        public void Load(string fileName, string password) => Load(File.ReadAllBytes(fileName), password);
+
+        public void Load(byte[] fileBytes) => Load(fileBytes, null);
+
+        /// <summary>A missing or wrong password throws here, with "password" in the message.</summary>
+        public void Load(byte[] fileBytes, string password)
+        {
+            Open(fileBytes, password).Dispose();
+            Bytes = fileBytes;
+            Password = password;
+        }
+
+        public int GetPageCount()
+        {
+            using (var document = Open(Bytes, Password))
+                return document.NumberOfPages;
+        }
+
+        internal int LastPage => EndPageNumber > 0 ? EndPageNumber : GetPageCount();
+
+        internal static UglyToad.PdfPig.PdfDocument Open(byte[] bytes, string password)
+        {
+            try
+            {
+                return UglyToad.PdfPig.PdfDocument.Open(bytes, new ParsingOptions { Password = password ?? "" });
+            }
+            catch (UglyToad.PdfPig.Exceptions.PdfDocumentEncryptedException e)
+            {
+                throw new Exception("The PDF document needs a valid password: " + e.Message, e);
+            }
+        }
+    }
+
+    public class PdfRasterizer : PdfTool
+    {
+        public PdfRasterizerColorSpace ColorSpace { get; set; }
+
+        /// <summary>Dots per inch.</summary>
+        public int Resolution { get; set; } = 72;
+
+        /// <summary>JPEG gives JPEG pages; anything else PNG.</summary>
+        public ImageFormat ImagesFormat { get; set; } = ImageFormat.Png;
+
+        public Image[] ConvertToImages() => Rasterize(ImageFormat.Jpeg.Equals(ImagesFormat) ? "-jpeg" : "-png")
+            .Select(bytes => Image.FromStream(new MemoryStream(bytes))).ToArray();
+
+        /// <summary>All pages of the range as one multi-page TIFF file.</summary>
+        public byte[] ConvertToTiff()
+        {
+            var pages = ConvertToImages();
+            var stream = new MemoryStream();
+            var codec = ImageCodecInfo.GetImageEncoders().First(encoder => encoder.FormatID == ImageFormat.Tiff.Guid);
+            var parameters = new EncoderParameters(1) { Param = { [0] = new EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)EncoderValue.MultiFrame) } };
+            pages[0].Save(stream, codec, parameters);
+            parameters.Param[0] = new EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)EncoderValue.FrameDimensionPage);
+            foreach (var page in pages.Skip(1))
+                pages[0].SaveAdd(page, parameters);
+            parameters.Param[0] = new EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)EncoderValue.Flush);
+            pages[0].SaveAdd(parameters);
+            return stream.ToArray();
+        }
+
+        /// <summary>Runs pdftoppm on the page range; the page files' bytes in page order.</summary>
+        List<byte[]> Rasterize(string format)
+        {
+            var folder = Path.Combine(Path.GetTempPath(), "selectpdf-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            try
+            {
+                var input = Path.Combine(folder, "in.pdf");
+                File.WriteAllBytes(input, Bytes);
+                var arguments = new StringBuilder(format + " -r " + Resolution + " -f " + StartPageNumber + " -l " + LastPage);
+                if (ColorSpace == PdfRasterizerColorSpace.GrayScale)
+                    arguments.Append(" -gray");
+                if (!string.IsNullOrEmpty(Password))
+                    arguments.Append(" -opw \"" + Password + "\" -upw \"" + Password + "\"");
+                arguments.Append(" \"" + input + "\" \"" + Path.Combine(folder, "page") + "\"");
+                var psi = new ProcessStartInfo("pdftoppm", arguments.ToString()) { UseShellExecute = false, RedirectStandardError = true };
+                using (var process = Process.Start(psi))
+                {
+                    var error = process.StandardError.ReadToEnd();
+                    process.WaitForExit();
+                    if (process.ExitCode != 0)
+                        throw new Exception("pdftoppm: " + error.Trim());
+                }
+                return Directory.GetFiles(folder, "page-*").OrderBy(file => file, StringComparer.Ordinal).Select(File.ReadAllBytes).ToList();
+            }
+            finally
+            {
+                Directory.Delete(folder, true);
+            }
+        }
+    }
+
+    public class PdfToText : PdfTool
+    {
+        /// <summary>Original: words keep their place on the line and lines their order on the page.</summary>
+        public TextLayout Layout { get; set; }
+
+        /// <summary>True leaves out text outside the page.</summary>
+        public bool ClipText { get; set; }
+
+        public void SaveText(string fileName) => File.WriteAllText(fileName, string.Join("\f", PageTexts()), Encoding.UTF8);
+
+        public void SaveHtml(string fileName) => File.WriteAllText(fileName,
+            "<html><head><meta charset=\"utf-8\"></head><body>\n"
+            + string.Concat(PageTexts().Select(text => "<pre>" + WebUtility.HtmlEncode(text) + "</pre>\n"))
+            + "</body></html>\n", Encoding.UTF8);
+
+        IEnumerable<string> PageTexts()
+        {
+            using (var document = Open(Bytes, Password))
+                for (var number = StartPageNumber; number <= LastPage; number++)
+                    yield return PageText(document.GetPage(number));
+        }
+
+        /// <summary>Words grouped into lines by baseline, each word at its column (by the page's mean letter width).</summary>
+        string PageText(Page page)
+        {
+            var words = page.GetWords().Where(word => !ClipText || word.BoundingBox.Left >= 0 && word.BoundingBox.Right <= page.Width && word.BoundingBox.Bottom >= 0 && word.BoundingBox.Top <= page.Height).ToList();
+            if (words.Count == 0)
+                return "";
+            var letterWidth = words.Sum(word => word.BoundingBox.Width) / Math.Max(1, words.Sum(word => word.Text.Length));
+            var lines = new List<List<Word>>();
+            foreach (var word in words.OrderByDescending(word => word.BoundingBox.Bottom))
+            {
+                var line = lines.LastOrDefault();
+                if (line != null && Math.Abs(line[0].BoundingBox.Bottom - word.BoundingBox.Bottom) < word.BoundingBox.Height / 2)
+                    line.Add(word);
+                else
+                    lines.Add(new List<Word> { word });
+            }
+            var text = new StringBuilder();
+            foreach (var line in lines)
+            {
+                var row = new StringBuilder();
+                foreach (var word in line.OrderBy(word => word.BoundingBox.Left))
+                {
+                    var column = (int)(word.BoundingBox.Left / letterWidth);
+                    row.Append(' ', Math.Max(row.Length == 0 ? 0 : 1, column - row.Length)).Append(word.Text);
+                }
+                text.AppendLine(row.ToString());
+            }
+            return text.ToString();
+        }
+    }
+}
