@@ -2,6 +2,7 @@
 // (--remote-debugging-pipe: JSON messages ended by a NUL byte, read from fd 3 and written to fd 4,
 // here the standard input and output of the shell that starts it) to print one page to PDF.
 using System;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Text;
@@ -35,6 +36,7 @@ namespace SelectPdf
                     session.Call("Runtime.enable", new JObject());
                     session.Call("Emulation.setEmulatedMedia", new JObject { ["media"] = media });
                     session.Call("Emulation.setDeviceMetricsOverride", new JObject { ["width"] = windowWidth, ["height"] = windowHeight, ["deviceScaleFactor"] = 1, ["mobile"] = false });
+                    session.Events.Clear();
                     var navigation = session.Call("Page.navigate", new JObject { ["url"] = url });
                     if (navigation["errorText"] != null)
                         throw new Exception("Could not load " + url + ": " + navigation["errorText"]);
@@ -71,6 +73,7 @@ namespace SelectPdf
             int lastId;
             internal string Id;
             internal readonly StringBuilder ConsoleLog = new StringBuilder();
+            internal readonly HashSet<string> Events = new HashSet<string>();
 
             internal Session(Process process)
             {
@@ -98,7 +101,12 @@ namespace SelectPdf
                 return (JObject)answer["result"];
             }
 
-            internal void WaitFor(string eventName) => Read(message => (string)message["method"] == eventName);
+            /// <summary>Returns once the event has come, also when it came while waiting for an answer.</summary>
+            internal void WaitFor(string eventName)
+            {
+                if (!Events.Contains(eventName))
+                    Read(message => (string)message["method"] == eventName);
+            }
 
             JObject Read(Func<JObject, bool> wanted)
             {
@@ -111,6 +119,8 @@ namespace SelectPdf
                         throw new Exception("Chromium ended without printing the page (is the Debian package chromium installed?)");
                     var message = JObject.Parse(Encoding.UTF8.GetString(pending.ToArray()));
                     pending.SetLength(0);
+                    if (message["method"] != null)
+                        Events.Add((string)message["method"]);
                     if ((string)message["method"] == "Runtime.consoleAPICalled")
                     {
                         ConsoleLog.Append(message["params"]["type"]).Append(':');

@@ -3,7 +3,6 @@
 using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
-using System.Linq;
 using PdfSharp.Drawing;
 using PdfSharp.Pdf.IO;
 using Sharp = PdfSharp.Pdf;
@@ -14,8 +13,9 @@ namespace SelectPdf
     {
         internal Sharp.PdfDocument Pdf;
         internal PdfSecurityOptions Security;
+        internal string OwnerPassword;
         readonly List<PdfTemplate> templates = new List<PdfTemplate>();
-        readonly Dictionary<Sharp.PdfPage, PdfPage> pages = new Dictionary<Sharp.PdfPage, PdfPage>();
+        readonly Dictionary<int, PdfPage> pages = new Dictionary<int, PdfPage>();
         readonly List<(Sharp.PdfOutline Outline, PdfDestination Destination)> pendingBookmarks = new List<(Sharp.PdfOutline, PdfDestination)>();
 
         public PdfDocument() => Pdf = new Sharp.PdfDocument();
@@ -54,9 +54,8 @@ namespace SelectPdf
 
         internal PdfPage Page(int index)
         {
-            var page = Pdf.Pages[index];
-            if (!pages.TryGetValue(page, out var wrapper))
-                pages[page] = wrapper = new PdfPage(this, page, new PdfMargins(0));
+            if (!pages.TryGetValue(index, out var wrapper))
+                pages[index] = wrapper = new PdfPage(this, index, new PdfMargins(0));
             return wrapper;
         }
 
@@ -68,7 +67,7 @@ namespace SelectPdf
             var landscape = pageOrientation == PdfPageOrientation.Landscape;
             page.Width = XUnit.FromPoint(landscape ? pageSize.Height : pageSize.Width);
             page.Height = XUnit.FromPoint(landscape ? pageSize.Width : pageSize.Height);
-            return pages[page] = new PdfPage(this, page, pageMargins);
+            return pages[Pdf.PageCount - 1] = new PdfPage(this, Pdf.PageCount - 1, pageMargins);
         }
 
         /// <summary>Adds a copy of a page of another document.</summary>
@@ -125,10 +124,14 @@ namespace SelectPdf
         {
             DrawTemplates();
             if (protect && Security != null)
-                PdfSecurityManager.Protect(Pdf, null, null, Security.CanAssembleDocument, Security.CanCopyContent, Security.CanEditAnnotations, Security.CanEditContent, Security.CanFillFormFields, Security.CanPrint, Security.CanPrint);
+                OwnerPassword = PdfSecurityManager.Protect(Pdf, null, null, Security.CanAssembleDocument, Security.CanCopyContent, Security.CanEditAnnotations, Security.CanEditContent, Security.CanFillFormFields, Security.CanPrint, Security.CanPrint);
             var stream = new MemoryStream();
             Pdf.Save(stream, false);
-            return stream.ToArray();
+            var bytes = stream.ToArray();
+            // PDFsharp saves a document only once: the saved bytes are opened again, so the document stays in use.
+            Pdf = OwnerPassword == null ? PdfReader.Open(new MemoryStream(bytes), PdfDocumentOpenMode.Modify) : PdfReader.Open(new MemoryStream(bytes), OwnerPassword, PdfDocumentOpenMode.Modify);
+            OwnerPassword = null;
+            return bytes;
         }
 
         void DrawTemplates()
@@ -169,17 +172,17 @@ namespace SelectPdf
     public class PdfPage
     {
         internal readonly PdfDocument Document;
-        internal readonly Sharp.PdfPage Page;
+        internal readonly int Index;
         internal readonly PdfMargins Margins;
 
-        internal PdfPage(PdfDocument document, Sharp.PdfPage page, PdfMargins margins)
+        internal PdfPage(PdfDocument document, int index, PdfMargins margins)
         {
             Document = document;
-            Page = page;
+            Index = index;
             Margins = margins;
         }
 
-        internal int Index => Enumerable.Range(0, Document.Pdf.PageCount).First(i => Document.Pdf.Pages[i] == Page);
+        internal Sharp.PdfPage Page => Document.Pdf.Pages[Index];
 
         /// <summary>The page inside its margins, at (0, 0).</summary>
         public RectangleF ClientRectangle => new RectangleF(0, 0, (float)Page.Width.Point - Margins.Left - Margins.Right, (float)Page.Height.Point - Margins.Top - Margins.Bottom);

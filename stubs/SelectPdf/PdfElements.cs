@@ -67,7 +67,8 @@ namespace SelectPdf
 
         public FontResolverInfo ResolveTypeface(string familyName, bool bold, bool italic)
         {
-            var pattern = familyName + (bold ? ":bold" : "") + (italic ? ":italic" : "");
+            // PDFsharp embeds TrueType outlines only.
+            var pattern = familyName + (bold ? ":bold" : "") + (italic ? ":italic" : "") + ":fontformat=TrueType";
             lock (Files)
             {
                 if (!Files.TryGetValue(pattern, out var file))
@@ -174,11 +175,13 @@ namespace SelectPdf
             this.image = image;
         }
 
-        /// <summary>The image keeps its size at its own resolution.</summary>
+        /// <summary>The image keeps its size at its own resolution (96 dpi when it has none).</summary>
         public PdfImageElement(float x, float y, Image image)
-            : this(x, y, image.Width * 72f / image.HorizontalResolution, image.Height * 72f / image.VerticalResolution, image)
+            : this(x, y, image.Width * 72f / Dpi(image.HorizontalResolution), image.Height * 72f / Dpi(image.VerticalResolution), image)
         {
         }
+
+        static float Dpi(float resolution) => resolution > 0 ? resolution : 96;
 
         public float X { get; set; }
         public float Y { get; set; }

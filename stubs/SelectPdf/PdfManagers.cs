@@ -54,7 +54,8 @@ namespace SelectPdf
 
         public override void Save(string fileName)
         {
-            if (Protect(Document.Pdf, OwnerPassword, UserPassword, CanAssembleDocument, CanCopyContent, CanEditAnnotations, CanEditContent, CanFillFields, CanPrint, CanFullQualityPrint))
+            Document.OwnerPassword = Protect(Document.Pdf, OwnerPassword, UserPassword, CanAssembleDocument, CanCopyContent, CanEditAnnotations, CanEditContent, CanFillFields, CanPrint, CanFullQualityPrint);
+            if (Document.OwnerPassword != null)
             {
                 var handler = Document.Pdf.SecurityHandler;
                 if (EncryptionKeySize == PdfEncryptionKeySize.Bit256)
@@ -73,14 +74,14 @@ namespace SelectPdf
 
         /// <summary>
         /// Sets passwords and permissions; a restriction without an owner password gets a random one.
-        /// Returns false, leaving the document unencrypted, when there is nothing to protect.
+        /// Returns the owner password, or null (the document left unencrypted) when there is nothing to protect.
         /// </summary>
-        internal static bool Protect(PdfSharp.Pdf.PdfDocument pdf, string owner, string user, bool assemble, bool copy, bool annotations, bool edit, bool fill, bool print, bool fullQualityPrint)
+        internal static string Protect(PdfSharp.Pdf.PdfDocument pdf, string owner, string user, bool assemble, bool copy, bool annotations, bool edit, bool fill, bool print, bool fullQualityPrint)
         {
             if (string.IsNullOrEmpty(owner) && string.IsNullOrEmpty(user) && assemble && copy && annotations && edit && fill && print && fullQualityPrint)
-                return false;
+                return null;
             var settings = pdf.SecuritySettings;
-            settings.OwnerPassword = string.IsNullOrEmpty(owner) ? Guid.NewGuid().ToString("N") : owner;
+            settings.OwnerPassword = owner = string.IsNullOrEmpty(owner) ? Guid.NewGuid().ToString("N") : owner;
             if (!string.IsNullOrEmpty(user))
                 settings.UserPassword = user;
             settings.PermitAssembleDocument = assemble;
@@ -90,7 +91,7 @@ namespace SelectPdf
             settings.PermitFormsFill = fill;
             settings.PermitPrint = print;
             settings.PermitFullQualityPrint = fullQualityPrint;
-            return true;
+            return owner;
         }
     }
 

@@ -69,27 +69,19 @@ namespace SelectPdf
         /// <summary>JPEG gives JPEG pages; anything else PNG.</summary>
         public ImageFormat ImagesFormat { get; set; } = ImageFormat.Png;
 
-        public Image[] ConvertToImages() => Rasterize(ImageFormat.Jpeg.Equals(ImagesFormat) ? "-jpeg" : "-png")
-            .Select(bytes => Image.FromStream(new MemoryStream(bytes))).ToArray();
+        public Image[] ConvertToImages() => Rasterize(ImageFormat.Jpeg.Equals(ImagesFormat) ? "-jpeg" : "-png",
+            files => files.Select(file => Image.FromStream(new MemoryStream(File.ReadAllBytes(file)))).ToArray());
 
-        /// <summary>All pages of the range as one multi-page TIFF file.</summary>
-        public byte[] ConvertToTiff()
+        /// <summary>All pages of the range as one multi-page TIFF file, joined by libtiff's tiffcp.</summary>
+        public byte[] ConvertToTiff() => Rasterize("-tiff", files =>
         {
-            var pages = ConvertToImages();
-            var stream = new MemoryStream();
-            var codec = ImageCodecInfo.GetImageEncoders().First(encoder => encoder.FormatID == ImageFormat.Tiff.Guid);
-            var parameters = new EncoderParameters(1) { Param = { [0] = new EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)EncoderValue.MultiFrame) } };
-            pages[0].Save(stream, codec, parameters);
-            parameters.Param[0] = new EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)EncoderValue.FrameDimensionPage);
-            foreach (var page in pages.Skip(1))
-                pages[0].SaveAdd(page, parameters);
-            parameters.Param[0] = new EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)EncoderValue.Flush);
-            pages[0].SaveAdd(parameters);
-            return stream.ToArray();
-        }
+            var output = Path.Combine(Path.GetDirectoryName(files[0]), "pages.tiff");
+            Run("tiffcp", string.Concat(files.Select(file => "\"" + file + "\" ")) + "\"" + output + "\"");
+            return File.ReadAllBytes(output);
+        });
 
-        /// <summary>Runs pdftoppm on the page range; the page files' bytes in page order.</summary>
-        List<byte[]> Rasterize(string format)
+        /// <summary>Runs pdftoppm on the page range and hands on its page files, in page order.</summary>
+        T Rasterize<T>(string format, Func<string[], T> read)
         {
             var folder = Path.Combine(Path.GetTempPath(), "selectpdf-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(folder);
@@ -103,19 +95,24 @@ namespace SelectPdf
                 if (!string.IsNullOrEmpty(Password))
                     arguments.Append(" -opw \"" + Password + "\" -upw \"" + Password + "\"");
                 arguments.Append(" \"" + input + "\" \"" + Path.Combine(folder, "page") + "\"");
-                var psi = new ProcessStartInfo("pdftoppm", arguments.ToString()) { UseShellExecute = false, RedirectStandardError = true };
-                using (var process = Process.Start(psi))
-                {
-                    var error = process.StandardError.ReadToEnd();
-                    process.WaitForExit();
-                    if (process.ExitCode != 0)
-                        throw new Exception("pdftoppm: " + error.Trim());
-                }
-                return Directory.GetFiles(folder, "page-*").OrderBy(file => file, StringComparer.Ordinal).Select(File.ReadAllBytes).ToList();
+                Run("pdftoppm", arguments.ToString());
+                return read(Directory.GetFiles(folder, "page-*").OrderBy(file => file, StringComparer.Ordinal).ToArray());
             }
             finally
             {
                 Directory.Delete(folder, true);
+            }
+        }
+
+        static void Run(string program, string arguments)
+        {
+            var psi = new ProcessStartInfo(program, arguments) { UseShellExecute = false, RedirectStandardError = true };
+            using (var process = Process.Start(psi))
+            {
+                var error = process.StandardError.ReadToEnd();
+                process.WaitForExit();
+                if (process.ExitCode != 0)
+                    throw new Exception(program + ": " + error.Trim());
             }
         }
     }
