@@ -5,6 +5,7 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
+using System.Text;
 using PdfSharp.Drawing;
 using PdfSharp.Drawing.Layout;
 
@@ -20,7 +21,10 @@ namespace SelectPdf
 
         public PdfDocument ConvertUrl(string url) => Convert(url);
 
-        /// <summary>The HTML is loaded from a temporary file, so relative links resolve against nothing.</summary>
+        /// <summary>
+        /// The HTML is loaded from a temporary file (UTF-8 with a byte-order mark, which the browser
+        /// follows), so relative links resolve against nothing.
+        /// </summary>
         public PdfDocument ConvertHtmlString(string htmlString)
         {
             var folder = Path.Combine(Path.GetTempPath(), "selectpdf-" + Guid.NewGuid().ToString("N"));
@@ -28,7 +32,7 @@ namespace SelectPdf
             try
             {
                 var file = Path.Combine(folder, "page.html");
-                File.WriteAllText(file, htmlString);
+                File.WriteAllText(file, htmlString, new UTF8Encoding(true));
                 return Convert(new Uri(file).AbsoluteUri);
             }
             finally

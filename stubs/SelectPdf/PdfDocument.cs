@@ -141,7 +141,6 @@ namespace SelectPdf
                 for (var i = 0; i < count; i++)
                 {
                     var page = Page(i);
-                    var client = page.ClientRectangle;
                     var area = new RectangleF(page.Margins.Left + template.Bounds.X, page.Margins.Top + template.Bounds.Y, template.Bounds.Width, template.Bounds.Height);
                     using (var graphics = XGraphics.FromPdfPage(page.Page, template.Background ? XGraphicsPdfPageOptions.Prepend : XGraphicsPdfPageOptions.Append))
                         foreach (var element in template.Elements)

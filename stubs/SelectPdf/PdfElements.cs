@@ -116,8 +116,17 @@ namespace SelectPdf
         public void Add(PdfPageElement element) => Elements.Add(element);
     }
 
+    /// <summary>A text or image element: position and size in points, from the top-left corner of its area.</summary>
     public abstract class PdfPageElement
     {
+        public float X { get; set; }
+        public float Y { get; set; }
+        public float Width { get; set; }
+        public float Height { get; set; }
+
+        /// <summary>Opacity from 0 (invisible) to 100 (opaque).</summary>
+        public int Transparency { get; set; } = 100;
+
         /// <summary>Draws the element with its X and Y taken from the top-left corner of area.</summary>
         internal abstract void Draw(XGraphics graphics, RectangleF area, int pageNumber, int totalPages);
     }
@@ -141,15 +150,8 @@ namespace SelectPdf
             ForeColor = color;
         }
 
-        public float X { get; set; }
-        public float Y { get; set; }
-        public float Width { get; set; }
-        public float Height { get; set; }
         public PdfFont Font { get; set; }
         public PdfColor ForeColor { get; set; }
-
-        /// <summary>Opacity from 0 (invisible) to 100 (opaque).</summary>
-        public int Transparency { get; set; } = 100;
 
         internal override void Draw(XGraphics graphics, RectangleF area, int pageNumber, int totalPages)
         {
@@ -182,14 +184,6 @@ namespace SelectPdf
         }
 
         static float Dpi(float resolution) => resolution > 0 ? resolution : 96;
-
-        public float X { get; set; }
-        public float Y { get; set; }
-        public float Width { get; set; }
-        public float Height { get; set; }
-
-        /// <summary>Opacity from 0 (invisible) to 100 (opaque).</summary>
-        public int Transparency { get; set; } = 100;
 
         internal override void Draw(XGraphics graphics, RectangleF area, int pageNumber, int totalPages)
         {
