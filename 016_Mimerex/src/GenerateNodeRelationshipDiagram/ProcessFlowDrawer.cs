@@ -1,4 +1,4 @@
-using Mimerex.GenerateNodeRelationshipDiagram.Properties.Resources;
+using Mimerex.GenerateNodeRelationshipDiagram.Properties;
 using Microsoft.Data.SqlClient;
 using Microsoft.Office.Interop.Visio;
 using System.Collections.Generic;
