@@ -259,8 +259,8 @@ Parameters:
                     var importSettings = new ImportCsvSettings
                     {
                         InputFile = input,
-                        ConnectionString = cmd.GetStringValue((int)CmdParam.Conn),
-                        DbName = cmd.GetStringValue((int)CmdParam.Conn),
+                        ConnectionString = ConnectionString,
+                        DbName = cmd.GetStringValue((int)CmdParam.Db),
                         ServerName = cmd.GetStringValue((int)CmdParam.Server),
                         TextOutput = outputWriter,
                         ImportToDb = cmd[CmdParam.Import].IsPresent,
