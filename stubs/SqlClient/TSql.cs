@@ -121,7 +121,7 @@ namespace Microsoft.Data.SqlClient
         /// </summary>
         List<Token> ReadStatement(string kind)
         {
-            var statement = new List<Token> { tokens[pos++] };
+            var statement = new List<Token>();
             bool mainPartSeen = kind != "insert" && kind != "with";
             int depth = 0, cases = 0;
             for (; pos < tokens.Count; pos++)
@@ -131,7 +131,7 @@ namespace Microsoft.Data.SqlClient
                 else if (token.Is(")")) depth--;
                 else if (depth == 0 && token.Is("case")) cases++;
                 else if (depth == 0 && cases > 0 && token.Is("end")) cases--;
-                else if (depth == 0 && cases == 0 && token.Kind == TokenKind.Word)
+                else if (statement.Count > 0 && depth == 0 && cases == 0 && token.Kind == TokenKind.Word)
                 {
                     var word = token.Text.ToLowerInvariant();
                     var previous = statement[statement.Count - 1];
