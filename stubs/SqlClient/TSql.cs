@@ -202,23 +202,14 @@ namespace Microsoft.Data.SqlClient
                 Results.Add(rows);
         }
 
-        /// <summary>declare @name type[(size)] [= value], … adds the variables, NULL or with the value.</summary>
+        /// <summary>declare @name type[(size)], … adds the variables, NULL.</summary>
         void Declare(List<Token> statement)
         {
-            for (int i = 1; i < statement.Count; i++)
+            for (int i = 1; i + 1 < statement.Count; i++)
             {
-                if (statement[i].Kind != TokenKind.Variable) continue;
-                var name = statement[i].Text;
+                if (statement[i].Kind != TokenKind.Variable || !(statement[i - 1].Is("declare") || statement[i - 1].Is(","))) continue;
                 Enum.TryParse(statement[i + 1].Text, true, out SqlDbType type);
-                variables[name] = new SqlParameter { ParameterName = name, SqlDbType = type, Value = DBNull.Value };
-                int value = statement.FindIndex(i, t => t.Is("=") || t.Is(","));
-                if (value > 0 && statement[value].Is("="))
-                {
-                    int end = statement.FindIndex(value, t => t.Is(","));
-                    var expression = statement.GetRange(value + 1, (end < 0 ? statement.Count : end) - value - 1);
-                    expression.Insert(0, new Token("select"));
-                    variables[name].Value = Query(expression).Rows[0][0];
-                }
+                variables[statement[i].Text] = new SqlParameter { ParameterName = statement[i].Text, SqlDbType = type, Value = DBNull.Value };
             }
         }
 

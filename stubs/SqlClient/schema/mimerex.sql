@@ -12,16 +12,9 @@ create function scope_identity() returns int language sql as $$ select lastval()
 -- object_id('tempdb..#t') finds the session's temporary table "#t"
 create function object_id(name text) returns oid language sql as $$
     select to_regclass(case when name ilike 'tempdb.%' then quote_ident(regexp_replace(name, '^tempdb\.[^.]*\.', '')) else name end)::oid $$;
+-- datediff(N, a, b): the minute boundaries between a and b (the unit the parts use)
 create function datediff(unit text, startdate timestamp, enddate timestamp) returns int language sql as $$
-    select (case lower(unit)
-        when 'n' then extract(epoch from date_trunc('minute', enddate) - date_trunc('minute', startdate)) / 60
-        when 'mi' then extract(epoch from date_trunc('minute', enddate) - date_trunc('minute', startdate)) / 60
-        when 'minute' then extract(epoch from date_trunc('minute', enddate) - date_trunc('minute', startdate)) / 60
-        when 'hh' then extract(epoch from date_trunc('hour', enddate) - date_trunc('hour', startdate)) / 3600
-        when 'hour' then extract(epoch from date_trunc('hour', enddate) - date_trunc('hour', startdate)) / 3600
-        when 'dd' then enddate::date - startdate::date
-        when 'day' then enddate::date - startdate::date
-    end)::int $$;
+    select case when lower(unit) in ('n', 'mi', 'minute') then extract(epoch from date_trunc('minute', enddate) - date_trunc('minute', startdate))::int / 60 end $$;
 -- collate Latin1_General_CI_AI: compare without case and accents
 create function ci_ai(value text) returns text language sql as $$ select lower(unaccent(value)) $$;
 
