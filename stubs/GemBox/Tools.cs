@@ -1,0 +1,149 @@
+// Stand-in for GemBox (all components): the outside programs the stand-in works through.
+// Headless LibreOffice converts Office files, qpdf decrypts and re-encrypts loaded PDF files,
+// pdftoppm renders pages, tesseract reads text from scans, fc-match finds fonts for PDFsharp.
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Text;
+using PdfSharp.Fonts;
+
+namespace GemBox
+{
+    internal static class Tools
+    {
+        public static int Run(string program, string arguments)
+        {
+            return Run(program, arguments, out _);
+        }
+
+        public static int Run(string program, string arguments, out string output)
+        {
+            var start = new ProcessStartInfo(program, arguments)
+            {
+                UseShellExecute = false,
+                RedirectStandardOutput = true,
+                RedirectStandardError = true,
+                CreateNoWindow = true
+            };
+            using (var process = Process.Start(start))
+            {
+                var error = process.StandardError.ReadToEndAsync();
+                output = process.StandardOutput.ReadToEnd();
+                process.WaitForExit();
+                if (process.ExitCode != 0) output += error.Result;
+                return process.ExitCode;
+            }
+        }
+
+        public static string Quote(string argument)
+        {
+            return "\"" + argument.Replace("\\", "\\\\").Replace("\"", "\\\"") + "\"";
+        }
+
+        public static string NewTempFolder()
+        {
+            var folder = Path.Combine(Path.GetTempPath(), "gembox-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            return folder;
+        }
+
+        public static void DeleteFolder(string folder)
+        {
+            try { Directory.Delete(folder, true); } catch (IOException) { } catch (UnauthorizedAccessException) { }
+        }
+
+        /// <summary>Converts a file with headless LibreOffice, in a fresh profile, and returns the bytes written.</summary>
+        public static byte[] LibreOfficeConvert(string inputFile, string extension, string filter, string inputFilter = null)
+        {
+            var folder = NewTempFolder();
+            try
+            {
+                var input = Path.Combine(folder, "input" + Path.GetExtension(inputFile));
+                File.Copy(inputFile, input);
+                var arguments = "-env:UserInstallation=file://" + folder + "/profile --headless --norestore"
+                    + (inputFilter == null ? "" : " --infilter=" + Quote(inputFilter))
+                    + " --convert-to " + Quote(filter == null ? extension : extension + ":" + filter)
+                    + " --outdir " + Quote(Path.Combine(folder, "out")) + " " + Quote(input);
+                Run("soffice", arguments, out var log);
+                var output = Path.Combine(folder, "out", "input." + extension);
+                if (!File.Exists(output)) throw new InvalidOperationException("LibreOffice could not convert " + Path.GetFileName(inputFile) + ": " + log);
+                return File.ReadAllBytes(output);
+            }
+            finally { DeleteFolder(folder); }
+        }
+
+        /// <summary>The PDF export filter options that LibreOffice takes for conformance level and image resolution.</summary>
+        public static string PdfExportFilter(string filterName, int pdfAPart, int imageDpi)
+        {
+            var options = new StringBuilder("{\"ExportBookmarks\":{\"type\":\"boolean\",\"value\":\"true\"}");
+            if (pdfAPart > 0) options.Append(",\"SelectPdfVersion\":{\"type\":\"long\",\"value\":\"" + pdfAPart + "\"}");
+            if (imageDpi > 0)
+                options.Append(",\"ReduceImageResolution\":{\"type\":\"boolean\",\"value\":\"true\"},\"MaxImageResolution\":{\"type\":\"long\",\"value\":\"" + imageDpi + "\"}");
+            return filterName + ":" + options.Append("}");
+        }
+
+        public static byte[] WithTempFile(byte[] content, string extension, Func<string, byte[]> work)
+        {
+            var folder = NewTempFolder();
+            try
+            {
+                var file = Path.Combine(folder, "file" + extension);
+                File.WriteAllBytes(file, content);
+                return work(file);
+            }
+            finally { DeleteFolder(folder); }
+        }
+
+        public static bool QpdfIsEncrypted(byte[] pdf)
+        {
+            return WithTempFile(pdf, ".pdf", file => Run("qpdf", "--is-encrypted " + Quote(file)) == 0 ? pdf : null) != null;
+        }
+
+        /// <summary>The decrypted file, or null when the password opens nothing.</summary>
+        public static byte[] QpdfDecrypt(byte[] pdf, string password)
+        {
+            return WithTempFile(pdf, ".pdf", file =>
+            {
+                var output = file + ".plain.pdf";
+                var code = Run("qpdf", "--password=" + Quote(password) + " --decrypt " + Quote(file) + " " + Quote(output));
+                return (code == 0 || code == 3) && File.Exists(output) ? File.ReadAllBytes(output) : null;
+            });
+        }
+
+        /// <summary>Gives a plain file the encryption of the file it was loaded from.</summary>
+        public static byte[] QpdfCopyEncryption(byte[] plain, byte[] encryptedSource, string password)
+        {
+            return WithTempFile(encryptedSource, ".pdf", source => WithTempFile(plain, ".pdf", file =>
+            {
+                var output = file + ".enc.pdf";
+                var code = Run("qpdf", Quote(file) + " --copy-encryption=" + Quote(source) + " --encryption-file-password=" + Quote(password) + " " + Quote(output), out var log);
+                if ((code != 0 && code != 3) || !File.Exists(output)) throw new InvalidOperationException("qpdf: " + log);
+                return File.ReadAllBytes(output);
+            }));
+        }
+
+        private static bool fontResolverSet;
+
+        /// <summary>PDFsharp finds no fonts of its own outside Windows: fontconfig names the file for each face.</summary>
+        public static void UseSystemFonts()
+        {
+            if (fontResolverSet) return;
+            fontResolverSet = true;
+            if (GlobalFontSettings.FontResolver == null) GlobalFontSettings.FontResolver = new FontConfigResolver();
+        }
+
+        private sealed class FontConfigResolver : IFontResolver
+        {
+            public FontResolverInfo ResolveTypeface(string familyName, bool bold, bool italic)
+            {
+                Run("fc-match", "-f %{file} " + Quote(familyName + ":weight=" + (bold ? "bold" : "regular") + (italic ? ":slant=italic" : "")), out var file);
+                return File.Exists(file) ? new FontResolverInfo(file) : null;
+            }
+
+            public byte[] GetFont(string faceName)
+            {
+                return File.ReadAllBytes(faceName);
+            }
+        }
+    }
+}
