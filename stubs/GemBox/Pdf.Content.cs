@@ -171,10 +171,13 @@ namespace GemBox.Pdf.Content
         private PdfImage(Bitmap bitmap)
         {
             this.bitmap = bitmap;
-            Size = new PdfSize(bitmap.Width * 72.0 / bitmap.HorizontalResolution, bitmap.Height * 72.0 / bitmap.VerticalResolution);
+            Size = new PdfSize(bitmap.Width * 72.0 / Dpi(bitmap.HorizontalResolution), bitmap.Height * 72.0 / Dpi(bitmap.VerticalResolution));
         }
 
         public PdfSize Size { get; }
+
+        /// <summary>An image that names no resolution is taken at 96 dpi.</summary>
+        private static double Dpi(float resolution) => resolution > 1 ? resolution : 96;
 
         public static PdfImage Load(string path)
         {

@@ -213,9 +213,10 @@ namespace GemBox.Pdf.Security
 
         public Task<byte[]> GetSignatureAsync(Stream stream)
         {
-            var data = new MemoryStream();
-            stream.CopyTo(data);
-            return Task.FromResult(signer.Sign(data.ToArray()));
+            var data = new byte[stream.Length];
+            stream.Position = 0;
+            if (stream.Read(data, 0, data.Length) != data.Length) throw new InvalidOperationException("The ranges to sign could not be read whole.");
+            return Task.FromResult(signer.Sign(data));
         }
     }
 }
@@ -289,7 +290,7 @@ namespace GemBox.Pdf.Forms
         {
             var field = AddSignature();
             field.PageIndex = document.PageList.IndexOf(page);
-            field.Rectangle = new XRect(left, page.Inner.Height.Point - bottom - height, width, height);
+            field.Rectangle = new XRect(left, bottom, width, height);
             return field;
         }
 
@@ -416,8 +417,9 @@ namespace GemBox.Pdf.Forms
                 this.signer = signer;
             }
 
-            public void DrawAppearance(XGraphics graphics, XRect rectangle)
+            public void DrawAppearance(XGraphics graphics, XRect field)
             {
+                var rectangle = new XRect(0, 0, field.Width, field.Height);
                 var textHeight = appearance.Icon == null ? rectangle.Height : rectangle.Height * appearance.TextExtent;
                 var iconArea = new XRect(rectangle.X, rectangle.Y, rectangle.Width, rectangle.Height - textHeight);
                 if (appearance.Icon != null && iconArea.Height > 0)

@@ -52,20 +52,19 @@ namespace GemBox
             try { Directory.Delete(folder, true); } catch (IOException) { } catch (UnauthorizedAccessException) { }
         }
 
-        /// <summary>Converts a file with headless LibreOffice, in a fresh profile, and returns the bytes written.</summary>
+        /// <summary>Converts a file where it lies (so that files it links stay found) with headless LibreOffice, in a fresh profile, and returns the bytes written.</summary>
         public static byte[] LibreOfficeConvert(string inputFile, string extension, string filter, string inputFilter = null)
         {
             var folder = NewTempFolder();
             try
             {
-                var input = Path.Combine(folder, "input" + Path.GetExtension(inputFile));
-                File.Copy(inputFile, input);
+                var input = Path.GetFullPath(inputFile);
                 var arguments = "-env:UserInstallation=file://" + folder + "/profile --headless --norestore"
                     + (inputFilter == null ? "" : " --infilter=" + Quote(inputFilter))
                     + " --convert-to " + Quote(filter == null ? extension : extension + ":" + filter)
                     + " --outdir " + Quote(Path.Combine(folder, "out")) + " " + Quote(input);
                 Run("soffice", arguments, out var log);
-                var output = Path.Combine(folder, "out", "input." + extension);
+                var output = Path.Combine(folder, "out", Path.GetFileNameWithoutExtension(input) + "." + extension);
                 if (!File.Exists(output)) throw new InvalidOperationException("LibreOffice could not convert " + Path.GetFileName(inputFile) + ": " + log);
                 return File.ReadAllBytes(output);
             }
@@ -124,7 +123,7 @@ namespace GemBox
 
         private static bool fontResolverSet;
 
-        /// <summary>PDFsharp finds no fonts of its own outside Windows: fontconfig names the file for each face.</summary>
+        /// <summary>PDFsharp finds no fonts of its own outside Windows: fontconfig names a TrueType file (the kind PDFsharp embeds) for each face.</summary>
         public static void UseSystemFonts()
         {
             if (fontResolverSet) return;
@@ -136,7 +135,7 @@ namespace GemBox
         {
             public FontResolverInfo ResolveTypeface(string familyName, bool bold, bool italic)
             {
-                Run("fc-match", "-f %{file} " + Quote(familyName + ":weight=" + (bold ? "bold" : "regular") + (italic ? ":slant=italic" : "")), out var file);
+                Run("fc-match", "-f %{file} " + Quote(familyName + ":fontformat=TrueType:weight=" + (bold ? "bold" : "regular") + (italic ? ":slant=italic" : "")), out var file);
                 return File.Exists(file) ? new FontResolverInfo(file) : null;
             }
 
