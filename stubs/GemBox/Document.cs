@@ -14,12 +14,7 @@ namespace GemBox.Document
 {
     public static class ComponentInfo
     {
-        internal static string LicenseKey;
-
-        public static void SetLicense(string serialKey)
-        {
-            LicenseKey = serialKey;
-        }
+        public static void SetLicense(string serialKey) => Tools.LicenseKeys["GemBox.Document"] = serialKey;
     }
 
     public class LoadOptions

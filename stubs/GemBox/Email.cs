@@ -6,12 +6,7 @@ namespace GemBox.Email
 {
     public static class ComponentInfo
     {
-        internal static string LicenseKey;
-
-        public static void SetLicense(string serialKey)
-        {
-            LicenseKey = serialKey;
-        }
+        public static void SetLicense(string serialKey) => Tools.LicenseKeys["GemBox.Email"] = serialKey;
     }
 
     public sealed class Attachment

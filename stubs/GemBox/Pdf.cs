@@ -19,12 +19,7 @@ namespace GemBox.Pdf
 {
     public static class ComponentInfo
     {
-        internal static string LicenseKey;
-
-        public static void SetLicense(string serialKey)
-        {
-            LicenseKey = serialKey;
-        }
+        public static void SetLicense(string serialKey) => Tools.LicenseKeys["GemBox.Pdf"] = serialKey;
     }
 
     public sealed class PdfDocument : IDisposable

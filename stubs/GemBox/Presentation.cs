@@ -6,12 +6,7 @@ namespace GemBox.Presentation
 {
     public static class ComponentInfo
     {
-        internal static string LicenseKey;
-
-        public static void SetLicense(string serialKey)
-        {
-            LicenseKey = serialKey;
-        }
+        public static void SetLicense(string serialKey) => Tools.LicenseKeys["GemBox.Presentation"] = serialKey;
     }
 
     public sealed class LoadOptions

@@ -15,12 +15,7 @@ namespace GemBox.Spreadsheet
 {
     public static class SpreadsheetInfo
     {
-        internal static string LicenseKey;
-
-        public static void SetLicense(string serialKey)
-        {
-            LicenseKey = serialKey;
-        }
+        public static void SetLicense(string serialKey) => Tools.LicenseKeys["GemBox.Spreadsheet"] = serialKey;
     }
 
     public sealed class LoadOptions

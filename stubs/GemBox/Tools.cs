@@ -11,6 +11,9 @@ namespace GemBox
 {
     internal static class Tools
     {
+        /// <summary>The component licence keys the program sets, by component; nothing checks them.</summary>
+        public static readonly System.Collections.Generic.Dictionary<string, string> LicenseKeys = new System.Collections.Generic.Dictionary<string, string>();
+
         public static int Run(string program, string arguments)
         {
             return Run(program, arguments, out _);
