@@ -31,6 +31,9 @@ namespace Microsoft.Data.SqlClient
 
         public SqlParameterCollection Parameters { get; } = new SqlParameterCollection();
 
+        /// <summary>Seconds each statement may run, as SQL Server's default: 30.</summary>
+        public int CommandTimeout { get; set; } = 30;
+
         public SqlDataReader ExecuteReader() => new SqlDataReader(Run().Results);
 
         /// <summary>The first column of the first row of the first result set; null when there is none.</summary>
@@ -46,7 +49,7 @@ namespace Microsoft.Data.SqlClient
         {
             if (Connection?.Session == null)
                 throw new InvalidOperationException("The command requires an open and available Connection.");
-            var batch = new TSqlBatch(Connection.Session, Parameters);
+            var batch = new TSqlBatch(Connection.Session, Parameters) { CommandTimeout = CommandTimeout };
             batch.Run(CommandText);
             return batch;
         }

@@ -60,6 +60,7 @@ namespace Microsoft.Data.SqlClient
 
         public readonly List<DataTable> Results = new List<DataTable>();
         public int RecordsAffected = -1;
+        public int CommandTimeout = 30;
 
         public TSqlBatch(NpgsqlConnection session, IEnumerable<SqlParameter> parameters)
         {
@@ -236,7 +237,7 @@ namespace Microsoft.Data.SqlClient
             var sql = Translate(statement);
             try
             {
-                using (var command = new NpgsqlCommand(sql, session))
+                using (var command = new NpgsqlCommand(sql, session) { CommandTimeout = CommandTimeout })
                 {
                     foreach (var name in statement.Where(t => t.Kind == TokenKind.Variable).Select(t => t.Text).Distinct())
                     {
