@@ -7,7 +7,7 @@ namespace Mimerex.API.Common
     /// <summary>
     /// Settings kept in the database (table tProperty).
     /// </summary>
-    public static class DbProperty
+    public static partial class DbProperty
     {
         /// <summary>
         /// The column separator of imported CSV files (AM.ImportCSV.ColumnSeparator), "," when not set.
