@@ -312,10 +312,14 @@ namespace Mimerex.AssetWebService
                     }
 
                     File.Move(_uploadSession.FileName, fname);
-                    var fSecurity = File.GetAccessControl(fname);
+                    // File access rules are Windows's; elsewhere the file keeps its mode.
+                    if (Environment.OSVersion.Platform == PlatformID.Win32NT)
+                    {
+                        var fSecurity = File.GetAccessControl(fname);
 
-                    fSecurity.SetAccessRuleProtection(false, false); //inherits access
-                    File.SetAccessControl(fname, fSecurity);
+                        fSecurity.SetAccessRuleProtection(false, false); //inherits access
+                        File.SetAccessControl(fname, fSecurity);
+                    }
 
                     UpdateDetectionCreatedDate(detectionId);
 

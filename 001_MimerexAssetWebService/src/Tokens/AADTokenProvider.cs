@@ -1,5 +1,7 @@
 using System;
 using System.Collections.Generic;
+using System.Configuration;
+using System.IO;
 using System.IdentityModel.Tokens.Jwt;
 using Mimerex.API.Utils;
 using Microsoft.IdentityModel.Protocols;
@@ -48,9 +50,19 @@ namespace Mimerex.AssetWebService.Tokens
 
         private static ICollection<SecurityKey> GetAzureSigningKeys()
         {
-            var issuer = $"https://login.microsoftonline.com/{AADConfig.App.AppConfig.TenantId}/v2.0/.well-known/openid-configuration";
+            var issuer = ConfigurationManager.AppSettings["AAD.MetadataAddress"];
+            if (string.IsNullOrEmpty(issuer))
+                issuer = $"https://login.microsoftonline.com/{AADConfig.App.AppConfig.TenantId}/v2.0/.well-known/openid-configuration";
 
-            var configurationManager = new ConfigurationManager<OpenIdConnectConfiguration>(issuer, new OpenIdConnectConfigurationRetriever());
+            // A metadata document that is no https URL is a file, found from the site's folder.
+            IDocumentRetriever retriever = new HttpDocumentRetriever();
+            if (!issuer.StartsWith("https://"))
+            {
+                issuer = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, issuer);
+                retriever = new FileDocumentRetriever();
+            }
+
+            var configurationManager = new ConfigurationManager<OpenIdConnectConfiguration>(issuer, new OpenIdConnectConfigurationRetriever(), retriever);
 
             // This blocks on an async call to fetch the tenant's OpenID metadata, and any network
             // failure surfaces here.

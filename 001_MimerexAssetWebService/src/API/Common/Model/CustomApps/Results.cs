@@ -1,0 +1,10 @@
+namespace Mimerex.API.Common.Model.CustomApps
+{
+    public class ObjectPropertyModifyResult
+    {
+    }
+
+    public class ObjectMoveResult
+    {
+    }
+}
