@@ -124,7 +124,7 @@ namespace Microsoft.Data.SqlClient
         {
             var statement = new List<Token>();
             bool mainPartSeen = kind != "insert" && kind != "with";
-            int depth = statement[0].Is("(") ? 1 : 0, cases = 0;
+            int depth = 0, cases = 0;
             for (; pos < tokens.Count; pos++)
             {
                 var token = tokens[pos];

@@ -91,10 +91,11 @@ namespace Metadata
             switch (row.RowState)
             {
                 case DataRowState.Added:
-                    columns = columns.Where(column => row[column] != DBNull.Value).ToList();
+                    // A key column the console numbers itself (AutoIncrement) is the table's identity: the database numbers the row.
+                    var identity = table.PrimaryKey.FirstOrDefault(column => column.AutoIncrement);
+                    columns = columns.Where(column => column != identity && row[column] != DBNull.Value).ToList();
                     cmd.CommandText = $"insert into {table.TableName} ({string.Join(", ", columns.Select(c => $"[{c.ColumnName}]"))}) " +
                         $"values ({string.Join(", ", columns.Select(c => Value(c, DataRowVersion.Current)))})";
-                    var identity = table.PrimaryKey.Length == 1 && row[table.PrimaryKey[0]] == DBNull.Value ? table.PrimaryKey[0] : null;
                     if (identity != null)
                     {
                         cmd.CommandText += " select scope_identity()";
