@@ -151,7 +151,7 @@ L0:
 40:         strReturn = Trim(strLicenseKey)
 50:     Else
 
-80:         If iAppType = AppType.Reader Then
+80:         If iAppType = AppType.Converter Then
 90:             If Strings.Right(strLicenseKey, 2) = "EL" Or Strings.Right(strLicenseKey, 2) = "LE" Then
                     strRequestPageURL = "https://www.peldenor.com/dbscripts/RegisterProduct2.php?App=FPWEL&Email=" & strRegisteredEmail & "&Key=" & strLicenseKey & "&Computer=" & ComputerName() & "&User=" & ComputerUserName() & "&IP=" & IPAddress() & "&Build=" & fncAppVersion()
 110:            ElseIf Strings.Right(strLicenseKey, 3) = "PRO" Then

@@ -25,6 +25,11 @@ Public Module mGlobal
     Public HELPCHM As String
     Public TOOLBARNAME As String
 
+    ''' <summary>
+    ''' The pipe the PDF automation program listens on for the tools' messages.
+    ''' </summary>
+    Public Const PIPE_NAME As String = "PeldeNor.FPW"
+
     'Converstion Options
     Public Enum enPDFExportMode
         ''' <summary>

@@ -130,4 +130,23 @@ Public Module mSettings
         BottomCenter = 4
         BottomRight = 5
     End Enum
+
+    ''' <summary>
+    ''' The font colours of watermarks and Bates numbers, stored by value.
+    ''' </summary>
+    Public Enum enColors
+        BLACK = 0
+        BLUE = 1
+        CYAN = 2
+        DARK_GRAY = 3
+        GRAY = 4
+        GREEN = 5
+        LIGHT_GRAY = 6
+        MAGENTA = 7
+        ORANGE = 8
+        PINK = 9
+        RED = 10
+        WHITE = 11
+        YELLOW = 12
+    End Enum
 End Module

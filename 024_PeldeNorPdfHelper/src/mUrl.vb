@@ -5,9 +5,9 @@ Public Module mUrl
 
   Public Sub PurchaseUrl()
     Dim sLink As String = ""
-    ' Any iAppType other than PdfConverter or Editor falls to the studio page, so a new edition
+    ' Any iAppType other than Converter or Editor falls to the studio page, so a new edition
     ' value opens studio links until it gets its own branch.
-    If iAppType = AppType.PdfConverter Then
+    If iAppType = AppType.Converter Then
       sLink = "https://www.peldenor.com/pdf-converter-for-windows/purchase/"
     ElseIf iAppType = AppType.Editor Then
       sLink = "https://www.peldenor.com/pdf-editor/purchase/"
@@ -19,7 +19,7 @@ Public Module mUrl
 
   Public Sub VideoUrl()
     Dim sLink As String = ""
-    If iAppType = AppType.PdfConverter Then
+    If iAppType = AppType.Converter Then
       sLink = "https://www.peldenor.com/pdf-converter-for-windows/video-tutorials/"
     ElseIf iAppType = AppType.Editor Then
       sLink = "https://www.peldenor.com/pdf-editor/video-tutorials/"
@@ -31,7 +31,7 @@ Public Module mUrl
 
   Public Sub ProductUrl()
     Dim sLink As String = ""
-    If iAppType = AppType.PdfConverter Then
+    If iAppType = AppType.Converter Then
       sLink = "https://www.peldenor.com/pdf-converter-for-windows/"
     ElseIf iAppType = AppType.Editor Then
       sLink = "https://www.peldenor.com/pdf-editor/"
@@ -56,7 +56,7 @@ Public Module mUrl
 
   Public Sub DownloadUrl()
     Dim sLink As String = ""
-    If iAppType = AppType.PdfConverter Then
+    If iAppType = AppType.Converter Then
       sLink = "https://www.peldenor.com/pdf-converter-for-windows/download-setup/"
     ElseIf iAppType = AppType.Editor Then
       sLink = "https://www.peldenor.com/pdf-editor/download-setup/"
@@ -68,7 +68,7 @@ Public Module mUrl
 
   Public Sub KbUrl()
     Dim sLink As String = ""
-    If iAppType = AppType.PdfConverter Then
+    If iAppType = AppType.Converter Then
       ' Knowledge-base slugs end in "-for-windows" for every edition, unlike the editor and studio
       ' paths elsewhere here, so they cannot be derived from those links.
       sLink = "https://www.peldenor.com/kb/category/pdf-converter-for-windows/"

@@ -1,0 +1,26 @@
+Namespace My.Resources
+
+    ''' <summary>
+    ''' The project's resources (My Project\Resources.resx).
+    ''' </summary>
+    <Global.Microsoft.VisualBasic.HideModuleName()>
+    Friend Module Resources
+        Private resourceMan As Global.System.Resources.ResourceManager
+
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If resourceMan Is Nothing Then resourceMan = New Global.System.Resources.ResourceManager("PeldeNor.PdfHelper.Resources", GetType(Resources).Assembly)
+                Return resourceMan
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The language text of the phrases in mTranslation.
+        ''' </summary>
+        Friend ReadOnly Property DEO() As String
+            Get
+                Return ResourceManager.GetString("DEO")
+            End Get
+        End Property
+    End Module
+End Namespace

@@ -1,0 +1,31 @@
+Imports System.IO
+Imports System.IO.Pipes
+
+''' <summary>
+''' Messages from a tool to the running program of the product, which listens on the named pipe
+''' PIPE_NAME of mGlobal.
+''' </summary>
+Public Module mInterProcess
+
+    ''' <summary>
+    ''' Sends strMessage as one UTF-8 text. Without a listener the message is dropped.
+    ''' </summary>
+    Public Sub subSendMessage(ByVal strMessage As String)
+        Try
+            Using objPipe As New NamedPipeClientStream(".", PIPE_NAME, PipeDirection.Out)
+                objPipe.Connect(2000)
+                Using objWriter As New StreamWriter(objPipe)
+                    objWriter.Write(strMessage)
+                End Using
+            End Using
+        Catch ex As Exception When TypeOf ex Is TimeoutException Or TypeOf ex Is IOException
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' True while the PDF automation program runs.
+    ''' </summary>
+    Public Function IsPdfAutomationProcessRunning() As Boolean
+        Return Process.GetProcessesByName("PeldeNor.PdfAutomation").Length > 0
+    End Function
+End Module
