@@ -57,11 +57,3 @@ Public Module mGlobal
 
 End Module
 
-'To retrieve shell icon sizes
-Public Enum ShellIconSize As UInteger
-    ''' <summary>
-    ''' SmallIcon is LargeIcon with the lowest bit added (257 = 256 Or 1).
-    ''' </summary>
-    SmallIcon = 257
-    LargeIcon = 256
-End Enum
