@@ -1,7 +1,7 @@
 Partial Public Class frmSettings
     Inherits System.Windows.Forms.Form
 
-    Private Sub frmSettings_Load(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub frmSettings_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         ' Any error before the Resume Next below jumps to the handler and stops the load, so every
         ' control after the failing line keeps its designer state.
         On Error GoTo ErrorHandler

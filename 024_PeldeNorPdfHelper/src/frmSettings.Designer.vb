@@ -569,6 +569,7 @@ Partial Class frmSettings
         Me.tabMain.Controls.Add(Me.tabOverwrite)
         Me.tabMain.Controls.Add(Me.tabMergingPdfs)
         Me.tabMain.ItemSize = New System.Drawing.Size(19, 1)
+        Me.tabMain.ImageList = Me.il16
         Me.tabMain.Location = New System.Drawing.Point(234, 2)
         Me.tabMain.Multiline = True
         Me.tabMain.Name = "tabMain"

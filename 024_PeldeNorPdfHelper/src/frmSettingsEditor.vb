@@ -336,6 +336,7 @@ Partial Public Class frmSettingsEditor
         Me.tabMain.Controls.Add(Me.tabDigitalSignature)
         Me.tabMain.Controls.Add(Me.tabCompression)
         Me.tabMain.ItemSize = New System.Drawing.Size(19, 1)
+        Me.tabMain.ImageList = Me.il16
         Me.tabMain.Location = New System.Drawing.Point(234, 2)
         Me.tabMain.Multiline = True
         Me.tabMain.Name = "tabMain"
