@@ -43,9 +43,9 @@ Public Module mLicense
     Public Function subGetLicense(Optional ByVal blnShowLicense As Boolean = False) As Boolean
         On Error GoTo L0
         Dim objRecord As XElement = ReadLicenseRecord()
-        strRegisteredEmail = CStr(objRecord.@Email)
-        strLicensedKey = CStr(objRecord.@Key)
-        strDateActivated = CStr(objRecord.@Activated)
+        strRegisteredEmail = If(objRecord.@Email, "")
+        strLicensedKey = If(objRecord.@Key, "")
+        strDateActivated = If(objRecord.@Activated, "")
 
         Dim blnExtendedTrial As Boolean = Right(strLicensedKey, 2) = "DX"
         blnRegistered = strLicensedKey <> "" And strRegisteredEmail <> "" And Not blnExtendedTrial
