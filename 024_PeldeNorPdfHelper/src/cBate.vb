@@ -18,7 +18,7 @@ End Class
 ''' string in the same layout as cWatermarks.
 ''' </summary>
 Public Class cBates
-    Public dicList As New Dictionary(Of String, cBate)
+    Inherits cTemplateList(Of cBate)
 
     Public Function ToText() As String
         Dim lstTemplates As New List(Of String)
@@ -58,16 +58,5 @@ Public Class cBates
         Exit Sub
 L0:
         subGlobalErrorHandler(Err.Description, Err.Number, Erl, "cBates.FromText")
-    End Sub
-
-    Public Sub ToComboBox(ByRef cboList As ComboBox, Optional blnEmptyValue As Boolean = True)
-        cboList.Items.Clear()
-        cboList.Items.AddRange(dicList.Keys.ToArray)
-        If blnEmptyValue Then cboList.Items.Add("")
-    End Sub
-
-    Public Sub ToListBox(ByRef lbList As ListBox)
-        lbList.Items.Clear()
-        lbList.Items.AddRange(dicList.Keys.ToArray)
     End Sub
 End Class

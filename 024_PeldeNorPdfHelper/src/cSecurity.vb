@@ -22,7 +22,7 @@ End Class
 ''' string in the same layout as cWatermarks.
 ''' </summary>
 Public Class cSecuritys
-    Public dicList As New Dictionary(Of String, cSecurity)
+    Inherits cTemplateList(Of cSecurity)
 
     Public Function ToText() As String
         Dim lstTemplates As New List(Of String)
@@ -67,16 +67,5 @@ Public Class cSecuritys
         Exit Sub
 L0:
         subGlobalErrorHandler(Err.Description, Err.Number, Erl, "cSecuritys.FromText")
-    End Sub
-
-    Public Sub ToComboBox(ByRef cboList As ComboBox, Optional blnEmptyValue As Boolean = True)
-        cboList.Items.Clear()
-        cboList.Items.AddRange(dicList.Keys.ToArray)
-        If blnEmptyValue Then cboList.Items.Add("")
-    End Sub
-
-    Public Sub ToListBox(ByRef lbList As ListBox)
-        lbList.Items.Clear()
-        lbList.Items.AddRange(dicList.Keys.ToArray)
     End Sub
 End Class

@@ -256,18 +256,15 @@ Partial Public Module mFileHandling
     ''' <summary>
     ''' Drops the characters Windows doesn't allow in a file name.
     ''' </summary>
-    Public Function GetValidWindowsFileName(ByVal strName As String) As String
+    Public Function GetValidWindowsFileName(ByVal strName As String, Optional ByVal strReplacement As String = "") As String
         For Each chrInvalid As Char In "\/:*?""<>|" & vbTab & vbCr & vbLf
-            strName = Replace(strName, chrInvalid, "")
+            strName = Replace(strName, chrInvalid, strReplacement)
         Next
         Return strName
     End Function
 
     Public Function GetValidWindowsFileNameReplaceWithUnderscore(ByVal strName As String) As String
-        For Each chrInvalid As Char In "\/:*?""<>|" & vbTab & vbCr & vbLf
-            strName = Replace(strName, chrInvalid, "_")
-        Next
-        Return strName
+        Return GetValidWindowsFileName(strName, "_")
     End Function
 
     Public Sub DeleteFileIOWithoutConfirmation(ByVal strFile As String)
