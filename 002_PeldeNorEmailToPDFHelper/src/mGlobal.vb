@@ -5,6 +5,20 @@ Public Module mGlobal
     Public objGlobalSettings As cSettings
     Public blnAddinMode As Boolean
     Public TOOLBARNAME As String = "PeldeNor Email to PDF"
+    Public IsEnterpriseSetup As Boolean
+    Public blnDomainDeployMode As Boolean
+    Public blnDebugMode As Boolean
+    Public blnMultipleItemsModeExplorer As Boolean
+    ''' <summary>
+    ''' Set to stop a run over many items.
+    ''' </summary>
+    Public blnStopProcessing As Boolean
+    Public intOutlookVersion As Integer
+    Public objAddinInstance As Object
+    ''' <summary>
+    ''' The folder monitors of the add-in, keyed by folder path.
+    ''' </summary>
+    Public colFolderMonitors As Collection
 
     ''' <summary>
     ''' The pipe the Outlook add-in listens on for the messages of the email tools.

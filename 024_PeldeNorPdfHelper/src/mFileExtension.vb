@@ -42,6 +42,21 @@ Public Module mFileExtension
         Return HasExtension(strFile, POWERPOINT_EXTENSIONS)
     End Function
 
+    ''' <summary>
+    ''' The documents, spreadsheets and presentations converted without Office.
+    ''' </summary>
+    Public Function IsGemBoxDocumentDocs(ByVal strFile As String) As Boolean
+        Return HasExtension(strFile, "docx docm dotx dotm doc dot rtf odt txt htm html mht mhtml xml")
+    End Function
+
+    Public Function IsGemBoxSpreadSheetDocs(ByVal strFile As String) As Boolean
+        Return HasExtension(strFile, "xlsx xlsm xltx xltm xls xlt ods csv")
+    End Function
+
+    Public Function IsGemBoxPresentationDocs(ByVal strFile As String) As Boolean
+        Return HasExtension(strFile, "pptx pptm ppsx ppsm potx potm ppt pps pot odp")
+    End Function
+
     Public Function IsGDIPlusSupportedImageFormat(ByVal strFile As String) As Boolean
         Return HasExtension(strFile, GDIPLUS_IMAGE_EXTENSIONS)
     End Function

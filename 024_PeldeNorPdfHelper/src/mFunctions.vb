@@ -13,6 +13,19 @@ Partial Public Module mFunctions
         Return objAssembly.GetName().Version.ToString
     End Function
 
+    Public Function IsProcessAppRunning(ByVal strProcessName As String) As Boolean
+        Return Process.GetProcessesByName(strProcessName).Length > 0
+    End Function
+
+    Public Sub KillAllProcesses(ByVal strProcessName As String)
+        For Each objProcess As Process In Process.GetProcessesByName(strProcessName)
+            Try
+                objProcess.Kill()
+            Catch ex As InvalidOperationException
+            End Try
+        Next
+    End Sub
+
     Public Sub PopupMessage(ByVal strMessage As String, Optional ByVal strTitle As String = "")
         MsgBox(strMessage, MsgBoxStyle.Information, If(strTitle = "", TOOLBARNAME, strTitle))
     End Sub
