@@ -258,6 +258,30 @@ namespace SYTAREX.Extensions
 			return Val;
 		}
 
+		public static short GetAttributeShort(this XmlNode Parent, string Name, short Default = 0)
+		{
+			if (Parent == null)
+				return Default;
+
+			short Val;
+			if (!short.TryParse(((XmlElement)Parent).GetAttribute(Name), out Val))
+				return Default;
+
+			return Val;
+		}
+
+		public static long GetAttributeLong(this XmlNode Parent, string Name, long Default = 0)
+		{
+			if (Parent == null)
+				return Default;
+
+			long Val;
+			if (!long.TryParse(((XmlElement)Parent).GetAttribute(Name), out Val))
+				return Default;
+
+			return Val;
+		}
+
     public static int GetAttributeInt32(this XmlNode Parent, string Name, int Default = 0)
     {
       if (Parent == null)
@@ -595,35 +619,35 @@ namespace SYTAREX.Extensions
               // Checks run in this order; any type not matched falls through to the string branch.
               if (thisProp.PropertyType.IsInt())
               {
-                thisProp.SetValue(destObject, node.GetInt(NameValue, 0));
+                thisProp.SetValue(destObject, node.GetAttributeInt(NameValue, 0));
               }
               else if (thisProp.PropertyType.IsFloat())
               {
-                thisProp.SetValue(destObject, node.GetFloat(NameValue, 0));
+                thisProp.SetValue(destObject, node.GetAttributeFloat(NameValue, 0));
               }
               else if (thisProp.PropertyType.IsDouble())
               {
-                thisProp.SetValue(destObject, node.GetDouble(NameValue, 0));
+                thisProp.SetValue(destObject, node.GetAttributeDouble(NameValue, 0));
               }
               else if (thisProp.PropertyType.IsDecimal())
               {
-                thisProp.SetValue(destObject, node.GetDecimal(NameValue, 0));
+                thisProp.SetValue(destObject, node.GetAttributeDecimal(NameValue, 0));
               }
               else if (thisProp.PropertyType.IsShort())
               {
-                thisProp.SetValue(destObject, node.GetShort(NameValue, 0));
+                thisProp.SetValue(destObject, node.GetAttributeShort(NameValue, 0));
               }
               else if (thisProp.PropertyType.IsLong())
               {
-                thisProp.SetValue(destObject, node.GetLong(NameValue, 0));
+                thisProp.SetValue(destObject, node.GetAttributeLong(NameValue, 0));
               }
               else if (thisProp.PropertyType.IsBool())
               {
-                thisProp.SetValue(destObject, node.GetBool(NameValue, false));
+                thisProp.SetValue(destObject, node.GetAttributeBool(NameValue, false));
               }
               else
               {
-                thisProp.SetValue(destObject, node.GetString(NameValue, ""));
+                thisProp.SetValue(destObject, node.GetAttributeString(NameValue, ""));
               }
             }
           }
