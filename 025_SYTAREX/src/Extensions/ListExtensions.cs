@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using System.Linq;
 
@@ -19,6 +20,12 @@ namespace SYTAREX.Extensions
                 return false;
             list.Add(item);
             return true;
+        }
+
+        public static void ForEach<T>(this IEnumerable<T> elements, Action<T> action)
+        {
+            foreach (var element in elements)
+                action(element);
         }
 
         public static string Join<T>(this IEnumerable<T> list, string separator) => string.Join(separator, list);

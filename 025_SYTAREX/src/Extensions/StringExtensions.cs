@@ -9,6 +9,8 @@ namespace SYTAREX.Extensions
     {
         public static bool IsNullOrEmpty(this string value) => string.IsNullOrEmpty(value);
 
+        public static bool Contains(this string source, string value, bool ignoreCase) => source.IndexOf(value, ignoreCase ? StringComparison.OrdinalIgnoreCase : StringComparison.Ordinal) >= 0;
+
         /// <summary>
         /// Removes carriage returns and line feeds from both ends.
         /// </summary>

@@ -148,7 +148,7 @@ namespace SYTAREX.Services
         /// the parent. Probes the top-left, then the centre, then the bottom-right. Returns null
         /// when none of these lies on any screen.
         /// </summary>
-        public static Screen GetControlScreen(Control control)
+        public static Screen GetControlScreen(this Control control)
         {
             var topLeft = control.Parent.PointToScreen(control.Location);
             foreach (var x in Screen.AllScreens)

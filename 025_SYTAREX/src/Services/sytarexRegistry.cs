@@ -4,7 +4,7 @@ using System.Windows.Forms;
 
 namespace SYTAREX.Services
 {
-    public static class sytarexRegistry
+    public static partial class sytarexRegistry
     {
         private static string SettingsRootKey
         {
@@ -188,16 +188,6 @@ namespace SYTAREX.Services
             }
 
             return false;
-        }
-
-        public static sytarexRegistryAppSetting AppSetting
-        {
-            get
-            {
-                // Each read creates a new instance, so state held on one instance is not shared
-                // with later reads.
-                return new sytarexRegistryAppSetting();
-            }
         }
 
         public static sytarexRegistryFormSettings FormSetting

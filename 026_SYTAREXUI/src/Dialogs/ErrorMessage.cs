@@ -53,7 +53,7 @@ namespace SYTAREX.UI.Dialogs
         const string SUPPORT_EMAIL = "support@errorreports.example";
 
 
-		readonly string PangeaWebApiUri = "https://telemetry.errorreports.example";
+		readonly string PangeaWebApiUri = sytarexRegistry.AppSetting.Load("PangeaWebApiUri", "https://telemetry.errorreports.example");
 
 
         #region Properties

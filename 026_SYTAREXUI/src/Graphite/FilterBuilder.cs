@@ -577,7 +577,7 @@ namespace SYTAREX.UI.Graphite
                         // An unknown operator short name leaves the row at its defaults.
                         if (niceXML != null)
                         {
-                            fbi.Operator = sytarexXML.GetString(niceXML, "Name");
+                            fbi.Operator = niceXML.GetAttributeString("Name");
                             fbi.Value = Value.Replace("&&", ";").Replace("||", ";");
                         }
                     }

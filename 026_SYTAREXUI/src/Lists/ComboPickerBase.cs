@@ -9,7 +9,6 @@ using System.Windows.Forms.Design;
 using System.Windows.Forms.Design.Behavior;
 using SYTAREX.UI.Extensions;
 using SYTAREX.UI.Popups;
-using SYTAREX.UI.Labels;
 
 namespace SYTAREX.UI.Lists
 {

@@ -2,7 +2,6 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Drawing;
 
-using SYTAREX.UI.Graphite.Text;
 using System.Drawing.Drawing2D;
 using SYTAREX.UI.Extensions;
 

@@ -1,6 +1,4 @@
-using SYTAREX.UI.Controls.Gallery;
 using SYTAREX.UI.Extensions;
-using SYTAREX.UI.Forms;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

@@ -274,7 +274,7 @@ namespace SYTAREX.UI.Misc
 				{
 					// Null, DBNull and anything whose text is empty all mean empty. ValueChanged
 					// is raised only when the picker moves into the empty state.
-					if (value == null || value == System.DBNull.Value || string.IsNullOrEmpty(Services.SafeDataCaster.ToString(value, "")))
+					if (value == null || value == System.DBNull.Value || string.IsNullOrEmpty(SYTAREX.Services.SafeDataCaster.ToString(value, "")))
 					{
 						if (!_isNull)
 						{
@@ -302,7 +302,7 @@ namespace SYTAREX.UI.Misc
 						else
 						{
 							_isNull = false;
-							if (string.Compare(Services.SafeDataCaster.ToString(value, ""), "%now%", true) != 0)
+							if (string.Compare(SYTAREX.Services.SafeDataCaster.ToString(value, ""), "%now%", true) != 0)
 							{ 
 								// this prevents Changed event firing if (attrib at runtime) Value = "%now%"
 								base.Value = date;

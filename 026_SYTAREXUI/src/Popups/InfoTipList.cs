@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using System.Drawing;
 using System.Text;
 using SYTAREX.Services;
-using SYTAREX.UI.Controls;
 using SYTAREX.UI.Toolstrip;
 using SYTAREX.UI.Services;
 using SYTAREX.UI.Properties;

@@ -7,7 +7,7 @@ using SYTAREX.Services;
 using SYTAREX.UI.Extensions;
 using SYTAREX.UI.Popups;
 using SYTAREX.UI.Style;
-using SYTAREX.UI.Style.StyleColor;
+using static SYTAREX.UI.Style.StyleColor;
 using SYTAREX.UI.Properties;
 using SYTAREX.UI.Services;
 

@@ -1,4 +1,3 @@
-using SYTAREX.UI.Controls.BaseControl.Painting;
 using System;
 using System.Drawing;
 using System.Windows.Forms;

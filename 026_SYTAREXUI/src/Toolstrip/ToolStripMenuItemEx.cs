@@ -1,4 +1,3 @@
-using SYTAREX.UI.Controls.BaseControl.Painting;
 using SYTAREX.UI.Misc;
 using SYTAREX.UI.Services;
 using System;

@@ -1,4 +1,3 @@
-using SYTAREX.Services.Messaging;
 using System;
 using System.Data;
 using System.Drawing.Drawing2D;

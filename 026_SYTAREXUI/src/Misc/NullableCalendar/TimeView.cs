@@ -1,8 +1,5 @@
-using SYTAREX.UI.Anchor;
 using SYTAREX.UI.Buttons;
-using SYTAREX.UI.Extenders;
 using SYTAREX.UI.Extensions;
-using SYTAREX.UI.Misc.GridUtil;
 using SYTAREX.Services;
 using System;
 using System.Xml.Serialization;
