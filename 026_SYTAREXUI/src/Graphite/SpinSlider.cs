@@ -25,7 +25,8 @@ namespace SYTAREX.UI.Graphite
             ReadoutAlignRight,
             SmallEdit,
             SmallReadout,
-            ReadoutAlignLeft
+            ReadoutAlignLeft,
+            PlusMinus
         }
         #endregion
 
