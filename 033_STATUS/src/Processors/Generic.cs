@@ -1,4 +1,3 @@
-using sytarexSoftLicense;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -6,7 +5,6 @@ using MathNet.Numerics.Distributions;
 using System.Windows.Forms.DataVisualization.Charting;
 using MathNet.Numerics.Optimization;
 using MathNet.Numerics.LinearAlgebra;
-using MathNet.Numerics.LinearAlgebra.Exceptions;
 using MathNet.Numerics.LinearAlgebra.Double;
 using MathNet.Numerics.LinearAlgebra.Solvers;
 using System.Data;

@@ -54,7 +54,54 @@ namespace STATUS.Processors
         }
 
         public override void ExecuteCalculation()
-        {           
+        {
+            // Each ticked distribution is fitted to the noise by maximum likelihood and gets its summary
+            // and five charts: histogram, quantile plot, false calls at the desired rate and at the
+            // slider's threshold, and false calls over the whole noise range.
+            var NoiseSorted = Noise.OrderBy(n => n).ToArray();
+            var distributions = new List<DistributionX>();
+            if (chkNormal.Checked)
+            {
+                var normal = Normal.Estimate(Noise);
+                distributions.Add(new DistributionX { Distribution = normal, InverseCDF = normal.InverseCumulativeDistribution, Name = "Normal" });
+            }
+            if (chkLogNormal.Checked)
+            {
+                var logNormal = LogNormal.Estimate(Noise);
+                distributions.Add(new DistributionX { Distribution = logNormal, InverseCDF = logNormal.InverseCumulativeDistribution, Name = "Log-Normal" });
+            }
+            if (chkweibull.Checked)
+            {
+                var weibull = Weibull.Estimate(Noise);
+                distributions.Add(new DistributionX { Distribution = weibull, InverseCDF = p => weibull.Scale * Math.Pow(-Math.Log(1 - p), 1 / weibull.Shape), Name = "Weibull" });
+            }
+
+            double threshold = (double)(decimal)valNoiseThreshold.Value;
+            var thint = ESstatsmath.Intervalarray(NoiseSorted.First(), NoiseSorted.Last(), 100, 0.1);
+            const int bins = 6;
+            var histogram = new MathNet.Numerics.Statistics.Histogram(Noise, bins);
+            var buckets = Enumerable.Range(0, bins).Select(b => histogram[b]).ToArray();
+            var xc = buckets.Select(b => (b.LowerBound + b.UpperBound) / 2).ToArray();
+            var frequency = buckets.Select(b => b.Count).ToArray();
+            // Blom plotting positions for the quantile plots.
+            var positions = Enumerable.Range(1, Noise.Length).Select(i => (i - 0.375) / (Noise.Length + 0.25)).ToArray();
+
+            foreach (var distribution in distributions)
+            {
+                var scores = positions.Select(distribution.InverseCDF).ToArray();
+                var b0 = ESstatsmath.LregressionIntercept(NoiseSorted, scores);
+                var b1 = ESstatsmath.LregressionSlope(NoiseSorted, scores);
+                if (Summary.Checked)
+                    AddSummary(Report, distribution, new[] { Tuple.Create("μ", distribution.Distribution.Mean), Tuple.Create("σ", distribution.Distribution.StdDev) });
+                BuildTable(Report, new Action[]
+                {
+                    () => AddHistogram(Report, distribution, thint, bins, xc, frequency, thint.Select(distribution.Distribution.Density).ToArray(), Noise.Length * buckets[0].Width),
+                    () => AddNoiseAnalysisPlot(Report, NoiseSorted, distribution, ESstatsmath.R_Squered(NoiseSorted, scores), scores, NoiseSorted.Select(n => b0 + b1 * n).ToArray()),
+                    () => AddFalseCallChartByProbability(NoiseSorted, Report, distribution, (double)(decimal)valDesiredFalseCall.Value / 100, threshold),
+                    () => AddFalseCallChartByThreshold(NoiseSorted, Report, distribution, Math.Round(100 * threshold / NoiseSorted.Last(), 2), threshold),
+                    () => AddThresholdOptimization(Report, distribution, thint, threshold)
+                });
+            }
         }
 
         private void BuildTable(ReportBuilder reportBuilder, Action[] actions)
