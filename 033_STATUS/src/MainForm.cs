@@ -76,6 +76,7 @@ namespace STATUS
             cboAnalysis.SelectedIndexChanged += (s, e) => ShowAnalysisOptions();
             ShowAnalysisOptions();
             Controller.ReportReady += ShowReport;
+            FormClosed += (s, e) => Controller.ReportReady -= ShowReport;
             if (fileName != null)
                 Shown += (s, e) => LoadData(fileName);
         }
