@@ -45,7 +45,7 @@ namespace SYTAREX.Services
                 return (Color)_options[key];
             }
 
-            string value = sytarexRegistry.AppSetting.Load(key, string.Empty);
+            string value = sytarexRegistry.LoadSetting(key, string.Empty);
 
             // Empty values are not cached, so each call reads the registry again until a colour
             // has been saved.
@@ -65,7 +65,7 @@ namespace SYTAREX.Services
                 return (Color)_options[key];
             }
 
-            string value = sytarexRegistry.AppSetting.Load(key, string.Empty);
+            string value = sytarexRegistry.LoadSetting(key, string.Empty);
 
             if (String.IsNullOrEmpty(value)) { return defaultValue; };
 

@@ -90,7 +90,7 @@ namespace SYTAREX.UI.HTML
         {
             try
             {
-                Type excelType = Type.GetTypeFromProgID("Excel.Application");
+                Type excelType = typeof(Microsoft.Office.Interop.Excel.Application);
                 dynamic excelApp = Activator.CreateInstance(excelType);
                 excelApp.Visible = true;
 
@@ -110,7 +110,7 @@ namespace SYTAREX.UI.HTML
         {
             try
             {
-                Type wtype = Type.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046"));
+                Type wtype = typeof(Microsoft.Office.Interop.Word.Application);
                 Microsoft.Office.Interop.Word.Application WordApp = (Microsoft.Office.Interop.Word.Application)Activator.CreateInstance(wtype);
                 WordApp.Visible = true;
 
