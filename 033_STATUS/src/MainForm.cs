@@ -87,7 +87,10 @@ namespace STATUS
             podOptions.Visible = analysis != NoiseStudy;
             processorPlace.Visible = analysis == NoiseStudy;
             cboModel.Enabled = analysis == HitMiss;
-            chkLnahat.Enabled = numSaturation.Enabled = analysis == SignalResponse;
+            chkLnahat.Enabled = analysis == SignalResponse;
+            // Nothing reruns on an option change until Run has started the newly chosen analysis.
+            Controller.CurrentProcessor = null;
+            Controller.ProcessorData = null;
         }
 
         void OpenData()
