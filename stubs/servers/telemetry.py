@@ -18,6 +18,9 @@ os.makedirs(args.dir, exist_ok=True)
 
 
 class Handler(BaseHTTPRequestHandler):
+    def log_message(self, format, *args):
+        pass
+
     def answer(self, status, value):
         body = json.dumps(value).encode()
         self.send_response(status)

@@ -25,6 +25,9 @@ file_name = os.path.basename(args.file)
 
 
 class Handler(BaseHTTPRequestHandler):
+    def log_message(self, format, *args):
+        pass
+
     def answer(self, body, kind):
         self.send_response(200)
         self.send_header("Content-Type", kind)

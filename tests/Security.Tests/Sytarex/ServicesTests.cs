@@ -1,0 +1,135 @@
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Xml;
+using SYTAREX.Extensions;
+using SYTAREX.Services;
+using Xunit;
+
+namespace Security.Tests.Sytarex
+{
+    // 025_SYTAREX: the conversions, the XML (de)serialization and the registry settings the other
+    // parts rest on.
+    public class ServicesTests
+    {
+        [Fact]
+        public void ConversionsFollowTheirRules()
+        {
+            Assert.True(SafeDataCaster.ToBool("10"));
+            Assert.False(SafeDataCaster.ToBool("0.5", true));
+            Assert.False(SafeDataCaster.ToBool(-1, true));
+            Assert.True(SafeDataCaster.ToBool("yes", true));
+            Assert.Equal(1, SafeDataCaster.ToInt(4294967297L));
+            Assert.Equal(3m, SafeDataCaster.ToDecimal("", 3));
+            Assert.Equal(new DateTime(2024, 3, 5), SafeDataCaster.ToDateTime(20240305));
+            Assert.Equal(DateTime.MinValue, SafeDataCaster.ToDateTime("2024-03-05"));
+            Assert.Equal(new DateTime(2024, 3, 5), SafeDataCaster.ToDate(new DateTime(2024, 3, 5, 14, 30, 0)).DateTime);
+            Assert.Equal(42L, "42".ToLong());
+            Assert.Equal(0, "x".ToInt());
+        }
+
+        public class Sample
+        {
+            public int Count { get; set; }
+            public short Small { get; set; }
+            public long Big { get; set; }
+            public float Ratio { get; set; }
+            public double Depth { get; set; }
+            public decimal Price { get; set; }
+            public bool Active { get; set; }
+            [XMLSerializeName("label")]
+            public string Name { get; set; }
+            [XMLDoNotSerialize]
+            public string Secret { get; set; }
+            public string ReadOnly => "not stored";
+        }
+
+        [Fact]
+        public void ObjectRoundTripsThroughXmlAttributes()
+        {
+            var doc = new XmlDocument();
+            var node = (XmlElement)doc.AppendChild(doc.CreateElement("Sample"));
+            node.SerializeObject(new Sample { Count = 7, Small = -3, Big = 9000000000L, Ratio = 0.5f, Depth = 2.25, Price = 19.99m, Active = true, Name = "weld", Secret = "s" });
+
+            Assert.Equal("weld", node.GetAttribute("label"));
+            Assert.False(node.HasAttribute("Secret"));
+            Assert.False(node.HasAttribute("ReadOnly"));
+
+            var back = new Sample { Secret = "kept" };
+            node.DeSerializeObject(back);
+            Assert.Equal(7, back.Count);
+            Assert.Equal(-3, back.Small);
+            Assert.Equal(9000000000L, back.Big);
+            Assert.Equal(0.5f, back.Ratio);
+            Assert.Equal(2.25, back.Depth);
+            Assert.Equal(19.99m, back.Price);
+            Assert.True(back.Active);
+            Assert.Equal("weld", back.Name);
+            Assert.Equal("kept", back.Secret);
+
+            // Missing attributes read as the type's zero or empty value.
+            node.RemoveAllAttributes();
+            node.DeSerializeObject(back);
+            Assert.Equal(0, back.Count);
+            Assert.Equal(0L, back.Big);
+            Assert.False(back.Active);
+            Assert.Equal("", back.Name);
+        }
+
+        [Fact]
+        public void SettingsAreKeptInTheRegistry()
+        {
+            var key = "Test" + Guid.NewGuid().ToString("N");
+            sytarexRegistry.AppSetting.Save(key, "value", "Grid");
+            Assert.Equal("value", sytarexRegistry.AppSetting.Load(key, "default", "Grid"));
+            Assert.Equal("default", sytarexRegistry.AppSetting.Load(key, "default"));
+            sytarexRegistry.AppSetting.SaveInt(key, 12);
+            Assert.Equal(12, sytarexRegistry.AppSetting.LoadInt(key));
+            Assert.True(sytarexRegistry.AppSetting.SettingExists(key));
+
+            // A colour saved the way StaticAppSettings.Set(Color) saves it reads back in a later session.
+            sytarexRegistry.SaveSettingInt(key + "Color", Color.FromArgb(255, 10, 20, 30).ToArgb());
+            Assert.Equal(Color.FromArgb(255, 10, 20, 30).ToArgb(), StaticAppSettings.GetColor(key + "Color").ToArgb());
+
+            var units = GlobalUnits.System;
+            GlobalUnits.System = UnitsSystems.Imperial;
+            Assert.Equal("I", sytarexRegistry.LoadSetting("GlobalUnitsSystem", ""));
+            GlobalUnits.System = units;
+        }
+
+        [Fact]
+        public void DiagnosticsPassAtOrBelowTheGlobalLevel()
+        {
+            var broker = new MessageBroker();
+            var lines = new List<string>();
+            broker.DiagLogEvent += lines.Add;
+            var level = GlobalUnits.DiagLogLevel;
+            GlobalUnits.DiagLogLevel = DiagLogLevel.Information;
+            broker.DiagLog(DiagLogLevel.Error, "error");
+            broker.DiagLog(DiagLogLevel.Information, "information");
+            broker.DiagLog(DiagLogLevel.Debugging, "debugging");
+            GlobalUnits.DiagLogLevel = level;
+            Assert.Equal(new[] { "error", "information" }, lines);
+        }
+
+        [Fact]
+        public void WebPageTextHasEntitiesInPlainText()
+        {
+            Assert.Equal("Depth > 2 mm & \"Crack\" - found...",
+                sytarexWeb.Text("<html><body><h1>Depth &gt; 2 mm &amp; &ldquo;Crack&rdquo; &ndash; found&hellip;</h1><script>x()</script></body></html>"));
+        }
+
+        [Fact]
+        public void CsvLinesSplitAtTheFirstCommaAndTrim()
+        {
+            var dictionary = new Dictionary<string, string>();
+            dictionary.LoadFromCSVString("name , Weld 7\r\nnote, a, b\nempty");
+            Assert.Equal("Weld 7", dictionary["name"]);
+            Assert.Equal("a, b", dictionary["note"]);
+            Assert.Equal("", dictionary["empty"]);
+
+            // NotIn drops repeats, CSV leads with a comma.
+            Assert.Equal(",b,a", new UUIDList("b", "a", "b", "c").NotIn(new UUIDList("c")).CSV());
+        }
+    }
+}
