@@ -1,25 +1,12 @@
-using System.Collections;
 using System.Drawing.Design;
 using System.Windows.Forms.Design;
-using System.Windows.Forms.Design.Behavior;
 
 namespace SYTAREX.UI
 {
     /// <summary>
-    /// Designer of the Graphite spin controls: a text baseline snap line.
+    /// Designer of the Graphite spin controls: the pickers' text baseline snap line.
     /// </summary>
-    public class SpinSliderDesigner : ControlDesigner
-    {
-        public override IList SnapLines
-        {
-            get
-            {
-                var snapLines = base.SnapLines;
-                snapLines.Add(new SnapLine(SnapLineType.Baseline, 15));
-                return snapLines;
-            }
-        }
-    }
+    public class SpinSliderDesigner : Lists.ComboPickerBaseDesigner { }
 
     /// <summary>
     /// Designer of the drop-down list controls: a text baseline snap line.

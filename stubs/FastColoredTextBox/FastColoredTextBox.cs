@@ -12,7 +12,7 @@ namespace SYTAREX.UI.FastColoredTextBoxNS
 {
     public enum Language { Custom, CSharp, VB, HTML, SQL }
 
-    public class FastColoredTextBox : RichTextBox
+    public class FastColoredTextBox : RichTextBox, System.ComponentModel.ISupportInitialize
     {
         static readonly Regex SqlTokens = new Regex(
             @"(?<comment>--[^\n]*|/\*.*?\*/)|(?<string>'(?:[^']|'')*'?)|(?<number>\b\d+(?:\.\d+)?\b)|(?<keyword>\b(?:SELECT|FROM|WHERE|AND|OR|NOT|IN|IS|NULL|LIKE|BETWEEN|EXISTS|INSERT|INTO|VALUES|UPDATE|SET|DELETE|CREATE|ALTER|DROP|TABLE|VIEW|INDEX|JOIN|INNER|LEFT|RIGHT|OUTER|FULL|CROSS|ON|AS|GROUP|BY|ORDER|HAVING|ASC|DESC|DISTINCT|TOP|UNION|ALL|CASE|WHEN|THEN|ELSE|END|DECLARE|BEGIN|COMMIT|ROLLBACK|TRANSACTION|EXEC|EXECUTE|PROCEDURE|RETURN|WITH|LIMIT|OFFSET)\b)",
@@ -81,6 +81,10 @@ namespace SYTAREX.UI.FastColoredTextBoxNS
                 Font = new Font(Font.FontFamily, _baseFontSize * value / 100f, Font.Style);
             }
         }
+
+        public void BeginInit() { }
+
+        public void EndInit() { }
 
         /// <summary>
         /// Moves the caret to the end of the text and scrolls to it.
