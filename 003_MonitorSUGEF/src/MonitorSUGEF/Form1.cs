@@ -1,6 +1,5 @@
 using HtmlAgilityPack;
 
-using ImageProcessor.Common.Extensions;
 
 using MonitorSUGEF.classes;
 using MonitorSUGEF.classes.Models;
@@ -10,7 +9,6 @@ using Newtonsoft.Json;
 using OpenQA.Selenium;
 using OpenQA.Selenium.Chrome;
 
-using Select.HtmlToPdf;
 
 using System;
 using System.Collections.Generic;

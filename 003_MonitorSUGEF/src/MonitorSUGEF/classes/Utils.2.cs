@@ -174,7 +174,7 @@ namespace MonitorSUGEF.classes
                         // Either portal message means signing was refused, so polling stops early
                         // and the missing-code exception below is thrown.
                         if (driver.PageSource.Contains("No se puede firmar la", StringComparison.OrdinalIgnoreCase)
-                            || driver.PageSource.Contains("No se logr� realizar la firma", StringComparison.OrdinalIgnoreCase))
+                            || driver.PageSource.Contains("No se logró realizar la firma", StringComparison.OrdinalIgnoreCase))
                         {
                             break;
                         }
@@ -208,7 +208,7 @@ namespace MonitorSUGEF.classes
             {
                 // A failed signature cannot be fixed by clicking again, so each attempt first
                 // checks for the refusal messages and gives up at once.
-                if (driver.PageSource.Contains("No se logr� realizar la firma", StringComparison.OrdinalIgnoreCase)
+                if (driver.PageSource.Contains("No se logró realizar la firma", StringComparison.OrdinalIgnoreCase)
                     || driver.PageSource.Contains("No se puede firmar la", StringComparison.OrdinalIgnoreCase))
                 {
                     throw new Exception("CICOC reporto que no se pudo firmar la declaracion.");

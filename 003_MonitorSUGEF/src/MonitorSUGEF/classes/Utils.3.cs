@@ -77,7 +77,7 @@ namespace MonitorSUGEF.classes
             // IdentificationDocument.
             if (frente == null || posterior == null)
             {
-                cicocRequest.Resultado = "Err:Alguna foto est� corrupta";
+                cicocRequest.Resultado = "Err:Alguna foto está corrupta";
                 cicocRequest.Status = (int)RequestStatus.DataWithErrors;
                 cicocRequest.Save();
                 return cicocRequest;
@@ -91,7 +91,7 @@ namespace MonitorSUGEF.classes
                 posterior = ResizeCicocImage(posterior, cicocRequest, "reverso");
             }
             cicocRequest.IdentificationDocument = CreatePDF(CreateDocumentoIdentificacion(frente, posterior));
-            AddLog("Documento de Identificaci�n CICOC creado " + cicocRequest.RequestID, pSerialNumber);
+            AddLog("Documento de Identificación CICOC creado " + cicocRequest.RequestID, pSerialNumber);
             return cicocRequest;
         }
 
@@ -111,14 +111,14 @@ namespace MonitorSUGEF.classes
                 }
                 catch (Exception ex)
                 {
-                    request.Resultado = "Err:Alguna foto est� corrupta";
+                    request.Resultado = "Err:Alguna foto está corrupta";
                     request.Status = (int)RequestStatus.DataWithErrors;
                     request.Save();
                     // The request is marked with an error, saved and sent back to the requester
                     // before the throw. Callers therefore get an exception after the request state
                     // has already changed.
-                    request.ReSendRequest("Alguna de las fotos est� corrupta o no se guard� correctamente. Se va a reiniciar la solicitud, por favor compl�tela nuevamente.");
-                    throw new Exception("La foto del " + side + " del documento de identidad est� corrupta.", ex);
+                    request.ReSendRequest("Alguna de las fotos está corrupta o no se guardó correctamente. Se va a reiniciar la solicitud, por favor complétela nuevamente.");
+                    throw new Exception("La foto del " + side + " del documento de identidad está corrupta.", ex);
                 }
             }
         }
@@ -133,7 +133,7 @@ namespace MonitorSUGEF.classes
             }
             var declaracionHtml = CreateDeclaracionJuradaCicoc(cicocId, cicocTipo, cicocNombre, cicocRequest, cicocRequest.Signature);
             cicocRequest.SignedDocument = CreatePDF(declaracionHtml);
-            AddLog("Documento de autorizaci�n CICOC creado " + cicocRequest.RequestID, pSerialNumber);
+            AddLog("Documento de autorización CICOC creado " + cicocRequest.RequestID, pSerialNumber);
             return cicocRequest;
         }
 
@@ -151,25 +151,25 @@ namespace MonitorSUGEF.classes
             // 05/03/2024.
             html.Append(DateTime.Now.ToString("dd/MM/yyyy"));
             html.Append("<br><br><div class=\"card-body\" style=\"margin-top:100px;margin-bottom:100px;margin-right:150px;margin-left:80px;\">");
-            html.Append("<h3 style=\"text-align:center;\">AUTORIZACI�N A OFERENTE CREDITICIO PARA OBTENER INFORMACI�N CREDITICIA DEL CIC</h3>");
-            html.Append("<p>Yo: <strong>" + names + "</strong>, tipo de persona <strong>" + tipo + "</strong>, documento de identidad <strong>" + identification + "</strong>, autorizo a la Superintendencia General de Entidades Financieras para que proporcione al oferente de cr�dito <strong>" + nameoferente + "</strong>, tipo de persona <strong>" + tipooferente + "</strong>, con n�mero de identidad <strong>" + idoferente + "</strong>, por �nica vez, la informaci�n crediticia correspondiente.</p>");
+            html.Append("<h3 style=\"text-align:center;\">AUTORIZACIÓN A OFERENTE CREDITICIO PARA OBTENER INFORMACIÓN CREDITICIA DEL CIC</h3>");
+            html.Append("<p>Yo: <strong>" + names + "</strong>, tipo de persona <strong>" + tipo + "</strong>, documento de identidad <strong>" + identification + "</strong>, autorizo a la Superintendencia General de Entidades Financieras para que proporcione al oferente de crédito <strong>" + nameoferente + "</strong>, tipo de persona <strong>" + tipooferente + "</strong>, con número de identidad <strong>" + idoferente + "</strong>, por única vez, la información crediticia correspondiente.</p>");
             if (request.IdentificationType == (int)IdentificationType.PersonaJuridica)
             {
-                html.Append("<p>La autorizaci�n corresponde a la persona jur�dica <strong>" + request.PersonName + "</strong>, identificaci�n <strong>" + request.Identification + "</strong>.</p>");
+                html.Append("<p>La autorización corresponde a la persona jurídica <strong>" + request.PersonName + "</strong>, identificación <strong>" + request.Identification + "</strong>.</p>");
             }
-            html.Append("<p><strong>Condiciones del Cr�dito:</strong></p>");
+            html.Append("<p><strong>Condiciones del Crédito:</strong></p>");
             html.Append("<table><tbody>");
             html.Append("<tr><td>Monto:</td><td>" + request.Amount.ToString() + "</td></tr>");
             html.Append("<tr><td>Tipo de Moneda:</td><td>" + request.CurrencyName() + "</td></tr>");
-            html.Append("<tr><td>Tipo de Cr�dito:</td><td>" + request.CreditTypeName() + "</td></tr>");
-            html.Append("<tr><td>Tasa de Inter�s Efectiva:</td><td>" + request.EffectiveRate.ToString() + "%</td></tr>");
-            html.Append("<tr><td>Tasa de Inter�s Nominal:</td><td>" + request.NominalRate.ToString() + "%</td></tr>");
+            html.Append("<tr><td>Tipo de Crédito:</td><td>" + request.CreditTypeName() + "</td></tr>");
+            html.Append("<tr><td>Tasa de Interés Efectiva:</td><td>" + request.EffectiveRate.ToString() + "%</td></tr>");
+            html.Append("<tr><td>Tasa de Interés Nominal:</td><td>" + request.NominalRate.ToString() + "%</td></tr>");
             html.Append("<tr><td>Plazo en Meses:</td><td>" + request.Periods.ToString() + "</td></tr>");
             html.Append("</tbody></table>");
             // The signature bytes are embedded inline as a base64 JPEG. A null signature makes
             // Convert.ToBase64String throw.
             html.Append("<p style=\"text-align:center;\"><image src=\"data:image/jpeg;base64," + Convert.ToBase64String(firma) + "\" style=\"height:100px;\"></p>");
-            html.Append("<p style=\"border-top:solid;width:240px;text-align:center;margin:auto;\">Firma solicitante del cr�dito</p>");
+            html.Append("<p style=\"border-top:solid;width:240px;text-align:center;margin:auto;\">Firma solicitante del crédito</p>");
             html.Append("</div></body></html>");
             return html.ToString();
         }
@@ -234,7 +234,7 @@ namespace MonitorSUGEF.classes
             res = cicocRequest.IdentificationType != (int)IdentificationType.PersonaJuridica ? processor.GetAuthorizationForm(form) : processor.GetAuthorizationFormJurdicia(form, juridiciaForm);
             // This step returns an HTML page, not JSON, so success is judged by the form heading
             // it contains.
-            if (!res.Contains("Formulario de Autorizaci�n")) { return res; }
+            if (!res.Contains("Formulario de Autorización")) { return res; }
 
             res = processor.UploadDeclarationDocument(cicocRequest.SignedDocument, declaracion).GetAwaiter().GetResult();
             if (!ValidarJsonErrores(res)) { return res; }
@@ -248,7 +248,7 @@ namespace MonitorSUGEF.classes
             var codigoConsecutivo = ReadJsonNumberValue(res, "CodigoConsecutivo");
 
             res = processor.ObtainAffidavit(form);
-            if (!res.Contains("Declaraci�n Jurada")) { return res; }
+            if (!res.Contains("Declaración Jurada")) { return res; }
 
             res = processor.ValidateInformationAuthorizationForAffidavit(codigoConsecutivo);
             if (!ValidarJsonErrores(res)) { return res; }
@@ -474,7 +474,7 @@ namespace MonitorSUGEF.classes
                 mail.To.Add(new MailAddress(r.Trim(), r.Trim()));
             }
             mail.Subject = "Reporte CICOC " + subject;
-            mail.Body = "Identificaci�n n�mero " + subject;
+            mail.Body = "Identificación número " + subject;
             mail.IsBodyHtml = true;
             // Each attachment is added only if its file exists, so a missing file does not stop
             // the mail.

@@ -21,11 +21,9 @@ using System.Collections.Generic;
 using OpenQA.Selenium.Support.Extensions;
 using MonitorSUGEF.classes.Services.Gaudi;
 using OpenQA.Selenium.DevTools;
-using OpenQA.Selenium.DevTools.V128.Network;
 using static System.Net.WebRequestMethods;
 using File = System.IO.File;
 using HtmlAgilityPack;
-using System.Net.Http.Json;
 
 
 namespace MonitorSUGEF.classes

@@ -1,4 +1,3 @@
-using MonitorSUGEF.Classes;
 using OpenQA.Selenium;
 using OpenQA.Selenium.Support.UI;
 using System;
@@ -953,49 +952,49 @@ namespace MonitorSUGEF.classes
         }
 
         /// <summary>
-        /// On a null result a second, separate wait runs, so the total can reach initialSeconds
-        /// plus recoverySeconds.
+        /// On a null result a second, separate wait runs, so the total can reach timeoutSec
+        /// plus maxRecoverySeconds.
         /// </summary>
-        private static IWebElement WaitVisibleWithRecovery(IWebDriver driver, By by, int initialSeconds, int recoverySeconds, string reqid, string context)
+        private static IWebElement WaitVisibleWithRecovery(IWebDriver driver, By by, int timeoutSec, int maxRecoverySeconds, string reqid, string context)
         {
-            IWebElement element = WaitVisible(driver, by, initialSeconds);
+            IWebElement element = WaitVisible(driver, by, timeoutSec);
             if (element != null)
             {
                 return element;
             }
 
-            TraceCicRecovery(reqid, context, $"no visible en {initialSeconds}s; reintentando búsqueda {recoverySeconds}s", driver);
-            element = WaitVisible(driver, by, recoverySeconds);
+            TraceCicRecovery(reqid, context, $"no visible en {timeoutSec}s; reintentando búsqueda {maxRecoverySeconds}s", driver);
+            element = WaitVisible(driver, by, maxRecoverySeconds);
             TraceCicRecovery(reqid, context, element == null ? "no encontrado tras recuperación" : "encontrado tras recuperación", driver);
             return element;
         }
 
-        private static IWebElement WaitClickableWithRecovery(IWebDriver driver, By by, int initialSeconds, int recoverySeconds, string reqid, string context)
+        private static IWebElement WaitClickableWithRecovery(IWebDriver driver, By by, int timeoutSec, int maxRecoverySeconds, string reqid, string context)
         {
-            IWebElement element = WaitClickable(driver, by, initialSeconds);
+            IWebElement element = WaitClickable(driver, by, timeoutSec);
             if (element != null)
             {
                 return element;
             }
 
-            TraceCicRecovery(reqid, context, $"no clickeable en {initialSeconds}s; reintentando búsqueda {recoverySeconds}s", driver);
-            element = WaitClickable(driver, by, recoverySeconds);
+            TraceCicRecovery(reqid, context, $"no clickeable en {timeoutSec}s; reintentando búsqueda {maxRecoverySeconds}s", driver);
+            element = WaitClickable(driver, by, maxRecoverySeconds);
             TraceCicRecovery(reqid, context, element == null ? "no encontrado tras recuperación" : "encontrado tras recuperación", driver);
             return element;
         }
 
-        private static CicPageResult WaitForCicPageResultWithRecovery(IWebDriver driver, int initialSeconds, int recoverySeconds, string reqid, string context, params By[] targetSelectors)
+        private static CicPageResult WaitForCicPageResultWithRecovery(IWebDriver driver, int timeoutSec, int maxRecoverySeconds, string reqid, string context, params By[] targetSelectors)
         {
             // Only a Timeout triggers the extended wait. A message result is returned at once even
             // if it is an error.
-            CicPageResult result = WaitForCicPageResult(driver, initialSeconds, targetSelectors);
+            CicPageResult result = WaitForCicPageResult(driver, timeoutSec, targetSelectors);
             if (result.Kind != CicPageResultKind.Timeout)
             {
                 return result;
             }
 
-            TraceCicRecovery(reqid, context, $"sin contenido/mensaje en {initialSeconds}s; extendiendo espera {recoverySeconds}s", driver);
-            result = WaitForCicPageResult(driver, recoverySeconds, targetSelectors);
+            TraceCicRecovery(reqid, context, $"sin contenido/mensaje en {timeoutSec}s; extendiendo espera {maxRecoverySeconds}s", driver);
+            result = WaitForCicPageResult(driver, maxRecoverySeconds, targetSelectors);
             TraceCicRecovery(reqid, context, $"resultado recuperación={result.Kind}", driver);
             return result;
         }

@@ -106,7 +106,7 @@ namespace MonitorSUGEF.classes
         /// with underscores. ("ab", 4) gives "ab__", and null gives all underscores. A negative len
         /// throws.
         /// </summary>
-        private static string SafeShort(string text, int len)
+        private static string SafeShort(string text, int len = 100)
         {
             text = text ?? string.Empty;
             if (text.Length >= len) return text.Substring(0, len);
@@ -114,18 +114,18 @@ namespace MonitorSUGEF.classes
         }
 
         /// <summary>
-        /// Makes up to retries attempts. Each attempt waits up to timeoutSeconds for a visible,
+        /// Makes up to retries attempts. Each attempt waits up to timeoutSec for a visible,
         /// enabled select that already shows the value or offers a matching option, selects it,
         /// then waits again for the selection to read back. One attempt can therefore take about
-        /// twice timeoutSeconds. A retries of zero or less returns false without touching the page.
+        /// twice timeoutSec. A retries of zero or less returns false without touching the page.
         /// </summary>
-        private static bool TrySelectByValueRobust(IWebDriver driver, By by, string value, int timeoutSeconds = 10, int retries = 3)
+        private static bool TrySelectByValueRobust(IWebDriver driver, By by, string value, int timeoutSec = 10, int retries = 3)
         {
             for (int attempt = 1; attempt <= retries; attempt++)
             {
                 try
                 {
-                    var wait = new WebDriverWait(driver, TimeSpan.FromSeconds(timeoutSeconds));
+                    var wait = new WebDriverWait(driver, TimeSpan.FromSeconds(timeoutSec));
 
                     var selectEl = wait.Until(d =>
                     {
