@@ -67,6 +67,7 @@ namespace Security.Tests.MonitorSUGEF
                 ["ChromeArguments"] = "--headless=new;--no-sandbox;--disable-gpu;--disable-dev-shm-usage;--disable-background-networking;--disable-component-update;--disable-sync;--no-first-run;--ignore-certificate-errors;" +
                                       $"--host-resolver-rules=MAP cic.sugef.fi.cr 127.0.0.1:{portal},MAP oauth2.bccr.fi.cr 127.0.0.1:{bccr}",
                 ["IntervaloConsultaSegundos"] = "1",
+                ["TamanoChunkLote"] = "2",
             };
             string config = Path.Combine(Folder, "MonitorSUGEF.exe.config");
             new XElement("configuration", new XElement("appSettings", settings.Select(x => new XElement("add", new XAttribute("key", x.Key), new XAttribute("value", x.Value))))).Save(config);
