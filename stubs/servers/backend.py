@@ -157,7 +157,8 @@ class Handler(BaseHTTPRequestHandler):
 
     def solicitudes(self, method, p, q, datos):
         if p == ["next"] and method == "POST":
-            s = next((s for s in solicitudes.values() if s["CustomerId"] == int(q["customerId"]) and s["Status"] == 1), None)
+            # The least tried first, then the oldest, so a request that is being retried does not hold up new ones.
+            s = min((s for s in solicitudes.values() if s["CustomerId"] == int(q["customerId"]) and s["Status"] == 1), key=lambda s: s["Processing"], default=None)
             if s is None:
                 return None
             s["Status"], s["Processing"] = 4, s["Processing"] + 1

@@ -122,9 +122,9 @@ namespace MonitorSUGEF.classes
         }
 
         /// <summary>
-        /// Runs one CICOC request end to end in a browser of its own: builds the identification and
-        /// authorization PDFs, signs in to CICOC, selects the client's entity, searches the person,
-        /// uploads the documents, fills the credit conditions, signs the declaration, generates the
+        /// Runs one CICOC request end to end in a browser of its own: signs in to CICOC, selects the
+        /// client's entity, searches the person, builds the identification and authorization PDFs,
+        /// uploads them, fills the credit conditions, signs the declaration, generates the
         /// report and saves it. Status 5 when done; a failure is retried (status 1) below ten tries
         /// and cancelled (99) from then on or when it must not be retried.
         /// </summary>
@@ -144,14 +144,6 @@ namespace MonitorSUGEF.classes
             try
             {
                 string cicocId = clientConfiguration.CedulaAutorizado;
-                GeneraDocumentoIdentificacionCicoc(request, pSerialNumber);
-                if (request.IdentificationDocument == null)
-                {
-                    return request;
-                }
-
-                GeneraDocumentoAutorizacionCicoc(request, cicocId, clientConfiguration.TipoAutorizado, clientConfiguration.NombreAutorizado, pSerialNumber);
-                GuardarArchivosCicoc(request, pSerialNumber);
                 request.Resultado = "Procesando con " + pSerialNumber + " " + clientConfiguration.CICLONVersion;
                 request.Save();
 
@@ -160,6 +152,16 @@ namespace MonitorSUGEF.classes
                 CicocSelectEntity(driver, cicocId, pSerialNumber);
                 driver.Navigate().GoToUrl("https://cic.sugef.fi.cr/CICOC/Autorizaciones/IncluirNuevaAutorizacion");
                 CicocSearchPerson(driver, request, pSerialNumber);
+
+                // The documents carry the names the portal gave for the person.
+                GeneraDocumentoIdentificacionCicoc(request, pSerialNumber);
+                if (request.IdentificationDocument == null)
+                {
+                    return request;
+                }
+
+                GeneraDocumentoAutorizacionCicoc(request, cicocId, clientConfiguration.TipoAutorizado, clientConfiguration.NombreAutorizado, pSerialNumber);
+                GuardarArchivosCicoc(request, pSerialNumber);
                 string rutaArchivos = ValidarRuta(clientConfiguration.RutaReporteAlmacenamiento);
                 CicocUploadIdentification(driver, Path.Combine(rutaArchivos, request.Identification + "-identificacion.pdf"), pSerialNumber);
                 CicocFillCreditData(driver, request, pSerialNumber);
@@ -197,7 +199,6 @@ namespace MonitorSUGEF.classes
             }
 
             request.Save();
-            TraceMonitorInfo($"Hilo {timerId}: request CICOC {reqid}: {request.Resultado}");
             return request;
         }
 
