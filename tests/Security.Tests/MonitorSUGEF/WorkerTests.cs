@@ -68,7 +68,9 @@ namespace Security.Tests.MonitorSUGEF
 
                 var domain = standIns.Run(TakeProcessAndSwitchOffThrottle);
 
-                Assert.Equal(1, (int)standIns.Api(HttpMethod.Get, "/api/request/cic/" + reqid)["Status"]);
+                var request = standIns.Api(HttpMethod.Get, "/api/request/cic/" + reqid);
+                Assert.Equal(1, (int)request["Status"]);
+                Assert.StartsWith("Reintentando - SUGEF bloqueó cuota API", (string)request["Resultado"]);
                 Assert.InRange((double)domain.GetData("waitSeconds"), 60, 120);
                 Assert.Equal(0.0, (double)domain.GetData("waitSecondsOff"));
             }
