@@ -127,7 +127,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
 
             // The converter executable is expected in the same folder as this assembly.
             string targetDir = Path.GetDirectoryName(Assembly.GetAssembly(GetType()).Location);
-            targetApp = fncClearEndSlash(targetDir) + @"\" + AppName;
+            targetApp = mFileHandling.fncClearEndSlash(targetDir) + @"\" + AppName;
 
             intShowContextMenuQuickPDF = Conversions.ToInteger(mRegistry.ReadSettingFromRegistry("", "intShowContextMenuQuickPDF", "1"));
             intShowContextMenuAppendPDF = Conversions.ToInteger(mRegistry.ReadSettingFromRegistry("", "intShowContextMenuAppendPDF", "1"));
@@ -419,12 +419,12 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
 
                             SelectedFileName = GetFormattedFileName(path);
 
-                            blnIsSelectedFilePDF = mRegistry.IsPDFFile(path);
-                            blnIsSelectedFileZIP = mRegistry.IsZIPFile(path);
+                            blnIsSelectedFilePDF = mFileExtension.IsPdfFile(path);
+                            blnIsSelectedFileZIP = mWordAutomation.IsZipFile(path);
                             // File supported?
                             // We enable EmbedUnsupportedFilesInOriginalFormat only, if the fileformat is not banned
                             // This is not so clear to the user, that is why we disable to option for banned filetypes
-                            blnIsSelectedFileSupported = mRegistry.IsSupportedFileFormat(path) | IsEmbedOptionEnabled(path);
+                            blnIsSelectedFileSupported = mFileExtension.IsSupportedSourceFileFormat(path) | IsEmbedOptionEnabled(path);
                             // Folder?
                             blnIsFolderSelected = My.MyProject.Computer.FileSystem.DirectoryExists(path);
                         }
@@ -453,7 +453,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
         private bool IsEmbedOptionEnabled(string strFile)
         {
             bool result = false;
-            if (mRegistry.IsBannedFileExtension(strFile))
+            if (mFileExtension.IsBannedFileExtension(strFile))
                 result = false;
             else
                 result = intEmbedUnsupportedFilesInOriginalFormat != 0;
@@ -466,8 +466,8 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
             string strFileNameWithoutExtension = "";
             string strExtensionWithoutDot = "";
 
-            strFileNameWithoutExtension = mRegistry.GetFileNameWithoutExtension(strSourceFile);
-            strExtensionWithoutDot = mRegistry.GetExtensionNameWithoutDotFromFileName(strSourceFile);
+            strFileNameWithoutExtension = mFileHandling.GetFileNameWithoutExtension(strSourceFile);
+            strExtensionWithoutDot = mFileHandling.GetExtensionNameWithoutDotFromFileName(strSourceFile);
 
             // intNamingScheme selects the label form. For "report.docx" with the default date
             // format, scheme 0 gives "report", scheme 1 gives "report.docx", schemes 2 and 3 give
