@@ -42,6 +42,22 @@ Public Module mFileExtension
         Return HasExtension(strFile, POWERPOINT_EXTENSIONS)
     End Function
 
+    ''' <summary>
+    ''' The documents, spreadsheets and presentations the tools convert through GemBox (013's
+    ''' GemBoxDocumentToPdf, GemBoxSpreadSheetToPdf, GemBoxPresentationToPdf) rather than Office.
+    ''' </summary>
+    Public Function IsGemBoxDocumentDocs(ByVal strFile As String) As Boolean
+        Return HasExtension(strFile, "doc dot docx dotx dotm docm txt rtf htm html mht mhtml mhtm odt xml")
+    End Function
+
+    Public Function IsGemBoxSpreadSheetDocs(ByVal strFile As String) As Boolean
+        Return HasExtension(strFile, "xls xlt xla xlr xlw xl xlm xlsx xlsm xltm xlam xltx xlsb ods csv prn")
+    End Function
+
+    Public Function IsGemBoxPresentationDocs(ByVal strFile As String) As Boolean
+        Return HasExtension(strFile, "ppt pptx")
+    End Function
+
     Public Function IsGDIPlusSupportedImageFormat(ByVal strFile As String) As Boolean
         Return HasExtension(strFile, GDIPLUS_IMAGE_EXTENSIONS)
     End Function
