@@ -88,6 +88,26 @@ Public Module mSettings
 		PdfPrint = 24
 		PdfViewer = 25
 		Ocr = 26
+        ' The jobs of the shell options (013 frmShellOptions): separate PDFs or one merged PDF.
+        Convert = 27
+        Merge = 28
+        ' Jobs that 013 tests for and that no menu or dialog starts.
+        ConvertToPdfa = 29
+        ExtractText = 30
+        AddMetaDataTags = 31
+        Convert3 = 32
+        ConvertToPDFWithSOffice = 33
+        Print = 34
+        PrintDirect = 35
+        PrintFacSimile = 36
+        ModifyPdf = 37
+        PdfCreated = 38
+        reGenerateNotifications = 39
+        PDFtoPDF = 40
+        FileToPDF = 41
+        DWGToPDF = 42
+        MsgEmlToPDF = 43
+        ZipToPDF = 44
 
     End Enum
 
