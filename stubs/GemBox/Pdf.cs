@@ -619,7 +619,7 @@ namespace GemBox.Pdf
 
         private byte[] Data => inner.Stream.UnfilteredValue;
 
-        public long Size => inner.Elements.GetDictionary("/Params")?.Elements.GetInteger("/Size") is int size && size > 0 ? size : Data.Length;
+        public long? Size => inner.Elements.GetDictionary("/Params")?.Elements.GetInteger("/Size") is int size && size > 0 ? size : Data.Length;
 
         public Stream OpenRead()
         {
