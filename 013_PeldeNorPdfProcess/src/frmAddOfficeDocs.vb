@@ -323,7 +323,7 @@ L0:
 90:         If Not ilFiles.Images.ContainsKey(strExtension) Then
                 ' If not, add the icon corresponding to the file type
 100:            On Error Resume Next
-110:            fileIcon = FileAssociatedIcon.GetIconForExtension(strExtension, ShellIconSize.IconSmall)
+110:            fileIcon = FileAssociatedIcon.GetIconForExtension(strExtension, ShellIconSize.SmallIcon)
 120:            ilFiles.Images.Add(strExtension, fileIcon)
 130:            Err.Clear()
 140:        End If

@@ -540,7 +540,7 @@ L0:
                                         ' GetFileNamePathWithoutOverwriting is applied before the
                                         ' file is created, because FileMode.Create replaces any
                                         ' file already at the path.
-                                        strFileName = mPDFMerger.fncClearEndSlash(Trim(strDefaultFolder)) & "\" & GetValidWindowsFileName(pdfAtt.Name)
+                                        strFileName = fncClearEndSlash(Trim(strDefaultFolder)) & "\" & GetValidWindowsFileName(pdfAtt.Name)
                                         strFileName = GetFileNamePathWithoutOverwriting(strFileName)
 
                                         Using stream As Stream = .OpenRead()
@@ -672,7 +672,7 @@ L0:
 
                                 ' The naming is the same as for a multi-file extract, so the two
                                 ' produce the same file names.
-                                strFileName = mPDFMerger.fncClearEndSlash(Trim(strDefaultFolder)) & "\" & GetValidWindowsFileName(pdfAtt.Name)
+                                strFileName = fncClearEndSlash(Trim(strDefaultFolder)) & "\" & GetValidWindowsFileName(pdfAtt.Name)
                                 strFileName = GetFileNamePathWithoutOverwriting(strFileName)
 
                                 Using stream As Stream = .OpenRead()

@@ -522,7 +522,7 @@ ErrHandler:
 60:         For index2 As Integer = 0 To document.Pages.Count - 1
 
 70:             intImagesCountPerPage = 0
-80:             Dim page As GemBox.Pdf.PdfPage = DirectCast(document.Pages(index2), PdfPage)
+80:             Dim page As GemBox.Pdf.PdfPage = DirectCast(document.Pages(index2), GemBox.Pdf.PdfPage)
 
 90:             For Each element In page.Content.Elements.All(page.Transform)
 

@@ -210,7 +210,7 @@ L0: Call subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmMergePDFs
         ' Converted files go to a folder with a 7-character random name under the temp path, so
         ' separate runs do not write into the same place. The folder is only created once the
         ' first non-PDF file is reached.
-        strTempFolder = mPDFMerger.fncClearEndSlash(mFileHandling.fncGetTempPath()) & "\" & mFileHandling.GenerateRandomString(7)
+        strTempFolder = fncClearEndSlash(mFileHandling.fncGetTempPath()) & "\" & mFileHandling.GenerateRandomString(7)
 
         ' Loop through the files one by one
         For Each item As ListViewItem In lvFiles.Items
@@ -223,7 +223,7 @@ L0: Call subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmMergePDFs
             'Check to see if this is a pdf file or convert the file type to pdf file using MSO/Gembox library
             If Not mFileExtension.IsPdfFile(strFile) Then
                 If Not My.Computer.FileSystem.DirectoryExists(strTempFolder) Then My.Computer.FileSystem.CreateDirectory(strTempFolder)
-                strNewFile = mPDFMerger.fncClearEndSlash(strTempFolder) & "\" & mFileHandling.fncGetFileName(strFile) & ".pdf"
+                strNewFile = fncClearEndSlash(strTempFolder) & "\" & mFileHandling.fncGetFileName(strFile) & ".pdf"
                 strNewFile = mMain.FileToPDF(strFile, strNewFile, False, False, "")
             Else
                 ' Source PDFs are not converted. The value stored for them is the original path

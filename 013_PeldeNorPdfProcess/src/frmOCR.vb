@@ -77,7 +77,7 @@ Public Class frmOCR
             ' it as a PDF.
             If mTIFF.IsTIFFMultiPage(Me.SourceFile, 0) Then
 
-                Me.strTempTiffPdf = mPDFMerger.fncClearEndSlash(fncGetTempPath()) & "\" & GenerateRandomString(7) & ".pdf"
+                Me.strTempTiffPdf = fncClearEndSlash(fncGetTempPath()) & "\" & GenerateRandomString(7) & ".pdf"
 
                 ' In this branch the page loop below depends on this call having filled
                 ' intTotalPdfPages. If the conversion fails, the file is shown as a single image
@@ -129,7 +129,7 @@ ErrHandler:
     Private Sub frmOCR_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         On Error GoTo ErrHandler
 
-        Dim strOCRDataFolder As String = mPDFMerger.fncClearEndSlash(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType).Location)) & "\ocr_data"
+        Dim strOCRDataFolder As String = fncClearEndSlash(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType).Location)) & "\ocr_data"
 
         If My.Computer.FileSystem.DirectoryExists(strOCRDataFolder) Then
             Dim sFiles() As String = (IO.Directory.GetFiles(strOCRDataFolder, "*.traineddata", SearchOption.TopDirectoryOnly))
@@ -760,7 +760,7 @@ ErrHandler:
 
 
         Using doc = GemBox.Pdf.Ocr.OcrReader.Read(strOcrFile, opt)
-            strTempPdf = mPDFMerger.fncClearEndSlash(fncGetTempPath()) & "\" & GenerateRandomString(7) & ".pdf"
+            strTempPdf = fncClearEndSlash(fncGetTempPath()) & "\" & GenerateRandomString(7) & ".pdf"
             doc.Save(strTempPdf)
         End Using
 
@@ -904,7 +904,7 @@ ErrHandler:
         End If
 
         Using doc = GemBox.Pdf.Ocr.OcrReader.Read(strOcrFile, opt)
-            strTempPdf = mPDFMerger.fncClearEndSlash(fncGetTempPath()) & "\" & GenerateRandomString(7) & ".pdf"
+            strTempPdf = fncClearEndSlash(fncGetTempPath()) & "\" & GenerateRandomString(7) & ".pdf"
             doc.Save(strTempPdf)
         End Using
 

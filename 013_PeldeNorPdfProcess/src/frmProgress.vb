@@ -23,7 +23,7 @@ Public Class frmProgress
 	End Sub
 
 	''' <summary>
-	''' Runs on a worker thread. Every action except MergeMultipleIntoSingleFile goes through ToPDF;
+	''' Runs on a worker thread. Every action except the append goes through ToPDF;
 	''' an unlisted action type does nothing.
 	''' </summary>
 	Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
@@ -31,13 +31,13 @@ Public Class frmProgress
 10:		On Error GoTo Err_Handler
 
 20:		Select Case PdfHelper.mSettings.ActionType
-			Case PdfHelper.mSettings.enActionType.MergeFiles
+			Case PdfHelper.mSettings.enActionType.Merge, PdfHelper.mSettings.enActionType.PdfCombine
 30:				Call ToPDF(BackgroundWorker1, e, lblFile)
 40:
-			Case PdfHelper.mSettings.enActionType.MergeMultipleIntoSingleFile
+			Case PdfHelper.mSettings.enActionType.PdfAppend
 50:				Call ToPDFAppend(BackgroundWorker1, e, lblFile)
 60:
-			Case PdfHelper.mSettings.enActionType.ConvertToPdf
+			Case PdfHelper.mSettings.enActionType.Convert, PdfHelper.mSettings.enActionType.PdfQuick, PdfHelper.mSettings.enActionType.PdfEmail, PdfHelper.mSettings.enActionType.PdfAutomation
 70:				Call ToPDF(BackgroundWorker1, e, lblFile)
 80:
 			Case PdfHelper.mSettings.enActionType.ConvertToPdfa

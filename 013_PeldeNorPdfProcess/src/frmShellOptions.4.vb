@@ -47,31 +47,31 @@ Partial Public Class frmShellOptions
 
 260:        Else
 
-270:            mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.Separate
+270:            mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.IndividualPDF
 
 
 280:            If optSingleSameFolder.Checked Then
 290:                If Not Trim(tbSinglePDFName.Text) = "" Then
-300:                    strNewFilePath = mPDFMerger.fncClearEndSlash(mFileHandling.fncGetFolderPath(strPrevFilePath)) & "\" & mFileHandling.EnsurePDFExtensionInFileNameOrPath(tbSinglePDFName.Text)
+300:                    strNewFilePath = fncClearEndSlash(mFileHandling.fncGetFolderPath(strPrevFilePath)) & "\" & mFileHandling.EnsurePDFExtensionInFileNameOrPath(tbSinglePDFName.Text)
 310:                Else
-320:                    strNewFilePath = mFileHandling.GetFilePathWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+320:                    strNewFilePath = mFileHandling.GetFilePathWithoutExtensionGeneric(strPrevFilePath) & ".pdf.tmp"
 330:                End If
 
 340:            ElseIf optSingleXSubFolder.Checked Then
 350:                strXSubFolderPath = mFileHandling.GetXSubFolder(strPrevFilePath)
 360:                If Not Trim(tbSinglePDFName.Text) = "" Then
-370:                    strNewFilePath = mPDFMerger.fncClearEndSlash(strXSubFolderPath) & "\" & mFileHandling.EnsurePDFExtensionInFileNameOrPath(tbSinglePDFName.Text)
+370:                    strNewFilePath = fncClearEndSlash(strXSubFolderPath) & "\" & mFileHandling.EnsurePDFExtensionInFileNameOrPath(tbSinglePDFName.Text)
 380:                Else
 
-390:                    strNewFilePath = mPDFMerger.fncClearEndSlash(strXSubFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
+390:                    strNewFilePath = fncClearEndSlash(strXSubFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
 400:                End If
 
 410:            ElseIf optSingleConvertedSubFolder.Checked Then
 420:                strConvertedSubFolderPath = mFileHandling.GetConvertedSubFolder(strPrevFilePath)
 430:                If Not Trim(tbSinglePDFName.Text) = "" Then
-440:                    strNewFilePath = mPDFMerger.fncClearEndSlash(strConvertedSubFolderPath) & "\" & mFileHandling.EnsurePDFExtensionInFileNameOrPath(tbSinglePDFName.Text)
+440:                    strNewFilePath = fncClearEndSlash(strConvertedSubFolderPath) & "\" & mFileHandling.EnsurePDFExtensionInFileNameOrPath(tbSinglePDFName.Text)
 450:                Else
-460:                    strNewFilePath = mPDFMerger.fncClearEndSlash(strConvertedSubFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
+460:                    strNewFilePath = fncClearEndSlash(strConvertedSubFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
 470:                End If
 
 480:            ElseIf optSingleCustomFolder.Checked Then
@@ -99,10 +99,10 @@ Partial Public Class frmShellOptions
 660:                strWinXPSubfolderFileName = mFileHandling.GetWindowsTempEpoSubFolder()
 
 670:                If Not Trim(tbSinglePDFName.Text) = "" Then
-680:                    strNewFilePath = mPDFMerger.fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.EnsurePDFExtensionInFileNameOrPath(tbSinglePDFName.Text)
+680:                    strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.EnsurePDFExtensionInFileNameOrPath(tbSinglePDFName.Text)
 690:                Else
 
-700:                    strNewFilePath = mPDFMerger.fncClearEndSlash(strWinXPSubfolderFileName) & "\" & strFileNameOnly & ".pdf.tmp"
+700:                    strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & strFileNameOnly & ".pdf.tmp"
 710:                End If
 
 720:                mSettings.PDFParameters.AttachToEmail = True
@@ -139,11 +139,11 @@ Partial Public Class frmShellOptions
 
 1140:       If optMultipleSeparatePDFSameFolder.Checked Then
 1150:           mSettings.ActionType = mSettings.enActionType.Convert
-1160:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.Separate
+1160:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.IndividualPDF
 
 1170:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 1180:               isZipMsgEml = False
-1200:               strNewFilePath = mFileHandling.GetFilePathWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+1200:               strNewFilePath = mFileHandling.GetFilePathWithoutExtensionGeneric(strPrevFilePath) & ".pdf.tmp"
 1210:               If strDefaultOutputFolder = "" Then strDefaultOutputFolder = mFileHandling.fncGetFolderPath(strNewFilePath)
 1220:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
@@ -163,7 +163,7 @@ Partial Public Class frmShellOptions
 
 1380:       ElseIf optMultipleSeparateConvertedSubFolder.Checked Then
 1390:           mSettings.ActionType = mSettings.enActionType.Convert
-1400:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.Separate
+1400:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.IndividualPDF
 
 1410:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 1420:               isZipMsgEml = False
@@ -172,7 +172,7 @@ Partial Public Class frmShellOptions
 1450:                   strFolderPath = mFileHandling.GetConvertedSubFolder(strPrevFilePath)
 1460:               End If
 1470:               strFileNameOnly = mFileHandling.GetFileNameWithoutExtension(strPrevFilePath)
-1480:               strNewFilePath = mPDFMerger.fncClearEndSlash(strFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
+1480:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
 1490:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
 1500:               If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then
@@ -193,7 +193,7 @@ Partial Public Class frmShellOptions
 
 1660:       ElseIf optMultipleSeparateCustomFolder.Checked Then
 1670:           mSettings.ActionType = mSettings.enActionType.Convert
-1680:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.Separate
+1680:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.IndividualPDF
 
                 'Create the options for the folder selection
 1700:           FBD.Description = "Choose a folder to which the PDF files will be saved to"
@@ -214,7 +214,7 @@ Partial Public Class frmShellOptions
 1810:                   isZipMsgEml = False
 
 1830:                   strFileNameOnly = mFileHandling.GetFileNameWithoutExtension(strPrevFilePath)
-1840:                   strNewFilePath = mPDFMerger.fncClearEndSlash(strFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
+1840:                   strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
 1850:                   File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
 1860:                   If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then
@@ -238,7 +238,7 @@ Partial Public Class frmShellOptions
 
 2050:       ElseIf optMultipleSeparateEmailAttachment.Checked Then
 2060:           mSettings.ActionType = mSettings.enActionType.Convert
-2070:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.Separate
+2070:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.IndividualPDF
 2080:           mSettings.PDFParameters.AttachToEmail = True
 
 2090:           strFolderPath = mFileHandling.GetWindowsTempEpoSubFolder()
@@ -246,7 +246,7 @@ Partial Public Class frmShellOptions
 
 2110:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 2120:               isZipMsgEml = False
-2140:               strNewFilePath = mPDFMerger.fncClearEndSlash(strFolderPath) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+2140:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
 2150:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
 2160:               If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then
@@ -265,13 +265,13 @@ Partial Public Class frmShellOptions
 2310:           strDefaultOutputFolder = ""
 
 2320:       ElseIf optMultipleOnePDFSameFolder.Checked Then
-2330:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.Merge
+2330:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll
 2340:           mSettings.ActionType = mSettings.enActionType.Merge
 
 2350:           strPrevFilePath = mSettings.PDFParameters.dicFiles.First().Key
 
 2360:           strFolderPath = mFileHandling.fncGetFolderPath(strPrevFilePath)
-2370:           strNewFilePath = mPDFMerger.fncClearEndSlash(strFolderPath) & "\" & mFileHandling.EnsureOnePDFFileName(tbOnePDFName.Text, intFilesProcessed)
+2370:           strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.EnsureOnePDFFileName(tbOnePDFName.Text, intFilesProcessed)
                 'Only after the file as determined, the file number to process has to be incremented first!
 2380:           strNewFilePath = mMain.GetFinalPdfOutputFile(strNewFilePath)
                 'Parent file here is the final result
@@ -281,7 +281,7 @@ Partial Public Class frmShellOptions
 2410:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 2420:               isZipMsgEml = False
 
-2440:               strNewFilePath = mPDFMerger.fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+2440:               strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
 2450:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 2460:               If Not File Is Nothing Then
 
@@ -303,12 +303,12 @@ Partial Public Class frmShellOptions
 
 2640:       ElseIf optMultipleOnePDFConvertedSubfolder.Checked Then
 2650:           mSettings.ActionType = mSettings.enActionType.Merge
-2660:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.Merge
+2660:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll
 
 2670:           strPrevFilePath = mSettings.PDFParameters.dicFiles.First().Key
 
 2680:           strFolderPath = mFileHandling.GetConvertedSubFolder(strPrevFilePath)
-2690:           strNewFilePath = mPDFMerger.fncClearEndSlash(strFolderPath) & "\" & mFileHandling.EnsureOnePDFFileName(tbOnePDFName.Text, intFilesProcessed)
+2690:           strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.EnsureOnePDFFileName(tbOnePDFName.Text, intFilesProcessed)
 2700:           strNewFilePath = mMain.GetFinalPdfOutputFile(strNewFilePath)
                 'Parent file here is the final result
 2710:           mSettings.PDFParameters.ParentPDFPath = strNewFilePath
@@ -317,7 +317,7 @@ Partial Public Class frmShellOptions
 2730:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 2740:               isZipMsgEml = False
 
-2760:               strNewFilePath = mPDFMerger.fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+2760:               strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
 2770:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 2780:               If Not File Is Nothing Then
 2790:                   If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then
@@ -338,7 +338,7 @@ Partial Public Class frmShellOptions
 
 2960:       ElseIf optMultipleOnePDFCustomFolder.Checked Then
 2970:           mSettings.ActionType = mSettings.enActionType.Merge
-2980:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.Merge
+2980:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll
 
 2990:           SFD.Filter = "PDF files (*.pdf)|*.pdf"
 3000:           SFD.FileName = "MergedDocuments.pdf"
@@ -346,7 +346,7 @@ Partial Public Class frmShellOptions
 3020:               strNewFilePath = SFD.FileName
 3030:               strFolderPath = mFileHandling.fncGetFolderPath(strNewFilePath)
 3040:               strFileNameOnly = mFileHandling.GetFileNameWithoutExtension(strNewFilePath)
-3050:               strNewFilePath = mPDFMerger.fncClearEndSlash(strFolderPath) & "\" & mFileHandling.EnsureOnePDFFileName(strFileNameOnly, 0)
+3050:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.EnsureOnePDFFileName(strFileNameOnly, 0)
 3060:               strNewFilePath = mMain.GetFinalPdfOutputFile(strNewFilePath)
                     'Parent file here is the main result
 3070:               mSettings.PDFParameters.ParentPDFPath = strNewFilePath
@@ -355,7 +355,7 @@ Partial Public Class frmShellOptions
 3090:               For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 3100:                   isZipMsgEml = False
 
-3120:                   strNewFilePath = mPDFMerger.fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+3120:                   strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
 3130:                   File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 3140:                   If Not File Is Nothing Then
 3150:                       If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then
@@ -380,11 +380,11 @@ Partial Public Class frmShellOptions
 
 3360:       ElseIf optMultipleOnePDFEmailAttachment.Checked Then
 3370:           mSettings.ActionType = mSettings.enActionType.Merge
-3380:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.Merge
+3380:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll
 3390:           mSettings.PDFParameters.AttachToEmail = True
 
 3400:           strFolderPath = mFileHandling.GetWindowsTempEpoSubFolder()
-3410:           strNewFilePath = mPDFMerger.fncClearEndSlash(strFolderPath) & "\" & mFileHandling.EnsureOnePDFFileName(tbOnePDFName.Text, intFilesProcessed)
+3410:           strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.EnsureOnePDFFileName(tbOnePDFName.Text, intFilesProcessed)
 3420:           strNewFilePath = mMain.GetFinalPdfOutputFile(strNewFilePath)
                 'Parent file here is the final result
 3430:           mSettings.PDFParameters.ParentPDFPath = strNewFilePath
@@ -392,7 +392,7 @@ Partial Public Class frmShellOptions
 3440:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 3450:               isZipMsgEml = False
 
-3470:               strNewFilePath = mPDFMerger.fncClearEndSlash(strFolderPath) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+3470:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
 3480:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 3490:               If Not File Is Nothing Then
 3500:                   If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then

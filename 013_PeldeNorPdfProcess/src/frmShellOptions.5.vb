@@ -47,10 +47,10 @@ Partial Public Class frmShellOptions
         ' Any intZIPChoice other than enExportToMultiplePDF is treated as single-PDF export when
         ' extracting.
         Dim en_exportMode As mGlobal.enPDFExportMode
-230:    If mGlobal.objGlobalSettings.intZIPChoice = mGlobal.enPDFExportMode.enExportToMultiplePDF Then
-240:        en_exportMode = mGlobal.enPDFExportMode.enExportToMultiplePDF
+230:    If mGlobal.objGlobalSettings.intZIPChoice = mGlobal.enPDFExportMode.IndividualPDF Then
+240:        en_exportMode = mGlobal.enPDFExportMode.IndividualPDF
 250:    Else
-260:        en_exportMode = mGlobal.enPDFExportMode.enExportToSinglePDF
+260:        en_exportMode = mGlobal.enPDFExportMode.MergeAll
 270:    End If
 
 280:    mMsgEml.ExtractZipFile(strZipFile, strTempZipFolder, en_exportMode, False, CType(-1, mGlobal.enPDFExportMode), False, "")
@@ -87,7 +87,7 @@ Partial Public Class frmShellOptions
             ' 16/10/2020 Separate (supported file) => One (txt) PDF => Same Folder
 450:        If optMultipleSeparatePDFSameFolderZIP.Checked Then
 
-460:            mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.enExportToMultiplePDF
+460:            mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.IndividualPDF
 
 470:            For Each strFile In mSettings.PDFParameters.dicFiles.Keys
 480:                strTempFile = fncClearEndSlash(strSourceFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(strFile) & ".pdf.tmp"
@@ -100,7 +100,7 @@ Partial Public Class frmShellOptions
                 ' 16/10/2020 Separate (supported file) => One (txt) PDF => XSubFolder
 530:        ElseIf optMultipleSeparateXSubFolderZIP.Checked Then
 
-540:            mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.enExportToMultiplePDF
+540:            mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.IndividualPDF
 550:            strTempFolder = mFileHandling.GetXSubFolder(strZipFile)
 
 560:            For Each strFile In mSettings.PDFParameters.dicFiles.Keys
@@ -115,7 +115,7 @@ Partial Public Class frmShellOptions
                 ' 16/10/2020 Separate (supported file) => One (txt) PDF => Custom Folder
 630:        ElseIf optMultipleSeparateCustomFolderZIP.Checked Then
 
-640:            mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.enExportToMultiplePDF
+640:            mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.IndividualPDF
 
 660:            FBD.Description = "Choose a folder to which the PDF files will be saved to"
 670:            If mSettings.objUISettings.ZipFile_CustomFolder <> "" Then
@@ -143,7 +143,7 @@ Partial Public Class frmShellOptions
                 ' 16/10/2020 Separate (supported file) => One (txt) PDF => Email Attachment
 860:        ElseIf optMultipleSeparateEmailAttachmentZIP.Checked Then
 
-870:            mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.enExportToMultiplePDF
+870:            mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.IndividualPDF
 
 880:            mSettings.PDFParameters.AttachToEmail = True
 890:            strTempFolder = mFileHandling.GetTempPDFSubFolder(strTempZipFolder)
@@ -160,7 +160,7 @@ Partial Public Class frmShellOptions
 970:        ElseIf optMultipleOnePDFSameFolderZIP.Checked Then
 
                 ' 16/10/2020 New Option: "Separate (supported file) => One PDF => Same Folder"
-980:            mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.enExportToSinglePDF
+980:            mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll
 990:            Dim firstEntry As KeyValuePair(Of String, mSettings.cFileInfo) = mSettings.PDFParameters.dicFiles.First
                 ' First cannot fail here because this branch runs only when numFiles > 0. The loop
                 ' below reassigns strFile.
@@ -188,7 +188,7 @@ Partial Public Class frmShellOptions
 1120:       ElseIf optMultipleOnePDFXSubfolderZIP.Checked Then
 
                 ' 16/10/2020 New Option: "Separate (supported file) => One PDF => XSubFolder"
-1130:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.enExportToSinglePDF
+1130:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll
 1140:           Dim firstEntry As KeyValuePair(Of String, mSettings.cFileInfo) = mSettings.PDFParameters.dicFiles.First
                 strFile = firstEntry.Key
 1150:           strTempFolder = mFileHandling.GetXSubFolder(strZipFile)
@@ -211,7 +211,7 @@ Partial Public Class frmShellOptions
 1270:       ElseIf optMultipleOnePDFCustomFolderZIP.Checked Then
 
                 ' 16/10/2020 New Option: "Separate (supported file) => One PDF => Custom Folder"
-1280:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.enExportToSinglePDF
+1280:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll
 
 1290:           SFD.Filter = "PDF files (*.pdf)|*.pdf"
 1300:           SFD.FileName = strTempFileNoExt
@@ -247,7 +247,7 @@ Partial Public Class frmShellOptions
 1470:       ElseIf optMultipleOnePDFEmailAttachmentZIP.Checked Then
 
                 ' 16/10/2020 New Option: "Separate (supported file) => One PDF => Email Attachment"
-1480:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.enExportToSinglePDF
+1480:           mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll
 1490:           mSettings.PDFParameters.AttachToEmail = True
 
 1500:           strTempFolder = mFileHandling.GetTempPDFSubFolder(strTempZipFolder)

@@ -43,7 +43,7 @@ Partial Public Class frmShellOptions
         strSpecificFolder = mFileHandling.fncGetFolderPath(strTiffFile)
 
         'Create the temp folder
-        strWorkingFolder = mPDFMerger.fncClearEndSlash(mFileHandling.GetWindowsTempEpoSubFolder)
+        strWorkingFolder = fncClearEndSlash(mFileHandling.GetWindowsTempEpoSubFolder)
 
         'Split the multi tiff into images in the temp folder'
         mTIFF.SplitMultiTIFF(strTiffFile, strWorkingFolder)
@@ -60,7 +60,7 @@ Partial Public Class frmShellOptions
                     objSingleFileInfo.SourceFile = strSourceFile
                     ' SourceFolder is the TIFF's folder, not the temp folder that holds the page
                     ' image.
-                    objSingleFileInfo.SourceFolder = mPDFMerger.fncClearEndSlash(mFileHandling.fncGetFolderPath(strTiffFile))
+                    objSingleFileInfo.SourceFolder = fncClearEndSlash(mFileHandling.fncGetFolderPath(strTiffFile))
                     ' Keys are full image paths, so this check only skips a path that is already
                     ' present; each file in the temp folder gets one entry.
                     If mSettings.PDFParameters.dicFiles.ContainsKey(objSingleFileInfo.SourceFile) = False Then
@@ -80,7 +80,7 @@ Partial Public Class frmShellOptions
             'Has at least 1 file'
             If optMultipleSeparatePDFSameFolderTIFF.Checked = True Then
                 'Separate PDFs - Same Folder
-                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.SeparatePDFs
+                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.IndividualPDF
                 For Each strSourceFile In mSettings.PDFParameters.dicFiles.Keys
 
                     ' Each page becomes "<image name>.pdf.tmp" beside the TIFF. For example, page
@@ -92,7 +92,7 @@ Partial Public Class frmShellOptions
                 strOutputFolder = strSpecificFolder
             ElseIf optMultipleSeparateXSubFolderTIFF.Checked = True Then
                 'Separate PDFs - X Subfolder
-                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.SeparatePDFs
+                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.IndividualPDF
                 ' GetXSubFolder is based on the TIFF path, so the subfolder belongs to the source
                 ' document and not to the temp folder.
                 strSubFolderPath = mFileHandling.GetXSubFolder(strTiffFile)
@@ -105,7 +105,7 @@ Partial Public Class frmShellOptions
                 strOutputFolder = strSubFolderPath
             ElseIf optMultipleSeparateCustomFolderTIFF.Checked Then
                 'Separate PDFs - Custom Folder
-                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.SeparatePDFs
+                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.IndividualPDF
                 Dim resDialog As DialogResult
                 FBD.Description = "Choose a folder to which the PDF files will be saved to"
                 ' The last custom folder is preselected only when it is set and still exists.
@@ -133,7 +133,7 @@ Partial Public Class frmShellOptions
                 End If
             ElseIf optMultipleSeparateEmailAttachmentTIFF.Checked = True Then
                 'Separate PDFs - Email Attachment
-                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.SeparatePDFs
+                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.IndividualPDF
                 mSettings.PDFParameters.AttachToEmail = True
                 ' Separate PDFs for email go into a subfolder of the temp folder. Here
                 ' ParentPDFPath holds that folder, while the one-PDF modes store the merged file's
@@ -148,7 +148,7 @@ Partial Public Class frmShellOptions
                 strOutputFolder = ""
             ElseIf optMultipleOnePDFSameFolderTIFF.Checked = True Then
                 'One PDF - Same Folder
-                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.OnePDF
+                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll
                 ' Get the output file name'
                 ' Set up a pair of variables to receive the first element.'
                 Dim values As KeyValuePair(Of String, mSettings.cFileInfo) = mSettings.PDFParameters.dicFiles.First()
@@ -176,7 +176,7 @@ Partial Public Class frmShellOptions
                 strOutputFolder = strSubFolderPath
             ElseIf optMultipleOnePDFXSubfolderTIFF.Checked = True Then
                 'One PDF - X Subfolder
-                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.OnePDF
+                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll
                 ' Get the output file name'
                 ' Set up a pair of variables to receive the first element.'
                 Dim values As KeyValuePair(Of String, mSettings.cFileInfo) = mSettings.PDFParameters.dicFiles.First()
@@ -200,7 +200,7 @@ Partial Public Class frmShellOptions
                 strOutputFolder = strSubFolderPath
             ElseIf optMultipleOnePDFCustomFolderTIFF.Checked Then
                 'One PDF - Custom Folder
-                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.OnePDF
+                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll
                 SFD.Filter = "PDF files (*.pdf)|*.pdf"
                 ' The save dialog starts from the TIFF's name without its extension.
                 SFD.FileName = strOneFileName
@@ -239,7 +239,7 @@ Partial Public Class frmShellOptions
                 ' In this case we need to generate one folder to store all the images
                 ' before the merge takes place
                 ' 05/04/2013
-                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.OnePDF
+                mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll
                 mSettings.PDFParameters.AttachToEmail = True
                 ' In one-PDF email mode the page PDFs and the merged file share one temp
                 ' subfolder, so nothing is written outside the temp folder.

@@ -25,12 +25,12 @@ Partial Public Class frmShellOptions
 
 100:            If .optText.Checked Then
                     PDFParameters.PDFWatermark.watermarkFontOpacity = CSng(.cboOpacity.Text)
-110:                PDFParameters.PDFWatermark.WatermarkType = enWatermarkType.watermarkText
+110:                PDFParameters.PDFWatermark.WatermarkType = enWatermarkType.Text
 120:            ElseIf .optImage.Checked = True Then
                     PDFParameters.PDFWatermark.watermarkFontOpacity = CSng(.cboOpacityImage.Text)
-130:                PDFParameters.PDFWatermark.WatermarkType = enWatermarkType.watermarkImage
+130:                PDFParameters.PDFWatermark.WatermarkType = enWatermarkType.Image
 140:            Else
-150:                PDFParameters.PDFWatermark.WatermarkType = enWatermarkType.watermarkNone
+150:                PDFParameters.PDFWatermark.WatermarkType = enWatermarkType.None
 160:            End If
 
 170:            PDFParameters.PDFWatermark.watermarkText = Split(.tbTexts.Text, vbNewLine)

@@ -23,7 +23,7 @@ Partial Public Module mMain
 50:                 blnPortFolioOutput = True
 60:             End If
 70:         Case mSettings.enActionType.FileToPDF
-80:             If mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.SinglePDF Then
+80:             If mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll Then
 90:                 blnPortFolioOutput = True
 100:            Else
 110:                If objGlobalSettings.intEmbedUnsupportedFilesInOriginalFormat Then
@@ -31,7 +31,7 @@ Partial Public Module mMain
 130:                End If
 140:            End If
 150:        Case mSettings.enActionType.DWGToPDF
-160:            If mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.SinglePDF Then
+160:            If mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll Then
 170:                blnPortFolioOutput = True
 180:            Else
 190:                If objGlobalSettings.intEmbedUnsupportedFilesInOriginalFormat Then
@@ -39,7 +39,7 @@ Partial Public Module mMain
 210:                End If
 220:            End If
 230:        Case mSettings.enActionType.MsgEmlToPDF
-240:            If objGlobalSettings.intEmailChoice = mGlobal.enEmailChoice.PortFolio Then
+240:            If objGlobalSettings.intEmailChoice = mGlobal.enPDFExportMode.Portfolio Then
 250:                blnPortFolioOutput = True
 260:            End If
 270:        Case mSettings.enActionType.ZipToPDF
@@ -157,7 +157,7 @@ errHandler:
                         ' SourceFolder is the folder of the zip itself, not the extraction folder.
                         objFileDetails.SourceFolder = fncClearEndSlash(mFileHandling.fncGetFolderPath(strZipFile))
 
-350:                    If intPDFType = enPDFExportMode.SeparatePDF Or intPDFType = -1 Then
+350:                    If intPDFType = enPDFExportMode.IndividualPDF Or intPDFType = -1 Then
 360:                        If ParentRelativeFolderPath <> "" Then
 370:                            objFileDetails.OutputFile = ParentRelativeFolderPath
 380:                        Else
@@ -174,8 +174,8 @@ errHandler:
                             End If
 440:                    End If
 
-450:                    If intLocalPDFExportMode <> enPDFExportMode.SinglePDF Then
-460:                        If intPDFType <> enPDFExportMode.MultiplePDF Then 'It will only extract the file if the output is a portfolio
+450:                    If intLocalPDFExportMode <> enPDFExportMode.MergeAll Then
+460:                        If intPDFType <> enPDFExportMode.IndividualPDF Then 'It will only extract the file if the output is a portfolio
 470:                            If mWordAutomation.IsZipFile(strOutputFileName) Then
                                     'Extract the files into any zip into the folder in the temporary folder extraction path inside a folder with a random name, so that it does not conflict with anything
 480:                                strAttacmentsFolder = fncClearEndSlash(strOutputFolder) & "\" & mFileHandling.GenerateRandomString(6) & "\"
@@ -279,7 +279,7 @@ errHandler:
 240:                entry.ExtractToFile(strOutputFilePath, True)
 
 250:                If My.Computer.FileSystem.FileExists(strOutputFilePath) Then
-260:                    If intLocalPDFExportMode <> enPDFExportMode.SinglePDF Then
+260:                    If intLocalPDFExportMode <> enPDFExportMode.MergeAll Then
 270:                        ExtractFilesFromMsgEmlZipAttachment3(strOutputFileName, strOutputFilePath, strOutputFolder, intPDFType)
 280:                    End If
 290:                End If

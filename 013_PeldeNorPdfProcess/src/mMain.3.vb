@@ -261,16 +261,16 @@ L0:
 90:     Dim strParentFolderNamePrefix As String = strPreviousFolderNamePrefix
 
 100:    If mGlobal.objGlobalSettings.intInsertFolderTitlePage Then
-110:        If mSettings.ActionType = mSettings.enActionType.MergePDF Then
-120:            If mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.ppeInsertFolderTitlePage Then
+110:        If mSettings.ActionType = mSettings.enActionType.PdfCombine Then
+120:            If mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.MergeAll Then
 
 130:                Dim objFileInfo = New mSettings.cFileInfo()
 140:                objFileInfo.SourceFile = CreateFolderHeadingPage(strParentFolderNamePrefix & objParentFolder.Name, objParentFolder)
-150:                objFileInfo.OutputFile = mFileHandling.GetFilePathWithoutExtension(objFileInfo.SourceFile) & ".pdf.tmp"
+150:                objFileInfo.OutputFile = mFileHandling.GetFilePathWithoutExtensionGeneric(objFileInfo.SourceFile) & ".pdf.tmp"
 
 160:                If mSettings.PDFParameters.dicFiles.ContainsKey(objFileInfo.SourceFile) = False Then mSettings.PDFParameters.dicFiles.Add(objFileInfo.SourceFile, objFileInfo)
 
-170:            ElseIf mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.ppeCombinedPDF Then
+170:            ElseIf mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.Portfolio Then
 
 180:            End If
 
@@ -287,7 +287,7 @@ L0:
 260:            Dim blnPortfolioOutput As Boolean = IsPortFolioOutput()
 270:            If blnPortfolioOutput = False Then blnPortfolioOutput = IsFileExtensionSupported(strSourceFile)
 300:            If blnPortfolioOutput Then
-310:                If mSettings.ActionType = mSettings.enActionType.ApplyToOutput And IsPdfFile(strSourceFile) Then blnScanFile = True
+310:                If mSettings.ActionType = mSettings.enActionType.PdfQuick And IsPdfFile(strSourceFile) Then blnScanFile = True
 
 320:                If Not blnScanFile Then
 330:                    Dim FileInfo = New mSettings.cFileInfo()
@@ -310,8 +310,8 @@ L0:
 450:    If mGlobal.objGlobalSettings.intIncludeSubFolders Then
 460:        Dim strTempSubFolder As String = strTempOutputFolder
 470:        For Each folders In objParentFolder.GetDirectories()
-480:            If mSettings.ActionType = mSettings.enActionType.SplitPDF Or mSettings.ActionType = mSettings.enActionType.MergePDF Then
-490:                If mSettings.PDFParameters.PDFExportMode <> mGlobal.enPDFExportMode.ppeCombinedPDF Then
+480:            If mSettings.ActionType = mSettings.enActionType.PdfAppend Or mSettings.ActionType = mSettings.enActionType.PdfCombine Then
+490:                If mSettings.PDFParameters.PDFExportMode <> mGlobal.enPDFExportMode.Portfolio Then
 500:                    strTempSubFolder = fncClearEndSlash(strTempOutputFolder) & "\" & folders.Name
 510:                    If My.Computer.FileSystem.DirectoryExists(strTempSubFolder) = False Then
 520:                        My.Computer.FileSystem.CreateDirectory(strTempSubFolder)
@@ -345,7 +345,7 @@ L0:
 30:     If Right(str, 8) = ".pdf.tmp" Then str = Left(str, Len(str) - 8)
 60:     If Right(str, 4) <> ".pdf" Then str = str & ".pdf"
 90:     str = mStringHandling.GetFileNamePathAfterOverwritePolicy(str)
-100:    str = mFileHandling.GetFilePathWithoutExtension(str) & ".pdf.tmp"
+100:    str = mFileHandling.GetFilePathWithoutExtensionGeneric(str) & ".pdf.tmp"
 
 110:    GetFinalPdfOutputFile = str
 120:    Exit Function
@@ -378,13 +378,13 @@ L0:
 110:    Dim blnIsMultiPage As Boolean = False
 
 
-120:    If mSettings.ActionType = mSettings.enActionType.ApplyToOutput Then
+120:    If mSettings.ActionType = mSettings.enActionType.PdfQuick Then
 130:        enPdfExportMode = -1
 150:        strOutputFile = GetOutputFileName(strSourceFile, "", strParentFolderNamePrefix)
 
 160:        If IsTiffFile(strSourceFile) Then
 170:            If mGlobal.objGlobalSettings.intTiFFChoice = 0 Then
-180:                enPdfExportMode = mGlobal.enPDFExportMode.ppeSeparatePDFPerPage
+180:                enPdfExportMode = mGlobal.enPDFExportMode.IndividualPDF
 190:                blnIsMultiPage = IsTIFFMultiPage(strSourceFile, intMultiPagesCount)
 200:                If blnIsMultiPage = True Then
 210:                    strAttachmentFolder = fncClearEndSlash(mFileHandling.GetWindowsTempEpoSubFolder())
@@ -392,7 +392,7 @@ L0:
 230:                    FileInfo.AttachmentsFolder = strAttachmentFolder
 240:                End If
 250:            Else
-260:                enPdfExportMode = mGlobal.enPDFExportMode.ppeInsertFolderTitlePage
+260:                enPdfExportMode = mGlobal.enPDFExportMode.MergeAll
 270:            End If
 280:            FileInfo.OutputFile = strOutputFile
 
@@ -403,7 +403,7 @@ L0:
 330:                    strOutputFile = GetOutputFileName(strSourceFile, fncClearEndSlash(strSubFolder), strParentFolderNamePrefix)
 340:                End If
 350:                If mGlobal.objGlobalSettings.intZIPChoice = 2 Then
-360:                    enPdfExportMode = mGlobal.enPDFExportMode.ppeCombinedPDF
+360:                    enPdfExportMode = mGlobal.enPDFExportMode.Portfolio
 370:                End If
 470:                FileInfo.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, PDFParameters.PDFExportMode, enPdfExportMode, True, "")
 450:            End If
@@ -411,7 +411,7 @@ L0:
 
 510:        End If
 
-520:    ElseIf mSettings.ActionType = mSettings.enActionType.CreatePDFeBook Then
+520:    ElseIf mSettings.ActionType = mSettings.enActionType.PdfAutomation Then
 
 530:        enPdfExportMode = -1
 
@@ -437,26 +437,26 @@ L0:
 640:                strOutputFile = GetOutputFileName(strSourceFile, fncClearEndSlash(strSubFolder), strParentFolderNamePrefix)
 650:            End If
 660:            If mGlobal.objGlobalSettings.intZIPChoice = 2 Then
-670:                enPdfExportMode = mGlobal.enPDFExportMode.ppeCombinedPDF
+670:                enPdfExportMode = mGlobal.enPDFExportMode.Portfolio
 680:            End If
 
 690:        ElseIf (IsMsgFile(strSourceFile) Or IsEmlFile(strSourceFile)) Then
 730:            If mGlobal.objGlobalSettings.intMSGChoice = 2 Then
-740:                enPdfExportMode = mGlobal.enPDFExportMode.ppeCombinedPDF
+740:                enPdfExportMode = mGlobal.enPDFExportMode.Portfolio
 750:            End If
 
 760:        End If
 770:        FileInfo.OutputFile = strOutputFile
 780:        FileInfo.AttachmentsFolder = ExtractFilesFromZIP2(strSourceFile, PDFParameters.PDFExportMode, enPdfExportMode, False, True)
 
-820:    ElseIf mSettings.ActionType = mSettings.enActionType.SplitPDF Then
-830:        If Not mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.ppeCombinedPDF Then
+820:    ElseIf mSettings.ActionType = mSettings.enActionType.PdfAppend Then
+830:        If Not mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.Portfolio Then
 850:            strOutputFile = GetOutputFileName(strSourceFile, fncClearEndSlash(strTempFolder), strParentFolderNamePrefix)
 910:            FileInfo.OutputFile = strOutputFile
-920:            FileInfo.AttachmentsFolder = ExtractFilesFromZIP2(strSourceFile, mGlobal.enPDFExportMode.ppeInsertFolderTitlePage, -1, False, True)
+920:            FileInfo.AttachmentsFolder = ExtractFilesFromZIP2(strSourceFile, mGlobal.enPDFExportMode.MergeAll, -1, False, True)
 960:        End If
 
-970:    ElseIf mSettings.ActionType = mSettings.enActionType.CreatePDFFromEMAIL Then
+970:    ElseIf mSettings.ActionType = mSettings.enActionType.PdfEmail Then
 
 980:        If mGlobal.objGlobalSettings.intEmailChoice = 0 Or mGlobal.objGlobalSettings.intEmailChoice = 1 Then
 1000:           strOutputFile = GetOutputFileName(strSourceFile, fncClearEndSlash(strOutputFolder), strParentFolderNamePrefix)
@@ -466,8 +466,8 @@ L0:
 
 1110:       End If
 
-1120:   ElseIf mSettings.ActionType = mSettings.enActionType.MergePDF Then
-1130:       If mSettings.PDFParameters.PDFExportMode <> mGlobal.enPDFExportMode.ppeCombinedPDF Then
+1120:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfCombine Then
+1130:       If mSettings.PDFParameters.PDFExportMode <> mGlobal.enPDFExportMode.Portfolio Then
 1150:           strOutputFile = GetOutputFileName(strSourceFile, fncClearEndSlash(strTempFolder), strParentFolderNamePrefix)
 
 1160:           If Not FileInfo Is Nothing Then

@@ -10,7 +10,7 @@ Partial Public Module mMain
     On Error GoTo Err_Handler
 
     ' Only the three listed app types show an About box; any other value shows nothing.
-    If iAppType = AppType.TypeFileToPDFMain Then
+    If iAppType = AppType.Converter Then
 
       Dim f As New frmAboutConverter()
       f.ShowDialog()
@@ -22,7 +22,7 @@ Partial Public Module mMain
       Err.Clear()
 
 
-    ElseIf iAppType = AppType.TypePDFEditor Then
+    ElseIf iAppType = AppType.Editor Then
 
       Dim f As New frmAboutEditor()
       f.ShowDialog()
@@ -31,7 +31,7 @@ Partial Public Module mMain
       f = Nothing
       Err.Clear()
 
-    ElseIf iAppType = AppType.TypePDFStudio Then
+    ElseIf iAppType = AppType.Studio Then
 
       Dim f As New frmAboutStudio()
       f.ShowDialog()
@@ -132,12 +132,12 @@ Err_Handler:
               ' 1 gives MultiFiles, 2 gives MultiPages, and any other value falls back to
               ' SingleFile.
               If objGlobalSettings.intZIPChoice = 1 Then
-                ExportMode = enPDFExportMode.MultiFiles
+                ExportMode = enPDFExportMode.MergeAll
               ElseIf objGlobalSettings.intZIPChoice = 2 Then
-                ExportMode = enPDFExportMode.MultiPages
+                ExportMode = enPDFExportMode.Portfolio
 
               Else
-                ExportMode = enPDFExportMode.SingleFile
+                ExportMode = enPDFExportMode.IndividualPDF
 
               End If
 
@@ -154,7 +154,7 @@ Err_Handler:
 
             Else ' If we select the Single Document Option From PDF files list 
 
-              PDFParameters.PDFExportMode = enPDFExportMode.SingleFile
+              PDFParameters.PDFExportMode = enPDFExportMode.IndividualPDF
 
               ' With OutputFolder "C:\Out" and first file "report.docx", case 0 gives
               ' "C:\Out\report" and case 1 gives "C:\Out\report.docx". Any other value leaves

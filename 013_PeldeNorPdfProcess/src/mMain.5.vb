@@ -51,7 +51,7 @@ Partial Public Module mMain
                     ' the temp file's folder.
                     SafeFileRename(strTempPath, strBaseFileName)
                     strOutputFolder = fncGetFolderPath(strTempPath)
-                    strDestination = mPDFMerger.fncClearEndSlash(strOutputFolder) & "\" & strBaseFileName
+                    strDestination = fncClearEndSlash(strOutputFolder) & "\" & strBaseFileName
                 End If
 
             ElseIf Right(LCase(strTempPath), 4) <> ".pdf" Then
@@ -68,7 +68,7 @@ Partial Public Module mMain
                 If My.Computer.FileSystem.FileExists(strTempPath) Then
                     SafeFileRename(strTempPath, strBaseFileName)
                     strOutputFolder = fncGetFolderPath(strTempPath)
-                    strDestination = mPDFMerger.fncClearEndSlash(strOutputFolder) & "\" & strBaseFileName
+                    strDestination = fncClearEndSlash(strOutputFolder) & "\" & strBaseFileName
                 End If
             End If
         End If
@@ -176,12 +176,12 @@ L0:
         blnAttachToEmailMain = PDFParameters.AttachToEmail
 
         strMergedZIPFileName = ""
-        If PDFParameters.PDFExportMode = enPDFExportMode.ZIP Then
+        If PDFParameters.PDFExportMode = enPDFExportMode.MergeAll Then
             blnPDFMergerNoZip = True
 
             blnFileForPDFMerger = PDFParameters.blnChoosePages
 
-        ElseIf PDFParameters.PDFExportMode = enPDFExportMode.ELREVAN Then
+        ElseIf PDFParameters.PDFExportMode = enPDFExportMode.Portfolio Then
             ' In ELREVAN mode no file is converted. A cover note is written at ParentPDFPath,
             ' every source is embedded into it unchanged, and the sub returns, so the output
             ' folder is never opened.

@@ -175,7 +175,7 @@ ErrorHandler:
 40:         blnCreateTempPDF = False
 
 50:         If Right(LCase(PDFFile), 8) = ".pdf.tmp" Then
-60:             strTempPDFFile = mFileHandling.GetFilePathWithoutExtension(PDFFile)
+60:             strTempPDFFile = mFileHandling.GetFilePathWithoutExtensionGeneric(PDFFile)
 70:             blnCreateTempPDF = True
 80:         ElseIf LCase(mFileHandling.GetExtensionNameWithoutDotFromFileName(PDFFile)) <> "pdf" Then
 90:             strTempPDFFile = PDFFile & ".pdf"
@@ -335,7 +335,7 @@ ErrorHandler:
 360:            If Not currentSourceFolder Is Nothing Then
 
 370:                If strZipDestinationFolder = "" Then
-380:                    strZipDestinationFolder = mPDFMerger.fncClearEndSlash(strSourceFolder) & "\PDF"
+380:                    strZipDestinationFolder = fncClearEndSlash(strSourceFolder) & "\PDF"
 390:                    If Not My.Computer.FileSystem.DirectoryExists(strZipDestinationFolder) Then
 400:                        My.Computer.FileSystem.CreateDirectory(strZipDestinationFolder)
 410:                        strDestinationFolder = strZipDestinationFolder
@@ -363,7 +363,7 @@ ErrorHandler:
 690:                                strProgressMessage = strProgressFeedback & intCurrentFileCount & " of " & intTotalFilesInfoCount & " (" & strCurrentSourceFileName & ")"
 700:                                BackgroundWorker1.ReportProgress(intCurrentFileCount, New mFileHandling.ControlWithText(strProgressMessage, intTotalFilesInfoCount, True))
 
-710:                                strCurrentSourceFileDestinationPDFPath = mPDFMerger.fncClearEndSlash(strZipDestinationFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(strCurrentFileInProcess) & ".pdf.tmp"
+710:                                strCurrentSourceFileDestinationPDFPath = fncClearEndSlash(strZipDestinationFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(strCurrentFileInProcess) & ".pdf.tmp"
 
 720:                                If mFileExtension.IsSupportedSourceFileFormat(strCurrentFileInProcess) Then
 730:                                    If strParentFileName <> "" Then
@@ -399,7 +399,7 @@ ErrorHandler:
 1000:                       Else
 1010:                           If blnZipFile Then
                                 'Created pdf file with attachments
-1020:                               strCurrentSourceFileDestinationPDFPath = mPDFMerger.fncClearEndSlash(strZipDestinationFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(strCurrentFileInProcess) & ".pdf"
+1020:                               strCurrentSourceFileDestinationPDFPath = fncClearEndSlash(strZipDestinationFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(strCurrentFileInProcess) & ".pdf"
 
 1030:                               WriteCoverNotePdfPortfolio(strCurrentSourceFileDestinationPDFPath, strCurrentFileInProcess, Split(strCurrentFileInProcess, vbCrLf))
 
@@ -432,7 +432,7 @@ ErrorHandler:
 1240:                   strPdfFile = mFileHandling.fncGetFileName(strParentPDFfile)
 1250:                   Dim strCurrentSourceFileDestinationPDFPathCopy As String = ""
 
-1260:                   strCurrentSourceFileDestinationPDFPathCopy = mPDFMerger.fncClearEndSlash(strZipDestinationFolder) & "\" & strPdfFile
+1260:                   strCurrentSourceFileDestinationPDFPathCopy = fncClearEndSlash(strZipDestinationFolder) & "\" & strPdfFile
 
 1270:                   If mFileHandling.SafeFileCopy(strParentPDFfile, strCurrentSourceFileDestinationPDFPathCopy) Then
 1280:                       If strAllNewPdfFiles = "" Then

@@ -201,12 +201,12 @@ Error_Handler:
 370:            strPath = ""
 380:            blnContinue = False
             End If
-400:        If PDFParameters.PDFExportMode <> enPDFExportMode.giPDF_EXPORT_MODE_ONE_PDF_PER_DOCUMENT Then
+400:        If PDFParameters.PDFExportMode <> enPDFExportMode.IndividualPDF Then
                 'Extract attachments 
 420:            If mWordAutomation.IsZipFile(strFile) Then
                     'Extract files in sub folder to avoid clashing with output
 430:                strTempFolder = fncClearEndSlash(GetWindowsTempEpoSubFolder())
-440:                ExtractZipFile(strFile, strTempFolder, enPDFExportMode.giPDF_EXPORT_MODE_ONE_PDF_ALL_DOCUMENTS, False, enPDFExportMode.giPDF_EXPORT_MODE_NONE, False, "")
+440:                ExtractZipFile(strFile, strTempFolder, enPDFExportMode.MergeAll, False, enPDFExportMode.None, False, "")
 450:                objFileInfo.AttachmentsFolder = strTempFolder
                 End If
             End If

@@ -62,7 +62,7 @@ Partial Public Module mMain
 170:    strOutputFile = PDFParameters.ExistingPDFFile
 180:    strExistingPDFPasswordFile = strOutputFile & ".PASSWORD"
 
-190:    If PDFParameters.PDFExportMode = enPDFExportMode.PdfPortfolio Then
+190:    If PDFParameters.PDFExportMode = enPDFExportMode.Portfolio Then
             'Embed all input files into the existing PDF.
 200:        For Each objInputFile In PDFParameters.dicFiles.Values
 
@@ -428,13 +428,13 @@ ErrorHandler:
 260:        PDFParameters.AttachToEmail = True
 270:        PDFParameters.ParentPDFPath = strOutputFile
 280:        objInputFile.OutputFile = strOutputFile
-290:        PDFParameters.PDFExportMode = enPDFExportMode.SeparatePdfForEachFile
+290:        PDFParameters.PDFExportMode = enPDFExportMode.IndividualPDF
 
 300:        'If the case of a ZIP file.
 310:        If IsZipFile(strSourceFile) Then
 
 320:            If objGlobalSettings.intZIPChoice <> 0 Then
-330:                PDFParameters.PDFExportMode = enPDFExportMode.MergeAllInOnePdf
+330:                PDFParameters.PDFExportMode = enPDFExportMode.MergeAll
 340:            End If
 
 350:            strTmp = fncClearEndSlash(GetWindowsTempEpoSubFolder())
@@ -448,7 +448,7 @@ ErrorHandler:
 650:        Dim tmpOutputFolder As String = ""
 
 670:        If objGlobalSettings.intEmailChoice = 0 Then
-680:            PDFParameters.PDFExportMode = enPDFExportMode.SeparatePdfForEachFile
+680:            PDFParameters.PDFExportMode = enPDFExportMode.IndividualPDF
 690:            PDFParameters.AttachToEmail = True
 
 700:            tmpOutputFolder = GetWindowsTempEpoSubFolder()
@@ -461,7 +461,7 @@ ErrorHandler:
 820:                objInputFile.AttachmentsFolder = ExtractFilesFromZIP2(strSourceFile, PDFParameters.PDFExportMode, -1, False, False)
 860:            Next
 870:        ElseIf objGlobalSettings.intEmailChoice = 1 Then
-880:            PDFParameters.PDFExportMode = enPDFExportMode.MergeAllInOnePdf
+880:            PDFParameters.PDFExportMode = enPDFExportMode.MergeAll
 890:            PDFParameters.AttachToEmail = True
 
 900:            tmpOutputFolder = GetWindowsTempEpoSubFolder()
@@ -478,7 +478,7 @@ ErrorHandler:
 1080:               End If
 1090:           Next
 1100:       Else
-1110:           PDFParameters.PDFExportMode = enPDFExportMode.PdfPortfolio
+1110:           PDFParameters.PDFExportMode = enPDFExportMode.Portfolio
 1120:           PDFParameters.AttachToEmail = True
 
 1130:           tmpOutputFolder = GetWindowsTempEpoSubFolder()

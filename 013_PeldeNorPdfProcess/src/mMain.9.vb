@@ -312,7 +312,7 @@ ErrorHandler:
             'Default should be all files into one pdf now.
 
 230:        If objGlobalSettings.intZIPChoice = 0 Then
-240:            PDFParameters.PDFExportMode = enPDFExportMode.IndividualFileToSeparatePDFFiles
+240:            PDFParameters.PDFExportMode = enPDFExportMode.IndividualPDF
 
 250:            If objGlobalSettings.intZipFileToPDFSubfolder = 0 Then
 260:                For Each strSourceFile In PDFParameters.dicFiles.Keys
@@ -335,9 +335,9 @@ ErrorHandler:
 400:            End If
 410:        Else
 420:            If objGlobalSettings.intZIPChoice = 1 Then
-430:                PDFParameters.PDFExportMode = enPDFExportMode.AllFileToOnePDF
+430:                PDFParameters.PDFExportMode = enPDFExportMode.MergeAll
 440:            ElseIf objGlobalSettings.intZIPChoice = 2 Then
-450:                PDFParameters.PDFExportMode = enPDFExportMode.EachFolderToOnePDF
+450:                PDFParameters.PDFExportMode = enPDFExportMode.Portfolio
 460:            End If
 
                 'To avoid zip files merger all conflict. This is not for QPDFMerger execution.
@@ -478,7 +478,7 @@ ErrorHandler:
 
                 'Output here
 
-370:            PDFParameters.PDFExportMode = enPDFExportMode.IndividualFileToSeparatePDFFiles
+370:            PDFParameters.PDFExportMode = enPDFExportMode.IndividualPDF
 
 380:            For Each strSourceFile In PDFParameters.dicFiles.Keys
 390:                strOutputFile = fncClearEndSlash(strParentOutputFolder) & "\" & GetFileNameWithoutExtension(strSourceFile)
@@ -493,7 +493,7 @@ ErrorHandler:
 
 450:        Else
 
-460:            PDFParameters.PDFExportMode = enPDFExportMode.AllFileToOnePDF
+460:            PDFParameters.PDFExportMode = enPDFExportMode.MergeAll
 
                 'build the parent pdf path
 470:            strSourceFile = PDFParameters.dicFiles.First.Key

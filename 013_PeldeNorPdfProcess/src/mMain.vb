@@ -98,7 +98,7 @@ Partial Public Module mMain
 170:    strOptionCommand = Command()
 
         'Get application type from local executable folder
-180:    Dim strAppPath As String = mPDFMerger.fncClearEndSlash(Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType()).Location))
+180:    Dim strAppPath As String = fncClearEndSlash(Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType()).Location))
 
 190:    Dim strPdfConverterPlugin As String = ""
 200:    Dim strPdfEditorPlugin As String = ""
@@ -109,26 +109,26 @@ Partial Public Module mMain
 240:    strPdfStudioPlugin = strAppPath & "\PeldeNor.PdfStudioPlugin.dll"
 
 250:    If My.Computer.FileSystem.FileExists(strPdfConverterPlugin) Then
-260:        iAppType = AppType.FILEPDF_CONVERTER
+260:        iAppType = AppType.Converter
 270:    ElseIf My.Computer.FileSystem.FileExists(strPdfEditorPlugin) Then
-280:        iAppType = AppType.PDF_EDITOR
+280:        iAppType = AppType.Editor
 290:    ElseIf My.Computer.FileSystem.FileExists(strPdfStudioPlugin) Then
-300:        iAppType = AppType.PDF_STUDIO
+300:        iAppType = AppType.Studio
 310:    End If
 
-320:    If iAppType = AppType.FILEPDF_CONVERTER Then
+320:    If iAppType = AppType.Converter Then
 330:        APP_TITLE = "PeldeNor PDF Converter"
 340:        APP_CODE = "FPW"
 350:        HELPCHM = "PDFConverterManual.pdf"
 360:        TOOLBARNAME = "PeldeNor PDF Converter"
 
-370:    ElseIf iAppType = AppType.PDF_EDITOR Then
+370:    ElseIf iAppType = AppType.Editor Then
 380:        APP_TITLE = "PeldeNor PDF Editor"
 390:        APP_CODE = "APEW"
 400:        HELPCHM = "PDFEditorManual.pdf"
 410:        TOOLBARNAME = "PeldeNor PDF Editor"
 
-420:    ElseIf iAppType = AppType.PDF_STUDIO Then
+420:    ElseIf iAppType = AppType.Studio Then
 430:        APP_TITLE = "PeldeNor PDF Studio"
 440:        APP_CODE = "APSW"
 450:        HELPCHM = "PDFStudioManual.pdf"
@@ -147,9 +147,9 @@ Partial Public Module mMain
         'Depending on the commandline command
 550:    If strOptionCommand = "" Then
 560:        blnEmptyCommand = True
-570:        mSettings.ActionType = mSettings.enActionType.ShowShellOptions
+570:        mSettings.ActionType = mSettings.enActionType.PdfSaveAdvanced
 580:    ElseIf strOptionCommand = "Settings" Then
-590:        mSettings.ActionType = mSettings.enActionType.ShowSetting
+590:        mSettings.ActionType = mSettings.enActionType.PdfSettings
 600:    Else
             'Process supported files send from Windows Shell explorer, send-to and command line
 
@@ -174,63 +174,63 @@ Partial Public Module mMain
 770:        Dim strEmailFolder As String = ""
 780:
 790:
-800:        If mSettings.ActionType = mSettings.enActionType.SendToCombine Then
+800:        If mSettings.ActionType = mSettings.enActionType.PdfCombine Then
 
 810:            Dim fCombineAll As New fCombineAll
 
 820:            If fCombineAll.ShowDialog() <> DialogResult.OK Then Exit Sub
 830:            If fCombineAll.optEmbed.Checked Then
-840:                mSettings.PDFParameters.PDFExportMode = enPDFExportMode.EMBED
+840:                mSettings.PDFParameters.PDFExportMode = enPDFExportMode.Portfolio
 850:            Else
 860:                mSettings.PDFParameters.blnChoosePages = fCombineAll.chkChoosePages.Checked
-870:                mSettings.PDFParameters.PDFExportMode = enPDFExportMode.NEWFILE
+870:                mSettings.PDFParameters.PDFExportMode = enPDFExportMode.MergeAll
 880:                strTempFolder = GetWindowsTempEpoSubFolder()
 890:            End If
 
 900:            fCombineAll = Nothing
 
-910:        ElseIf mSettings.ActionType = mSettings.enActionType.APPENDPDF Then
+910:        ElseIf mSettings.ActionType = mSettings.enActionType.PdfAppend Then
 
 920:            Dim fAppend As New frmAppend
 
 930:            If fAppend.ShowDialog() <> DialogResult.OK Then Exit Sub
 940:            If fAppend.optAttachments.Checked Then
-950:                mSettings.PDFParameters.PDFExportMode = enPDFExportMode.EMBED
+950:                mSettings.PDFParameters.PDFExportMode = enPDFExportMode.Portfolio
 960:            Else
-970:                mSettings.PDFParameters.PDFExportMode = enPDFExportMode.NEWFILE
+970:                mSettings.PDFParameters.PDFExportMode = enPDFExportMode.MergeAll
 980:                strTempFolder = GetWindowsTempEpoSubFolder()
 990:            End If
 
 1000:           fAppend = Nothing
 
-1010:       ElseIf mSettings.ActionType = mSettings.enActionType.SendToPDF Or mSettings.ActionType = mSettings.enActionType.AutoMode Then
-1020:           mSettings.PDFParameters.PDFExportMode = enPDFExportMode.SEPARATEFILES
+1010:       ElseIf mSettings.ActionType = mSettings.enActionType.PdfQuick Or mSettings.ActionType = mSettings.enActionType.PdfAutomation Then
+1020:           mSettings.PDFParameters.PDFExportMode = enPDFExportMode.IndividualPDF
 
-1030:       ElseIf mSettings.ActionType = mSettings.enActionType.EmailPDF Then
+1030:       ElseIf mSettings.ActionType = mSettings.enActionType.PdfEmail Then
 1040:           If objGlobalSettings.intEmailChoice = 0 Then
-1050:               mSettings.PDFParameters.PDFExportMode = enPDFExportMode.SEPARATEFILES
+1050:               mSettings.PDFParameters.PDFExportMode = enPDFExportMode.IndividualPDF
 1060:               mSettings.PDFParameters.AttachToEmail = True
 1070:               strEmailFolder = GetWindowsTempEpoSubFolder()
 1080:               mSettings.PDFParameters.ParentPDFPath = strEmailFolder
 1090:           ElseIf objGlobalSettings.intEmailChoice = 1 Then
-1100:               mSettings.PDFParameters.PDFExportMode = enPDFExportMode.NEWFILE
+1100:               mSettings.PDFParameters.PDFExportMode = enPDFExportMode.MergeAll
 1110:               mSettings.PDFParameters.AttachToEmail = True
 1120:               strEmailFolder = GetWindowsTempEpoSubFolder()
-1130:               strParentPDFPath = mPDFMerger.fncClearEndSlash(strEmailFolder) & "\" & objGlobalSettings.EmailOnePDFName & ".pdf.tmp"
+1130:               strParentPDFPath = fncClearEndSlash(strEmailFolder) & "\" & objGlobalSettings.EmailOnePDFName & ".pdf.tmp"
 1140:               mSettings.PDFParameters.ParentPDFPath = strParentPDFPath
 1150:           Else
-1160:               mSettings.PDFParameters.PDFExportMode = enPDFExportMode.EMBED
+1160:               mSettings.PDFParameters.PDFExportMode = enPDFExportMode.Portfolio
 1170:               mSettings.PDFParameters.AttachToEmail = True
 1180:               strEmailFolder = GetWindowsTempEpoSubFolder()
-1190:               strParentPDFPath = mPDFMerger.fncClearEndSlash(strEmailFolder) & "\" & objGlobalSettings.EmailPortfolioName & ".pdf.tmp"
+1190:               strParentPDFPath = fncClearEndSlash(strEmailFolder) & "\" & objGlobalSettings.EmailPortfolioName & ".pdf.tmp"
 1200:               mSettings.PDFParameters.ParentPDFPath = strParentPDFPath
 1210:           End If
 
-1220:       ElseIf mSettings.ActionType = mSettings.enActionType.LicenseKey Then
+1220:       ElseIf mSettings.ActionType = mSettings.enActionType.LicenseMode Then
 1230:           ShowLicenseForm()
 1240:           Exit Sub
 
-1250:       ElseIf mSettings.ActionType = mSettings.enActionType.AboutApp Then
+1250:       ElseIf mSettings.ActionType = mSettings.enActionType.AboutMode Then
 1260:           ShowAboutForm()
 1270:           Exit Sub
 1280:       End If
@@ -279,9 +279,9 @@ Partial Public Module mMain
 1520:                       blnHasFolderOnly = False
 1530:                       fi = New mSettings.cFileInfo
 1540:                       fi.SourceFile = strFileToProcess
-1550:                       fi.SourceFolder = mPDFMerger.fncClearEndSlash(fncGetFolderPath(strFileToProcess))
+1550:                       fi.SourceFolder = fncClearEndSlash(fncGetFolderPath(strFileToProcess))
 
-1560:                       If mSettings.ActionType <> mSettings.enActionType.AutoMode Then
+1560:                       If mSettings.ActionType <> mSettings.enActionType.PdfAutomation Then
 1570:                           InitDirectoryFile(strFileToProcess, fi, strTempFolder, "")
 1580:                       End If
 
@@ -315,13 +315,13 @@ Partial Public Module mMain
 
 1810:   End If
 
-1820:   If mSettings.ActionType = mSettings.enActionType.SendToPDF Then
+1820:   If mSettings.ActionType = mSettings.enActionType.PdfQuick Then
 1830:       subGetLicense(True)
 
 1840:       If blnEval Then
 1850:           QuickPDF()
 1860:       End If
-1870:   ElseIf mSettings.ActionType = mSettings.enActionType.ShowShellOptions Then
+1870:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfSaveAdvanced Then
 1880:       subGetLicense(False)
 
 1890:       Dim frmShell As New frmShellOptions
@@ -333,28 +333,28 @@ Partial Public Module mMain
 1940:           End If
 1950:       End If
 
-1960:   ElseIf mSettings.ActionType = mSettings.enActionType.APPENDPDF Then
+1960:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfAppend Then
 1970:       subGetLicense(True)
 
 1980:       If blnEval Then
 1990:           AppendToExistingPDF()
 2000:       End If
-2010:   ElseIf mSettings.ActionType = mSettings.enActionType.EmailPDF Then
+2010:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfEmail Then
 2020:       subGetLicense(True)
 
 2030:       If blnEval Then
 2040:           EmailPDF()
 2050:       End If
 
-2060:   ElseIf mSettings.ActionType = mSettings.enActionType.SendToCombine Then
+2060:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfCombine Then
 2070:       subGetLicense(True)
 
 2080:       If blnEval Then
 2090:           QuickCombinePDF()
 2100:       End If
-2110:   ElseIf mSettings.ActionType = mSettings.enActionType.ShowSetting Then
+2110:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfSettings Then
 2120:       subGetLicense(False)
-2130:       If iAppType = AppType.PDF_EDITOR Then
+2130:       If iAppType = AppType.Editor Then
 2140:           Dim frmSettings As New PeldeNor.PdfHelper.frmSettingsEditor()
 2150:           frmSettings.ShowDialog()
 2160:       Else
@@ -362,39 +362,39 @@ Partial Public Module mMain
 2180:           frmSettings.ShowDialog()
 2190:       End If
 
-2200:   ElseIf mSettings.ActionType = mSettings.enActionType.AutoMode Then
+2200:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfAutomation Then
 2210:       AutoPDF()
-2220:   ElseIf mSettings.ActionType = mSettings.enActionType.PrintPDF Then
+2220:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfPrint Then
 2230:       PrintPdfFile(strFileToProcess)
-2240:   ElseIf mSettings.ActionType = mSettings.enActionType.SplitPDF Then
+2240:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfSplit Then
 2250:       OpenSplitPdf(strFileToProcess)
-2260:   ElseIf mSettings.ActionType = mSettings.enActionType.OrganizePDF Then
+2260:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfOrganize Then
 2270:       OpenOrganizePdf(strFileToProcess)
-2280:   ElseIf mSettings.ActionType = mSettings.enActionType.EMPED_ATTACHMENT Then
+2280:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfEmbed Then
 2290:       OpenEmbedPdf(strFileToProcess)
-2300:   ElseIf mSettings.ActionType = mSettings.enActionType.MergePdf Then
+2300:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfMerge Then
 2310:       OpenMergePdfs(strFileToProcess)
-2320:   ElseIf mSettings.ActionType = mSettings.enActionType.SavePDFToDocx Then
+2320:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfToDocx Then
 2330:       OpenSavePdfToDocx(strFileToProcess)
-2340:   ElseIf mSettings.ActionType = mSettings.enActionType.ExtractImagesFromPdf Then
+2340:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfExtractImages Then
 2350:       OpenExtractImagesFromPdf(strFileToProcess)
-2360:   ElseIf mSettings.ActionType = mSettings.enActionType.WatermarkPdf Then
+2360:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfWatermark Then
 2370:       OpenWatermarkPdf(strFileToProcess)
-2380:   ElseIf mSettings.ActionType = mSettings.enActionType.ProtectPdf Then
+2380:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfLock Then
 2390:       OpenProtectPdf(strFileToProcess)
-2400:   ElseIf mSettings.ActionType = mSettings.enActionType.SIGN_PDF_ACTION Then
+2400:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfSign Then
 2410:       OpenSignPdf(strFileToProcess)
-2420:   ElseIf mSettings.ActionType = mSettings.enActionType.UnlockPdf Then
+2420:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfUnlock Then
 2430:       OpenUnlockPdf(strFileToProcess)
-2440:   ElseIf mSettings.ActionType = mSettings.enActionType.InsertPageNumber Then
+2440:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfNumbering Then
 2450:       OpenInsertPageNumberToPdf(strFileToProcess)
-2460:   ElseIf mSettings.ActionType = mSettings.enActionType.InsertBates Then
+2460:   ElseIf mSettings.ActionType = mSettings.enActionType.PdfInsertBates Then
 2470:       OpenInsertBatesToPdf(strFileToProcess)
 2480:   ElseIf mSettings.ActionType = mSettings.enActionType.PDFtoImage Then
 2490:       OpenPdfToImage(strFileToProcess)
 2500:   ElseIf mSettings.ActionType = mSettings.enActionType.PDFtoText Then
 2510:       OpenPdfToText(strFileToProcess)
-2520:   ElseIf mSettings.ActionType = mSettings.enActionType.OcrToPdfWord Then
+2520:   ElseIf mSettings.ActionType = mSettings.enActionType.Ocr Then
 2530:       OcrToPdfWord(strFileToProcess)
 2540:
 2550:

@@ -114,15 +114,15 @@ L0:
 20:                 If objGlobalSettings.intSecurityPdfFileSystem Then
 30:                     blnApplyPassword = True
 40:                 End If
-50:             Case enActionType.MergeToPDF
+50:             Case enActionType.PdfAppend
 60:                 If objGlobalSettings.intSecurityPdfAppended Then
 70:                     blnApplyPassword = True
 80:                 End If
-90:             Case enActionType.EmailPDF
+90:             Case enActionType.PdfEmail
 100:                If objGlobalSettings.intSecurityPdfEmailed Then
 110:                    blnApplyPassword = True
 120:                End If
-130:            Case enActionType.SaveToPDF
+130:            Case enActionType.PdfAutomation
 140:                If objGlobalSettings.intSecurityAutoPdf Then
 150:                    blnApplyPassword = True
 160:                End If
@@ -730,15 +730,15 @@ L0:
 70:                 If objGlobalSettings.intSignaturePdfFileSystem Then
 80:                     blnApplySignature = True
 90:                 End If
-100:            Case enActionType.MergeToPDF
+100:            Case enActionType.PdfAppend
 110:                If objGlobalSettings.intSignaturePdfAppended Then
 120:                    blnApplySignature = True
 130:                End If
-140:            Case enActionType.EmailPDF
+140:            Case enActionType.PdfEmail
 150:                If objGlobalSettings.intSignaturePdfEmailed Then
 160:                    blnApplySignature = True
 170:                End If
-180:            Case enActionType.SaveToPDF
+180:            Case enActionType.PdfAutomation
 190:                If objGlobalSettings.intSignatureAutoPdf Then
 200:                    blnApplySignature = True
 210:                End If

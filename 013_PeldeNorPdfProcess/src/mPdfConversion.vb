@@ -271,7 +271,7 @@ L0:
             ' left for the caller.
             If blnForceParentMerge = False Then
                 'MAS 4.5.4-DR3437
-                If objGlobalSettings.intZIPChoice = enuZIPChoice.enuZIP_Separate Then
+                If objGlobalSettings.intZIPChoice = enPDFExportMode.IndividualPDF Then
                     'Files inside zip will not be merged
                     blnBlockedFolder = False
                 Else
@@ -282,7 +282,7 @@ L0:
 
                 ' In merged mode the per-file PDFs go to a temp folder, and only the combined
                 ' parent PDF is written to OutputFolder.
-                If objGlobalSettings.intZIPChoice = enuZIPChoice.enuZIP_Merged Then
+                If objGlobalSettings.intZIPChoice = enPDFExportMode.MergeAll Then
                     'MAS 4.6 - This is to embed the pdf and incorporate it in an EPO File
                     strPdfOutputFolder = GetWindowsTempEpoSubFolder()
                 End If
@@ -366,7 +366,7 @@ L0:
         ' banned files are passed back to the caller instead.
         If Not blnForceParentMerge Then
 
-            If objGlobalSettings.intZIPChoice = enuZIPChoice.enuZIP_Merged Then
+            If objGlobalSettings.intZIPChoice = enPDFExportMode.MergeAll Then
 
                 ' Named after the zip with ".zip" kept, for example "docs.zip.pdf".
                 strParentPdfFile = fncClearEndSlash(OutputFolder) & "\" & strZipBaseName & ".pdf"
@@ -397,7 +397,7 @@ L0:
                 End If
 
                 'MAS 4.6 - to extract files under ZIP Files Total
-            ElseIf objGlobalSettings.intZIPChoice = enuZIPChoice.enuZIP_Separate Then
+            ElseIf objGlobalSettings.intZIPChoice = enPDFExportMode.IndividualPDF Then
 
                 ' In separate mode the banned file paths point into the extraction folder, which
                 ' is kept below for that reason.
@@ -833,22 +833,22 @@ REM ============================================================================
             Dim hfAlignment As GemBox.Document.HorizontalAlignment = Nothing
 
             Select Case objGlobalSettings.intPageNumberLocation
-                Case enuBatesLocation.enuLeft_Header
+                Case enBatesPlacement.TopLeft
                     hfType = GemBox.Document.HeaderFooterType.HeaderDefault
                     hfAlignment = GemBox.Document.HorizontalAlignment.Left
-                Case enuBatesLocation.enuCenter_Header
+                Case enBatesPlacement.TopCenter
                     hfType = GemBox.Document.HeaderFooterType.HeaderDefault
                     hfAlignment = GemBox.Document.HorizontalAlignment.Center
-                Case enuBatesLocation.enuRight_Header
+                Case enBatesPlacement.TopRight
                     hfType = GemBox.Document.HeaderFooterType.HeaderDefault
                     hfAlignment = GemBox.Document.HorizontalAlignment.Right
-                Case enuBatesLocation.enuLeft_Footer
+                Case enBatesPlacement.BottomLeft
                     hfType = GemBox.Document.HeaderFooterType.FooterDefault
                     hfAlignment = GemBox.Document.HorizontalAlignment.Left
-                Case enuBatesLocation.enuCenter_Footer
+                Case enBatesPlacement.BottomCenter
                     hfType = GemBox.Document.HeaderFooterType.FooterDefault
                     hfAlignment = GemBox.Document.HorizontalAlignment.Center
-                Case enuBatesLocation.enuRight_Footer
+                Case enBatesPlacement.BottomRight
                     hfType = GemBox.Document.HeaderFooterType.FooterDefault
                     hfAlignment = GemBox.Document.HorizontalAlignment.Right
                 ' An unknown location falls back to the right side of the footer.
@@ -1381,6 +1381,74 @@ L1:
     End Function
 
 
+    ''' <summary>
+    ''' One image on one page of the PDF strOutputFile, titled strTitle. True when it was written.
+    ''' </summary>
+    Public Function ImageToPDF(strImageFile As String, strOutputFile As String, strTitle As String, intPaperSize As Integer, intPaperOrientation As Integer) As Boolean
+        Return ImagesToPDF(New List(Of String) From {strImageFile}, strOutputFile, strTitle, intPaperSize, intPaperOrientation)
+    End Function
+
+    ''' <summary>
+    ''' Every page of a TIFF on a page of the PDF strOutputPDFFile; intPages receives their count.
+    ''' </summary>
+    Public Function ConvertMultipageTifftoPdf(strTiffFile As String, strOutputPDFFile As String, intPaperSize As Integer, intPaperOrientation As Integer, strTitle As String, ByRef intPages As Integer) As Boolean
+10:     On Error GoTo L1
+20:     Dim strTempFolder As String = ""
+30:     Dim listPages As List(Of String) = GetAllPagesFromTiFF(strTiffFile, strTempFolder)
+40:     intPages = listPages.Count
+50:     ConvertMultipageTifftoPdf = ImagesToPDF(listPages, strOutputPDFFile, strTitle, intPaperSize, intPaperOrientation)
+60:     DeleteFolderRobust(strTempFolder)
+70:     Exit Function
+L1:
+80:     subGlobalErrorHandler(Err.Description, Err.Number, Erl, "mPdfConversion.ConvertMultipageTifftoPdf")
+    End Function
+
+    ''' <summary>
+    ''' Writes each image of listImages on a page of its own, on the paper of the settings list
+    ''' (Letter, Legal, A2, A3, A4, A5, A6, B4, B5, Tabloid; A4 for -2 and for the sizes the PDF
+    ''' library has not) in the orientation given (for -2 the image's own), scaled down to fit and
+    ''' centred.
+    ''' </summary>
+    Private Function ImagesToPDF(listImages As List(Of String), strOutputFile As String, strTitle As String, intPaperSize As Integer, intPaperOrientation As Integer) As Boolean
+10:     On Error GoTo L1
+20:     Dim objDocument As New SelectPdf.PdfDocument
+30:     Dim objPaper As SelectPdf.PdfCustomPageSize = SelectPdf.PdfCustomPageSize.A4
+40:     Dim blnLandscape As Boolean
+50:     Dim objArea As RectangleF
+60:     Dim sngScale As Single
+
+70:     Select Case intPaperSize
+            Case 0 : objPaper = SelectPdf.PdfCustomPageSize.Letter
+            Case 1 : objPaper = SelectPdf.PdfCustomPageSize.Legal
+            Case 3 : objPaper = SelectPdf.PdfCustomPageSize.A3
+            Case 5 : objPaper = SelectPdf.PdfCustomPageSize.A5
+            Case 7 : objPaper = SelectPdf.PdfCustomPageSize.B4
+            Case 8 : objPaper = SelectPdf.PdfCustomPageSize.B5
+            Case 9 : objPaper = SelectPdf.PdfCustomPageSize.Letter11x17
+        End Select
+
+80:     For Each strImage As String In listImages
+90:         Using objImage As Image = Image.FromFile(strImage)
+100:            Dim objElement As New SelectPdf.PdfImageElement(0, 0, objImage)
+110:            blnLandscape = IIf(intPaperOrientation = -2, objImage.Width > objImage.Height, intPaperOrientation = 1)
+120:            objArea = objDocument.AddPage(objPaper, New SelectPdf.PdfMargins(0), IIf(blnLandscape, SelectPdf.PdfPageOrientation.Landscape, SelectPdf.PdfPageOrientation.Portrait)).ClientRectangle
+130:            sngScale = Math.Min(1, Math.Min(objArea.Width / objElement.Width, objArea.Height / objElement.Height))
+140:            objElement.Width *= sngScale
+150:            objElement.Height *= sngScale
+160:            objElement.X = (objArea.Width - objElement.Width) / 2
+170:            objElement.Y = (objArea.Height - objElement.Height) / 2
+180:            objDocument.Pages(objDocument.Pages.Count - 1).Add(objElement)
+190:        End Using
+200:    Next
+
+210:    objDocument.DocumentInformation.Title = strTitle
+220:    objDocument.Save(strOutputFile)
+230:    objDocument.Close()
+240:    Return True
+L1:
+250:    subGlobalErrorHandler(Err.Description, Err.Number, Erl, "mPdfConversion.ImagesToPDF")
+    End Function
+
 #End Region
 
 #Region "Watermark"
@@ -1400,31 +1468,31 @@ REM ============================================================================
 
         Dim oFontColor As System.Drawing.Color = System.Drawing.Color.Black
         Select Case intFontColor
-            Case enuFontColor.enuBlack
+            Case enColors.BLACK
                 oFontColor = System.Drawing.Color.Black
-            Case enuFontColor.enuBlue
+            Case enColors.BLUE
                 oFontColor = System.Drawing.Color.Blue
-            Case enuFontColor.enuCyan
+            Case enColors.CYAN
                 oFontColor = System.Drawing.Color.Cyan
-            Case enuFontColor.enuDarkGrey
+            Case enColors.DARK_GRAY
                 oFontColor = System.Drawing.Color.DarkGray
-            Case enuFontColor.enuGrey
+            Case enColors.GRAY
                 oFontColor = System.Drawing.Color.Gray
-            Case enuFontColor.enuGreen
+            Case enColors.GREEN
                 oFontColor = System.Drawing.Color.Green
-            Case enuFontColor.enuLightGreen
+            Case enColors.LIGHT_GRAY
                 oFontColor = System.Drawing.Color.LightGreen
-            Case enuFontColor.enuMagenta
+            Case enColors.MAGENTA
                 oFontColor = System.Drawing.Color.Magenta
-            Case enuFontColor.enuOrange
+            Case enColors.ORANGE
                 oFontColor = System.Drawing.Color.Orange
-            Case enuFontColor.enuPink
+            Case enColors.PINK
                 oFontColor = System.Drawing.Color.Pink
-            Case enuFontColor.enuRed
+            Case enColors.RED
                 oFontColor = System.Drawing.Color.Red
-            Case enuFontColor.enuWhite
+            Case enColors.WHITE
                 oFontColor = System.Drawing.Color.White
-            Case enuFontColor.enuYellow
+            Case enColors.YELLOW
                 oFontColor = System.Drawing.Color.Yellow
             Case Else
                 oFontColor = System.Drawing.Color.Black
@@ -1436,6 +1504,45 @@ REM ============================================================================
 L0:
         subGlobalErrorHandler(Err.Description, Err.Number, Erl, "adxTicketForm.GetWatermarkFontColorObjectFromIndex")
     End Function
+
+#End Region
+
+#Region "Settings Values"
+
+    ''' <summary>
+    ''' The values of the settings read above: the index of the choice in the settings dialog, or 0
+    ''' for its first option button.
+    ''' </summary>
+    Public Enum enuImageDpi
+        enuImage96Dpi = 0
+        enuImage150Dpi = 1
+        enuImage220Dpi = 2
+        enuImage330Dpi = 3
+    End Enum
+
+    Public Enum enuPdfConformanceLevel
+        enuGembox_None = 0
+        enuGembox_PDF_A1a = 1
+        enuGembox_PDF_A2a = 2
+        enuGembox_PDF_A3a = 3
+        enuGembox_PDF_A1b = 4
+        enuGembox_PDF_A2b = 5
+        enuGembox_PDF_A3b = 6
+        enuGembox_PDF_A2u = 7
+        enuGembox_PDF_A3u = 8
+    End Enum
+
+    Public Enum enuCaptionLocation
+        enuTopLeft = 0
+    End Enum
+
+    Public Enum enuHeaderFooterLocation
+        enuHeader = 0
+    End Enum
+
+    Public Enum enuPageOrientation
+        enuPortrait = 0
+    End Enum
 
 #End Region
 

@@ -599,22 +599,22 @@ err_Renamed:
                 ' per page, and positions use that page's own size. Bottom placements sit 30pt
                 ' above the page bottom. An unmatched placement keeps the previous page's
                 ' position, or 0,0 on the first page.
-                Case enBatesPlacement.Left_Top
+                Case enBatesPlacement.TopLeft
 150:                left = 50
 160:                top = 10
-170:            Case enBatesPlacement.Center_Top
+170:            Case enBatesPlacement.TopCenter
 180:                left = (reader.Pages(intLastPage).ClientRectangle.Width - te.Font.GetTextWidth(strNumbering)) / 2
 190:                top = 10
-200:            Case enBatesPlacement.Right_Top
+200:            Case enBatesPlacement.TopRight
 210:                left = reader.Pages(intLastPage).ClientRectangle.Width - 50 - te.Font.GetTextWidth(strNumbering)
 220:                top = 10
-230:            Case enBatesPlacement.Left_Bottom
+230:            Case enBatesPlacement.BottomLeft
 240:                left = 50
 250:                top = reader.Pages(intLastPage).ClientRectangle.Height - 30
-260:            Case enBatesPlacement.Center_Bottom
+260:            Case enBatesPlacement.BottomCenter
 270:                left = (reader.Pages(intLastPage).ClientRectangle.Width - te.Font.GetTextWidth(strNumbering)) / 2
 280:                top = reader.Pages(intLastPage).ClientRectangle.Height - 30
-290:            Case enBatesPlacement.Right_Bottom
+290:            Case enBatesPlacement.BottomRight
 300:                left = reader.Pages(intLastPage).ClientRectangle.Width - 50 - te.Font.GetTextWidth(strNumbering)
 310:                top = reader.Pages(intLastPage).ClientRectangle.Height - 30
 320:        End Select
@@ -717,21 +717,21 @@ err_Renamed:
 130:                If objGlobalSettings.intSignaturePdfFileSystem <> 0 Then
 140:                    blnApplySignature = True
 150:                End If
-160:            Case enActionType.ModifyAppendPDF
+160:            Case enActionType.PdfAppend
 170:                If objGlobalSettings.intSecurityPdfAppended <> 0 Then
 180:                    blnApplyPassword = True
 190:                End If
 200:                If objGlobalSettings.intSignaturePdfAppended <> 0 Then
 210:                    blnApplySignature = True
 220:                End If
-230:            Case enActionType.PdfEmailed
+230:            Case enActionType.PdfEmail
 240:                If objGlobalSettings.intSecurityPdfEmailed <> 0 Then
 250:                    blnApplyPassword = True
 260:                End If
 270:                If objGlobalSettings.intSignaturePdfEmailed <> 0 Then
 280:                    blnApplySignature = True
 290:                End If
-300:            Case enActionType.AutoPdfProcess
+300:            Case enActionType.PdfAutomation
 310:                If objGlobalSettings.intSecurityAutoPdf <> 0 Then
 320:                    blnApplyPassword = True
 330:                End If
@@ -1133,18 +1133,18 @@ err_Renamed:
 160:            pdfToText.StartPageNumber = intaddPage
 170:            pdfToText.EndPageNumber = intaddPage
 180:            If blnHtml = False Then
-190:                strTextFile = mPDFMerger.fncClearEndSlash(strOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(sourcePdf) & " - " & intaddPage & ".txt"
+190:                strTextFile = fncClearEndSlash(strOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(sourcePdf) & " - " & intaddPage & ".txt"
 200:                pdfToText.SaveText(strTextFile)
 210:            Else
-220:                strTextFile = mPDFMerger.fncClearEndSlash(strOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(sourcePdf) & " - " & intaddPage & ".htm"
+220:                strTextFile = fncClearEndSlash(strOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(sourcePdf) & " - " & intaddPage & ".htm"
 230:                pdfToText.SaveHtml(strTextFile)
 240:            End If
 250:        Next
 260:    Else
 270:        If blnHtml = False Then
-280:            strOutputFile = mPDFMerger.fncClearEndSlash(strOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(sourcePdf) & ".txt"
+280:            strOutputFile = fncClearEndSlash(strOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(sourcePdf) & ".txt"
 290:        Else
-300:            strOutputFile = mPDFMerger.fncClearEndSlash(strOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(sourcePdf) & ".htm"
+300:            strOutputFile = fncClearEndSlash(strOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(sourcePdf) & ".htm"
 310:        End If
 320:        strOutputFile = mFileHandling.GetFileNamePathWithoutOverwriting(strOutputFile)
 330:        pdfToText.StartPageNumber = StartPageNumber
@@ -1182,10 +1182,10 @@ err_Renamed:
 100:    pdfToText.StartPageNumber = StartPageNumber
 110:    pdfToText.EndPageNumber = EndPageNumber
 120:    If blnHtml = False Then
-130:        strOutputFile = mPDFMerger.fncClearEndSlash(strOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(sourcePdf) & " - " & StartPageNumber & ".txt"
+130:        strOutputFile = fncClearEndSlash(strOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(sourcePdf) & " - " & StartPageNumber & ".txt"
 140:        pdfToText.SaveText(strOutputFile)
 150:    Else
-160:        strOutputFile = mPDFMerger.fncClearEndSlash(strOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(sourcePdf) & " - " & StartPageNumber & ".htm"
+160:        strOutputFile = fncClearEndSlash(strOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(sourcePdf) & " - " & StartPageNumber & ".htm"
 170:        pdfToText.SaveHtml(strOutputFile)
 180:    End If
 190:    blnComplete = True

@@ -1,0 +1,6 @@
+''' <summary>
+''' The About box of the Editor edition.
+''' </summary>
+Public Class frmAboutEditor
+    Inherits frmAboutConverter
+End Class
