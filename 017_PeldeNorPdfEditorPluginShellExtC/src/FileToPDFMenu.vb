@@ -317,10 +317,10 @@ PROC_ERR:
         ' Both are looked for in the folder this assembly was loaded from.
         If intActionType = enActionType.PdfViewer Then
             ' fncClearEndSlash drops a trailing slash so the join does not double the
-            ' backslash: "C:\Tools\" becomes "C:\Tools".
-            targetApp = fncClearEndSlash(masterRegistry) & "\" & AppReaderName
+            ' separator: "C:\Tools\" becomes "C:\Tools".
+            targetApp = fncClearEndSlash(masterRegistry) & Path.DirectorySeparatorChar & AppReaderName
         Else
-            targetApp = fncClearEndSlash(masterRegistry) & "\" & AppProcessName
+            targetApp = fncClearEndSlash(masterRegistry) & Path.DirectorySeparatorChar & AppProcessName
         End If
         If String.IsNullOrEmpty(targetApp) Then
             Throw New FileNotFoundException("cannot find targetApp", targetApp)

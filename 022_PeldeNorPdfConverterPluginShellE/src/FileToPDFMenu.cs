@@ -127,7 +127,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
 
             // The converter executable is expected in the same folder as this assembly.
             string targetDir = Path.GetDirectoryName(Assembly.GetAssembly(GetType()).Location);
-            targetApp = mFileHandling.fncClearEndSlash(targetDir) + @"\" + AppName;
+            targetApp = mFileHandling.fncClearEndSlash(targetDir) + Path.DirectorySeparatorChar + AppName;
 
             intShowContextMenuQuickPDF = Conversions.ToInteger(mRegistry.ReadSettingFromRegistry("", "intShowContextMenuQuickPDF", "1"));
             intShowContextMenuAppendPDF = Conversions.ToInteger(mRegistry.ReadSettingFromRegistry("", "intShowContextMenuAppendPDF", "1"));

@@ -4,7 +4,8 @@
 // HKCR\AllFileSystemObjects\shellex\ContextMenuHandlers as Explorer does, hands it the selected
 // files as a CF_HDROP data object (IShellExtInit.Initialize), asks for its menu
 // (IContextMenu.QueryContextMenu) and prints it, then invokes the command at the given offset
-// (IContextMenu.InvokeCommand) and prints the program the handler started, with its arguments.
+// (IContextMenu.InvokeCommand), or each command of the menu in turn, and prints the program the
+// handler started, with its arguments.
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
@@ -37,50 +38,82 @@ namespace ShellDriver
         [DllImport("user32.dll", CharSet = CharSet.Unicode, EntryPoint = "GetMenuStringW")]
         private static extern int GetMenuString(IntPtr hMenu, uint uIDItem, StringBuilder lpString, int cchMax, uint flags);
 
+        private static readonly HashSet<string> reported = new HashSet<string>();
+
         private static int Main(string[] args)
         {
             if (args.Length < 2)
             {
-                Console.Error.WriteLine("usage: ShellDriver.exe <handler dll> <file or folder>... [--invoke <offset>] [--wait <seconds>]");
+                Console.Error.WriteLine("usage: ShellDriver.exe <handler dll> <file or folder>... [--invoke <offset>|all] [--wait <seconds>]");
                 return 2;
             }
             var files = new List<string>();
-            int offset = -1, waitSeconds = -1;
+            string command = null;
+            int waitSeconds = -1;
             for (int i = 1; i < args.Length; i++)
             {
-                if (args[i] == "--invoke") offset = int.Parse(args[++i]);
+                if (args[i] == "--invoke") command = args[++i];
                 else if (args[i] == "--wait") waitSeconds = int.Parse(args[++i]);
                 else files.Add(Path.GetFullPath(args[i]));
             }
 
-            object handler = CreateHandler(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, args[0]));
+            Type handlerType = RegisterHandler(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, args[0]));
+            List<int> offsets;
+            IContextMenu menu = ShowMenu(handlerType, files, true, out offsets);
+            if (command == null) return 0;
+            if (command != "all") return InvokeCommand(menu, int.Parse(command), waitSeconds);
+
+            // Each command from a fresh right-click: a new handler, initialized and asked for its menu.
+            int result = 0;
+            foreach (int offset in offsets)
+            {
+                Console.Write("{0,3}  ", offset);
+                result |= InvokeCommand(ShowMenu(handlerType, files, false, out _), offset, waitSeconds);
+            }
+            return result;
+        }
+
+        /// <summary>
+        /// Creates the handler, hands it the selection and asks for its menu: the offsets of its
+        /// commands, printed with their texts as the menu shows them.
+        /// </summary>
+        private static IContextMenu ShowMenu(Type handlerType, List<string> files, bool print, out List<int> offsets)
+        {
+            object handler = Activator.CreateInstance(handlerType);
             ((IShellExtInit)handler).Initialize(IntPtr.Zero, Marshal.GetIUnknownForObject(new HDropDataObject(files)), IntPtr.Zero);
 
             IntPtr hMenu = CreatePopupMenu();
             int hr = ((IContextMenu)handler).QueryContextMenu(hMenu, 0, IdCmdFirst, 0x7FFF, (uint)CMF.CMF_NORMAL);
-            Console.WriteLine("menu ({0} command ids), offset and text:", hr & 0xFFFF);
+            if (print) Console.WriteLine("menu ({0} command ids), offset and text:", hr & 0xFFFF);
+            offsets = new List<int>();
             for (int pos = 0; pos < GetMenuItemCount(hMenu); pos++)
             {
                 var text = new StringBuilder(260);
                 if (GetMenuString(hMenu, (uint)pos, text, text.Capacity, MF_BYPOSITION) == 0)
-                    Console.WriteLine("  ----");
-                else
-                    Console.WriteLine("  {0,3}  {1}", GetMenuItemID(hMenu, pos) - IdCmdFirst, text);
+                {
+                    if (print) Console.WriteLine("  ----");
+                    continue;
+                }
+                offsets.Add((int)(GetMenuItemID(hMenu, pos) - IdCmdFirst));
+                if (print) Console.WriteLine("  {0,3}  {1}", offsets.Last(), text);
             }
-            if (offset < 0) return 0;
+            return (IContextMenu)handler;
+        }
 
+        private static int InvokeCommand(IContextMenu menu, int offset, int waitSeconds)
+        {
             var ici = new CMINVOKECOMMANDINFO { cbSize = (uint)Marshal.SizeOf(typeof(CMINVOKECOMMANDINFO)), verb = (IntPtr)offset, nShow = 1 };
             IntPtr pici = Marshal.AllocHGlobal((int)ici.cbSize);
             Marshal.StructureToPtr(ici, pici, false);
-            ((IContextMenu)handler).InvokeCommand(pici);
+            menu.InvokeCommand(pici);
             return ReportStartedProgram(waitSeconds);
         }
 
         /// <summary>
-        /// Calls each ComRegisterFunction of the DLL as regasm does, then creates the class whose
+        /// Calls each ComRegisterFunction of the DLL as regasm does, then finds the class whose
         /// CLSID the registration put under AllFileSystemObjects.
         /// </summary>
-        private static object CreateHandler(string dll)
+        private static Type RegisterHandler(string dll)
         {
             Type[] types = Assembly.LoadFrom(dll).GetExportedTypes();
             foreach (Type type in types)
@@ -96,7 +129,7 @@ namespace ShellDriver
                     if (type == null) continue;
                     using (RegistryKey key = handlers.OpenSubKey(clsid))
                         Console.WriteLine("context-menu handler of AllFileSystemObjects: {0} {1}", clsid, key.GetValue(null));
-                    return Activator.CreateInstance(type);
+                    return type;
                 }
             }
             throw new InvalidOperationException(dll + " registers no context-menu handler");
@@ -104,41 +137,45 @@ namespace ShellDriver
 
         /// <summary>
         /// The handler starts its program and lets it go: it is found among this process's children
-        /// (/proc) once it runs its .exe, and waited for (killed after waitSeconds, if given).
+        /// (/proc/self/task/*/children) once it runs its .exe, within 5 s, and waited for (ended after waitSeconds, if
+        /// given).
         /// </summary>
         private static int ReportStartedProgram(int waitSeconds)
         {
-            string self = Process.GetCurrentProcess().Id.ToString();
-            for (int tries = 0; tries < 100; tries++, Thread.Sleep(100))
+            for (int tries = 0; tries < 250; tries++, Thread.Sleep(20))
             {
-                foreach (string dir in Directory.GetDirectories("/proc"))
+                foreach (string task in Directory.GetDirectories("/proc/self/task"))
                 {
-                    string[] cmdline;
+                    string[] children;
                     try
                     {
-                        string stat = File.ReadAllText(dir + "/stat");
-                        if (stat.Substring(stat.LastIndexOf(')') + 2).Split(' ')[1] != self) continue;
-                        cmdline = File.ReadAllText(dir + "/cmdline").TrimEnd('\0').Split('\0');
+                        children = File.ReadAllText(task + "/children").Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                     }
                     catch (IOException)
                     {
                         continue;
                     }
-                    int exe = Array.FindIndex(cmdline, a => a.EndsWith(".exe", StringComparison.OrdinalIgnoreCase));
-                    if (exe < 0) continue;
-                    Console.WriteLine("started: " + Path.GetFileName(cmdline[exe]) + string.Concat(cmdline.Skip(exe + 1).Select(a => " \"" + a + "\"")));
-                    Console.Out.Flush();
-                    using (Process program = Process.GetProcessById(int.Parse(Path.GetFileName(dir))))
+                    foreach (string pid in children)
                     {
-                        if (waitSeconds < 0)
-                            program.WaitForExit();
-                        else if (!program.WaitForExit(waitSeconds * 1000))
+                        string started = File.ReadAllText("/proc/" + pid + "/cmdline");
+                        if (started == File.ReadAllText("/proc/self/cmdline")) continue;   // forked, not yet run
+                        string[] cmdline = started.TrimEnd('\0').Split('\0');
+                        int exe = Array.FindIndex(cmdline, a => a.EndsWith(".exe", StringComparison.OrdinalIgnoreCase));
+                        if (exe < 0 || !reported.Add(pid)) continue;
+                        Console.WriteLine("started: " + Path.GetFileName(cmdline[exe]) + string.Concat(cmdline.Skip(exe + 1).Select(a => " \"" + a + "\"")));
+                        Console.Out.Flush();
+                        using (Process program = Process.GetProcessById(int.Parse(pid)))
                         {
-                            program.Kill();
-                            Console.WriteLine("still running after {0} s: ended", waitSeconds);
+                            if (waitSeconds < 0)
+                                program.WaitForExit();
+                            else if (!program.WaitForExit(waitSeconds * 1000))
+                            {
+                                program.Kill();
+                                Console.WriteLine("still running after {0} s: ended", waitSeconds);
+                            }
                         }
+                        return 0;
                     }
-                    return 0;
                 }
             }
             Console.WriteLine("nothing started");
