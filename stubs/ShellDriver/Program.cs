@@ -67,7 +67,7 @@ namespace ShellDriver
             int result = 0;
             foreach (int offset in offsets)
             {
-                Console.Write("{0,3}  ", offset);
+                Console.Write("invoke {0}: ", offset);
                 result |= InvokeCommand(ShowMenu(handlerType, files, false, out _), offset, waitSeconds);
             }
             return result;
