@@ -25,6 +25,11 @@ Public Module mGlobal
     Public HELPCHM As String
     Public TOOLBARNAME As String
 
+    ''' <summary>
+    ''' The pipe the PDF automation program listens on for the tools' messages.
+    ''' </summary>
+    Public Const PIPE_NAME As String = "PeldeNor.FPW"
+
     'Converstion Options
     Public Enum enPDFExportMode
         ''' <summary>
@@ -52,11 +57,3 @@ Public Module mGlobal
 
 End Module
 
-'To retrieve shell icon sizes
-Public Enum ShellIconSize As UInteger
-    ''' <summary>
-    ''' SmallIcon is LargeIcon with the lowest bit added (257 = 256 Or 1).
-    ''' </summary>
-    SmallIcon = 257
-    LargeIcon = 256
-End Enum
