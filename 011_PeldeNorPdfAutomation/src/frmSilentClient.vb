@@ -195,6 +195,13 @@ L0:
     End Sub
 
     ''' <summary>
+    ''' Shows a message of the PDF tools in a balloon of the tray icon.
+    ''' </summary>
+    Public Sub ShowMessage(ByVal strMessage As String)
+        Me.objNI.ShowBalloonTip(10000, Me.objNI.Text, strMessage, ToolTipIcon.Info)
+    End Sub
+
+    ''' <summary>
     ''' Removes the tray icon. Any error is ignored.
     ''' </summary>
     Public Sub DisposeIcon()
