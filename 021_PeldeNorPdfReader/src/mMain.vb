@@ -5,10 +5,6 @@ Public Module mMain
     Public Const CONST_PDF_EXTENSION As String = ".pdf"
     Public Const CONST_TMP_EXTENSION As String = ".tmp"
     Public Const CONST_PDF_TMP_EXTENSION As String = ".pdf.tmp"
-    Public APP_TITLE As String = "PeldeNor PDF Reader"
-    Public APP_CODE As String = "APR"
-    Public HELPCHM As String = "PdfReaderManual.pdf"
-    Public TOOLBARNAME As String = "PeldeNor PDF Reader"
     Public objUiSettings As New cUISettings
 
     Public originalPdfDoc As PdfDocument = Nothing
@@ -22,6 +18,10 @@ Public Module mMain
         On Error GoTo ErrorHandler
 
         System.Windows.Forms.Application.EnableVisualStyles()
+        APP_TITLE = "PeldeNor PDF Reader"
+        APP_CODE = "APR"
+        HELPCHM = "PdfReaderManual.pdf"
+        TOOLBARNAME = "PeldeNor PDF Reader"
         ComponentInfo.SetLicense("YOUR-GEMBOX-LICENSE-KEY")
 
         Dim args() As String = System.Environment.GetCommandLineArgs()
