@@ -68,6 +68,7 @@ Partial Class fMain
         Me.FBD = New System.Windows.Forms.FolderBrowserDialog()
         Me.cmsOCR = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.ToolStripMenuItem2 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.RemoveFromQueueToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.sbBar.SuspendLayout()
         Me.tb.SuspendLayout()
         Me.tlpFolder.SuspendLayout()
@@ -442,9 +443,9 @@ Partial Class fMain
         '
         'cmsOCR
         '
-        Me.cmsOCR.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem2})
+        Me.cmsOCR.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem2, Me.RemoveFromQueueToolStripMenuItem})
         Me.cmsOCR.Name = "cms"
-        Me.cmsOCR.Size = New System.Drawing.Size(145, 26)
+        Me.cmsOCR.Size = New System.Drawing.Size(170, 48)
         '
         'ToolStripMenuItem2
         '
@@ -452,6 +453,12 @@ Partial Class fMain
         Me.ToolStripMenuItem2.Name = "ToolStripMenuItem2"
         Me.ToolStripMenuItem2.Size = New System.Drawing.Size(144, 22)
         Me.ToolStripMenuItem2.Text = "Perform OCR"
+        '
+        'RemoveFromQueueToolStripMenuItem
+        '
+        Me.RemoveFromQueueToolStripMenuItem.Name = "RemoveFromQueueToolStripMenuItem"
+        Me.RemoveFromQueueToolStripMenuItem.Size = New System.Drawing.Size(169, 22)
+        Me.RemoveFromQueueToolStripMenuItem.Text = "Remove from Queue"
         '
         'fMain
         '
@@ -510,6 +517,7 @@ Partial Class fMain
     Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents cmsOCR As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents ToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RemoveFromQueueToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents cmdClearList As System.Windows.Forms.ToolStripButton
     Friend WithEvents ToolStripSeparator8 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents lblFolderName As System.Windows.Forms.Label

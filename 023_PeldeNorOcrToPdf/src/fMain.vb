@@ -702,7 +702,7 @@ ErrLabel:
 err_:
         subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmShellOptions.lvFiles_MouseMove")
     End Sub
-    Private Sub RemoveFromQueueToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub RemoveFromQueueToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RemoveFromQueueToolStripMenuItem.Click
         RemoveFiles()
     End Sub
 
