@@ -122,15 +122,7 @@ namespace Win32
     [StructLayout(LayoutKind.Sequential)]
     public struct CMINVOKECOMMANDINFOEX
     {
-        public uint cbSize;
-        public uint fMask;
-        public IntPtr hwnd;
-        public IntPtr verb;
-        public IntPtr parameters;
-        public IntPtr directory;
-        public int nShow;
-        public uint dwHotKey;
-        public IntPtr hIcon;
+        public CMINVOKECOMMANDINFO info;
         public IntPtr title;
         public IntPtr verbW;
         public IntPtr parametersW;
