@@ -1,7 +1,9 @@
 Imports System.Drawing.Imaging
 
 ''' <summary>
-''' Multi-page TIFF files: counting, splitting into one file per page and joining.
+''' Multi-page TIFF files: counting, splitting into one file per page and joining. Files are read
+''' and written through streams, so that paths with "\" work under Mono, whose GDI+ opens files
+''' by their name as given.
 ''' </summary>
 Public Module mTIFF
 
@@ -10,7 +12,7 @@ Public Module mTIFF
     ''' </summary>
     Public Function IsTIFFMultiPage(ByVal strFile As String, ByRef intPages As Integer) As Boolean
         On Error GoTo L0
-        Using objImage As Image = Image.FromFile(strFile)
+        Using objStream As IO.Stream = IO.File.OpenRead(strFile), objImage As Image = Image.FromStream(objStream)
             intPages = objImage.GetFrameCount(FrameDimension.Page)
         End Using
         Return intPages > 1
@@ -25,10 +27,13 @@ L0:
     Public Sub SplitMultiTIFF(ByVal strFile As String, ByVal strOutputFolder As String)
         On Error GoTo L0
         If Not My.Computer.FileSystem.DirectoryExists(strOutputFolder) Then My.Computer.FileSystem.CreateDirectory(strOutputFolder)
-        Using objImage As Image = Image.FromFile(strFile)
+        Using objStream As IO.Stream = IO.File.OpenRead(strFile), objImage As Image = Image.FromStream(objStream)
             For intPage As Integer = 0 To objImage.GetFrameCount(FrameDimension.Page) - 1
                 objImage.SelectActiveFrame(FrameDimension.Page, intPage)
-                objImage.Save(fncClearEndSlash(strOutputFolder) & "\" & GetFileNameWithoutExtension(strFile) & "_" & Format(intPage + 1, "000") & ".tif", ImageFormat.Tiff)
+                ' The page is saved from a copy: Mono's GDI+ crashes saving a frame of a loaded TIFF.
+                Using objPage As New Bitmap(objImage), objPageStream As IO.Stream = IO.File.Create(fncClearEndSlash(strOutputFolder) & "\" & GetFileNameWithoutExtension(strFile) & "_" & Format(intPage + 1, "000") & ".tif")
+                    objPage.Save(objPageStream, ImageFormat.Tiff)
+                End Using
             Next
         End Using
         Exit Sub
