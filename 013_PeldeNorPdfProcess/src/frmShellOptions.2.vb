@@ -7,6 +7,60 @@ Partial Public Class frmShellOptions
     Inherits Form
 
     ''' <summary>
+    ''' Shows the options of the mode (one file, a zip, a multi-page TIFF, or several files) with
+    ''' the choice saved last time checked, then the queued files, the default templates and the
+    ''' tooltips. The choices are listed in the order SaveUISettings numbers them.
+    ''' </summary>
+    Private Sub frmShellOptions_Load(sender As Object, e As EventArgs) Handles Me.Load
+10:     On Error GoTo ErrorHandler
+20:     Dim panelMode As Panel
+30:     Dim optChoices() As RadioButton
+40:     Dim intChoice As Integer
+
+50:     If blnSingleFileMode And blnMultiPagesTiffFileGlobal Then
+60:         mSettings.objUISettings.ReadUITiffFile()
+70:         panelMode = panelTIFF
+80:         optChoices = {optMultipleSeparatePDFSameFolderTIFF, optMultipleSeparateXSubFolderTIFF, optMultipleSeparateEmailAttachmentTIFF, optMultipleSeparateCustomFolderTIFF,
+                          optMultipleOnePDFSameFolderTIFF, optMultipleOnePDFXSubfolderTIFF, optMultipleOnePDFEmailAttachmentTIFF, optMultipleOnePDFCustomFolderTIFF}
+90:         intChoice = mSettings.objUISettings.TiffFile_Choice
+100:    ElseIf blnSingleFileMode And blnZipFile Then
+110:        mSettings.objUISettings.ReadUIZipFile()
+120:        panelMode = panelZip
+130:        optChoices = {optMultipleSeparatePDFSameFolderZIP, optMultipleSeparateXSubFolderZIP, optMultipleSeparateEmailAttachmentZIP, optMultipleSeparateCustomFolderZIP,
+                          optMultipleOnePDFSameFolderZIP, optMultipleOnePDFXSubfolderZIP, optMultipleOnePDFEmailAttachmentZIP, optMultipleOnePDFCustomFolderZIP}
+140:        intChoice = mSettings.objUISettings.ZipFile_Choice
+150:    ElseIf blnSingleFileMode Then
+160:        mSettings.objUISettings.ReadUISingleFile()
+170:        panelMode = panelSingleFile
+180:        optChoices = {optSingleSameFolder, optSingleConvertedSubFolder, optSingleXSubFolder, optSingleCustomFolder, optSingleAsEmailAttachment}
+190:        intChoice = mSettings.objUISettings.SingleFile_Choice
+200:    Else
+210:        mSettings.objUISettings.ReadUIMultipleFiles()
+220:        panelMode = panelMultipleFiles
+230:        optChoices = {optMultipleSeparatePDFSameFolder, optMultipleSeparateConvertedSubFolder, optMultipleSeparateEmailAttachment, optMultipleSeparateCustomFolder,
+                          optMultipleOnePDFSameFolder, optMultipleOnePDFConvertedSubfolder, optMultipleOnePDFEmailAttachment, optMultipleOnePDFCustomFolder}
+240:        intChoice = mSettings.objUISettings.MultipleFiles_Choice
+250:        tbOnePDFName.Text = mSettings.objUISettings.MultipleFiles_MergedDocName
+260:        chkShowOutput.Checked = mSettings.objUISettings.intShow_Output_Folder <> 0
+270:    End If
+
+280:    For Each panelOption As Panel In {panelSingleFile, panelMultipleFiles, panelZip, panelTIFF}
+290:        panelOption.Visible = panelOption Is panelMode
+300:    Next
+310:    panelMode.Location = New Point(0, 0)
+320:    If intChoice >= 0 And intChoice < optChoices.Length Then optChoices(intChoice).Checked = True
+
+330:    If mSettings.PDFParameters.dicFiles.Count > 0 Then strChosenFilePathTT = mSettings.PDFParameters.dicFiles.First.Key
+340:    ShowFiles()
+350:    tsQueue.Text = GetFilesDisplay()
+360:    ApplyDefaultTemplatesToPDFParameters()
+370:    SetupCaptions()
+380:    Exit Sub
+ErrorHandler:
+390:    subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmShellOptions.frmShellOptions_Load")
+    End Sub
+
+    ''' <summary>
     ''' Tooltip texts are built once, from strChosenFilePathTT and the current text of the PDF name
     ''' boxes. If a name box or the chosen path changes afterwards, this must run again or the
     ''' tooltips show the old names. For example, with a chosen file in C:\Docs named Report.docx,

@@ -40,9 +40,10 @@ REM ============================================================================
         On Error GoTo L1
 
         Dim listFiles As New List(Of String)
-        ' Bitmap.FromFile keeps the source file open until Dispose, so the TIFF cannot be deleted
+        ' The stream keeps the source file open until Dispose, so the TIFF cannot be deleted
         ' or moved while this runs.
-        Dim objTiffImg As System.Drawing.Bitmap = Drawing.Bitmap.FromFile(file)
+        Dim objTiffStream As IO.Stream = IO.File.OpenRead(file)
+        Dim objTiffImg As System.Drawing.Bitmap = Drawing.Bitmap.FromStream(objTiffStream)
         Dim intPageCount As Integer = objTiffImg.GetFrameCount(Drawing.Imaging.FrameDimension.Page)
         Dim strOuputName As String = ""
         Dim strAttachmentName As String = GetFileNameWithoutExtension(file)
@@ -54,7 +55,9 @@ REM ============================================================================
             ' "scan.tif" would both be named scan11.png.
             strOuputName = fncClearEndSlash(strOutputTempFolder) & "\" & strAttachmentName & i & ".png"
             strOuputName = GetTruncatedFullFilePath(strOuputName)
-            objTiffImg.Save(strOuputName, ImageFormat.Png)
+            Using objPageStream As IO.Stream = IO.File.Create(strOuputName)
+                objTiffImg.Save(objPageStream, ImageFormat.Png)
+            End Using
             listFiles.Add(strOuputName)
         Next
 
@@ -62,6 +65,7 @@ REM ============================================================================
         ' already written.
         On Error Resume Next
         objTiffImg.Dispose()
+        objTiffStream.Dispose()
         objTiffImg = Nothing
 
         ' Assigned only on the success path, after the loop; the caller deletes this folder.
@@ -1428,7 +1432,7 @@ L1:
         End Select
 
 80:     For Each strImage As String In listImages
-90:         Using objImage As Image = Image.FromFile(strImage)
+90:         Using objStream As IO.Stream = IO.File.OpenRead(strImage), objImage As Image = Image.FromStream(objStream)
 100:            Dim objElement As New SelectPdf.PdfImageElement(0, 0, objImage)
 110:            blnLandscape = IIf(intPaperOrientation = -2, objImage.Width > objImage.Height, intPaperOrientation = 1)
 120:            objArea = objDocument.AddPage(objPaper, New SelectPdf.PdfMargins(0), IIf(blnLandscape, SelectPdf.PdfPageOrientation.Landscape, SelectPdf.PdfPageOrientation.Portrait)).ClientRectangle
