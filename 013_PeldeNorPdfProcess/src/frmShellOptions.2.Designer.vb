@@ -27,6 +27,10 @@ Partial Class frmShellOptions
     Friend WithEvents ilFiles As System.Windows.Forms.ImageList
     Friend WithEvents optSingleXSubFolder As System.Windows.Forms.RadioButton
     Friend WithEvents lvFiles As System.Windows.Forms.ListView
+    Friend WithEvents colFileName As System.Windows.Forms.ColumnHeader
+    Friend WithEvents colSize As System.Windows.Forms.ColumnHeader
+    Friend WithEvents colModified As System.Windows.Forms.ColumnHeader
+    Friend WithEvents colFolder As System.Windows.Forms.ColumnHeader
     Friend WithEvents lblFiles As System.Windows.Forms.Label
     Friend WithEvents cbAdd As System.Windows.Forms.Button
     Friend WithEvents cbRemove As System.Windows.Forms.Button

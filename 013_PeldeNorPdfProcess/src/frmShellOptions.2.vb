@@ -42,6 +42,10 @@ Partial Public Class frmShellOptions
 240:        intChoice = mSettings.objUISettings.MultipleFiles_Choice
 250:        tbOnePDFName.Text = mSettings.objUISettings.MultipleFiles_MergedDocName
 260:        chkShowOutput.Checked = mSettings.objUISettings.intShow_Output_Folder <> 0
+262:        colFileName.Width = mSettings.objUISettings.MultipleFiles_Col_Name
+264:        colSize.Width = mSettings.objUISettings.MultipleFiles_Col_Size
+266:        colModified.Width = mSettings.objUISettings.MultipleFiles_Col_Modified
+268:        colFolder.Width = mSettings.objUISettings.MultipleFiles_Col_Folder
 270:    End If
 
 280:    For Each panelOption As Panel In {panelSingleFile, panelMultipleFiles, panelZip, panelTIFF}

@@ -53,6 +53,10 @@ Partial Class frmShellOptions
         Me.OFD = New System.Windows.Forms.OpenFileDialog()
         Me.ilFiles = New System.Windows.Forms.ImageList(Me.components)
         Me.lvFiles = New System.Windows.Forms.ListView()
+        Me.colFileName = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
+        Me.colSize = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
+        Me.colModified = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
+        Me.colFolder = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
         Me.lblFiles = New System.Windows.Forms.Label()
         Me.lblDivider = New System.Windows.Forms.Label()
         Me.panelZip = New System.Windows.Forms.Panel()
@@ -657,6 +661,7 @@ Partial Class frmShellOptions
         'lvFiles
         '
         Me.lvFiles.AllowColumnReorder = True
+        Me.lvFiles.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.colFileName, Me.colSize, Me.colModified, Me.colFolder})
         Me.lvFiles.AllowDrop = True
         Me.lvFiles.Dock = System.Windows.Forms.DockStyle.Fill
         Me.lvFiles.FullRowSelect = True
@@ -668,6 +673,30 @@ Partial Class frmShellOptions
         Me.lvFiles.TabIndex = 2
         Me.lvFiles.UseCompatibleStateImageBehavior = False
         Me.lvFiles.View = System.Windows.Forms.View.Details
+        '
+        'colFileName
+        '
+        Me.colFileName.Name = "colFileName"
+        Me.colFileName.Text = "File Name"
+        Me.colFileName.Width = 200
+        '
+        'colSize
+        '
+        Me.colSize.Name = "colSize"
+        Me.colSize.Text = "Size"
+        Me.colSize.Width = 100
+        '
+        'colModified
+        '
+        Me.colModified.Name = "colModified"
+        Me.colModified.Text = "Modified"
+        Me.colModified.Width = 200
+        '
+        'colFolder
+        '
+        Me.colFolder.Name = "colFolder"
+        Me.colFolder.Text = "Folder"
+        Me.colFolder.Width = 200
         '
         'lblFiles
         '
