@@ -81,7 +81,6 @@ Partial Class frmProgress
 		'
 		'cmdCancel
 		'
-		Me.cmdCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
 		Me.cmdCancel.Location = New System.Drawing.Point(357, 0)
 		Me.cmdCancel.Margin = New System.Windows.Forms.Padding(0)
 		Me.cmdCancel.Name = "cmdCancel"

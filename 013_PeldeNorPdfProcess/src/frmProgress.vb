@@ -1,9 +1,10 @@
 Public Class frmProgress
 
 	Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
+		' The form closes in RunWorkerCompleted, once the file being converted is done, so the caller
+		' doesn't go on (and clear the settings) while the worker still uses them.
 		BackgroundWorker1.CancelAsync()
 		BackgroundWorker1.Dispose()
-		Me.Close()
 
 	End Sub
 

@@ -245,6 +245,8 @@ Partial Public Module mMain
 1310:       fProcessingDialog.Show()
 
 1320:       For intIndex = 1 To strFilesToProcess.Length - 1
+                ' Lets the processing dialog paint and take a click on its Cancel.
+1325:           Application.DoEvents()
 1330:           If blnCancelProcessing Then Exit For
 1340:           strFileToProcess = strFilesToProcess(intIndex)
 
