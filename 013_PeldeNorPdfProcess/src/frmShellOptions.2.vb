@@ -8,8 +8,9 @@ Partial Public Class frmShellOptions
 
     ''' <summary>
     ''' Shows the options of the mode (one file, a zip, a multi-page TIFF, or several files) with
-    ''' the choice saved last time checked, then the queued files, the default templates and the
-    ''' tooltips. The choices are listed in the order SaveUISettings numbers them.
+    ''' the choice saved last time checked, then the queued files, the default templates, the
+    ''' tooltips and the licence state. The choices are listed in the order SaveUISettings numbers
+    ''' them.
     ''' </summary>
     Private Sub frmShellOptions_Load(sender As Object, e As EventArgs) Handles Me.Load
 10:     On Error GoTo ErrorHandler
@@ -59,6 +60,9 @@ Partial Public Class frmShellOptions
 350:    tsQueue.Text = GetFilesDisplay()
 360:    ApplyDefaultTemplatesToPDFParameters()
 370:    SetupCaptions()
+        ' As after the licence dialog: converting needs the licence or the trial.
+372:    cmdSave.Enabled = blnEval
+374:    lblPurchase.Visible = Not blnRegistered
 380:    Exit Sub
 ErrorHandler:
 390:    subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmShellOptions.frmShellOptions_Load")
