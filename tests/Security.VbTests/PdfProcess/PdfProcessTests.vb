@@ -1,0 +1,295 @@
+Imports System.Drawing
+Imports System.IO
+Imports Microsoft.Win32
+Imports PeldeNor.PdfHelper
+
+''' <summary>
+''' 013's jobs, each started as the Explorer menus start it: PeldeNor.PdfProcess.exe with the files
+''' and the action number, on files made here, from empty settings in the trial. Its windows are
+''' clicked and typed into with xdotool, at places relative to the window; the PDFs are checked by
+''' their text and their page images.
+''' </summary>
+Public Class PdfProcessTests
+    Implements IDisposable
+
+    Private ReadOnly strDir As String = NewTempDir()
+
+    Public Sub New()
+        Registry.CurrentUser.DeleteSubKeyTree("Software\PeldeNor\PdfHelper", False)
+        objGlobalSettings = New cSettings
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Registry.CurrentUser.DeleteSubKeyTree("Software\PeldeNor\PdfHelper", False)
+        Registry.CurrentUser.DeleteSubKeyTree("Software\OfficeStandIn", False)
+    End Sub
+
+    ''' <summary>
+    ''' Stores the settings and writes them to disk at once, for the program started next (Mono's
+    ''' registry writes its files a few seconds after a change).
+    ''' </summary>
+    Private Shared Sub SaveSettings()
+        objGlobalSettings.WriteSettings()
+        Registry.CurrentUser.OpenSubKey("Software\PeldeNor\PdfHelper").Flush()
+    End Sub
+
+    Private Function TextFile(strName As String, strText As String) As String
+        Dim strFile As String = Path.Combine(strDir, strName)
+        File.WriteAllText(strFile, strText)
+        Return strFile
+    End Function
+
+    ''' <summary>
+    ''' A picture of one colour, 300 x 200 pixels; with more colours a TIFF of one page each.
+    ''' </summary>
+    Private Function ImageFile(strName As String, ParamArray objColors() As Color) As String
+        Dim strFile As String = Path.Combine(strDir, strName)
+        Dim lstPages As New List(Of String)
+        For Each objColor As Color In objColors
+            Using objPage As New Bitmap(300, 200), g As Graphics = Graphics.FromImage(objPage)
+                g.Clear(objColor)
+                lstPages.Add(strFile & lstPages.Count & ".tif")
+                objPage.Save(If(objColors.Length = 1, strFile, lstPages.Last), If(objColors.Length = 1, Imaging.ImageFormat.Png, Imaging.ImageFormat.Tiff))
+            End Using
+        Next
+        If objColors.Length > 1 Then Tool("tiffcp", String.Join(" ", lstPages) & " """ & strFile & """")
+        Return strFile
+    End Function
+
+    Private Shared Function Tool(strProgram As String, strArguments As String) As String
+        Dim psi As New ProcessStartInfo(strProgram, strArguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p As Process = Process.Start(psi)
+            Dim strOutput As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return strOutput
+        End Using
+    End Function
+
+    Private Shared Function PdfText(strPdf As String, Optional strPassword As String = "") As String
+        Return Tool("pdftotext", If(strPassword = "", "", "-upw " & strPassword & " ") & """" & strPdf & """ -")
+    End Function
+
+    ''' <summary>The pages of the PDF as images, 20 dpi.</summary>
+    Private Function PageImages(strPdf As String) As List(Of Bitmap)
+        Dim strPrefix As String = Path.Combine(NewTempDir(), "page")
+        Tool("pdftoppm", "-r 20 -png """ & strPdf & """ """ & strPrefix & """")
+        Return Directory.GetFiles(Path.GetDirectoryName(strPrefix)).OrderBy(Function(f) f).Select(Function(f) New Bitmap(f)).ToList()
+    End Function
+
+    Private Shared Function HasColor(objPage As Bitmap, objColor As Color) As Boolean
+        For x As Integer = 0 To objPage.Width - 1 Step 2
+            For y As Integer = 0 To objPage.Height - 1 Step 2
+                Dim objPixel As Color = objPage.GetPixel(x, y)
+                If Math.Abs(CInt(objPixel.R) - objColor.R) + Math.Abs(CInt(objPixel.G) - objColor.G) + Math.Abs(CInt(objPixel.B) - objColor.B) < 30 Then Return True
+            Next
+        Next
+        Return False
+    End Function
+
+    Private Shared Function Start(strArguments As String, Optional strExe As String = Nothing) As Process
+        Dim psi As New ProcessStartInfo("mono", """" & If(strExe, Path.Combine(Bin, "PeldeNor.PdfProcess.exe")) & """ " & strArguments) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = Bin}
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Return Process.Start(psi)
+    End Function
+
+    Private Shared Sub Finish(p As Process, Optional intTimeout As Integer = 240000)
+        Dim blnExited As Boolean = p.WaitForExit(intTimeout)
+        If Not blnExited Then p.Kill()
+        Assert.True(blnExited, "The program didn't end")
+    End Sub
+
+    Private Shared Function Xdotool(strArguments As String) As String
+        Return Tool("xdotool", strArguments).Trim()
+    End Function
+
+    ''' <summary>The first shown window whose title starts with strTitle, once there is one.</summary>
+    Private Shared Function WaitWindow(strTitle As String) As String
+        For intTry As Integer = 1 To 240
+            Dim strId As String = Xdotool("search --onlyvisible --name ""^" & strTitle & """").Split(CChar(vbLf)).First()
+            If strId <> "" Then Threading.Thread.Sleep(1500) : Return strId
+            Threading.Thread.Sleep(500)
+        Next
+        Throw New TimeoutException(strTitle)
+    End Function
+
+    Private Shared Sub Click(strTitle As String, x As Integer, y As Integer)
+        Xdotool("mousemove --window " & WaitWindow(strTitle) & " " & x & " " & y & " click 1")
+    End Sub
+
+    ''' <summary>Types into the file name box of the file dialog strTitle and presses Enter.</summary>
+    Private Shared Sub ChooseFile(strTitle As String, strFile As String)
+        WaitWindow(strTitle)
+        Xdotool("type --delay 10 """ & strFile & """")
+        Xdotool("key Return")
+    End Sub
+
+    <Fact>
+    Public Sub QuickPdfPutsOnePdfBesideEachFile()
+        Dim strText As String = TextFile("notes.txt", "Quarterly report")
+        Dim strPhoto As String = ImageFile("photo.png", Color.LightBlue)
+        Dim strScan As String = ImageFile("scan.tif", Color.Yellow, Color.Pink)
+
+        Finish(Start("""" & strText & """ """ & strPhoto & """ """ & strScan & """ 1"))
+
+        Assert.Contains("Quarterly report", PdfText(Path.Combine(strDir, "notes.pdf")))
+        Assert.True(HasColor(PageImages(Path.Combine(strDir, "photo.pdf")).Single(), Color.LightBlue))
+        Assert.True(HasColor(PageImages(Path.Combine(strDir, "scan_001.pdf")).Single(), Color.Yellow))
+        Assert.True(HasColor(PageImages(Path.Combine(strDir, "scan_002.pdf")).Single(), Color.Pink))
+    End Sub
+
+    <Fact>
+    Public Sub ShellOptionsConvertAddedFilesIntoOnePdfWithTheDefaultWatermark()
+        Dim objWatermark As New cWatermark With {.TemplateName = "Draft", .WatermarkType = enWatermarkType.Text, .watermarkText = {"DRAFT"}, .watermarkFontOpacity = 50, .FontName = "Helvetica"}
+        objGlobalSettings.Watermarks.dicList.Add("Draft", objWatermark)
+        objGlobalSettings.DefaultTemplateWatermark = "Draft"
+        SaveSettings()
+        Dim strText As String = TextFile("notes.txt", "Quarterly report")
+        Dim strPhoto As String = ImageFile("photo.png", Color.LightBlue)
+
+        Dim p As Process = Start("")
+        Click("PeldeNor PDF Converter", 440, 41)
+        ChooseFile("Open", strText)
+        Click("PeldeNor PDF Converter", 440, 41)
+        ChooseFile("Open", strPhoto)
+        Click("PeldeNor PDF Converter", 41, 192)
+        Click("PeldeNor PDF Converter", 276, 330)
+        Finish(p)
+
+        Dim strMerged As String = Path.Combine(strDir, "MergedDocuments.pdf")
+        Assert.Equal(2, Enumerable.Count(Split(PdfText(strMerged), "DRAFT")) - 1)
+        Assert.Contains("Quarterly report", PdfText(strMerged))
+        Assert.True(HasColor(PageImages(strMerged)(1), Color.LightBlue))
+    End Sub
+
+    <Fact>
+    Public Sub ShellOptionsWithFilesSaveProtectedPdfsInTheConvertedFolder()
+        Dim objSecurity As New cSecurity With {.TemplateName = "Locked", .blnOpenPassword = True, .strOpenPassword = "open123"}
+        objGlobalSettings.Securitys.dicList.Add("Locked", objSecurity)
+        objGlobalSettings.DefaultTemplateSecurity = "Locked"
+        SaveSettings()
+        Dim strText As String = TextFile("notes.txt", "Quarterly report")
+        Dim strPhoto As String = ImageFile("photo.png", Color.LightBlue)
+
+        Dim p As Process = Start("""" & strText & """ """ & strPhoto & """ 2")
+        Click("PeldeNor PDF Converter", 41, 89)
+        Click("PeldeNor PDF Converter", 276, 330)
+        Finish(p)
+
+        Dim strPdf As String = Path.Combine(strDir, "Converted", "notes.pdf")
+        Assert.DoesNotContain("Quarterly report", PdfText(strPdf))
+        Assert.Contains("Quarterly report", PdfText(strPdf, "open123"))
+        Assert.True(File.Exists(Path.Combine(strDir, "Converted", "photo.pdf")))
+    End Sub
+
+    <Fact>
+    Public Sub CombineMergesTheFilesIntoTheChosenPdf()
+        Dim strText As String = TextFile("notes.txt", "Quarterly report")
+        Dim strPhoto As String = ImageFile("photo.png", Color.LightBlue)
+        Dim strCombined As String = Path.Combine(strDir, "Combined.pdf")
+
+        Dim p As Process = Start("""" & strText & """ """ & strPhoto & """ 3")
+        Click("Combine into One PDF", 418, 172)
+        ChooseFile("Save As", strCombined)
+        Finish(p)
+
+        Dim lstPages As List(Of Bitmap) = PageImages(strCombined)
+        Assert.Equal(2, lstPages.Count)
+        Assert.Contains("Quarterly report", PdfText(strCombined))
+        Assert.True(HasColor(lstPages(1), Color.LightBlue))
+    End Sub
+
+    <Fact>
+    Public Sub AppendAddsThePagesToTheChosenPdf()
+        Dim strExisting As String = Path.Combine(strDir, "existing.pdf")
+        Dim p As Process = Start("""" & ImageFile("photo.png", Color.LightBlue) & """ 1")
+        Finish(p)
+        File.Move(Path.Combine(strDir, "photo.pdf"), strExisting)
+        Dim strText As String = TextFile("notes.txt", "Quarterly report")
+
+        p = Start("""" & strText & """ 4")
+        Click("Append to PDF", 398, 197)
+        ChooseFile("Open", strExisting)
+        Finish(p)
+
+        Dim lstPages As List(Of Bitmap) = PageImages(strExisting)
+        Assert.Equal(2, lstPages.Count)
+        Assert.True(HasColor(lstPages(0), Color.LightBlue))
+        Assert.Contains("Quarterly report", PdfText(strExisting))
+    End Sub
+
+    <Fact>
+    Public Sub EmailAttachesThePdfsToANewMail()
+        Dim strOutbox As String = NewTempDir()
+        Registry.SetValue("HKEY_CURRENT_USER\Software\OfficeStandIn", "Outbox", strOutbox)
+        Registry.CurrentUser.OpenSubKey("Software\OfficeStandIn").Flush()
+        Dim strText As String = TextFile("notes.txt", "Quarterly report")
+
+        Finish(Start("""" & strText & """ """ & ImageFile("photo.png", Color.LightBlue) & """ 5"))
+
+        Dim strMail As String = File.ReadAllText(Directory.GetFiles(strOutbox, "*.eml").Single())
+        Assert.Contains("filename=notes.pdf", strMail)
+        Assert.Contains("filename=photo.pdf", strMail)
+        Assert.False(File.Exists(Path.Combine(strDir, "notes.pdf")))
+    End Sub
+
+    <Fact>
+    Public Sub AutomationModeConvertsIntoTheOutputFolderOfTheWatchedFolder()
+        Dim strOutput As String = NewTempDir()
+        Dim objAutomation As New cAutomation With {.SourceFolder = strDir, .OutputFolder = strOutput}
+        objGlobalSettings.objAutomationList.dicList.Add(strDir, objAutomation)
+        SaveSettings()
+
+        Finish(Start("""" & TextFile("new.txt", "Scanned letter") & """ 7"))
+
+        Assert.Contains("Scanned letter", PdfText(Path.Combine(strOutput, "new.pdf")))
+    End Sub
+
+    ''' <summary>
+    ''' The Editor's plug-in beside the program (a copy of bin/ made of links) makes it the Editor,
+    ''' whose settings dialog differs from the Converter's.
+    ''' </summary>
+    <Fact>
+    Public Sub SettingsOpenTheDialogOfTheEdition()
+        Dim p As Process = Start("Settings")
+        WaitWindow("PDF Output Settings")
+        p.Kill()
+
+        Dim strInstall As String = NewTempDir()
+        For Each strFile As String In Directory.GetFiles(Bin).Where(Function(f) Not f.EndsWith("Plugin.dll"))
+            Tool("ln", """" & strFile & """ """ & Path.Combine(strInstall, Path.GetFileName(strFile)) & """")
+        Next
+        File.WriteAllText(Path.Combine(strInstall, ShellAppNameEditor), "")
+        p = Start("Settings", Path.Combine(strInstall, "PeldeNor.PdfProcess.exe"))
+        WaitWindow("PDF Editor Settings")
+        p.Kill()
+    End Sub
+
+    <Fact>
+    Public Sub AfterTheTrialTheLicenceDialogOpensAndNothingIsConverted()
+        WriteSettingToRegistry("", "linfo", fncEncrypt("<License FirstRun=""" & Today.AddDays(-CONST_TRIAL_DAYS - 1).ToString("yyyy-MM-dd") & """ />"))
+        Registry.CurrentUser.OpenSubKey("Software\PeldeNor\PdfHelper").Flush()
+        Dim strText As String = TextFile("notes.txt", "Quarterly report")
+
+        Dim p As Process = Start("""" & strText & """ 1")
+        WaitWindow("PeldeNor PDF Converter")
+        p.Kill()
+
+        Assert.False(File.Exists(Path.Combine(strDir, "notes.pdf")))
+    End Sub
+
+    <Fact>
+    Public Sub CancelStopsTheConversionAfterTheCurrentFile()
+        Dim lstFiles As New List(Of String)
+        For intFile As Integer = 1 To 20
+            lstFiles.Add("""" & TextFile("notes" & intFile & ".txt", "Quarterly report") & """")
+        Next
+
+        Dim p As Process = Start(String.Join(" ", lstFiles) & " 1")
+        Click("Progress Status", 482, 68)
+        Finish(p)
+
+        Dim intPdfs As Integer = Directory.GetFiles(strDir, "*.pdf").Length
+        Assert.InRange(intPdfs, 1, 19)
+    End Sub
+End Class
