@@ -266,7 +266,7 @@ L0:
 
 130:                Dim objFileInfo = New mSettings.cFileInfo()
 140:                objFileInfo.SourceFile = CreateFolderHeadingPage(strParentFolderNamePrefix & objParentFolder.Name, objParentFolder)
-150:                objFileInfo.OutputFile = mFileHandling.GetFilePathWithoutExtensionGeneric(objFileInfo.SourceFile) & ".pdf.tmp"
+150:                objFileInfo.OutputFile = mFileHandling.GetFilePathWithoutExtension(objFileInfo.SourceFile) & ".pdf.tmp"
 
 160:                If mSettings.PDFParameters.dicFiles.ContainsKey(objFileInfo.SourceFile) = False Then mSettings.PDFParameters.dicFiles.Add(objFileInfo.SourceFile, objFileInfo)
 
@@ -345,7 +345,7 @@ L0:
 30:     If Right(str, 8) = ".pdf.tmp" Then str = Left(str, Len(str) - 8)
 60:     If Right(str, 4) <> ".pdf" Then str = str & ".pdf"
 90:     str = mStringHandling.GetFileNamePathAfterOverwritePolicy(str)
-100:    str = mFileHandling.GetFilePathWithoutExtensionGeneric(str) & ".pdf.tmp"
+100:    str = mFileHandling.GetFilePathWithoutExtension(str) & ".pdf.tmp"
 
 110:    GetFinalPdfOutputFile = str
 120:    Exit Function

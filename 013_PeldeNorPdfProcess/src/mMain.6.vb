@@ -175,7 +175,7 @@ ErrorHandler:
 40:         blnCreateTempPDF = False
 
 50:         If Right(LCase(PDFFile), 8) = ".pdf.tmp" Then
-60:             strTempPDFFile = mFileHandling.GetFilePathWithoutExtensionGeneric(PDFFile)
+60:             strTempPDFFile = mFileHandling.GetFilePathWithoutExtension(PDFFile)
 70:             blnCreateTempPDF = True
 80:         ElseIf LCase(mFileHandling.GetExtensionNameWithoutDotFromFileName(PDFFile)) <> "pdf" Then
 90:             strTempPDFFile = PDFFile & ".pdf"

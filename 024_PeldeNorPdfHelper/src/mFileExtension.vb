@@ -43,19 +43,18 @@ Public Module mFileExtension
     End Function
 
     ''' <summary>
-    ''' The documents, spreadsheets and presentations the tools convert through GemBox (013's
-    ''' GemBoxDocumentToPdf, GemBoxSpreadSheetToPdf, GemBoxPresentationToPdf) rather than Office.
+    ''' The documents, spreadsheets and presentations converted without Office.
     ''' </summary>
     Public Function IsGemBoxDocumentDocs(ByVal strFile As String) As Boolean
-        Return HasExtension(strFile, "doc dot docx dotx dotm docm txt rtf htm html mht mhtml mhtm odt xml")
+        Return HasExtension(strFile, "docx docm dotx dotm doc dot rtf odt txt htm html mht mhtml xml")
     End Function
 
     Public Function IsGemBoxSpreadSheetDocs(ByVal strFile As String) As Boolean
-        Return HasExtension(strFile, "xls xlt xla xlr xlw xl xlm xlsx xlsm xltm xlam xltx xlsb ods csv prn")
+        Return HasExtension(strFile, "xlsx xlsm xltx xltm xls xlt ods csv")
     End Function
 
     Public Function IsGemBoxPresentationDocs(ByVal strFile As String) As Boolean
-        Return HasExtension(strFile, "ppt pptx")
+        Return HasExtension(strFile, "pptx pptm ppsx ppsm potx potm ppt pps pot odp")
     End Function
 
     Public Function IsGDIPlusSupportedImageFormat(ByVal strFile As String) As Boolean
