@@ -156,7 +156,7 @@ Public Class PdfProcessTests
         Click("PeldeNor PDF Converter", 276, 330)
         Finish(p)
 
-        Dim strMerged As String = Path.Combine(strDir, "MergedDocuments.pdf")
+        Dim strMerged As String = Directory.GetFiles(strDir, "MergedDocuments*.pdf").Single()
         Assert.Equal(2, Enumerable.Count(Split(PdfText(strMerged), "DRAFT")) - 1)
         Assert.Contains("Quarterly report", PdfText(strMerged))
         Assert.True(HasColor(PageImages(strMerged)(1), Color.LightBlue))
