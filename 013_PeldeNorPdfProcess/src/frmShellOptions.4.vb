@@ -54,7 +54,7 @@ Partial Public Class frmShellOptions
 290:                If Not Trim(tbSinglePDFName.Text) = "" Then
 300:                    strNewFilePath = fncClearEndSlash(mFileHandling.fncGetFolderPath(strPrevFilePath)) & "\" & mFileHandling.EnsurePDFExtensionInFileNameOrPath(tbSinglePDFName.Text)
 310:                Else
-320:                    strNewFilePath = mFileHandling.GetFilePathWithoutExtensionGeneric(strPrevFilePath) & ".pdf.tmp"
+320:                    strNewFilePath = mFileHandling.GetFilePathWithoutExtension(strPrevFilePath) & ".pdf.tmp"
 330:                End If
 
 340:            ElseIf optSingleXSubFolder.Checked Then
@@ -143,7 +143,7 @@ Partial Public Class frmShellOptions
 
 1170:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 1180:               isZipMsgEml = False
-1200:               strNewFilePath = mFileHandling.GetFilePathWithoutExtensionGeneric(strPrevFilePath) & ".pdf.tmp"
+1200:               strNewFilePath = mFileHandling.GetFilePathWithoutExtension(strPrevFilePath) & ".pdf.tmp"
 1210:               If strDefaultOutputFolder = "" Then strDefaultOutputFolder = mFileHandling.fncGetFolderPath(strNewFilePath)
 1220:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
