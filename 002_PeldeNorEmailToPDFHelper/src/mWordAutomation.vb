@@ -22,6 +22,12 @@ Partial Public Module mWordAutomation
         wdFormatRTF = 6
         wdFormatDocumentDefault = 16
         wdFormatOpenDocumentText = 23
+        PDF = wdFormatPDF
+        ''' <summary>
+        ''' The mail's document of a whole-mail sticky PDF, which is merged with the attachment
+        ''' PDFs and so is written as PDF.
+        ''' </summary>
+        ConversionToDocX = wdFormatPDF
     End Enum
 
     Public Enum typHTMLBodyCopy
