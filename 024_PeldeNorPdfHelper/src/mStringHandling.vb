@@ -62,6 +62,18 @@ L0:
     End Function
 
     ''' <summary>
+    ''' The text between the last strEnd and the last strStart before it; strText itself when
+    ''' either is missing. "a (1) (3 Pages)" with "(" and " Pages)" gives "3".
+    ''' </summary>
+    Public Function GetContentBetweenTwoPhrasesRev(ByVal strText As String, ByVal strStart As String, ByVal strEnd As String) As String
+        Dim intEnd As Integer = InStrRev(strText, strEnd)
+        If intEnd = 0 Then Return strText
+        Dim intStart As Integer = InStrRev(strText, strStart, intEnd)
+        If intStart = 0 Then Return strText
+        Return Mid(strText, intStart + Len(strStart), intEnd - intStart - Len(strStart))
+    End Function
+
+    ''' <summary>
     ''' Shortens a file name to intMaxLength characters, keeping its extension.
     ''' </summary>
     Public Function TruncateFileNamesWithInnerAttachmentSpace(ByVal strFileName As String, ByVal intMaxLength As Integer) As String
