@@ -387,7 +387,7 @@ ErrorHandler:
 
                     ' The overwrite policy may return a different path. It is applied before
                     ' conversion, so the converter writes straight to the final name.
-                    strReturnValue = mFileHandling.GetFileNamePathAfterOverwritePolicy(strReturnValue)
+                    strReturnValue = mStringHandling.GetFileNamePathAfterOverwritePolicy(strReturnValue)
 
 190:            Else
 
@@ -467,7 +467,7 @@ ErrorHandler:
                         ' For copied PDFs the overwrite policy is applied first and then path
                         ' truncation, so the truncated name is the one checked against the copy. A
                         ' failed copy leaves the path empty before the tag is added.
-                        strReturnValue = mFileHandling.GetFileNamePathAfterOverwritePolicy(strReturnValue)
+                        strReturnValue = mStringHandling.GetFileNamePathAfterOverwritePolicy(strReturnValue)
 
 750:                    strReturnValue = mFileHandling.GetTruncatedFullFilePath(strReturnValue)
 

@@ -164,7 +164,7 @@ PROC_ERR:
         If IsPasswordApplied() = True Or IsSignatureApplied() = True Then
             'Rename Temp Generated File to PDF 
             Dim strNewPdfFilePath As String = ""
-            strNewPdfFilePath = GetFilePathWithoutExtension2(strOutputPDFFile)
+            strNewPdfFilePath = GetFilePathWithoutExtensionGeneric(strOutputPDFFile)
             ' A separate target path keeps the source intact until protection reports success.
             ' Only then is the source deleted.
             blnIsPdfPasswordApplied = ApplyPassword(strOutputPDFFile, strNewPdfFilePath, SuccessPassword)

@@ -60,7 +60,7 @@ Public Module mPDFMerger
         strSourcePdfs = DecodeFriendlyCommandParameter(arrDocuments(0))
         strSourceNames = DecodeFriendlyCommandParameter(arrDocuments(1))
         strDestinationPdf = DecodeFriendlyCommandParameter(arrDocuments(2))
-        strDestinationPdf = Trim(fNZ(GetTruncatedFullFilePath(strDestinationPdf), vbChar))
+        strDestinationPdf = Trim(fNZ(GetTruncatedFullFilePath(strDestinationPdf), VariantType.Char))
         If strDestinationPdf = "" Then
             Exit Function
         End If
@@ -391,7 +391,7 @@ L1:
         On Error Resume Next
 
         Dim strSource As String
-        strSource = fNZ(strName, vbChar)
+        strSource = fNZ(strName, VariantType.Char)
 
         strSource = Replace(strSource, "  -.htm", "")
         Err.Clear()
@@ -507,7 +507,7 @@ L0:
             For IntFiles = 0 To NewpdfFiles.Length - 1
                 strFiles = NewpdfFiles(IntFiles)
                 strExistingPdfName = ""
-                If Trim(fNZ(strFiles, vbChar)) <> "" Then
+                If Trim(fNZ(strFiles, VariantType.Char)) <> "" Then
 
                     If Not My.Computer.FileSystem.FileExists(strFiles) Then
                         strFiles = Replace(strFiles, ".pdf.tmp", ".pdf")
