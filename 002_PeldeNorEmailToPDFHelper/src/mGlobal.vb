@@ -132,10 +132,4 @@ Public Module mGlobal
     Public Enum enApplyPdfCompression
         CompressPdfFile = -1
     End Enum
-
-    ''' <summary>
-    ''' Shows the process's messages about files it could not make.
-    ''' </summary>
-    Public blnDebugMode As Boolean
-    Public intOutlookVersion As Integer
 End Module
