@@ -29,7 +29,7 @@ L0:
     ''' </summary>
     Public Function GetContentBeforePhrase(ByVal strText As String, ByVal strPhrase As String) As String
         Dim intPos As Integer = InStr(strText, strPhrase)
-        Return IIf(intPos > 0, Left(strText, intPos - 1), "")
+        Return If(intPos > 0, Left(strText, intPos - 1), "")
     End Function
 
     ''' <summary>
@@ -37,7 +37,7 @@ L0:
     ''' </summary>
     Public Function GetContentBeforePhraseRev(ByVal strText As String, ByVal strPhrase As String) As String
         Dim intPos As Integer = InStrRev(strText, strPhrase)
-        Return IIf(intPos > 0, Left(strText, intPos - 1), "")
+        Return If(intPos > 0, Left(strText, intPos - 1), "")
     End Function
 
     ''' <summary>
