@@ -623,7 +623,7 @@ Partial Module mMain
 
                                 For Each strDeletefile In strSplitedRecord
                                     On Error Resume Next
-                                    My.Computer.FileSystem.DeleteFile(strDeletefile, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
+                                    My.Computer.FileSystem.DeleteFile(strDeletefile)
                                     Err.Clear()
 
                                 Next

@@ -173,7 +173,7 @@ PROC_ERR:
                 On Error Resume Next
                 ' Callers that still need the unprotected file pass False.
                 If blnDeleteTempFile Then
-                    My.Computer.FileSystem.DeleteFile(strOutputPDFFile, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
+                    My.Computer.FileSystem.DeleteFile(strOutputPDFFile)
                 End If
                 Err.Clear()
             Else

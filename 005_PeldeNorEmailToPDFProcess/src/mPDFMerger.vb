@@ -721,7 +721,7 @@ L0:
                 If My.Computer.FileSystem.FileExists(strOriginalFileName) Then
                     If Not CreateNewFile Then
                         If My.Computer.FileSystem.FileExists(outputPath) Then
-                            My.Computer.FileSystem.DeleteFile(outputPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
+                            My.Computer.FileSystem.DeleteFile(outputPath)
                             Call Threading.Thread.Sleep(1000)
                         End If
                     Else
