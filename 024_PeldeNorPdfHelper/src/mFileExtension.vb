@@ -85,12 +85,13 @@ Public Module mFileExtension
     End Function
 
     ''' <summary>
-    ''' The files that no converter opens: PDF, taken as it is, and zip, unpacked first. The callers
-    ''' convert spreadsheets, presentations, images and emails in the branch for the other files
-    ''' (013 FileToPDF, 005 attachments).
+    ''' The files that no converter opens: PDF, taken as it is, and zip, msg and eml, unpacked first
+    ''' (the email tools' attachment extraction, 005's sticky PDFs). The callers convert
+    ''' spreadsheets, presentations and images in the branch for the other files (013 FileToPDF,
+    ''' 005 attachments).
     ''' </summary>
     Public Function IsWordUnfriendlyFileFormat(ByVal strFile As String) As Boolean
-        Return HasExtension(strFile, "pdf zip")
+        Return HasExtension(strFile, "pdf zip msg eml")
     End Function
 
     ''' <summary>
