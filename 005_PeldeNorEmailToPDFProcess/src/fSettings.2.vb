@@ -8,7 +8,7 @@ Partial Public Class fSettings
     ''' selection can only match an item already in the list. Moving a selection step above its
     ''' Items.Add block leaves that box blank.
     ''' </summary>
-    Private Sub fSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub fSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 10:     On Error GoTo ErrHandler
 
 20:     setupCaptions()
