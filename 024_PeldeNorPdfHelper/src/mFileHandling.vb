@@ -353,7 +353,9 @@ L0:
         If Not File.Exists(strProgram) Then
             ExecuteShell(strFile, strArguments)
         ElseIf Type.GetType("Mono.Runtime") IsNot Nothing Then
-            Process.Start(New ProcessStartInfo("mono", """" & strProgram & """ " & strArguments) With {.UseShellExecute = False, .WorkingDirectory = strWorkingFolder})
+            ' Mono splits the arguments as a shell does, where a backslash escapes the next
+            ' character, so each backslash of the paths is doubled.
+            Process.Start(New ProcessStartInfo("mono", """" & strProgram & """ " & Replace(strArguments, "\", "\\")) With {.UseShellExecute = False, .WorkingDirectory = strWorkingFolder})
         Else
             Process.Start(New ProcessStartInfo(strProgram, strArguments) With {.WorkingDirectory = strWorkingFolder})
         End If
