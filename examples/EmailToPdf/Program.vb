@@ -30,7 +30,7 @@ Module Program
                 If args(0) = "sticky" Then
                     strCommand = EncodeFriendlyCommandParameter(strPage) & "|StickyPDF|" & objMail.EntryID & "|" & StoreID(objMail) & "|" & args(1) & "|" & EncodeFriendlyCommandParameter(strAttachments) & "|" & strSubject & "|"
                 Else
-                    Dim strOutput As String = If(args(0) = "forward", fncClearEndSlash(GetWindowsTempEpoFolder()) & "\" & GetValidWindowsFileName(objMail.Subject), args(3))
+                    Dim strOutput As String = If(args(0) = "forward", fncClearEndSlash(GetWindowsTempEpoFolder()) & "\" & GetValidWindowsFileName(objMail.Subject), WindowsPath(args(3)))
                     strCommand = EncodeFriendlyCommandParameter(strPage) & "|" & EncodeFriendlyCommandParameter(strOutput) & "|17|" & CInt(args(0) = "forward") & "|" & args(1) & "|" &
                         EncodeFriendlyCommandParameter(strAttachments) & "|0|" & strSubject & "|0||" & objMail.EntryID & "|" & StoreID(objMail) & "|"
                 End If
@@ -41,6 +41,14 @@ Module Program
                 Console.WriteLine(USAGE) : Return 2
         End Select
         Return RunProcess(strCommand)
+    End Function
+
+    ''' <summary>
+    ''' A path as Windows writes it, which is how the helper and the process take paths apart
+    ''' (MONO_IOMAP=all reads it back).
+    ''' </summary>
+    Private Function WindowsPath(ByVal strPath As String) As String
+        Return Replace(Path.GetFullPath(strPath), "/", "\")
     End Function
 
     ''' <summary>
@@ -71,13 +79,13 @@ Module Program
         Dim objRoot As XmlNode = objList.AppendChild(objList.CreateElement("DocumentProcess"))
         For intMail As Integer = 4 To args.Length - 1
             Dim objMail As Object = CreateObject("Redemption.RDOSession").GetMessageFromMsgFile(args(intMail))
-            Dim strDestination As String = If(args(0) = "batch", fncClearEndSlash(args(2)) & "\", fncClearEndSlash(GetWindowsTempEpoFolder()) & "\" & (intMail - 3) & " ") & GetValidWindowsFileName(objMail.Subject)
+            Dim strDestination As String = If(args(0) = "batch", fncClearEndSlash(WindowsPath(args(2))) & "\", fncClearEndSlash(GetWindowsTempEpoFolder()) & "\" & (intMail - 3) & " ") & GetValidWindowsFileName(objMail.Subject)
             Dim objFile As XmlNode = objRoot.AppendChild(objList.CreateElement("ConvertFile"))
             For Each strValue As String In {"17", SaveMailPage(objMail), strDestination, SaveAttachments(objMail, CInt(args(1))), "Email " & (intMail - 3) & ": " & objMail.Subject}
                 objFile.AppendChild(objList.CreateElement("Value")).InnerText = strValue
             Next
         Next
-        objRoot.AppendChild(objList.CreateElement("PDFFilePath")).InnerText = If(args(0) = "batch", "", GetFilePathWithoutExtensionGeneric(args(2)))
+        objRoot.AppendChild(objList.CreateElement("PDFFilePath")).InnerText = If(args(0) = "batch", "", GetFilePathWithoutExtensionGeneric(WindowsPath(args(2))))
         Dim strListPath As String = fncClearEndSlash(GetWindowsTempEpoFolder()) & "\" & GenerateRandomString(7) & ".xml"
         objList.Save(strListPath)
         Return strListPath
@@ -91,6 +99,7 @@ Module Program
         Dim objListener As New Threading.Thread(AddressOf Listen) With {.IsBackground = True}
         objListener.Start()
         Dim strProgram As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PeldeNor.EmailToPDFProcess.exe")
+        ' The backslashes are doubled as in subExecute: Mono splits the arguments as a shell does.
         Using objProcess As Process = Process.Start(New ProcessStartInfo("mono", """" & strProgram & """ " & Replace(strCommand, "\", "\\")) With {.UseShellExecute = False})
             objProcess.WaitForExit()
             Threading.Thread.Sleep(1000)
