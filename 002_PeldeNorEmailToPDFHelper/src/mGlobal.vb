@@ -71,6 +71,7 @@ Public Module mGlobal
         SaveAsSingleFile = SeparatePDF
         CreatePDFPerEmailInfolder = SeparatePDF
         peSinglePasswordProtectedOutlookEmailPDF = SeparatePDF
+        OUTPUT_BOTH_ORIGINAL_EMAIL_AND_ATTACHMENTS = SeparatePDF
         enPDF_SeparatePdfAndAttachments = SeparatePDF
 
         OnePDF = 1
@@ -79,7 +80,6 @@ Public Module mGlobal
         MergedPDF = OnePDF
         AllAttachmentsPDF = OnePDF
         CombineAllInOnePDF = OnePDF
-        OUTPUT_BOTH_ORIGINAL_EMAIL_AND_ATTACHMENTS = OnePDF
         MergedAttachments2 = OnePDF
         enPDF_MergeEmailAndAttachments = OnePDF
 
