@@ -139,7 +139,9 @@ ProcErr:
     ''' array field is a line of its own. A missing file gives the empty profile.
     ''' </summary>
     Private Function LoadTemplate(Of T As Structure)(ByVal strTemplatePath As String) As T
-        Dim objTemplate As Object = New T
+        ' Held as ValueType, not Object: VB passes a boxed value held as Object by copy, and the
+        ' fields would be set on the copy.
+        Dim objTemplate As ValueType = New T
         Dim dicArrays As New Dictionary(Of Reflection.PropertyInfo, List(Of String))
         If Not My.Computer.FileSystem.FileExists(strTemplatePath) Then Return CType(objTemplate, T)
         For Each strLine As String In IO.File.ReadAllLines(strTemplatePath)
