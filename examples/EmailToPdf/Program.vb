@@ -25,7 +25,7 @@ Module Program
             Case "save", "forward", "sticky"
                 Dim objMail As Object = CreateObject("Redemption.RDOSession").GetMessageFromMsgFile(args(2))
                 Dim strPage As String = SaveMailPage(objMail)
-                Dim strAttachments As String = SaveAttachments(objMail, CInt(args(1)))
+                Dim strAttachments As String = SaveAttachments(objMail, CInt(args(1)), args(0) = "sticky")
                 Dim strSubject As String = EncodeFriendlyCommandParameter(objMail.Subject)
                 If args(0) = "sticky" Then
                     strCommand = EncodeFriendlyCommandParameter(strPage) & "|StickyPDF|" & objMail.EntryID & "|" & StoreID(objMail) & "|" & args(1) & "|" & EncodeFriendlyCommandParameter(strAttachments) & "|" & strSubject & "|"
@@ -65,9 +65,15 @@ Module Program
         Return ReplaceinlineImageCIDToFilePath(objMail, fncClearEndSlash(GetWindowsTempEpoSubFolder()) & "\" & GetValidWindowsFileName(objMail.Subject))
     End Function
 
-    Private Function SaveAttachments(ByVal objMail As Object, ByVal intMode As enPDFExportMode) As String
-        Return subSaveAttachmentsToFolder(objMail, GetWindowsTempEpoFolder(), GenerateRandomString(7), objGlobalSettings.intExcludeInlineImages <> 0,
-                                          objGlobalSettings.intExcludeHiddenAttachments <> 0, False, True, "", False, False, intMode)
+    ''' <summary>
+    ''' The attachments in a folder of their own; for a sticky PDF without the lists that the
+    ''' conversion of several mails reads.
+    ''' </summary>
+    Private Function SaveAttachments(ByVal objMail As Object, ByVal intMode As enPDFExportMode, Optional ByVal blnSticky As Boolean = False) As String
+        Dim blnExcludeInline As Boolean = objGlobalSettings.intExcludeInlineImages <> 0
+        Dim blnExcludeHidden As Boolean = objGlobalSettings.intExcludeHiddenAttachments <> 0
+        If blnSticky Then Return subSaveAttachmentsToFolderStickyPDF(objMail, GetWindowsTempEpoFolder(), GenerateRandomString(7), blnExcludeInline, blnExcludeHidden, False, True, "", intMode)
+        Return subSaveAttachmentsToFolder(objMail, GetWindowsTempEpoFolder(), GenerateRandomString(7), blnExcludeInline, blnExcludeHidden, False, True, "", False, False, intMode)
     End Function
 
     ''' <summary>
@@ -103,26 +109,30 @@ Module Program
         Using objProcess As Process = Process.Start(New ProcessStartInfo("mono", """" & strProgram & """ " & Replace(strCommand, "\", "\\")) With {.UseShellExecute = False})
             objProcess.WaitForExit()
             Threading.Thread.Sleep(1000)
-            Return objProcess.ExitCode
+            SyncLock GetType(Program)
+                Return objProcess.ExitCode
+            End SyncLock
         End Using
     End Function
 
+    ''' <summary>
+    ''' Each message is one connection; the next instance of the pipe waits before a message is
+    ''' read, so none is missed.
+    ''' </summary>
     Private Sub Listen()
+        Dim objNext As New NamedPipeServerStream(PIPE_NAME, PipeDirection.In, NamedPipeServerStream.MaxAllowedServerInstances)
         Do
-            Dim objPipe As New NamedPipeServerStream(PIPE_NAME, PipeDirection.In, NamedPipeServerStream.MaxAllowedServerInstances)
+            Dim objPipe As NamedPipeServerStream = objNext
             objPipe.WaitForConnection()
-            Threading.ThreadPool.QueueUserWorkItem(AddressOf PrintMessage, objPipe)
-        Loop
-    End Sub
-
-    Private Sub PrintMessage(ByVal objPipe As Object)
-        Using objReader As New StreamReader(CType(objPipe, NamedPipeServerStream))
-            Dim strMessage As String = objReader.ReadToEnd()
+            objNext = New NamedPipeServerStream(PIPE_NAME, PipeDirection.In, NamedPipeServerStream.MaxAllowedServerInstances)
             SyncLock GetType(Program)
-                Console.WriteLine("message: " & strMessage)
-                Dim strIndexFile As String = Split(strMessage, "|")(Math.Min(1, UBound(Split(strMessage, "|"))))
-                If LCase(Right(strIndexFile, 4)) = ".xml" AndAlso File.Exists(strIndexFile) Then Console.WriteLine(File.ReadAllText(strIndexFile))
+                Using objReader As New StreamReader(objPipe)
+                    Dim strMessage As String = objReader.ReadToEnd()
+                    Console.WriteLine("message: " & strMessage)
+                    Dim strIndexFile As String = Split(strMessage, "|")(Math.Min(1, UBound(Split(strMessage, "|"))))
+                    If LCase(Right(strIndexFile, 4)) = ".xml" AndAlso File.Exists(strIndexFile) Then Console.WriteLine(File.ReadAllText(strIndexFile))
+                End Using
             End SyncLock
-        End Using
+        Loop
     End Sub
 End Module
