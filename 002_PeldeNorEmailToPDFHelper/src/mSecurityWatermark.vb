@@ -173,6 +173,9 @@ ProcErr:
                 For Each strValue As String In CType(objValue, String())
                     strLines.Add(objProperty.Name & "=" & strValue)
                 Next
+            ElseIf objProperty.PropertyType.IsEnum Then
+                ' By number, which an unset choice (0 where no member has it) has too.
+                strLines.Add(objProperty.Name & "=" & CInt(objValue))
             Else
                 strLines.Add(objProperty.Name & "=" & ComponentModel.TypeDescriptor.GetConverter(objProperty.PropertyType).ConvertToInvariantString(objValue))
             End If
