@@ -8,11 +8,7 @@ Public Module mExcelAutomation
     Public objExcelApplication As Object = Nothing
 
     Public Sub ShutdownExcel()
-        On Error Resume Next
-        If objExcelApplication IsNot Nothing Then objExcelApplication.Quit()
-        mOutlookCode.ReleaseCOM(objExcelApplication, True)
-        objExcelApplication = Nothing
-        Err.Clear()
+        QuitOfficeApplication(objExcelApplication)
     End Sub
 
     ''' <summary>
@@ -21,18 +17,32 @@ Public Module mExcelAutomation
     ''' </summary>
     Public Function fncConvertExcelDocumentsToPDF(ByVal strSourceFile As String, ByVal strOutputFile As String, ByVal wdSaveFormat As Integer, ByVal blnShutdownExcel As Boolean) As String
         On Error GoTo L0
-        fncConvertExcelDocumentsToPDF = ""
         If objExcelApplication Is Nothing Then objExcelApplication = CreateObject("Excel.Application")
         objExcelApplication.DisplayAlerts = False
         Dim objWorkbook As Object = objExcelApplication.Workbooks.Open(strSourceFile)
-        If LCase(Right(strOutputFile, 4)) <> ".pdf" Then strOutputFile = strOutputFile & ".pdf"
-        strOutputFile = GetFileNamePathAfterOverwritePolicy(GetTruncatedFullFilePath(strOutputFile))
+        strOutputFile = PdfOutputPath(strOutputFile)
         objWorkbook.ExportAsFixedFormat(0, strOutputFile)
         objWorkbook.Close(False)
         If blnShutdownExcel Then ShutdownExcel()
-        If My.Computer.FileSystem.FileExists(strOutputFile) Then fncConvertExcelDocumentsToPDF = strOutputFile
-        Exit Function
+        Return If(My.Computer.FileSystem.FileExists(strOutputFile), strOutputFile, "")
 L0:
         subGlobalErrorHandler(Err.Description, Err.Number, Erl, "mExcelAutomation.fncConvertExcelDocumentsToPDF")
+        Return ""
     End Function
+
+    ''' <summary>
+    ''' The output with the PDF extension, under the overwrite policy.
+    ''' </summary>
+    Friend Function PdfOutputPath(ByVal strOutputFile As String) As String
+        If LCase(Right(strOutputFile, 4)) <> ".pdf" Then strOutputFile = strOutputFile & ".pdf"
+        Return GetFileNamePathAfterOverwritePolicy(GetTruncatedFullFilePath(strOutputFile))
+    End Function
+
+    Friend Sub QuitOfficeApplication(ByRef objApplication As Object)
+        On Error Resume Next
+        If objApplication IsNot Nothing Then objApplication.Quit()
+        mOutlookCode.ReleaseCOM(objApplication, True)
+        objApplication = Nothing
+        Err.Clear()
+    End Sub
 End Module

@@ -8,11 +8,7 @@ Public Module mPowerPointAutomation
     Public objPowerPointApplication As Object = Nothing
 
     Public Sub ShutdownPowerPoint()
-        On Error Resume Next
-        If objPowerPointApplication IsNot Nothing Then objPowerPointApplication.Quit()
-        mOutlookCode.ReleaseCOM(objPowerPointApplication, True)
-        objPowerPointApplication = Nothing
-        Err.Clear()
+        QuitOfficeApplication(objPowerPointApplication)
     End Sub
 
     ''' <summary>
@@ -21,17 +17,15 @@ Public Module mPowerPointAutomation
     ''' </summary>
     Public Function fncConvertPowerPointDocumentsToPDF(ByVal strSourceFile As String, ByVal strOutputFile As String, ByVal wdSaveFormat As Integer, ByVal blnShutdownPowerPoint As Boolean) As String
         On Error GoTo L0
-        fncConvertPowerPointDocumentsToPDF = ""
         If objPowerPointApplication Is Nothing Then objPowerPointApplication = CreateObject("PowerPoint.Application")
         Dim objPresentation As Object = objPowerPointApplication.Presentations.Open(strSourceFile, -1, 0, 0)
-        If LCase(Right(strOutputFile, 4)) <> ".pdf" Then strOutputFile = strOutputFile & ".pdf"
-        strOutputFile = GetFileNamePathAfterOverwritePolicy(GetTruncatedFullFilePath(strOutputFile))
+        strOutputFile = PdfOutputPath(strOutputFile)
         objPresentation.ExportAsFixedFormat(strOutputFile, 2)
         objPresentation.Close()
         If blnShutdownPowerPoint Then ShutdownPowerPoint()
-        If My.Computer.FileSystem.FileExists(strOutputFile) Then fncConvertPowerPointDocumentsToPDF = strOutputFile
-        Exit Function
+        Return If(My.Computer.FileSystem.FileExists(strOutputFile), strOutputFile, "")
 L0:
         subGlobalErrorHandler(Err.Description, Err.Number, Erl, "mPowerPointAutomation.fncConvertPowerPointDocumentsToPDF")
+        Return ""
     End Function
 End Module
