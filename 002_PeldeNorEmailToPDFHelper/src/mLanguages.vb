@@ -42,9 +42,6 @@ Public Module mLanguages
     Public LANG_lblRibbonRestartRequired As String
 
     Public Sub InitializeLanguagePhrases()
-        For Each strLine As String In Split(Replace(ExtractResourceTextContent("LANG"), vbCr, ""), vbLf)
-            Dim objField As Reflection.FieldInfo = GetType(mLanguages).GetField(GetContentBeforePhrase(strLine, "="))
-            If objField IsNot Nothing Then objField.SetValue(Nothing, GetContentAfterPhrase(strLine, "="))
-        Next
+        SetPhrasesFromText(GetType(mLanguages), ExtractResourceTextContent("LANG"))
     End Sub
 End Module

@@ -74,6 +74,17 @@ L0:
     End Function
 
     ''' <summary>
+    ''' Sets the phrase fields of a language module (objModule) from the language text, one
+    ''' "LANG_NAME=phrase" per line; lines naming no field of it are passed over.
+    ''' </summary>
+    Public Sub SetPhrasesFromText(ByVal objModule As Type, ByVal strText As String)
+        For Each strLine As String In Split(Replace(strText, vbCr, ""), vbLf)
+            Dim objField As Reflection.FieldInfo = objModule.GetField(GetContentBeforePhrase(strLine, "="))
+            If objField IsNot Nothing Then objField.SetValue(Nothing, GetContentAfterPhrase(strLine, "="))
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Shortens a file name to intMaxLength characters, keeping its extension.
     ''' </summary>
     Public Function TruncateFileNamesWithInnerAttachmentSpace(ByVal strFileName As String, ByVal intMaxLength As Integer) As String

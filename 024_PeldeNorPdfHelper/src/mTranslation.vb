@@ -27,10 +27,7 @@ Public Module mTranslation
     End Sub
 
     Private Function LoadLanguagePhrases() As Boolean
-        For Each strLine As String In Split(Replace(ExtractResourceTextContent("LANG"), vbCr, ""), vbLf)
-            Dim objField As Reflection.FieldInfo = GetType(mTranslation).GetField(GetContentBeforePhrase(strLine, "="))
-            If objField IsNot Nothing Then objField.SetValue(Nothing, GetContentAfterPhrase(strLine, "="))
-        Next
+        SetPhrasesFromText(GetType(mTranslation), ExtractResourceTextContent("LANG"))
         Return True
     End Function
 End Module
