@@ -39,6 +39,39 @@ Partial Class fSettings
         Return objList
     End Function
 
+    ''' <summary>
+    ''' A page of profiles: their list, New, Edit and Remove, the profile used and the PDFs it applies to.
+    ''' </summary>
+    Private Sub ProfilePage(ByVal tpPage As TabPage, ByVal strKind As String, ByRef lbProfiles As ListBox, ByRef cbNew As Button, ByRef cbEdit As Button,
+                            ByRef cbRemove As Button, ByRef cboUsed As ComboBox, ByRef chkFileSystem As CheckBox, ByRef chkForwarded As CheckBox,
+                            ByRef chkAppended As CheckBox, ByRef chkConverted As CheckBox, ByRef chkEmbedded As CheckBox)
+        Add(tpPage, New Label, strKind & " profiles")
+        lbProfiles = List(tpPage, New ListBox)
+        cbNew = Add(tpPage, New Button, "New...")
+        cbEdit = Add(tpPage, New Button, "Edit...")
+        cbRemove = Add(tpPage, New Button, "Remove")
+        Add(tpPage, New Label, "Profile used")
+        cboUsed = Add(tpPage, New ComboBox)
+        chkFileSystem = Add(tpPage, New CheckBox, "On PDFs saved to disk")
+        chkForwarded = Add(tpPage, New CheckBox, "On PDFs forwarded")
+        chkAppended = Add(tpPage, New CheckBox, "On PDFs appended to")
+        chkConverted = Add(tpPage, New CheckBox, "On attachments converted to PDF")
+        chkEmbedded = Add(tpPage, New CheckBox, "On PDFs embedded in the email")
+    End Sub
+
+    ''' <summary>
+    ''' The combos of a file name for one kind of item: field, separator, field... (cboMail1,
+    ''' cboSeparatorMail, cboMail2, cboSeparatorMail2... cboMail5) below the kind's label.
+    ''' </summary>
+    Private Sub NameParts(ByVal strKind As String)
+        Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+        GetType(fSettings).GetProperty("lblForOutlook" & strKind & "Item", Flags).SetValue(Me, Add(tpNaming, New Label))
+        For intPart As Integer = 1 To 5
+            GetType(fSettings).GetProperty("cbo" & strKind & intPart, Flags).SetValue(Me, Add(tpNaming, New ComboBox))
+            If intPart < 5 Then GetType(fSettings).GetProperty("cboSeparator" & strKind & If(intPart = 1, "", CStr(intPart)), Flags).SetValue(Me, Add(tpNaming, New ComboBox))
+        Next
+    End Sub
+
     Private Sub InitializeComponent()
         components = New System.ComponentModel.Container()
         OpenFileDialog1 = New OpenFileDialog With {.Multiselect = True}
@@ -111,24 +144,7 @@ Partial Class fSettings
         optZipPrompt = Add(gbZip, New RadioButton, "Ask each time")
 
         'File names made of item fields and separators
-        lblForOutlookMailItem = Add(tpNaming, New Label)
-        cboMail1 = Add(tpNaming, New ComboBox) : cboSeparatorMail = Add(tpNaming, New ComboBox)
-        cboMail2 = Add(tpNaming, New ComboBox) : cboSeparatorMail2 = Add(tpNaming, New ComboBox)
-        cboMail3 = Add(tpNaming, New ComboBox) : cboSeparatorMail3 = Add(tpNaming, New ComboBox)
-        cboMail4 = Add(tpNaming, New ComboBox) : cboSeparatorMail4 = Add(tpNaming, New ComboBox)
-        cboMail5 = Add(tpNaming, New ComboBox)
-        lblForOutlookAppointmentItem = Add(tpNaming, New Label)
-        cboAppointment1 = Add(tpNaming, New ComboBox) : cboSeparatorAppointment = Add(tpNaming, New ComboBox)
-        cboAppointment2 = Add(tpNaming, New ComboBox) : cboSeparatorAppointment2 = Add(tpNaming, New ComboBox)
-        cboAppointment3 = Add(tpNaming, New ComboBox) : cboSeparatorAppointment3 = Add(tpNaming, New ComboBox)
-        cboAppointment4 = Add(tpNaming, New ComboBox) : cboSeparatorAppointment4 = Add(tpNaming, New ComboBox)
-        cboAppointment5 = Add(tpNaming, New ComboBox)
-        lblForOutlookTaskItem = Add(tpNaming, New Label)
-        cboTask1 = Add(tpNaming, New ComboBox) : cboSeparatorTask = Add(tpNaming, New ComboBox)
-        cboTask2 = Add(tpNaming, New ComboBox) : cboSeparatorTask2 = Add(tpNaming, New ComboBox)
-        cboTask3 = Add(tpNaming, New ComboBox) : cboSeparatorTask3 = Add(tpNaming, New ComboBox)
-        cboTask4 = Add(tpNaming, New ComboBox) : cboSeparatorTask4 = Add(tpNaming, New ComboBox)
-        cboTask5 = Add(tpNaming, New ComboBox)
+        NameParts("Mail") : NameParts("Appointment") : NameParts("Task")
         lblDateFormatToUse = Add(tpNaming, New Label, "Date format")
         cboDateFormat = Add(tpNaming, New ComboBox)
 
@@ -169,31 +185,10 @@ Partial Class fSettings
         cmdRemoveExtensions2 = Add(tpExemptedExtensions, New Button, "Remove")
 
         'Watermark, security and Bates profiles and where they apply
-        Add(tpWatermark, New Label, "Watermark profiles")
-        lbTemplatesWatermark = List(tpWatermark, New ListBox)
-        cbNewWatermark = Add(tpWatermark, New Button, "New...")
-        cbEditWatermark = Add(tpWatermark, New Button, "Edit...")
-        cbRemoveWatermark = Add(tpWatermark, New Button, "Remove")
-        Add(tpWatermark, New Label, "Profile used")
-        cboTemplatesWatermark1 = Add(tpWatermark, New ComboBox)
-        chkWatermarkPdfFileSystem = Add(tpWatermark, New CheckBox, "On PDFs saved to disk")
-        chkWatermarkPdfForwarded = Add(tpWatermark, New CheckBox, "On PDFs forwarded")
-        chkWatermarkPdfAppended = Add(tpWatermark, New CheckBox, "On PDFs appended to")
-        chkWatermarkPdfConverted = Add(tpWatermark, New CheckBox, "On attachments converted to PDF")
-        chkWatermarkPdfEmbedded = Add(tpWatermark, New CheckBox, "On PDFs embedded in the email")
-
-        Add(tpSecurity, New Label, "Security profiles")
-        lbTemplatesSecurity = List(tpSecurity, New ListBox)
-        cbNewSecurity = Add(tpSecurity, New Button, "New...")
-        cbEditSecurity = Add(tpSecurity, New Button, "Edit...")
-        cbRemoveSecurity = Add(tpSecurity, New Button, "Remove")
-        Add(tpSecurity, New Label, "Profile used")
-        cboTemplatesSecurity1 = Add(tpSecurity, New ComboBox)
-        chkSecurityPdfFileSystem = Add(tpSecurity, New CheckBox, "On PDFs saved to disk")
-        chkSecurityPdfForwarded = Add(tpSecurity, New CheckBox, "On PDFs forwarded")
-        chkSecurityPdfAppended = Add(tpSecurity, New CheckBox, "On PDFs appended to")
-        chkSecurityPdfConverted = Add(tpSecurity, New CheckBox, "On attachments converted to PDF")
-        chkSecurityPdfEmbedded = Add(tpSecurity, New CheckBox, "On PDFs embedded in the email")
+        ProfilePage(tpWatermark, "Watermark", lbTemplatesWatermark, cbNewWatermark, cbEditWatermark, cbRemoveWatermark, cboTemplatesWatermark1,
+                    chkWatermarkPdfFileSystem, chkWatermarkPdfForwarded, chkWatermarkPdfAppended, chkWatermarkPdfConverted, chkWatermarkPdfEmbedded)
+        ProfilePage(tpSecurity, "Security", lbTemplatesSecurity, cbNewSecurity, cbEditSecurity, cbRemoveSecurity, cboTemplatesSecurity1,
+                    chkSecurityPdfFileSystem, chkSecurityPdfForwarded, chkSecurityPdfAppended, chkSecurityPdfConverted, chkSecurityPdfEmbedded)
         chkAdvancedEncryptionSettings = Add(tpSecurity, New CheckBox, "Advanced encryption")
         lblEncryptionAlgorithm = Add(tpSecurity, New Label, "Algorithm")
         Dim gbAlgorithm As GroupBox = Group(tpSecurity, "")
@@ -205,18 +200,9 @@ Partial Class fSettings
         opt128bits = Add(gbKeyLength, New RadioButton, "128 bits")
         opt256bits = Add(gbKeyLength, New RadioButton, "256 bits")
 
-        Add(tpBates, New Label, "Bates numbering profiles")
-        lbTemplatesBates = List(tpBates, New ListBox)
-        cbNewBates = Add(tpBates, New Button, "New...")
-        cbEditBates = Add(tpBates, New Button, "Edit...")
-        cbDeleteBates = Add(tpBates, New Button, "Remove")
-        Add(tpBates, New Label, "Profile used")
-        cboTemplatesBates1 = Add(tpBates, New ComboBox)
-        chkBatesPdfFileSystem = Add(tpBates, New CheckBox, "On PDFs saved to disk")
-        chkBatesPdfForwarded = Add(tpBates, New CheckBox, "On PDFs forwarded")
-        chkBatesPdfAppended = Add(tpBates, New CheckBox, "On PDFs appended to")
-        chkBatesPdfConverted = Add(tpBates, New CheckBox, "On attachments converted to PDF")
-        chkBatesPdfEmbedded = Add(tpBates, New CheckBox, "On PDFs embedded in the email")
+
+        ProfilePage(tpBates, "Bates numbering", lbTemplatesBates, cbNewBates, cbEditBates, cbDeleteBates, cboTemplatesBates1,
+                    chkBatesPdfFileSystem, chkBatesPdfForwarded, chkBatesPdfAppended, chkBatesPdfConverted, chkBatesPdfEmbedded)
 
         'Mails that forward the PDFs
         Add(tpForward, New Label, "To")

@@ -3,24 +3,24 @@
 ''' profile's extension in the templates folder, its fields shown in a property grid and written
 ''' back by Save.
 ''' </summary>
-Public MustInherit Class frmProfile
+Public Class frmProfile
     Inherits System.Windows.Forms.Form
 
     Public TemplateNameToEdit As String = ""
     Private ReadOnly strExtension As String
+    Private ReadOnly fncLoadProfile As Func(Of String, Object)
     Private WithEvents pgProfile As New PropertyGrid With {.Dock = DockStyle.Fill, .ToolbarVisible = False, .PropertySort = PropertySort.NoSort}
     Private WithEvents cmdSave As New Button With {.Text = "Save", .Dock = DockStyle.Bottom}
 
-    Protected Sub New(ByVal strTitle As String, ByVal strProfileExtension As String)
+    Protected Sub New(ByVal strTitle As String, ByVal strProfileExtension As String, ByVal fncLoad As Func(Of String, Object))
         Text = strTitle
         strExtension = strProfileExtension
+        fncLoadProfile = fncLoad
         StartPosition = FormStartPosition.CenterParent
         Size = New Size(460, 420)
         Controls.Add(pgProfile)
         Controls.Add(cmdSave)
     End Sub
-
-    Protected MustOverride Function LoadProfile(ByVal strTemplatePath As String) As Object
 
     Private ReadOnly Property TemplatePath As String
         Get
@@ -30,7 +30,7 @@ Public MustInherit Class frmProfile
 
     Private Sub frmProfile_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         Text = Text & " - " & TemplateNameToEdit
-        pgProfile.SelectedObject = LoadProfile(TemplatePath)
+        pgProfile.SelectedObject = fncLoadProfile(TemplatePath)
     End Sub
 
     Private Sub cmdSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdSave.Click
@@ -39,38 +39,20 @@ Public MustInherit Class frmProfile
     End Sub
 End Class
 
-Public Class frmWatermark
-    Inherits frmProfile
-
+Public Class frmWatermark : Inherits frmProfile
     Public Sub New()
-        MyBase.New("Watermark profile", mSecurityWatermark.CONST_WATERMARK_TEMPLATE_EXTENSION)
+        MyBase.New("Watermark profile", mSecurityWatermark.CONST_WATERMARK_TEMPLATE_EXTENSION, Function(strPath) LoadTemplateWatermark(strPath))
     End Sub
-
-    Protected Overrides Function LoadProfile(ByVal strTemplatePath As String) As Object
-        Return LoadTemplateWatermark(strTemplatePath)
-    End Function
 End Class
 
-Public Class frmSecurity
-    Inherits frmProfile
-
+Public Class frmSecurity : Inherits frmProfile
     Public Sub New()
-        MyBase.New("Security profile", mSecurityWatermark.CONST_SECURITY_TEMPLATE_EXTENSION)
+        MyBase.New("Security profile", mSecurityWatermark.CONST_SECURITY_TEMPLATE_EXTENSION, Function(strPath) LoadTemplateSecurity(strPath))
     End Sub
-
-    Protected Overrides Function LoadProfile(ByVal strTemplatePath As String) As Object
-        Return LoadTemplateSecurity(strTemplatePath)
-    End Function
 End Class
 
-Public Class frmBates
-    Inherits frmProfile
-
+Public Class frmBates : Inherits frmProfile
     Public Sub New()
-        MyBase.New("Bates profile", mSecurityWatermark.CONST_BATES_TEMPLATE_EXTENSION)
+        MyBase.New("Bates profile", mSecurityWatermark.CONST_BATES_TEMPLATE_EXTENSION, Function(strPath) LoadTemplateBates(strPath))
     End Sub
-
-    Protected Overrides Function LoadProfile(ByVal strTemplatePath As String) As Object
-        Return LoadTemplateBates(strTemplatePath)
-    End Function
 End Class
