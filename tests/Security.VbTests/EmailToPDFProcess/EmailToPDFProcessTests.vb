@@ -72,6 +72,13 @@ Namespace EmailToPDFProcess
             Return objResult.Item2
         End Function
 
+        ''' <summary>
+        ''' The index file that the message names, as the add-in reads it.
+        ''' </summary>
+        Private Shared Function MessageIndex(ByVal strOutput As String, ByVal strMessage As String) As String
+            Return File.ReadAllText(Text.RegularExpressions.Regex.Match(strOutput, "message: " & strMessage & "\|([^|]+)\|").Groups(1).Value.Replace("\", "/"))
+        End Function
+
         Private Shared Function Tool(ByVal strProgram As String, ByVal strArguments As String) As String
             Using objProcess = Process.Start(New ProcessStartInfo(strProgram, strArguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
                 Dim strOutput As String = objProcess.StandardOutput.ReadToEnd() & objProcess.StandardError.ReadToEnd()
@@ -242,8 +249,7 @@ Namespace EmailToPDFProcess
         Public Sub ForwardHandsThePdfsToTheAddinForAForwardMail()
             Dim strOutput As String = EmailToPdf("forward 0 " & objMails.PlainMail)
 
-            Dim strIndex As String = Text.RegularExpressions.Regex.Match(strOutput, "message: ATTACH_PDFS_TO_FORWARD_MAIL\|([^|]+)\|").Groups(1).Value.Replace("\", "/")
-            Dim strFields As String() = Split(File.ReadAllText(strIndex), "|")
+            Dim strFields As String() = Split(MessageIndex(strOutput, "ATTACH_PDFS_TO_FORWARD_MAIL"), "|")
             Assert.Contains("Second line of the note.", PdfText(strFields(0).Replace("\", "/")))
             Assert.Equal(1, PdfPages(strFields(1).Trim().Replace("\", "/")))
             Assert.Equal("Plain note", strFields(2))
@@ -253,8 +259,7 @@ Namespace EmailToPDFProcess
         Public Sub BatchForwardHandsThePdfsToTheAddinForANewMail()
             Dim strOutput As String = EmailToPdf("batch -1 " & strOut & " 1 " & objMails.HtmlMail & " " & objMails.PlainMail)
 
-            Dim strIndex As String = Text.RegularExpressions.Regex.Match(strOutput, "message: ATTACH_FILES_TO_NEW_MAIL\|([^|]+)\|").Groups(1).Value.Replace("\", "/")
-            Dim strPdfs As String() = File.ReadAllLines(strIndex)
+            Dim strPdfs As String() = Split(MessageIndex(strOutput, "ATTACH_FILES_TO_NEW_MAIL"), vbCrLf).Where(Function(strPdf) strPdf <> "").ToArray()
             Assert.Equal(4, strPdfs.Length)
             Assert.Contains("Plain note", PdfText(strPdfs.First(Function(strPdf) strPdf.EndsWith("Plain note.pdf")).Replace("\", "/")))
         End Sub
@@ -263,8 +268,7 @@ Namespace EmailToPDFProcess
         Public Sub StickyPdfHandsThePdfToTheAddinForTheOriginalMail()
             Dim strOutput As String = EmailToPdf("sticky " & CInt(enPDFExportMode.WholeEmailAndAttachmentsPDF) & " " & objMails.HtmlMail)
 
-            Dim strIndex As String = Text.RegularExpressions.Regex.Match(strOutput, "message: ATTACH_FILES_TO_ORIGINAL_MAIL\|([^|]+)\|").Groups(1).Value.Replace("\", "/")
-            Dim strFields As String() = Split(File.ReadAllText(strIndex), "|")
+            Dim strFields As String() = Split(MessageIndex(strOutput, "ATTACH_FILES_TO_ORIGINAL_MAIL"), "|")
             Dim strPdf As String = strFields(0).Replace("\", "/")
             Assert.Contains("All_Attachments_and_Email(", strPdf)
             Dim strText As String = PdfText(strPdf)
