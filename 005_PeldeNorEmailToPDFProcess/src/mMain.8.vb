@@ -164,7 +164,7 @@ PROC_ERR:
         If IsPasswordApplied() = True Or IsSignatureApplied() = True Then
             'Rename Temp Generated File to PDF 
             Dim strNewPdfFilePath As String = ""
-            strNewPdfFilePath = GetFilePathWithoutExtension2(strOutputPDFFile)
+            strNewPdfFilePath = GetFilePathWithoutExtensionGeneric(strOutputPDFFile)
             ' A separate target path keeps the source intact until protection reports success.
             ' Only then is the source deleted.
             blnIsPdfPasswordApplied = ApplyPassword(strOutputPDFFile, strNewPdfFilePath, SuccessPassword)
@@ -173,7 +173,7 @@ PROC_ERR:
                 On Error Resume Next
                 ' Callers that still need the unprotected file pass False.
                 If blnDeleteTempFile Then
-                    My.Computer.FileSystem.DeleteFile(strOutputPDFFile, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
+                    My.Computer.FileSystem.DeleteFile(strOutputPDFFile)
                 End If
                 Err.Clear()
             Else

@@ -2,7 +2,7 @@
 ''' Tells the kind of a file from its extension, in any letter case. Each list names the
 ''' extensions the tools convert through that route.
 ''' </summary>
-Public Module mFileExtension
+Partial Public Module mFileExtension
     Private Const WORD_EXTENSIONS As String = "doc docx docm dot dotx dotm rtf odt wpd wps txt log xml htm html mht mhtml vb c h config ini css"
     Private Const EXCEL_EXTENSIONS As String = "xl xls xlsx xlsm xlsb xlam xltx xltm xlt xla xlm xlw odc uxdc ods csv prn"
     Private Const POWERPOINT_EXTENSIONS As String = "ppt pptx pptm ppsx pps ppsm potx pot potm odp"
@@ -82,15 +82,6 @@ Public Module mFileExtension
 
     Public Function IsEmailMBoxFormat(ByVal strFile As String) As Boolean
         Return HasExtension(strFile, "mbox mbx")
-    End Function
-
-    ''' <summary>
-    ''' The files that no converter opens: PDF, taken as it is, and zip, unpacked first. The callers
-    ''' convert spreadsheets, presentations, images and emails in the branch for the other files
-    ''' (013 FileToPDF, 005 attachments).
-    ''' </summary>
-    Public Function IsWordUnfriendlyFileFormat(ByVal strFile As String) As Boolean
-        Return HasExtension(strFile, "pdf zip")
     End Function
 
     ''' <summary>

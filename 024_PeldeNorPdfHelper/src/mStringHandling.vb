@@ -29,7 +29,7 @@ L0:
     ''' </summary>
     Public Function GetContentBeforePhrase(ByVal strText As String, ByVal strPhrase As String) As String
         Dim intPos As Integer = InStr(strText, strPhrase)
-        Return IIf(intPos > 0, Left(strText, intPos - 1), "")
+        Return If(intPos > 0, Left(strText, intPos - 1), "")
     End Function
 
     ''' <summary>
@@ -37,7 +37,7 @@ L0:
     ''' </summary>
     Public Function GetContentBeforePhraseRev(ByVal strText As String, ByVal strPhrase As String) As String
         Dim intPos As Integer = InStrRev(strText, strPhrase)
-        Return IIf(intPos > 0, Left(strText, intPos - 1), "")
+        Return If(intPos > 0, Left(strText, intPos - 1), "")
     End Function
 
     ''' <summary>
@@ -60,6 +60,29 @@ L0:
         If intEnd = 0 Then Return strText
         Return Mid(strText, intStart, intEnd - intStart)
     End Function
+
+    ''' <summary>
+    ''' The text between the last strEnd and the last strStart before it; strText itself when
+    ''' either is missing. "a (1) (3 Pages)" with "(" and " Pages)" gives "3".
+    ''' </summary>
+    Public Function GetContentBetweenTwoPhrasesRev(ByVal strText As String, ByVal strStart As String, ByVal strEnd As String) As String
+        Dim intEnd As Integer = InStrRev(strText, strEnd)
+        If intEnd = 0 Then Return strText
+        Dim intStart As Integer = InStrRev(strText, strStart, intEnd)
+        If intStart = 0 Then Return strText
+        Return Mid(strText, intStart + Len(strStart), intEnd - intStart - Len(strStart))
+    End Function
+
+    ''' <summary>
+    ''' Sets the phrase fields of a language module (objModule) from the language text, one
+    ''' "LANG_NAME=phrase" per line; lines naming no field of it are passed over.
+    ''' </summary>
+    Public Sub SetPhrasesFromText(ByVal objModule As Type, ByVal strText As String)
+        For Each strLine As String In Split(Replace(strText, vbCr, ""), vbLf)
+            Dim objField As Reflection.FieldInfo = objModule.GetField(GetContentBeforePhrase(strLine, "="))
+            If objField IsNot Nothing Then objField.SetValue(Nothing, GetContentAfterPhrase(strLine, "="))
+        Next
+    End Sub
 
     ''' <summary>
     ''' Shortens a file name to intMaxLength characters, keeping its extension.
