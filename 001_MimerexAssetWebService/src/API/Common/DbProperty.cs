@@ -3,7 +3,7 @@ using Mimerex.Global;
 
 namespace Mimerex.API.Common
 {
-    public static partial class DbProperty
+    public static class DbProperty
     {
         /// <summary>Whether the console may work through the asset web service: AssetManagement.WebService.AllowConsoleConnection, no when missing.</summary>
         public static bool AssetWebserviceAllowConsoleConnection =>

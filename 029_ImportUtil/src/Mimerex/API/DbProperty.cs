@@ -1,37 +1,24 @@
 using System.Data;
 using Microsoft.Data.SqlClient;
-using Mimerex.API.Setting;
+using Mimerex.API.Context;
 
 namespace Mimerex.API.Common
 {
     /// <summary>
     /// Settings kept in the database (table tProperty).
     /// </summary>
-    public static partial class DbProperty
+    public static class DbProperty
     {
         /// <summary>
         /// The column separator of imported CSV files (AM.ImportCSV.ColumnSeparator), "," when not set.
         /// </summary>
-        public static string ImportCSVColumnSeparator
+        public static string ImportCSVColumnSeparator => ProvidedConnection.Use((con, tr) =>
         {
-            get
+            using (var cmd = new SqlCommand("select sPropertyValue from tProperty where sProperty = @name", con, tr))
             {
-                var provider = ProviderSetting.ConnectionProvider;
-                var con = (SqlConnection)provider.GetDbConnection();
-                if (con.State != ConnectionState.Open) con.Open();
-                try
-                {
-                    using (var cmd = new SqlCommand("select sPropertyValue from tProperty where sProperty = @name", con, (SqlTransaction)provider.GetDbTransaction()))
-                    {
-                        cmd.Parameters.Add("name", SqlDbType.NVarChar, 255).Value = "AM.ImportCSV.ColumnSeparator";
-                        return cmd.ExecuteScalar() as string ?? ",";
-                    }
-                }
-                finally
-                {
-                    provider.ReleaseConnection(con);
-                }
+                cmd.Parameters.Add("name", SqlDbType.NVarChar, 255).Value = "AM.ImportCSV.ColumnSeparator";
+                return cmd.ExecuteScalar() as string ?? ",";
             }
-        }
+        });
     }
 }
