@@ -10,7 +10,7 @@ using System.Windows.Forms;
 
 namespace SYTAREX.UI.FastColoredTextBoxNS
 {
-    public enum Language { Custom, CSharp, VB, HTML, SQL }
+    public enum Language { Custom, SQL }
 
     public class FastColoredTextBox : RichTextBox, System.ComponentModel.ISupportInitialize
     {
