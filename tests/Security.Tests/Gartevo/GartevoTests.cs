@@ -12,10 +12,8 @@ namespace Security.Tests.Gartevo
             var train = new msTrain { ID = "IC 521", Type = TrainType.Passengers, Direction = ObjDir.Clockwise };
             train.GpsCuHeadPos = new GeoCoordinate { Latitude = 40.4168, Longitude = -3.7038 };
 
-            var sent = train;
-
-            Assert.Equal(TrainType.Passengers, sent.Type);
-            Assert.Equal(-3.7038, sent.GpsCuHeadPos.Longitude);
+            Assert.Equal(TrainType.Passengers, train.Type);
+            Assert.Equal(-3.7038, train.GpsCuHeadPos.Longitude);
         }
     }
 }

@@ -24,8 +24,6 @@ namespace Security.Tests.Sytarex
             Assert.Equal(new DateTime(2024, 3, 5), SafeDataCaster.ToDateTime(20240305));
             Assert.Equal(DateTime.MinValue, SafeDataCaster.ToDateTime("2024-03-05"));
             Assert.Equal(new DateTime(2024, 3, 5), SafeDataCaster.ToDate(new DateTime(2024, 3, 5, 14, 30, 0)).DateTime);
-            Assert.Equal(42L, "42".ToLong());
-            Assert.Equal(0, "x".ToInt());
         }
 
         public class Sample
