@@ -1,6 +1,9 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Threading;
 
 namespace Security.Tests
 {
@@ -43,6 +46,33 @@ namespace Security.Tests
                 var output = p.StandardOutput.ReadToEnd();
                 if (!p.WaitForExit(timeoutMs)) { p.Kill(); throw new TimeoutException(program + " " + arguments); }
                 return (p.ExitCode, output + err.Result);
+            }
+        }
+
+        public static int FreePort()
+        {
+            var listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
+            listener.Stop();
+            return port;
+        }
+
+        /// <summary>Starts a stand-in server of stubs/servers and returns it once it listens on the port.</summary>
+        public static Process StartServer(string script, string arguments, int port)
+        {
+            var server = Process.Start(new ProcessStartInfo("python3", $"\"{Path.Combine(Root, "stubs", "servers", script)}\" {arguments}") { UseShellExecute = false });
+            for (int i = 0; ; i++)
+            {
+                try
+                {
+                    using (new TcpClient("127.0.0.1", port))
+                        return server;
+                }
+                catch (SocketException) when (i < 100)
+                {
+                    Thread.Sleep(100);
+                }
             }
         }
     }

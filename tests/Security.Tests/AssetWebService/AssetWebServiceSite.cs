@@ -3,7 +3,6 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Sockets;
 using System.Security.Cryptography;
 using System.Threading;
 using System.Xml.Linq;
@@ -61,7 +60,7 @@ insert into tPersonRole (iPersonId, sModule, sRole) values (1, 'AM', 'Administra
             AccessTokenKey = Setting("AccessTokenSignatureKey");
             config.Save(Path.Combine(Dir, "web.config"));
 
-            int httpPort = FreePort(), fastCgiPort = FreePort();
+            int httpPort = TestEnv.FreePort(), fastCgiPort = TestEnv.FreePort();
             File.WriteAllText(Path.Combine(Dir, "nginx.conf"), "master_process off;\n" + File.ReadAllText(Path.Combine(site, "nginx.conf"))
                 .Replace("127.0.0.1:8090", "127.0.0.1:" + httpPort).Replace("127.0.0.1:9090", "127.0.0.1:" + fastCgiPort));
             fastCgi = Start("fastcgi-mono-server4", $"/applications=/:{Dir} /socket=tcp:127.0.0.1:{fastCgiPort}");
@@ -114,15 +113,6 @@ insert into tPersonRole (iPersonId, sModule, sRole) values (1, 'AM', 'Administra
         {
             var salt = Guid.NewGuid().ToByteArray();
             return Convert.ToBase64String(salt.Concat(new Rfc2898DeriveBytes(password, salt, 10000).GetBytes(32)).ToArray());
-        }
-
-        static int FreePort()
-        {
-            var listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-            return port;
         }
 
         Process Start(string program, string arguments)

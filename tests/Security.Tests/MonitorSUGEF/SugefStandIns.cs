@@ -5,12 +5,9 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
-using System.Net;
 using System.Net.Http;
-using System.Net.Sockets;
 using System.Security.Cryptography.X509Certificates;
 using System.Text;
-using System.Threading;
 using System.Xml.Linq;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
@@ -31,7 +28,7 @@ namespace Security.Tests.MonitorSUGEF
 
         public SugefStandIns(string personMessage = null)
         {
-            int portal = FreePort(), bccr = FreePort(), backend = FreePort();
+            int portal = TestEnv.FreePort(), bccr = TestEnv.FreePort(), backend = TestEnv.FreePort();
             BackendUrl = "http://127.0.0.1:" + backend;
             var datos = new
             {
@@ -43,14 +40,10 @@ namespace Security.Tests.MonitorSUGEF
                 entidades = new Dictionary<string, string> { ["3101123456"] = "FINANCIERA EJEMPLO S.A." }
             };
             File.WriteAllText(Path.Combine(Folder, "datos.json"), JsonConvert.SerializeObject(datos));
-            Start("bccr.py", $"--port {bccr}");
-            Start("sugef.py", $"--port {portal} --bccr-port {bccr} --datos \"{Folder}/datos.json\"");
-            Start("backend.py", $"--port {backend} --usuario ana:clave:2:ana@example.com --cliente {CustomerId}:7");
+            servers.Add(TestEnv.StartServer("bccr.py", $"--port {bccr}", bccr));
+            servers.Add(TestEnv.StartServer("sugef.py", $"--port {portal} --bccr-port {bccr} --datos \"{Folder}/datos.json\"", portal));
+            servers.Add(TestEnv.StartServer("backend.py", $"--port {backend} --usuario ana:clave:2:ana@example.com --cliente {CustomerId}:7", backend));
             Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -days 30 -subj \"/CN=JUAN PEREZ/serialNumber=CPF-01-2345-6789\" -outform DER -out \"{Folder}/firmante.der\" -keyout \"{Folder}/firmante.key\"");
-            foreach (int port in new[] { portal, bccr, backend })
-            {
-                WaitForPort(port);
-            }
 
             var settings = new Dictionary<string, string>
             {
@@ -144,11 +137,6 @@ namespace Security.Tests.MonitorSUGEF
             }
         }
 
-        private void Start(string script, string arguments)
-        {
-            servers.Add(Process.Start(new ProcessStartInfo("python3", $"\"{Path.Combine(TestEnv.Root, "stubs", "servers", script)}\" {arguments}") { UseShellExecute = false }));
-        }
-
         private static void Run(string program, string arguments)
         {
             using (var process = Process.Start(new ProcessStartInfo(program, arguments) { UseShellExecute = false, RedirectStandardError = true }))
@@ -156,35 +144,6 @@ namespace Security.Tests.MonitorSUGEF
                 process.StandardError.ReadToEnd();
                 process.WaitForExit();
             }
-        }
-
-        private static int FreePort()
-        {
-            var listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-            return port;
-        }
-
-        private static void WaitForPort(int port)
-        {
-            for (int i = 0; i < 100; i++)
-            {
-                try
-                {
-                    using (new TcpClient("127.0.0.1", port))
-                    {
-                        return;
-                    }
-                }
-                catch (SocketException)
-                {
-                    Thread.Sleep(100);
-                }
-            }
-
-            throw new TimeoutException("stand-in on port " + port + " did not start");
         }
     }
 }

@@ -1,8 +1,5 @@
 using System;
-using System.Diagnostics;
 using System.IO;
-using System.Net.Sockets;
-using System.Threading;
 using Xunit;
 
 namespace Security.Tests.QuavaLix
@@ -17,13 +14,10 @@ namespace Security.Tests.QuavaLix
         {
             var companies = Path.Combine(TestEnv.NewTempDir(), "companies.json");
             File.WriteAllText(companies, Companies);
-            var script = Path.Combine(TestEnv.Root, "stubs/servers/company.py");
-            using (var server = Process.Start(new ProcessStartInfo("python3", $"{script} --port 18008 --companies {companies} --user YOUR_USERNAME --password {password}") { UseShellExecute = false }))
+            using (var server = TestEnv.StartServer("company.py", $"--port 18008 --companies {companies} --user YOUR_USERNAME --password {password}", 18008))
             {
                 try
                 {
-                    for (var i = 0; i < 100; i++)
-                        try { new TcpClient("127.0.0.1", 18008).Close(); break; } catch (SocketException) { Thread.Sleep(100); }
                     return TestEnv.Run("CompanyLookup.exe", taxCodes).Output;
                 }
                 finally { server.Kill(); server.WaitForExit(); }

@@ -1,10 +1,8 @@
 using System;
 using System.Data;
-using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Sockets;
 using System.Threading;
 using System.Windows.Forms;
 using Microsoft.Win32;
@@ -120,19 +118,11 @@ namespace Security.Tests.Sytarex
             Assert.Contains("Chart.js v2.9.4", HTMLChartBuilder.ChartJSBundleScript);
         }
 
-        static Process StartServer(string arguments, int port)
-        {
-            var server = Process.Start(new ProcessStartInfo("python3", Path.Combine(TestEnv.Root, "stubs/servers/" + arguments)) { UseShellExecute = false });
-            for (var i = 0; i < 100; i++)
-                try { new TcpClient("127.0.0.1", port).Close(); break; } catch (SocketException) { Thread.Sleep(100); }
-            return server;
-        }
-
         [Fact]
         public void ErrorReportGoesToTheTelemetryService()
         {
             var reports = TestEnv.NewTempDir();
-            using (var server = StartServer($"telemetry.py --port 18026 --dir {reports}", 18026))
+            using (var server = TestEnv.StartServer("telemetry.py", $"--port 18026 --dir {reports}", 18026))
             {
                 try
                 {
@@ -176,7 +166,7 @@ namespace Security.Tests.Sytarex
             File.WriteAllText(file, "chart data 3");
             var target = Path.Combine(dir, "installed") + "/";
             Directory.CreateDirectory(target);
-            using (var server = StartServer($"webupdate.py --port 18027 --product Charts --version 1.0.0.0 --file {file} --resource ChartPack --resource-version 3", 18027))
+            using (var server = TestEnv.StartServer("webupdate.py", $"--port 18027 --product Charts --version 1.0.0.0 --file {file} --resource ChartPack --resource-version 3", 18027))
             {
                 try
                 {
