@@ -26,6 +26,7 @@ namespace Microsoft.Web.WebView2.WinForms
         public WebView2()
         {
             Controls.Add(pages);
+            pages.Resize += (sender, e) => PlacePages();
         }
 
         public event EventHandler<CoreWebView2InitializationCompletedEventArgs> CoreWebView2InitializationCompleted;
@@ -88,30 +89,43 @@ namespace Microsoft.Web.WebView2.WinForms
                 picture.Image?.Dispose();
                 picture.Dispose();
             }
-            if (source == null || !source.IsFile || !File.Exists(source.LocalPath) || zoomFactor <= 0) return;
+            // A path written with backslashes (file:///C:\... or file:////tmp\...) names the file with slashes here.
+            var file = source?.IsFile == true ? source.LocalPath : null;
+            if (Path.DirectorySeparatorChar == '/') file = file?.Replace('\\', '/');
+            if (file == null || !File.Exists(file) || zoomFactor <= 0) return;
 
             var folder = Path.Combine(Path.GetTempPath(), "webview2-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(folder);
             try
             {
-                var start = new ProcessStartInfo("pdftoppm", "-png -r " + Math.Round(96 * zoomFactor) + " \"" + source.LocalPath + "\" \"" + Path.Combine(folder, "page") + "\"")
+                var start = new ProcessStartInfo("pdftoppm", "-png -r " + Math.Round(96 * zoomFactor) + " \"" + file + "\" \"" + Path.Combine(folder, "page") + "\"")
                 {
                     UseShellExecute = false,
                     CreateNoWindow = true
                 };
                 using (var process = Process.Start(start)) process.WaitForExit();
-                var top = 8;
-                foreach (var file in Directory.GetFiles(folder, "page-*.png").OrderBy(file => file.Length).ThenBy(file => file, StringComparer.Ordinal))
+                foreach (var page in Directory.GetFiles(folder, "page-*.png").OrderBy(page => page.Length).ThenBy(page => page, StringComparer.Ordinal))
                 {
                     Image image;
-                    using (var stream = new MemoryStream(File.ReadAllBytes(file))) image = new Bitmap(stream);
-                    pages.Controls.Add(new PictureBox { Image = image, Size = image.Size, Location = new Point(Math.Max(8, (pages.ClientSize.Width - image.Width) / 2), top + pages.AutoScrollPosition.Y) });
-                    top += image.Height + 8;
+                    using (var loaded = Image.FromFile(page)) image = new Bitmap(loaded);
+                    pages.Controls.Add(new PictureBox { Image = image, Size = image.Size });
                 }
             }
             finally
             {
                 Directory.Delete(folder, true);
+            }
+            PlacePages();
+        }
+
+        /// <summary>The pages one under the other, centred in the view.</summary>
+        private void PlacePages()
+        {
+            var top = 8;
+            foreach (var picture in pages.Controls.OfType<PictureBox>())
+            {
+                picture.Location = new Point(Math.Max(8, (pages.ClientSize.Width - picture.Width) / 2) + pages.AutoScrollPosition.X, top + pages.AutoScrollPosition.Y);
+                top += picture.Height + 8;
             }
         }
     }
