@@ -1,0 +1,16 @@
+''' <summary>
+''' The start of the OCR tool: its name for the shared dialogs, the settings and the licence state
+''' that the main window shows, then the main window.
+''' </summary>
+Public Module mMain
+    <STAThread>
+    Public Sub Main()
+        Application.EnableVisualStyles()
+        APP_TITLE = "PeldeNor OCR to PDF"
+        TOOLBARNAME = APP_TITLE
+        objGlobalSettings = New cSettings
+        objGlobalSettings.ReadSettings()
+        subGetLicense()
+        Application.Run(New fMain)
+    End Sub
+End Module
