@@ -382,7 +382,8 @@ L0:
         If Not File.Exists(strProgram) Then
             ExecuteShell(strFile, strArguments)
         ElseIf Type.GetType("Mono.Runtime") IsNot Nothing Then
-            Process.Start(New ProcessStartInfo("mono", """" & strProgram & """ " & strArguments) With {.UseShellExecute = False, .WorkingDirectory = strWorkingFolder})
+            ' With slashes, so that mono finds the program's libraries beside it.
+            Process.Start(New ProcessStartInfo("mono", """" & Replace(strProgram, "\", "/") & """ " & strArguments) With {.UseShellExecute = False, .WorkingDirectory = strWorkingFolder})
         Else
             Process.Start(New ProcessStartInfo(strProgram, strArguments) With {.WorkingDirectory = strWorkingFolder})
         End If
