@@ -23,9 +23,22 @@ Public Module mInterProcess
     End Sub
 
     ''' <summary>
-    ''' True while the PDF automation program runs.
+    ''' True while the PDF automation program runs. Under Mono every program's process bears mono's
+    ''' name, so there the command line tells.
     ''' </summary>
     Public Function IsPdfAutomationProcessRunning() As Boolean
-        Return Process.GetProcessesByName("PeldeNor.PdfAutomation").Length > 0
+        If Process.GetProcessesByName("PeldeNor.PdfAutomation").Length > 0 Then Return True
+        Return Process.GetProcesses().Any(Function(p) ReadCommandLine(p.Id).Contains("PeldeNor.PdfAutomation.exe"))
+    End Function
+
+    ''' <summary>
+    ''' The command line of a process where the system lists it (/proc), else "".
+    ''' </summary>
+    Private Function ReadCommandLine(ByVal intProcessId As Integer) As String
+        Try
+            Return File.ReadAllText("/proc/" & intProcessId & "/cmdline")
+        Catch ex As Exception When TypeOf ex Is IOException Or TypeOf ex Is UnauthorizedAccessException
+            Return ""
+        End Try
     End Function
 End Module
