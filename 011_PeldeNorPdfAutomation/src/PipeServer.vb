@@ -10,17 +10,22 @@ Public Class PipeServer
     Public Shared pipeName As String
     Public Shared owner As frmSilentClient
 
+    ''' <summary>
+    ''' Listens on its own thread while the owner window lives.
+    ''' </summary>
     Public Shared Sub createPipeServer()
-        Do
+        Do Until owner.IsDisposed
             Try
                 Using objPipe As New NamedPipeServerStream(pipeName, PipeDirection.In)
                     objPipe.WaitForConnection()
                     Using objReader As New StreamReader(objPipe)
                         Dim strMessage As String = objReader.ReadToEnd()
-                        owner.Invoke(Sub() ShowMessage(strMessage))
+                        If Not owner.IsDisposed Then owner.Invoke(Sub() ShowMessage(strMessage))
                     End Using
                 End Using
             Catch ex As IOException
+                ' The pipe is taken or the sender went away: listen again a moment later.
+                Threading.Thread.Sleep(1000)
             End Try
         Loop
     End Sub

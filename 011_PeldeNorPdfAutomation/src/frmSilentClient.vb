@@ -198,7 +198,9 @@ L0:
     ''' Shows a message of the PDF tools in a balloon of the tray icon.
     ''' </summary>
     Public Sub ShowMessage(ByVal strMessage As String)
-        Me.objNI.ShowBalloonTip(10000, Me.objNI.Text, strMessage, ToolTipIcon.Info)
+        Me.objNI.BalloonTipTitle = Me.objNI.Text
+        Me.objNI.BalloonTipText = strMessage
+        Me.objNI.ShowBalloonTip(10000)
     End Sub
 
     ''' <summary>

@@ -1,0 +1,108 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Microsoft.Win32
+Imports PeldeNor.PdfAutomation
+Imports PeldeNor.PdfHelper
+
+''' <summary>
+''' The PDF automation's jobs from empty settings in the trial: watched folders handed to 013, the
+''' tools' messages in the tray balloon, the menu's programs.
+''' </summary>
+Public Class PdfAutomationTests
+    Implements IDisposable
+
+    Private ReadOnly strDir As String = NewTempDir()
+
+    Public Sub New()
+        Registry.CurrentUser.DeleteSubKeyTree("Software\PeldeNor\PdfHelper", False)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SubPauseAutomation()
+        Registry.CurrentUser.DeleteSubKeyTree("Software\PeldeNor\PdfHelper", False)
+    End Sub
+
+    ''' <summary>
+    ''' Waits for the file, at most intSeconds.
+    ''' </summary>
+    Private Shared Function Appears(strFile As String, intSeconds As Integer) As Boolean
+        Dim dteEnd As Date = Now.AddSeconds(intSeconds)
+        Do Until File.Exists(strFile) OrElse Now > dteEnd
+            Wait(250)
+        Loop
+        Return File.Exists(strFile)
+    End Function
+
+    ''' <summary>
+    ''' The programs this test process started, with their command lines.
+    ''' </summary>
+    Private Shared Function StartedPrograms() As Dictionary(Of Integer, String)
+        Dim intSelf As Integer = Process.GetCurrentProcess().Id
+        Dim dicPrograms As New Dictionary(Of Integer, String)
+        For Each objProcess As Process In Process.GetProcesses()
+            Try
+                Dim strStat As String = File.ReadAllText("/proc/" & objProcess.Id & "/stat")
+                If CInt(strStat.Substring(strStat.LastIndexOf(")"c) + 2).Split(" "c)(1)) = intSelf Then
+                    dicPrograms.Add(objProcess.Id, File.ReadAllText("/proc/" & objProcess.Id & "/cmdline").Replace(ChrW(0), " "))
+                End If
+            Catch ex As IOException
+            End Try
+        Next
+        Return dicPrograms
+    End Function
+
+    <Fact>
+    Public Sub FileDroppedIntoAWatchedFolderBecomesAPdfUntilPaused()
+        Dim strWatched As String = Path.Combine(strDir, "in")
+        Dim strOutput As String = Path.Combine(strDir, "out")
+        Directory.CreateDirectory(strWatched)
+        Directory.CreateDirectory(strOutput)
+        Dim objAutomation As New cAutomation With {.SourceFolder = strWatched, .OutputFolder = strOutput}
+        objAutomation.Extensions.FromString("txt", ",")
+        objGlobalSettings = New cSettings
+        objGlobalSettings.objAutomationList.dicList.Add(strWatched, objAutomation)
+        objGlobalSettings.WriteSettings()
+
+        subMain()
+        File.WriteAllText(Path.Combine(strWatched, "minutes.txt"), "Minutes of the meeting")
+        File.WriteAllText(Path.Combine(strWatched, "photo.png"), "")
+        Assert.True(Appears(Path.Combine(strOutput, "minutes.pdf"), 120))
+
+        SubPauseAutomation()
+        File.WriteAllText(Path.Combine(strWatched, "later.txt"), "Written while paused")
+        Assert.False(Appears(Path.Combine(strOutput, "later.pdf"), 20))
+        Assert.False(File.Exists(Path.Combine(strOutput, "photo.pdf")))
+    End Sub
+
+    <Fact>
+    Public Sub MessageSentThroughThePipeIsShownInTheTrayBalloon()
+        Using frm As New frmSilentClient
+            frm.Show()
+            Dim objIcon As NotifyIcon = DirectCast(GetType(frmSilentClient).GetField("_objNI", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), NotifyIcon)
+
+            subSendMessage("report.pdf is successfully Encrypted/Protected")
+            Dim dteEnd As Date = Now.AddSeconds(10)
+            Do Until objIcon.BalloonTipText <> "" OrElse Now > dteEnd
+                Wait(100)
+            Loop
+
+            Assert.Equal("report.pdf is successfully Encrypted/Protected", objIcon.BalloonTipText)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MenuItemsStartTheScreensOfThePdfProcess()
+        startAppp(enumStartApps.startExplorer)
+        startAppp(enumStartApps.startSetOutputOptions)
+        startAppp(enumStartApps.startLicense)
+        startAppp(enumStartApps.startAbout)
+        Wait(1000)
+
+        Dim dicStarted As Dictionary(Of Integer, String) = StartedPrograms()
+        For Each intId As Integer In dicStarted.Keys
+            Process.GetProcessById(intId).Kill()
+        Next
+        Dim lstArguments As List(Of String) = dicStarted.Values.Where(Function(c) c.Contains("PeldeNor.PdfProcess.exe")).Select(Function(c) Mid(c, InStr(c, ".exe") + 5).Trim()).ToList()
+        Assert.Equal({"", "8", "9", "Settings"}, lstArguments.OrderBy(Function(a) a, StringComparer.Ordinal))
+    End Sub
+End Class
