@@ -87,6 +87,8 @@ Public Class PdfAutomationTests
             Loop
 
             Assert.Equal("report.pdf is successfully Encrypted/Protected", objIcon.BalloonTipText)
+            ' The tray icon goes first, as Shutdown takes it away.
+            objIcon.Dispose()
         End Using
     End Sub
 
