@@ -353,9 +353,10 @@ L0:
         If Not File.Exists(strProgram) Then
             ExecuteShell(strFile, strArguments)
         ElseIf Type.GetType("Mono.Runtime") IsNot Nothing Then
-            ' Mono splits the arguments as a shell does, where a backslash escapes the next
-            ' character, so each backslash of the paths is doubled.
-            Process.Start(New ProcessStartInfo("mono", """" & strProgram & """ " & Replace(strArguments, "\", "\\")) With {.UseShellExecute = False, .WorkingDirectory = strWorkingFolder})
+            ' The program with slashes, so that mono finds its libraries beside it; Mono splits the
+            ' arguments as a shell does, where a backslash escapes the next character, so each
+            ' backslash of the arguments is doubled.
+            Process.Start(New ProcessStartInfo("mono", """" & Replace(strProgram, "\", "/") & """ " & Replace(strArguments, "\", "\\")) With {.UseShellExecute = False, .WorkingDirectory = strWorkingFolder})
         Else
             Process.Start(New ProcessStartInfo(strProgram, strArguments) With {.WorkingDirectory = strWorkingFolder})
         End If
