@@ -7,6 +7,9 @@ Public Module mGlobal
     Public TOOLBARNAME As String = "PeldeNor Email to PDF"
     Public IsEnterpriseSetup As Boolean
     Public blnDomainDeployMode As Boolean
+    ''' <summary>
+    ''' Shows the process's messages about files it could not make.
+    ''' </summary>
     Public blnDebugMode As Boolean
     Public blnMultipleItemsModeExplorer As Boolean
     ''' <summary>
@@ -132,10 +135,4 @@ Public Module mGlobal
     Public Enum enApplyPdfCompression
         CompressPdfFile = -1
     End Enum
-
-    ''' <summary>
-    ''' Shows the process's messages about files it could not make.
-    ''' </summary>
-    Public blnDebugMode As Boolean
-    Public intOutlookVersion As Integer
 End Module
