@@ -28,6 +28,10 @@ Partial Public Module mWordAutomation
         ''' PDFs and so is written as PDF.
         ''' </summary>
         ConversionToDocX = wdFormatPDF
+        ''' <summary>
+        ''' The format the add-in's automatic export writes: the monitored folders make PDFs.
+        ''' </summary>
+        ConvertToSelectedFormat = wdFormatPDF
     End Enum
 
     Public Enum typHTMLBodyCopy
