@@ -40,6 +40,77 @@ Public Module mLanguages
     Public LANG_TASK As String
     Public LANG_WHEN_APPENDING_TO_EXISTING_PDF As String
     Public LANG_lblRibbonRestartRequired As String
+    ''' <summary>
+    ''' The phrases of the add-in's ribbon and windows.
+    ''' </summary>
+    Public LANG_ABOUT As String
+    Public LANG_APPEND_TO_EXISTING_PDF As String
+    Public LANG_AS_ATTACHMENT_MSG_FILE As String
+    Public LANG_AS_ATTACHMENT_PDF_FILE As String
+    Public LANG_AS_ORIGINAL_ATTACHMENTS As String
+    Public LANG_AS_PDF_PAGES As String
+    Public LANG_AUTOMATIC_EXPORT As String
+    Public LANG_AUTOMATION As String
+    Public LANG_BATCH_EXPORT As String
+    Public LANG_BATCH_INFO_STICKY As String
+    Public LANG_CANCEL As String
+    Public LANG_CHOOSE_ATLEAST_ONE_NAMING_SCHEME As String
+    Public LANG_CHOOSE_FOLDER_TO_STORE As String
+    Public LANG_CHOOSE_OPTION_TO_CONTINUE As String
+    Public LANG_CHOOSE_VALID_FOLDER As String
+    Public LANG_CLICK_UPDATE_INFO As String
+    Public LANG_CONFIRM_AND_ADD As String
+    Public LANG_CONFIRM_TO_ADD_FOLDER As String
+    Public LANG_CONVERT_MERGED_ATTACHMENTS_PDF_EMBED As String
+    Public LANG_DESTINATION_FOLDER As String
+    Public LANG_DOCUMENT_NAME As String
+    Public LANG_EXPORT_AS As String
+    Public LANG_EXPORT_AS_PDF As String
+    Public LANG_EXPORT_SETTINGS As String
+    Public LANG_FORWARD_AS As String
+    Public LANG_FORWARD_AS_PDF As String
+    Public LANG_FORWARD_AS_PDF_PORTFOLIO As String
+    Public LANG_FORWARD_AS_SEPARATE_PDFS As String
+    Public LANG_FORWARD_COMBINE_ATTACHMENTS_TO_ONE_PDF As String
+    Public LANG_FOWARD_AS_PDF_WITH_ORIGINAL_ATTACHMENTS_AS_FILES As String
+    Public LANG_FrameNewFolder As String
+    Public LANG_GENERIC_NAME As String
+    Public LANG_HELP As String
+    Public LANG_HELP_TOPICS As String
+    Public LANG_HOME_PAGE As String
+    Public LANG_INPUT_GENERIC_NAME_INFO As String
+    Public LANG_LICENSE_INFORMATION As String
+    Public LANG_LIMIT_REACHED As String
+    Public LANG_MERGE_TO_SINGLE As String
+    Public LANG_NAMING_SCHEME As String
+    Public LANG_NEW_FOLDERS_FOR_AUTO_DOC As String
+    Public LANG_NEW_FOLDERS_FOR_AUTO_DOC2 As String
+    Public LANG_PLEASE_WAIT As String
+    Public LANG_PROCEED As String
+    Public LANG_PROCESS_ITEMS_IN_FOLDER As String
+    Public LANG_PURCHASE_NOW As String
+    Public LANG_REGISTER As String
+    Public LANG_SELECTED_FOLDER_MAILBOX As String
+    Public LANG_SELECT_FOLDER As String
+    Public LANG_SEPARATOR As String
+    Public LANG_SPECIFY_FOLDER_TO_SAVE_DOCS As String
+    Public LANG_SUCCESS_PROCESS As String
+    Public LANG_UPDATE_CHANGES As String
+    Public LANG_USE_OUTLOOK_METADATA As String
+    Public LANG_VIDEO_TOUR As String
+    Public LANG_WHAT_DO_YOU_WANT_TO_DO As String
+    Public LANG_lblMonitoredFoldersList As String
+    Public LANG_optNothing As String
+    Public Const CONST_CHECK_FOR_NEW_VERSION As String = "Check for a New Version"
+
+    ''' <summary>
+    ''' The languages of the phrases; the language text holds English.
+    ''' </summary>
+    Public Enum enumLanguages
+        English = 0
+    End Enum
+
+    Public intLangIndex As enumLanguages = enumLanguages.English
 
     Public Sub InitializeLanguagePhrases()
         For Each strLine As String In Split(Replace(ExtractResourceTextContent("LANG"), vbCr, ""), vbLf)
