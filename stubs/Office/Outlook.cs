@@ -30,6 +30,8 @@ namespace Microsoft.Office.Interop.Outlook
         private readonly NameSpace session = new NameSpace();
         private readonly Explorer explorer = new Explorer();
         internal static Inspector LastInspector;
+        /// <summary>The window the user works in: the explorer or an opened item's window.</summary>
+        internal static object Active;
 
         public string Version => "16.0";
         public NameSpace Session => session;
@@ -38,6 +40,7 @@ namespace Microsoft.Office.Interop.Outlook
         public NameSpace GetNamespace(string Type) => session;
         public Explorer ActiveExplorer() => explorer;
         public Inspector ActiveInspector() => LastInspector;
+        public object ActiveWindow() => Active ?? explorer;
 
         /// <summary>Only mail items are made.</summary>
         public object CreateItem(OlItemType ItemType)
@@ -246,6 +249,7 @@ namespace Microsoft.Office.Interop.Outlook
         }
 
         public Selection Selection => new Selection(selected.ToList());
+        public void Activate() => _Application.Active = this;
         public void AddToSelection(object Item) => selected.Add(Item);
         public void ClearSelection() => selected.Clear();
     }
@@ -277,6 +281,14 @@ namespace Microsoft.Office.Interop.Outlook
     {
         internal _Inspector(object item) { CurrentItem = item; }
         public object CurrentItem { get; }
+        public void Activate() => _Application.Active = this;
+
+        /// <summary>Closes the window; the explorer becomes the active window again.</summary>
+        public void Close(object SaveMode = null)
+        {
+            if (_Application.Active == this) _Application.Active = null;
+            if (_Application.LastInspector == this) _Application.LastInspector = null;
+        }
     }
 
     public class Inspector : _Inspector
@@ -304,6 +316,7 @@ namespace Microsoft.Office.Interop.Outlook
                 Save();
             }
             _Application.LastInspector = new Inspector(this);
+            _Application.Active = _Application.LastInspector;
         }
 
         public void Send() => Save();
@@ -379,6 +392,13 @@ namespace Microsoft.Office.Interop.Outlook
             {
                 using (var stream = new MemoryStream()) { Write(stream); return (int)stream.Length; }
             }
+        }
+
+        /// <summary>Takes the attachment off its mail.</summary>
+        public void Delete()
+        {
+            item.Parts.Remove(part);
+            item.Changed();
         }
 
         public void SaveAsFile(string Path)
