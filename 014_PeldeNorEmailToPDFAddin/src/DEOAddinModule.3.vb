@@ -131,6 +131,14 @@ ERROR_HANDLER:
         Exit Sub
     End Sub
 
+    ''' <summary>
+    ''' Outlook closes: the item connections are dropped and the add-in's work ends (subEnd).
+    ''' </summary>
+    Private Sub DEOAddinModule_AddinBeginShutdown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.AddinBeginShutdown
+        subKillAddinObjects()
+        subEnd()
+    End Sub
+
 #End Region
 
 #Region "Helper functions"
@@ -160,7 +168,7 @@ ERROR_HANDLER:
     ''' The selected item is connected first. The inline-response sink is added only once per key,
     ''' so each item's PropertyChange is hooked a single time.
     ''' </summary>
-    Private Sub adxOutlookEvents_ExplorerActivate(ByVal sender As Object, ByVal explorer As Object)
+    Private Sub adxOutlookEvents_ExplorerActivate(ByVal sender As Object, ByVal explorer As Object) Handles adxOutlookEvents.ExplorerActivate
 10:     On Error GoTo ERROR_HANDLER
         'This event runs when the Mail Item inline reponse activated (clicked inside or TAB to) and when the Mail Item is displayed in the reading pane. 
 20:     Dim strTempEntryID As String = ""
@@ -200,7 +208,7 @@ ERROR_HANDLER:
     ''' <summary>
     ''' Any failure while connecting to the opened item is discarded without a report.
     ''' </summary>
-    Private Sub adxOutlookEvents_NewInspector(ByVal sender As Object, ByVal inspector As Object, ByVal folderName As String)
+    Private Sub adxOutlookEvents_NewInspector(ByVal sender As Object, ByVal inspector As Object, ByVal folderName As String) Handles adxOutlookEvents.NewInspector
 10:     On Error GoTo ERROR_HANDLER
         'This event runs when an item is opened.
 20:     ConnectToInspectorItem(inspector)
@@ -243,7 +251,7 @@ ERROR_HANDLER:
     ''' The register and support buttons are hidden only when IsEnterpriseLicense and
     ''' IsEnterpriseSetup are both True.
     ''' </summary>
-    Private Sub SetExplorerButtonsLicenseVisibility()
+    Friend Sub SetExplorerButtonsLicenseVisibility()
 10:     On Error GoTo ERROR_HANDLER
 20:     cmdPurchaseNowRibbon.Visible = blnEval = True And blnRegistered = False
 

@@ -18,7 +18,7 @@ Partial Public Class DEOAddinModule
     ''' single-item set is shown, and with more the multiple-item set is shown. If the first item of
     ''' a one-item selection cannot be read, the buttons keep their previous state.
     ''' </summary>
-    Private Sub adxOutlookEvents_ExplorerSelectionChange(sender As Object, explorer As Object)
+    Private Sub adxOutlookEvents_ExplorerSelectionChange(sender As Object, explorer As Object) Handles adxOutlookEvents.ExplorerSelectionChange
 10:     On Error GoTo ErrorHandler
 
 20:     On Error Resume Next
@@ -310,7 +310,7 @@ ErrorHandler:
     ''' Each closed inspector drops its item's event connection, so the dictionary does not grow
     ''' with every opened item.
     ''' </summary>
-    Private Sub adxOutlookEvents_InspectorClose(sender As Object, inspector As Object, folderName As String)
+    Private Sub adxOutlookEvents_InspectorClose(sender As Object, inspector As Object, folderName As String) Handles adxOutlookEvents.InspectorClose
         DisconnectItemFromOutlook(inspector)
     End Sub
 
@@ -369,55 +369,55 @@ ErrorHandler:
     End Sub
 
 
-    Private Sub cmdExportRibbonMergeAllPDF_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub cmdExportRibbonMergeAllPDF_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdCombineSelectedItemsIntoOnePDF.OnClick
         ExportSelectedItemsMergeMode(False)
     End Sub
 
-    Private Sub dnExportPopup_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub dnExportPopup_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdSaveAsPDF.OnClick
         ExportSelectedItemsSingleMode(17, CType(-1, mGlobal.enPDFExportMode), False)
     End Sub
-    Private Sub dnForwardPopup_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub dnForwardPopup_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardAsPDF.OnClick
         AttachAndForwardSelectedItemsSingleMode(17, CType(-1, mGlobal.enPDFExportMode), False)
     End Sub
 
 
-    Private Sub cmdAutomationExportRibbon_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub cmdAutomationExportRibbon_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdAutomaticExport.OnClick
         AutomationDocuments()
     End Sub
 
-    Private Sub cmdSettings_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub cmdSettings_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdSettings.OnClick
         ShowSettings()
     End Sub
-    Private Sub cmdRegisterRibbon_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub cmdRegisterRibbon_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdRegisterRibbon.OnClick
         ShowRegister()
     End Sub
 
-    Private Sub cmdHelpPDF_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub cmdHelpPDF_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdHelpPDF.OnClick
         OpenHelpPDFFile()
     End Sub
-    Private Sub cmdPurchaseNowRibbon_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub cmdPurchaseNowRibbon_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdPurchaseNowRibbon.OnClick
         mUrl.PurchaseUrl()
     End Sub
-    Private Sub cmdVideoTourRibbon_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub cmdVideoTourRibbon_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdVideoTourRibbon.OnClick
         mUrl.VideoUrl()
     End Sub
-    Private Sub cmdProductPageRibbon_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub cmdProductPageRibbon_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdProductPageRibbon.OnClick
         mUrl.ProductUrl()
     End Sub
 
-    Private Sub cmdAboutRibbon_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub cmdAboutRibbon_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdAboutRibbon.OnClick
         ShowAbout()
     End Sub
 
-    Private Sub cmdExportPopupInspector_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub cmdExportPopupInspector_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdSaveAsPDF_I.OnClick
         subSaveToFile(17, CType(-1, mGlobal.enPDFExportMode), False)
     End Sub
 
-    Private Sub cmdPopupForwardInspector_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub cmdPopupForwardInspector_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardAsPDF_I.OnClick
         subAttachAndForward(17, CType(-1, mGlobal.enPDFExportMode), False)
     End Sub
 
-    Private Sub cmdAppendInspectorPDF_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub cmdAppendInspectorPDF_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdAddAsPdfPages_I.OnClick
         AddToExistingPdfFile(CType(2, mGlobal.enPDFExportMode))
     End Sub
 

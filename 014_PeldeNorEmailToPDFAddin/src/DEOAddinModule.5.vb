@@ -17,10 +17,10 @@ Partial Public Class DEOAddinModule
     ''' These forward handlers pass False for the same modes that the A-suffixed forward buttons
     ''' call with True.
     ''' </summary>
-    Private Sub cmdForwardContextPDF_MergedAttachments_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdForwardContextPDF_MergedAttachments_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardCombineAttachmentsIntoOnePDF_C.OnClick, cmdForwardCombineAttachmentsIntoOnePDF.OnClick
         AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.MergedAttachments2, False)
     End Sub
-    Private Sub cmdForwardContextPDF_MergedEmailAttachments_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdForwardContextPDF_MergedEmailAttachments_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardCombineAllIntoOnePDF_C.OnClick, cmdForwardCombineAllIntoOnePDF.OnClick
         AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.MergedEmailAttachments2, False)
     End Sub
 
@@ -28,38 +28,38 @@ Partial Public Class DEOAddinModule
     ''' This entry adds to an existing PDF with MergedEmailAttachments2, not with one of the three
     ''' modes the Add As buttons use.
     ''' </summary>
-    Private Sub cmdAddToExistingPDFContext_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdAddToExistingPDFContext_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdAddAsPdfPages_C.OnClick, cmdAddAsPdfPages.OnClick
         AddToExistingPdfFile(enPDFExportMode.MergedEmailAttachments2)
     End Sub
 
-    Private Sub dnExportPopupAttachments1_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub dnExportPopupAttachments1_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles dnExportPopupAttachments1.OnClick
         subSaveToFile(17, enPDFExportMode.NotSet, False)
     End Sub
 
-    Private Sub cmdCheckNewVersion_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdCheckNewVersion_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCheckNewVersion.OnClick
         subCheckUpgrade(False)
     End Sub
 
-    Private Sub cmdExportRibbonPDF_MergedAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdExportRibbonPDF_MergedAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCombineAttachmentsIntoOnePDFA.OnClick
         ExportSelectedItemsSingleMode(17, enPDFExportMode.MergedAttachments2, True)
     End Sub
 
-    Private Sub cmdExportRibbonPDF_MergedEmailAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdExportRibbonPDF_MergedEmailAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCombineAllIntoOnePDFA.OnClick
         ExportSelectedItemsSingleMode(17, enPDFExportMode.MergedEmailAttachments2, True)
     End Sub
 
-    Private Sub cmdExportInspectorPDF_MergedAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdExportInspectorPDF_MergedAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCombineAttachmentsIntoOnePDF_IA.OnClick
         subSaveToFile(17, enPDFExportMode.MergedAttachments2, True)
     End Sub
 
-    Private Sub cmdExportInspectorPDF_MergedEmailAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdExportInspectorPDF_MergedEmailAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCombineAllIntoOnePDF_IA.OnClick
         subSaveToFile(17, enPDFExportMode.MergedEmailAttachments2, True)
     End Sub
 
-    Private Sub cmdExportContextPDF_MergedAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As System.Boolean)
+    Private Sub cmdExportContextPDF_MergedAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As System.Boolean) Handles cmdCombineAttachmentsIntoOnePDF_CA.OnClick
         ExportSelectedItemsSingleMode(17, enPDFExportMode.MergedAttachments2, True)
     End Sub
-    Private Sub cmdExportContextPDF_MergedEmailAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As System.Boolean)
+    Private Sub cmdExportContextPDF_MergedEmailAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As System.Boolean) Handles cmdCombineAllIntoOnePDF_CA.OnClick
         ExportSelectedItemsSingleMode(17, enPDFExportMode.MergedEmailAttachments2, True)
     End Sub
 
@@ -402,7 +402,7 @@ ErrorHandler:
     ''' <summary>
     ''' Runs each time an explorer window closes. Once no explorers remain, canConnect is cleared.
     ''' </summary>
-    Private Sub adxOutlookEvents_ExplorerClose(sender As Object, explorer As Object)
+    Private Sub adxOutlookEvents_ExplorerClose(sender As Object, explorer As Object) Handles adxOutlookEvents.ExplorerClose
         'used to watch the explorers closing so that Outlook can close
         Dim intCount As Integer = 0
         Dim olExplore As Outlook._Explorers = Nothing
@@ -431,7 +431,7 @@ ErrorHandler:
     ''' Does nothing when no item events were ever attached. outlookItemEvents is not set to Nothing
     ''' after RemoveConnection, so each later send calls RemoveConnection again on the same object.
     ''' </summary>
-    Private Sub adxOutlookEvents_ItemSend(sender As Object, e As ADXOlItemSendEventArgs)
+    Private Sub adxOutlookEvents_ItemSend(sender As Object, e As ADXOlItemSendEventArgs) Handles adxOutlookEvents.ItemSend
         'now need to remove the ItemEvents beacause have sent (and the event is not triggered on delete)
         If outlookItemEvents Is Nothing Then Exit Sub
 
@@ -494,7 +494,7 @@ ErrorHandler:
     ''' Passes Nothing as the mode argument, where the other folder handlers pass an explicit
     ''' enPDFExportMode value.
     ''' </summary>
-    Private Sub cmdSaveAsSeparatePDFs_F_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdSaveAsSeparatePDFs_F_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdSaveAsSeparatePDFs_F.OnClick
 10:     On Error GoTo ErrorHandler
 
 20:     If Not IsValidCall() Then Exit Sub
@@ -517,7 +517,7 @@ ErrorHandler:
 
     End Sub
 
-    Private Sub cmdCombineAttachmentsIntoOnePDF_F_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdCombineAttachmentsIntoOnePDF_F_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCombineAttachmentsIntoOnePDF_F.OnClick
 10:     On Error GoTo ErrorHandler
 
 20:     If Not IsValidCall() Then Exit Sub
@@ -537,7 +537,7 @@ ErrorHandler:
 
     End Sub
 
-    Private Sub cmdCombineAllIntoOnePDF_F_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdCombineAllIntoOnePDF_F_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCombineAllIntoOnePDF_F.OnClick
 10:     On Error GoTo ErrorHandler
 
 20:     If Not IsValidCall() Then Exit Sub
@@ -557,7 +557,7 @@ ErrorHandler:
 
     End Sub
 
-    Private Sub cmdCombineSelectedItemsIntoOnePDF_F_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdCombineSelectedItemsIntoOnePDF_F_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCombineSelectedItemsIntoOnePDF_F.OnClick
 10:     On Error GoTo ErrorHandler
 
 20:     If Not IsValidCall() Then Exit Sub
@@ -581,7 +581,7 @@ ErrorHandler:
     ''' Sends the whole folder through ConvertFolderToOnePdf with Collection mode.
     ''' cmdSaveAsPDFPortfolio_F_OnClick passes the same mode to SaveFolderItemsAsPdf instead.
     ''' </summary>
-    Private Sub cmdCombineEmailsIntoPdfPortfolio_F_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdCombineEmailsIntoPdfPortfolio_F_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCombineEmailsIntoPdfPortfolio_F.OnClick
 10:     On Error GoTo ErrorHandler
 
 20:     If Not IsValidCall() Then Exit Sub
@@ -603,7 +603,7 @@ ErrorHandler:
 
 #Region "Advanced Ribbon Component"
 
-    Private Sub kb14_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean)
+    Private Sub kb14_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles kb14.OnClick
         Call OpenKbArticle(14)
     End Sub
 
@@ -611,7 +611,7 @@ ErrorHandler:
     ''' Differs from cmdCombineSelectedItemsIntoOnePDF_F_OnClick only by passing True as the last
     ''' argument.
     ''' </summary>
-    Private Sub cmdCombineSelectedItemsIntoOnePDF_FA_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdCombineSelectedItemsIntoOnePDF_FA_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCombineSelectedItemsIntoOnePDF_FA.OnClick
 10:     On Error GoTo ErrorHandler
 
 20:     If Not IsValidCall() Then Exit Sub
@@ -638,11 +638,11 @@ ErrorHandler:
 #Region "Individual Attachment Save as PDF"
 
 
-    Private Sub cmdSaveAsPdfOriginalAttachments_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdSaveAsPdfOriginalAttachments_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdSaveAsPdfOriginalAttachments.OnClick
         ExportSelectedItemsSingleMode(17, enPDFExportMode.AttachmentsAsPdf, False)
     End Sub
 
-    Private Sub cmdSaveAsPdfOriginalAttachments_C_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdSaveAsPdfOriginalAttachments_C_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdSaveAsPdfOriginalAttachments_C.OnClick
         ExportSelectedItemsSingleMode(17, enPDFExportMode.AttachmentsAsPdf, False)
     End Sub
 

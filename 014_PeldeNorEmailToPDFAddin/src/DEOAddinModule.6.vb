@@ -7,12 +7,12 @@ Partial Public Class DEOAddinModule
     ''' <param name="sender">Passed  by the ribbon button</param>
     ''' <param name="control">Passed  by the ribbon button</param>
     ''' <param name="pressed">Passed  by the ribbon button</param>
-    Private Sub cmdSaveAsPdfOriginalAttachments_I_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdSaveAsPdfOriginalAttachments_I_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdSaveAsPdfOriginalAttachments_I.OnClick
         ' Same call as the _E handler, so any change to the arguments must be made in both.
         Call subSaveToFile(17, enPDFExportMode.enPDF_PdfWithOriginalAttachments, False)
     End Sub
 
-    Private Sub cmdSaveAsPdfOriginalAttachments_E_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdSaveAsPdfOriginalAttachments_E_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdSaveAsPdfOriginalAttachments_E.OnClick
         Call subSaveToFile(17, enPDFExportMode.enPDF_PdfWithOriginalAttachments, False)
     End Sub
 
@@ -21,7 +21,7 @@ Partial Public Class DEOAddinModule
     ''' does nothing. The numeric labels feed Erl, so keep them on new statements or the error
     ''' report loses the failing step.
     ''' </summary>
-    Private Sub cmdSaveAsPdfOriginalAttachments_F_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdSaveAsPdfOriginalAttachments_F_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdSaveAsPdfOriginalAttachments_F.OnClick
 10:     On Error GoTo EH
 
 20:     If Not IsValidCall() Then
@@ -50,11 +50,11 @@ EH:
 110:    subGlobalErrorHandler(Err.Description, Err.Number, Erl, "OutlookCode.cmdSaveAsPdfOriginalAttachments_F_OnClick")
     End Sub
 
-    Private Sub cmdStickyPDFRibbon_Individual_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdStickyPDFRibbon_Individual_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdStickyPDFRibbon_Individual.OnClick
         Call AttachPDFBackToEmail(enPDFExportMode.enPDF_SeparatePdfAndAttachments, "", "")
     End Sub
 
-    Private Sub cmdStickyPDFRibbon_MergedEmailAttachments_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdStickyPDFRibbon_MergedEmailAttachments_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdStickyPDFRibbon_MergedAttachments.OnClick
         Call AttachPDFBackToEmail(enPDFExportMode.enPDF_MergeEmailAndAttachments, "", "")
     End Sub
 
@@ -62,19 +62,19 @@ EH:
     ''' Uses the same export mode as cmdEmbedInspectorPDF_MergedEmailAttachments and
     ''' cmdEmbedContextPDF_MergedEmailAttachments.
     ''' </summary>
-    Private Sub AdxRibbonButton16_OnClick_1(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub AdxRibbonButton16_OnClick_1(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdStickyPDFRibbon_MergedEmailAttachments.OnClick
         Call AttachPDFBackToEmail(enPDFExportMode.enPDF_MergeEmailAndAttachmentsAndAttachmentsIntoPDF, "", "")
     End Sub
 
-    Private Sub cmdEmbedInspectorPDF_Individual_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdEmbedInspectorPDF_Individual_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdEmbedInspectorPDF_Individual.OnClick
         Call AttachPDFBackToEmail(enPDFExportMode.enPDF_SeparatePdfAndAttachments, "", "")
     End Sub
 
-    Private Sub cmdEmbedInspectorPDF_MergedAttachments_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdEmbedInspectorPDF_MergedAttachments_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdEmbedInspectorPDF_MergedAttachments.OnClick
         Call AttachPDFBackToEmail(enPDFExportMode.enPDF_MergeEmailAndAttachments, "", "")
     End Sub
 
-    Private Sub cmdEmbedInspectorPDF_MergedEmailAttachments_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdEmbedInspectorPDF_MergedEmailAttachments_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdEmbedInspectorPDF_MergedEmailAttachments.OnClick
         Call AttachPDFBackToEmail(enPDFExportMode.enPDF_MergeEmailAndAttachmentsAndAttachmentsIntoPDF, "", "")
     End Sub
 
@@ -82,27 +82,27 @@ EH:
     ''' Unlike the other attach handlers, these three pass the stored inline IDs, so their result
     ''' depends on what strInlineEntryID and strInlineStoreID hold when clicked.
     ''' </summary>
-    Private Sub AdxRibbonButton8_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub AdxRibbonButton8_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdEmbedAttachmentsPDF_Individual.OnClick
         Call AttachPDFBackToEmail(enPDFExportMode.enPDF_SeparatePdfAndAttachments, strInlineEntryID, strInlineStoreID)
     End Sub
 
-    Private Sub AdxRibbonButton9_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub AdxRibbonButton9_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdEmbedAttachmentsPDF_MergedAttachments.OnClick
         Call AttachPDFBackToEmail(enPDFExportMode.enPDF_MergeEmailAndAttachments, strInlineEntryID, strInlineStoreID)
     End Sub
 
-    Private Sub AdxRibbonButton10_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub AdxRibbonButton10_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdEmbedAttachmentsPDF_MergedEmailAttachments.OnClick
         Call AttachPDFBackToEmail(enPDFExportMode.enPDF_MergeEmailAndAttachmentsAndAttachmentsIntoPDF, strInlineEntryID, strInlineStoreID)
     End Sub
 
-    Private Sub cmdEmbedContextPDF_Individual_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdEmbedContextPDF_Individual_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdEmbedContextPDF_Individual.OnClick
         Call AttachPDFBackToEmail(enPDFExportMode.enPDF_SeparatePdfAndAttachments, "", "")
     End Sub
 
-    Private Sub cmdEmbedContextPDF_MergedEmailAttachments_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdEmbedContextPDF_MergedEmailAttachments_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdEmbedContextPDF_MergedEmailAttachments.OnClick
         Call AttachPDFBackToEmail(enPDFExportMode.enPDF_MergeEmailAndAttachmentsAndAttachmentsIntoPDF, "", "")
     End Sub
 
-    Private Sub cmdEmbedContextPDF_MergedAttachments_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean)
+    Private Sub cmdEmbedContextPDF_MergedAttachments_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdEmbedContextPDF_MergedAttachments.OnClick
         Call AttachPDFBackToEmail(enPDFExportMode.enPDF_MergeEmailAndAttachments, "", "")
     End Sub
 
@@ -160,6 +160,51 @@ EH:
 
     Private Sub DEOAddinModule_OnTaskPaneAfterShow(ByVal sender As System.Object, ByVal instance As AddinExpress.MSO.ADXTaskPane.ADXCustomTaskPaneInstance) Handles Me.OnTaskPaneAfterShow
 
+    End Sub
+
+    ''' <summary>
+    ''' The separate-PDFs and non-advanced combine buttons of the explorer and its context menu act on
+    ''' the selection, those of an opened item and of the attachments tab on that item; each passes
+    ''' the export mode its caption names.
+    ''' </summary>
+    Private Sub cmdSaveAsSeparatePDFs_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdSaveAsSeparatePDFs.OnClick, cmdSaveAsSeparatePDFs_C.OnClick
+        ExportSelectedItemsSingleMode(17, enPDFExportMode.SeparatePDF, False)
+    End Sub
+
+    Private Sub cmdCombineAttachmentsIntoOnePDF_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdCombineAttachmentsIntoOnePDF.OnClick, cmdCombineAttachmentsIntoOnePDF_C.OnClick
+        ExportSelectedItemsSingleMode(17, enPDFExportMode.MergedAttachments2, False)
+    End Sub
+
+    Private Sub cmdCombineAllIntoOnePDF_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdCombineAllIntoOnePDF.OnClick, cmdCombineAllIntoOnePDF_C.OnClick
+        ExportSelectedItemsSingleMode(17, enPDFExportMode.MergedEmailAttachments2, False)
+    End Sub
+
+    Private Sub cmdForwardAsSeparatePDFs_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardAsSeparatePDFs.OnClick, cmdForwardAsSeparatePDFs_C.OnClick
+        AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.SeparatePDF, False)
+    End Sub
+
+    Private Sub cmdSaveAsSeparatePDFs_I_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdSaveAsSeparatePDFs_I.OnClick, cmdSaveAsSeparatePDFs_E.OnClick
+        subSaveToFile(17, enPDFExportMode.SeparatePDF, False)
+    End Sub
+
+    Private Sub cmdCombineAttachmentsIntoOnePDF_I_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdCombineAttachmentsIntoOnePDF_I.OnClick, cmdCombineAttachmentsIntoOnePDF_E.OnClick
+        subSaveToFile(17, enPDFExportMode.MergedAttachments2, False)
+    End Sub
+
+    Private Sub cmdCombineAllIntoOnePDF_I_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdCombineAllIntoOnePDF_I.OnClick, cmdCombineAllIntoOnePDF_E.OnClick
+        subSaveToFile(17, enPDFExportMode.MergedEmailAttachments2, False)
+    End Sub
+
+    Private Sub cmdForwardAsSeparatePDFs_I_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardAsSeparatePDFs_I.OnClick
+        subAttachAndForward(17, enPDFExportMode.SeparatePDF, False)
+    End Sub
+
+    Private Sub cmdForwardCombineAttachmentsIntoOnePDF_I_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardCombineAttachmentsIntoOnePDF_I.OnClick
+        subAttachAndForward(17, enPDFExportMode.MergedAttachments2, False)
+    End Sub
+
+    Private Sub cmdForwardCombineAllIntoOnePDF_I_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardCombineAllIntoOnePDF_I.OnClick
+        subAttachAndForward(17, enPDFExportMode.MergedEmailAttachments2, False)
     End Sub
 
 End Class
