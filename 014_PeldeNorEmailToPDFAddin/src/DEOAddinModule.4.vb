@@ -257,7 +257,7 @@ Partial Public Class DEOAddinModule
             End If
         Finally
             ' Runs even when an earlier call throws, so the selection is released on every path.
-            If Not objSelection Is Nothing Then
+            If Not objSelection Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(objSelection) Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(objSelection)
             End If
         End Try

@@ -416,7 +416,7 @@ ErrorHandler:
         Finally
             ' The Explorers wrapper is released in Finally so the reference is dropped even when
             ' reading Count throws. Holding it would work against Outlook being able to close.
-            If olExplore IsNot Nothing Then
+            If olExplore IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(olExplore) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(olExplore)
             End If
         End Try

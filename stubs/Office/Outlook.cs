@@ -13,6 +13,10 @@ using System.Windows.Forms;
 using MimeKit;
 using OfficeStandIn;
 
+// The host that plays Outlook for the add-in (stubs/AddinExpress/OutlookHost) delivers mails into
+// the store's folders.
+[assembly: System.Runtime.CompilerServices.InternalsVisibleTo("OutlookHost")]
+
 namespace Microsoft.Office.Interop.Outlook
 {
     public enum OlItemType { olMailItem = 0, olAppointmentItem = 1, olTaskItem = 3, olPostItem = 6 }
@@ -58,6 +62,8 @@ namespace Microsoft.Office.Interop.Outlook
     public class NameSpace
     {
         public Folders Folders => new Folders(null);
+        /// <summary>The MAPI session that Redemption is logged on to; the store is the same.</summary>
+        public object MAPIOBJECT => this;
 
         public MAPIFolder GetDefaultFolder(OlDefaultFolders FolderType)
         {
