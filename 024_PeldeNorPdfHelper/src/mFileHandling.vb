@@ -349,7 +349,9 @@ L0:
     ''' </summary>
     Public Sub subExecute(ByVal strFile As String, ByVal strArguments As String, ByVal strWorkingFolder As String)
         On Error GoTo L0
-        Dim strProgram As String = fncClearEndSlash(GetAppFolderPath()) & "\" & strFile & ".exe"
+        ' Path.Combine joins with the system's separator: Mono takes the program's folder, where it
+        ' finds the libraries, from the path as given.
+        Dim strProgram As String = Path.Combine(GetAppFolderPath(), strFile & ".exe")
         If Not File.Exists(strProgram) Then
             ExecuteShell(strFile, strArguments)
         ElseIf Type.GetType("Mono.Runtime") IsNot Nothing Then
