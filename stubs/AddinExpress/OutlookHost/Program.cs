@@ -247,6 +247,7 @@ namespace OutlookHost
         {
             foreach (Form form in Application.OpenForms.Cast<Form>().Where(form => form.Visible).ToList())
             {
+                if (windows.TryGetValue(form, out DateTime closing) && closing == DateTime.MaxValue) continue;
                 if (!windows.ContainsKey(form))
                 {
                     windows[form] = DateTime.Now;
@@ -260,6 +261,7 @@ namespace OutlookHost
                 }
                 else if (form.Modal && DateTime.Now - windows[form] > TimeSpan.FromSeconds(3))
                 {
+                    windows[form] = DateTime.MaxValue;
                     Console.WriteLine("closed unanswered: " + form.Text);
                     Button ok = Buttons(form).FirstOrDefault(button => button.DialogResult == DialogResult.OK);
                     if (ok != null) ok.PerformClick(); else form.Close();
