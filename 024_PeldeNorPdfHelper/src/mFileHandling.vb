@@ -339,7 +339,12 @@ L0:
     ''' </summary>
     Public Sub ExecuteShell(ByVal strFile As String, Optional ByVal strArguments As String = "")
         On Error Resume Next
-        Process.Start(New ProcessStartInfo(strFile, strArguments) With {.UseShellExecute = True})
+        If Type.GetType("Mono.Runtime") IsNot Nothing And strArguments = "" Then
+            ' Mono's shell start opens no web address: the desktop's opener is asked instead.
+            Process.Start(New ProcessStartInfo("xdg-open",  & strFile & ) With {.UseShellExecute = False})
+        Else
+            Process.Start(New ProcessStartInfo(strFile, strArguments) With {.UseShellExecute = True})
+        End If
         Err.Clear()
     End Sub
 
