@@ -48,7 +48,7 @@ Public Class frmPopupMessage
 50:             If objGlobalSettings.HidePopupMessage = 0 Then PopupMessage("The PDF was saved:" & vbNewLine & arrParams(1))
             Case "ATTACH_PDFS_TO_FORWARD_MAIL"
 60:             Dim arrIndex() As String = Split(ReadIndexFile(arrParams(1)) & "|||", "|")
-70:             NewMailWithFiles(arrIndex(0) & vbNewLine & arrIndex(1), IIf(arrIndex(2) <> "", "FW: " & arrIndex(2), ""))
+70:             NewMailWithFiles(arrIndex(0) & vbNewLine & arrIndex(1), IIf(arrIndex(2) <> "", "FW: " & arrIndex(2), GetFileNameWithoutExtension(arrIndex(0))))
             Case "ATTACH_FILES_TO_NEW_MAIL"
 80:             NewMailWithFiles(ReadIndexFile(arrParams(1)), "")
             Case "ATTACH_FILES_TO_ORIGINAL_MAIL"
@@ -79,10 +79,7 @@ L0:
     Private Sub NewMailWithFiles(ByVal strFiles As String, ByVal strSubject As String)
         Dim ouiMail As Object = oua.CreateItem(olMailItem)
         For Each strFile As String In Split(Replace(strFiles, vbCr, ""), vbLf)
-            If strFile <> "" AndAlso File.Exists(strFile) Then
-                ouiMail.Attachments.Add(strFile)
-                If strSubject = "" Then strSubject = GetFileNameWithoutExtension(strFile)
-            End If
+            If strFile <> "" AndAlso File.Exists(strFile) Then ouiMail.Attachments.Add(strFile)
         Next
         ouiMail.Subject = strSubject
         ouiMail.Display()

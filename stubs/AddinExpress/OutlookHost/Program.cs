@@ -15,8 +15,8 @@
 //   choose <name|id> <n>     picks entry n (from 0) of a drop-down
 //   answer <window> [<control>=<value>]... [press=<button>]
 //                            fills the next window whose title or type holds <window> and presses
-//                            a button; file=<path> types a file dialog's name, node=<a/b> picks a
-//                            folder of a folder dialog, text=<value> the first text box
+//                            a button; file=<path> types a file dialog's name, node=<path> picks
+//                            a folder of a folder dialog, text=<value> the first text box
 //   deliver <mail file> <folder>   a mail arrives in a folder of the store
 //   wait <file or pattern> [seconds]  waits until the file is written
 //   sleep <milliseconds>
@@ -256,70 +256,93 @@ namespace OutlookHost
                 string[] answer = answers.FirstOrDefault(words => form.Text.IndexOf(words[0], StringComparison.OrdinalIgnoreCase) >= 0 || form.GetType().Name.IndexOf(words[0], StringComparison.OrdinalIgnoreCase) >= 0);
                 if (answer != null)
                 {
+                    // Filled from the message loop, not from the timer, which doesn't tick again
+                    // while a dialog that the filling opens is shown.
                     answers.Remove(answer);
-                    Fill(form, answer.Skip(1));
+                    windows[form] = DateTime.MaxValue;
+                    form.BeginInvoke(new Action(() => Fill(form, answer.Skip(1))));
                 }
                 else if (form.Modal && DateTime.Now - windows[form] > TimeSpan.FromSeconds(3))
                 {
                     windows[form] = DateTime.MaxValue;
                     Console.WriteLine("closed unanswered: " + form.Text);
                     Button ok = Buttons(form).FirstOrDefault(button => button.DialogResult == DialogResult.OK);
-                    if (ok != null) ok.PerformClick(); else form.Close();
+                    form.BeginInvoke(new Action(() => { if (ok != null) ok.PerformClick(); else form.Close(); }));
                 }
             }
             foreach (Form gone in windows.Keys.Where(form => !form.Visible).ToList()) windows.Remove(gone);
         }
 
-        /// <summary>The text of a message box or of an error report.</summary>
+        /// <summary>The text of a message box, an error report, or else the window's labels.</summary>
         private static string Message(Form form)
         {
             FieldInfo text = form.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic);
             if (text != null) return ": " + text.GetValue(form);
             TextBox report = All(form).OfType<TextBox>().FirstOrDefault(box => box.ReadOnly && box.Multiline);
-            return report != null ? ": " + report.Text : "";
+            if (report != null) return ": " + report.Text;
+            string labels = string.Join(" | ", All(form).OfType<Label>().Where(label => label.Visible && label.Text.Trim() != "").Select(label => label.Text.Trim()));
+            return labels == "" ? "" : ": " + labels;
         }
 
         private static void Fill(Form form, IEnumerable<string> settings)
         {
-            foreach (string setting in settings)
+            try
             {
-                int equals = setting.IndexOf('=');
-                string key = setting.Substring(0, equals), value = setting.Substring(equals + 1);
-                if (key == "press")
+                foreach (string setting in settings) Set(form, setting);
+            }
+            catch (Exception e) when (!(e is OutOfMemoryException))
+            {
+                Console.WriteLine("error: " + e.Message);
+                exitCode = 1;
+                form.Close();
+            }
+        }
+
+        private static void Set(Form form, string setting)
+        {
+            int equals = setting.IndexOf('=');
+            string key = setting.Substring(0, equals), value = setting.Substring(equals + 1);
+            if (key == "press")
+            {
+                Button button = Buttons(form).FirstOrDefault(b => b.Name == value || b.Text.Replace("&", "") == value)
+                    ?? throw new ArgumentException(form.Text + " has no button " + value);
+                Console.WriteLine("pressed: " + form.Text + " " + value);
+                button.PerformClick();
+                if (form.Visible) Console.WriteLine("window: " + form.Text + Message(form));
+            }
+            else if (key == "file" || key == "text")
+            {
+                Control box = All(form).FirstOrDefault(control => control.Visible && control is ComboBox combo && combo.DropDownStyle != ComboBoxStyle.DropDownList)
+                    ?? All(form).First(control => control.Visible && control is TextBox);
+                box.Text = value;
+                if (key == "file") Buttons(form).First(b => new[] { "Save", "Open", "OK" }.Contains(b.Text.Replace("&", ""))).PerformClick();
+            }
+            else if (key == "node")
+            {
+                // A folder dialog's tree holds the file system under My Computer, at the node "/".
+                TreeView tree = All(form).OfType<TreeView>().First();
+                TreeNode node = tree.Nodes[0].Nodes.Cast<TreeNode>().First(child => (string)child.Tag == "MyComputer://");
+                node.Expand();
+                node = node.Nodes.Cast<TreeNode>().First(child => (string)child.Tag == "/");
+                foreach (string name in value.Split('/').Where(name => name != ""))
                 {
-                    Button button = Buttons(form).FirstOrDefault(b => b.Name == value || b.Text.Replace("&", "") == value)
-                        ?? throw new ArgumentException(form.Text + " has no button " + value);
-                    Console.WriteLine("pressed: " + form.Text + " " + value);
-                    button.PerformClick();
+                    node.Expand();
+                    node = node.Nodes.Cast<TreeNode>().FirstOrDefault(child => child.Text == name)
+                        ?? throw new ArgumentException(node.Text + " has no folder " + name + ": " + string.Join(", ", node.Nodes.Cast<TreeNode>().Select(child => child.Text)));
                 }
-                else if (key == "file" || key == "text")
-                {
-                    Control box = All(form).FirstOrDefault(control => control.Visible && control is ComboBox combo && combo.DropDownStyle != ComboBoxStyle.DropDownList)
-                        ?? All(form).First(control => control.Visible && control is TextBox);
-                    box.Text = value;
-                    if (key == "file") Buttons(form).First(b => new[] { "Save", "Open", "OK" }.Contains(b.Text.Replace("&", ""))).PerformClick();
-                }
-                else if (key == "node")
-                {
-                    TreeView tree = All(form).OfType<TreeView>().First();
-                    TreeNode node = tree.SelectedNode ?? tree.Nodes[0];
-                    foreach (string name in value.Split('/'))
-                    {
-                        node.Expand();
-                        node = node.Nodes.Cast<TreeNode>().First(child => child.Text == name);
-                    }
-                    tree.SelectedNode = node;
-                }
+                tree.SelectedNode = node;
+            }
+            else
+            {
+                Control control = All(form).FirstOrDefault(c => c.Name == key) ?? throw new ArgumentException(form.Text + " has no control " + key);
+                if (control is CheckBox check)
+                    check.Checked = bool.Parse(value);
+                else if (control is RadioButton option)
+                    option.Checked = bool.Parse(value);
+                else if (control is ListControl list && value.StartsWith("#"))
+                    list.SelectedIndex = int.Parse(value.Substring(1));
                 else
-                {
-                    Control control = All(form).FirstOrDefault(c => c.Name == key) ?? throw new ArgumentException(form.Text + " has no control " + key);
-                    if (control is ButtonBase check && (check is CheckBox || check is RadioButton))
-                        check.GetType().GetProperty("Checked").SetValue(check, bool.Parse(value));
-                    else if (control is ListControl list && value.StartsWith("#"))
-                        list.SelectedIndex = int.Parse(value.Substring(1));
-                    else
-                        control.Text = value;
-                }
+                    control.Text = value;
             }
         }
 
