@@ -341,7 +341,7 @@ L0:
         On Error Resume Next
         If Type.GetType("Mono.Runtime") IsNot Nothing And strArguments = "" Then
             ' Mono's shell start opens no web address: the desktop's opener is asked instead.
-            Process.Start(New ProcessStartInfo("xdg-open",  & strFile & ) With {.UseShellExecute = False})
+            Process.Start(New ProcessStartInfo("xdg-open", """" & strFile & """") With {.UseShellExecute = False})
         Else
             Process.Start(New ProcessStartInfo(strFile, strArguments) With {.UseShellExecute = True})
         End If
