@@ -340,8 +340,9 @@ L0:
     Public Sub ExecuteShell(ByVal strFile As String, Optional ByVal strArguments As String = "")
         On Error Resume Next
         If Type.GetType("Mono.Runtime") IsNot Nothing And strArguments = "" Then
-            ' Mono's shell start opens no web address: the desktop's opener is asked instead.
-            Process.Start(New ProcessStartInfo("xdg-open", """" & strFile & """") With {.UseShellExecute = False})
+            ' Mono's shell start opens no web address: the desktop's opener is asked instead, with
+            ' the path as the system writes it.
+            Process.Start(New ProcessStartInfo("xdg-open", """" & Replace(strFile, "\", "/") & """") With {.UseShellExecute = False})
         Else
             Process.Start(New ProcessStartInfo(strFile, strArguments) With {.UseShellExecute = True})
         End If
