@@ -4,22 +4,7 @@
 // start events; then it plays the user, one command per argument, on Outlook's thread; last it
 // raises the shutdown events. Dialogs that the add-in opens are answered as the commands say;
 // any other window is printed, and a message box or dialog nobody answers is closed.
-//
-// Usage: OutlookHost.exe <add-in.dll> [command]...
-//   folder <path>            shows the store's folder (Inbox, Inbox/Sub) in the explorer
-//   select <n>[,<n>...]|all  selects mails of the shown folder by their place (from 1)
-//   open <n>                 opens that mail in its own window (inspector)
-//   close                    closes the opened mail's window
-//   ribbon                   lists the ribbon: type, name, caption, hidden
-//   click <name|id>          clicks a ribbon control as the user would
-//   choose <name|id> <n>     picks entry n (from 0) of a drop-down
-//   answer <window> [<control>=<value>]... [press=<button>]
-//                            fills the next window whose title or type holds <window> and presses
-//                            a button; file=<path> types a file dialog's name, node=<path> picks
-//                            a folder of a folder dialog, text=<value> the first text box
-//   deliver <mail file> <folder>   a mail arrives in a folder of the store
-//   wait <file or pattern> [seconds]  waits until the file is written
-//   sleep <milliseconds>
+
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -44,12 +29,29 @@ namespace OutlookHost
         private static readonly Dictionary<Form, DateTime> windows = new Dictionary<Form, DateTime>();
         private static int exitCode;
 
+        private const string Usage = @"Usage: OutlookHost.exe <add-in.dll> [command]...
+  folder <path>            shows the store's folder (Inbox, Inbox/Sub) in the explorer
+  select <n>[,<n>...]|all  selects mails of the shown folder by their place (from 1)
+  open <n>                 opens that mail in its own window (inspector)
+  close                    closes the opened mail's window
+  ribbon                   lists the ribbon: type, name, caption, hidden
+  click <name|id>          clicks a ribbon control as the user would
+  choose <name|id> <n>     picks entry n (from 0) of a drop-down
+  answer <window> [<control>=<value>]... [press=<button>]
+                           fills the next window whose title or type holds <window> and presses
+                           a button; file=<path> types a file dialog's name and saves or opens,
+                           node=<path> picks a folder of a folder dialog, text=<value> fills the
+                           first text box
+  deliver <mail file> <folder>      a mail arrives in a folder of the store
+  wait <file or pattern> [seconds]  waits until the file is written
+  sleep <milliseconds>";
+
         [STAThread]
         private static int Main(string[] args)
         {
             if (args.Length == 0)
             {
-                Console.Error.WriteLine("usage: OutlookHost.exe <add-in.dll> [command]...");
+                Console.Error.WriteLine(Usage);
                 return 2;
             }
             outlook = new Outlook.Application();
