@@ -43,7 +43,7 @@ namespace OutlookHost
                            node=<path> picks a folder of a folder dialog, text=<value> fills the
                            first text box
   deliver <mail file> <folder>      a mail arrives in a folder of the store
-  wait <file or pattern> [seconds]  waits until the file is written
+  wait <file or pattern> [seconds] [text]  waits until the file is written (and holds the text)
   sleep <milliseconds>";
 
         [STAThread]
@@ -146,7 +146,7 @@ namespace OutlookHost
                     File.Copy(words[1], Path.Combine(Folder(words[2]).Directory, Path.GetFileName(words[1])), true);
                     break;
                 case "wait":
-                    WaitForFile(words[1], words.Length > 2 ? int.Parse(words[2]) : 120);
+                    WaitForFile(words[1], words.Length > 2 ? int.Parse(words[2]) : 120, words.Length > 3 ? words[3] : null);
                     break;
                 case "sleep":
                     Pump(int.Parse(words[1]));
@@ -219,8 +219,9 @@ namespace OutlookHost
             }
         }
 
-        /// <summary>Waits until the file (or one matching the pattern) exists and stops growing.</summary>
-        private static void WaitForFile(string pattern, int seconds)
+        /// <summary>Waits until the file (or one matching the pattern) exists, stops growing and, when
+        /// asked, holds the text.</summary>
+        private static void WaitForFile(string pattern, int seconds, string text)
         {
             string folder = Path.GetDirectoryName(pattern), name = Path.GetFileName(pattern);
             DateTime end = DateTime.Now.AddSeconds(seconds);
@@ -231,7 +232,7 @@ namespace OutlookHost
                 if (found != null)
                 {
                     long now = new FileInfo(found).Length;
-                    if (now > 0 && now == size)
+                    if (now > 0 && now == size && (text == null || File.ReadAllText(found).Contains(text)))
                     {
                         Console.WriteLine("written: " + found);
                         return;
