@@ -171,7 +171,7 @@ Namespace EmailToPDFAddin
                 Function(d)
                     Try
                         Return File.ReadAllText(d & "/cmdline").Contains("PeldeNor.EmailToPDFProcess.exe" & vbNullChar & "Settings|0|") And File.ReadAllText(d & "/environ").Contains(Dir)
-                    Catch ex As IOException
+                    Catch ex As Exception When TypeOf ex Is IOException Or TypeOf ex Is UnauthorizedAccessException
                         Return False
                     End Try
                 End Function)
