@@ -7,6 +7,9 @@ Public Module mGlobal
     Public TOOLBARNAME As String = "PeldeNor Email to PDF"
     Public IsEnterpriseSetup As Boolean
     Public blnDomainDeployMode As Boolean
+    ''' <summary>
+    ''' Shows the process's messages about files it could not make.
+    ''' </summary>
     Public blnDebugMode As Boolean
     Public blnMultipleItemsModeExplorer As Boolean
     ''' <summary>
