@@ -5,7 +5,7 @@ set -u
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build Security.sln -nologo -v:q || { echo "0 passed, 1 failed"; exit 1; }
-runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
+runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 mkdir -p tests/results
 xvfb-run -a mono "$runner" tests/Security.Tests/bin/Security.Tests.dll tests/Security.VbTests/bin/Security.VbTests.dll \
   -parallel none -noshadow -xml tests/results/results.xml
