@@ -274,7 +274,7 @@ namespace GemBox.Pdf.Content
 
         public PdfFormattedText Append(string text)
         {
-            Tools.UseSystemFonts();
+            FontConfigResolver.Install();
             var style = (FontWeight == PdfFontWeight.Normal ? XFontStyleEx.Regular : XFontStyleEx.Bold) | (FontStyle == PdfFontStyle.Italic ? XFontStyleEx.Italic : XFontStyleEx.Regular);
             runs.Add((text ?? "", new XFont(FontFamily.Name, FontSize, style), XColor.FromArgb((int)Math.Round(Opacity * 255), Color.Value)));
             return this;

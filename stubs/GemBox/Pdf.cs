@@ -36,7 +36,7 @@ namespace GemBox.Pdf
 
         public PdfDocument()
         {
-            Tools.UseSystemFonts();
+            FontConfigResolver.Install();
             Inner = new PS.PdfDocument();
             Pages = new PdfPages(this);
             Form = new PdfInteractiveForm(this);

@@ -1,11 +1,10 @@
 // Stand-in for GemBox (all components): the outside programs the stand-in works through.
 // Headless LibreOffice converts Office files, qpdf decrypts and re-encrypts loaded PDF files,
-// pdftoppm renders pages, tesseract reads text from scans, fc-match finds fonts for PDFsharp.
+// pdftoppm renders pages, tesseract reads text from scans.
 using System;
 using System.Diagnostics;
 using System.IO;
 using System.Text;
-using PdfSharp.Fonts;
 
 namespace GemBox
 {
@@ -122,30 +121,6 @@ namespace GemBox
                 if ((code != 0 && code != 3) || !File.Exists(output)) throw new InvalidOperationException("qpdf: " + log);
                 return File.ReadAllBytes(output);
             }));
-        }
-
-        private static bool fontResolverSet;
-
-        /// <summary>PDFsharp finds no fonts of its own outside Windows: fontconfig names a TrueType file (the kind PDFsharp embeds) for each face.</summary>
-        public static void UseSystemFonts()
-        {
-            if (fontResolverSet) return;
-            fontResolverSet = true;
-            if (GlobalFontSettings.FontResolver == null) GlobalFontSettings.FontResolver = new FontConfigResolver();
-        }
-
-        private sealed class FontConfigResolver : IFontResolver
-        {
-            public FontResolverInfo ResolveTypeface(string familyName, bool bold, bool italic)
-            {
-                Run("fc-match", "-f %{file} " + Quote(familyName + ":fontformat=TrueType:weight=" + (bold ? "bold" : "regular") + (italic ? ":slant=italic" : "")), out var file);
-                return File.Exists(file) ? new FontResolverInfo(file) : null;
-            }
-
-            public byte[] GetFont(string faceName)
-            {
-                return File.ReadAllBytes(faceName);
-            }
         }
     }
 }

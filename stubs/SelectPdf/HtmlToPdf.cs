@@ -166,7 +166,7 @@ namespace SelectPdf
 
         internal void Draw(XGraphics graphics, RectangleF band, int pageNumber, int totalPages)
         {
-            FontResolver.Install();
+            FontConfigResolver.Install();
             var xfont = new XFont(font.Name, font.SizeInPoints, (font.Bold ? XFontStyleEx.Bold : 0) | (font.Italic ? XFontStyleEx.Italic : 0));
             var value = text.Replace("{page_number}", pageNumber.ToString()).Replace("{total_pages}", totalPages.ToString());
             var area = new XRect(band.X + x, band.Y + y, band.Width - x, band.Height - y);

@@ -1,15 +1,12 @@
 // Stand-in for SelectPdf's fonts, colours, templates and page elements (text and images),
-// drawn with PDFsharp. Fonts are found through fontconfig (fc-match), so the standard PDF names
-// Helvetica, Times and Courier come out as their metric-compatible system faces.
+// drawn with PDFsharp, with the fonts that FontConfigResolver finds.
 using System;
 using System.Collections.Generic;
-using System.Diagnostics;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
 using PdfSharp.Drawing;
 using PdfSharp.Drawing.Layout;
-using PdfSharp.Fonts;
 
 namespace SelectPdf
 {
@@ -48,44 +45,10 @@ namespace SelectPdf
         {
             get
             {
-                FontResolver.Install();
+                FontConfigResolver.Install();
                 return new XFont(family, Size, style);
             }
         }
-    }
-
-    /// <summary>Maps a family and style to a font file through fontconfig's fc-match.</summary>
-    class FontResolver : IFontResolver
-    {
-        static readonly Dictionary<string, string> Files = new Dictionary<string, string>();
-
-        internal static void Install()
-        {
-            if (GlobalFontSettings.FontResolver == null)
-                GlobalFontSettings.FontResolver = new FontResolver();
-        }
-
-        public FontResolverInfo ResolveTypeface(string familyName, bool bold, bool italic)
-        {
-            // PDFsharp embeds TrueType outlines only.
-            var pattern = familyName + (bold ? ":bold" : "") + (italic ? ":italic" : "") + ":fontformat=TrueType";
-            lock (Files)
-            {
-                if (!Files.TryGetValue(pattern, out var file))
-                {
-                    var psi = new ProcessStartInfo("fc-match", "-f %{file} \"" + pattern + "\"") { UseShellExecute = false, RedirectStandardOutput = true };
-                    using (var process = Process.Start(psi))
-                    {
-                        file = process.StandardOutput.ReadToEnd().Trim();
-                        process.WaitForExit();
-                    }
-                    Files[pattern] = file;
-                }
-                return new FontResolverInfo(file);
-            }
-        }
-
-        public byte[] GetFont(string faceName) => File.ReadAllBytes(faceName);
     }
 
     public class PdfColor
