@@ -170,8 +170,9 @@ Namespace EmailToPDFProcess
                 AddHandler frm.Shown, Sub() frm.cmdCancel.PerformClick()
                 frm.ShowDialog()
                 Dim objWorker = frm.BackgroundWorker1
+                ' The worker ends through the window's message loop, which must keep running.
                 While objWorker.IsBusy
-                    Threading.Thread.Sleep(200)
+                    FormsDriver.Wait(200)
                 End While
             End Using
 
@@ -312,15 +313,6 @@ Namespace EmailToPDFProcess
                 Assert.Equal(strChanged, Snapshot(frm))
             End Using
         End Sub
-
-        Private Shared Iterator Function AllControls(ByVal objParent As Control) As IEnumerable(Of Control)
-            For Each objControl As Control In objParent.Controls
-                Yield objControl
-                For Each objChild As Control In AllControls(objControl)
-                    Yield objChild
-                Next
-            Next
-        End Function
 
         ''' <summary>
         ''' Every option's value, one "name=value" line each.
