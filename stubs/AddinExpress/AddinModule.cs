@@ -103,15 +103,12 @@ namespace AddinExpress.MSO
         }
     }
 
-    /// <summary>The events of one Outlook item; a derived class overrides what it handles.</summary>
+    /// <summary>The events of one Outlook item; the stand-in's items raise none.</summary>
     public class ADXOutlookItemEvents
     {
-        public ADXOutlookItemEvents(ADXAddinModule module) { Module = module; }
+        public ADXOutlookItemEvents(ADXAddinModule module) { }
 
-        public ADXAddinModule Module { get; }
-        public object ItemObj { get; private set; }
-
-        public void ConnectTo(object item, bool eventsOnly) => ItemObj = item;
-        public void RemoveConnection() => ItemObj = null;
+        public void ConnectTo(object item, bool eventsOnly) { }
+        public void RemoveConnection() { }
     }
 }

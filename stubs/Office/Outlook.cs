@@ -25,7 +25,6 @@ namespace Microsoft.Office.Interop.Outlook
     public enum OlFlagStatus { olNoFlag = 0, olFlagComplete = 1, olFlagMarked = 2 }
     public enum OlMailRecipientType { olTo = 1, olCC = 2, olBCC = 3 }
     public enum OlAttachmentType { olByValue = 1 }
-    public enum OlDefaultFolders { olFolderDeletedItems = 3, olFolderOutbox = 4, olFolderSentMail = 5, olFolderInbox = 6, olFolderDrafts = 16 }
 
     public delegate void ItemsEvents_ItemAddEventHandler(object Item);
 
@@ -65,30 +64,11 @@ namespace Microsoft.Office.Interop.Outlook
         /// <summary>The MAPI session that Redemption is logged on to; the store is the same.</summary>
         public object MAPIOBJECT => this;
 
-        public MAPIFolder GetDefaultFolder(OlDefaultFolders FolderType)
-        {
-            switch (FolderType)
-            {
-                case OlDefaultFolders.olFolderOutbox: return new Folder(Settings.Outbox);
-                case OlDefaultFolders.olFolderSentMail: return new Folder(Path.Combine(MailStore.Root, "Sent Items"));
-                case OlDefaultFolders.olFolderDrafts: return new Folder(Path.Combine(MailStore.Root, "Drafts"));
-                case OlDefaultFolders.olFolderDeletedItems: return new Folder(Path.Combine(MailStore.Root, "Deleted Items"));
-                default: return new Folder(Path.Combine(MailStore.Root, "Inbox"));
-            }
-        }
-
         public object GetItemFromID(string EntryIDItem, object EntryIDStore = null)
         {
             string path = MailStore.FromID(EntryIDItem);
             if (!File.Exists(path)) throw new COMException("The item could not be found.");
             return new MailItem(path);
-        }
-
-        public MAPIFolder GetFolderFromID(string EntryIDFolder, object EntryIDStore = null)
-        {
-            string path = MailStore.FromID(EntryIDFolder);
-            if (!Directory.Exists(path)) throw new COMException("The folder could not be found.");
-            return new Folder(path);
         }
 
         /// <summary>A folder dialog opened on the mail store; a folder outside it is no choice.</summary>
@@ -246,7 +226,7 @@ namespace Microsoft.Office.Interop.Outlook
 
         public MAPIFolder CurrentFolder
         {
-            get => current ?? (current = new NameSpace().GetDefaultFolder(OlDefaultFolders.olFolderInbox));
+            get => current ?? (current = new Folder(Path.Combine(MailStore.Root, "Inbox")));
             set
             {
                 current = value;

@@ -12,12 +12,11 @@ namespace Redemption
     {
         /// <summary>Outlook's session may be handed in; the store is the same folder tree either way.</summary>
         public object MAPIOBJECT { get; set; }
-        public bool LoggedOn { get; private set; }
-
+        /// <summary>The store needs no logon.</summary>
         public void Logon(object ProfileName = null, object Password = null, object ShowDialog = null, object NewSession = null,
-            object ParentWindowHandle = null, object NoMailbox = null) => LoggedOn = true;
+            object ParentWindowHandle = null, object NoMailbox = null) { }
 
-        public void Logoff() => LoggedOn = false;
+        public void Logoff() { }
 
         public RDOMail GetMessageFromMsgFile(string FileName, bool CreateNew = false) =>
             CreateNew && !File.Exists(FileName) ? CreateMessageFromMsgFile(FileName) : new RDOMail(FileName);

@@ -57,12 +57,7 @@ namespace Microsoft.Web.WebView2.Core
 
     public sealed class CoreWebView2InitializationCompletedEventArgs : EventArgs
     {
-        internal CoreWebView2InitializationCompletedEventArgs(Exception exception)
-        {
-            InitializationException = exception;
-        }
-
-        public bool IsSuccess => InitializationException == null;
-        public Exception InitializationException { get; }
+        /// <summary>The page images need no browser, so the start always succeeds.</summary>
+        public bool IsSuccess => true;
     }
 }
