@@ -23,6 +23,28 @@ Public Module TestEnv
         Return dir
     End Function
 
+    Public Function FreePort() As Integer
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        FreePort = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        listener.Stop()
+    End Function
+
+    ''' <summary>Starts a stand-in server of stubs/servers and returns it once it listens on the port.</summary>
+    Public Function StartServer(script As String, arguments As String, port As Integer) As Process
+        Dim server = Process.Start(New ProcessStartInfo("python3", """" & IO.Path.Combine(Root, "stubs", "servers", script) & """ " & arguments) With {.UseShellExecute = False})
+        For i = 1 To 100
+            Try
+                Using New Net.Sockets.TcpClient("127.0.0.1", port)
+                End Using
+                Exit For
+            Catch ex As Net.Sockets.SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+        Return server
+    End Function
+
     ''' <summary>Runs a program of bin/ under Mono and returns its exit code and output.</summary>
     Public Function Run(program As String, arguments As String, Optional timeoutMs As Integer = 120000, Optional workDir As String = Nothing) As Tuple(Of Integer, String)
         Dim exe = IO.Path.Combine(Bin, program)

@@ -1,8 +1,6 @@
 Imports System.Drawing
 Imports System.Xml.Linq
 Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
 
 Namespace EmailToPDFAddin
     ''' <summary>
@@ -192,13 +190,9 @@ Namespace EmailToPDFAddin
 
         <Fact>
         Public Sub ActivationIsRefusedAndTheTrialStays()
-            Dim objListener As New TcpListener(IPAddress.Loopback, 0)
-            objListener.Start()
-            Dim intPort = CType(objListener.LocalEndpoint, IPEndPoint).Port
-            objListener.Stop()
+            Dim intPort = FreePort()
             Settings("peldenor/emailtopdfhelper", "LicenseServerUrl", "http://127.0.0.1:" & intPort & "/RegisterProduct2.php")
-            Using objServer = Process.Start("python3", Path.Combine(TestEnv.Root, "stubs", "servers", "license.py") & " --port " & intPort)
-                Threading.Thread.Sleep(1000)
+            Using objServer = StartServer("license.py", "--port " & intPort, intPort)
                 Dim strOutput = Host("answer Register txtRegisteredEmail=me@example.org txtCode=ABCD-1234 press=cmdActivate press=cmdExit", "click cmdRegisterRibbon",
                                      "answer About press=cmdOK", "click cmdAboutRibbon")
                 objServer.Kill()

@@ -1,5 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports PeldeNor.PdfHelper
@@ -22,10 +20,6 @@ Public Class PdfHelperTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Registry.CurrentUser.DeleteSubKeyTree("Software\PeldeNor\PdfHelper", False)
     End Sub
-
-    Private Shared Function Find(Of T As Control)(objForm As Form, strName As String) As T
-        Return DirectCast(objForm.Controls.Find(strName, True).Single(), T)
-    End Function
 
     Private Shared Function ReadSavedSettings() As cSettings
         Dim objSettings As New cSettings
@@ -208,14 +202,6 @@ Public Class PdfHelperTests
         End Using
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim objListener As New TcpListener(IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, IPEndPoint).Port
-        objListener.Stop()
-        Return intPort
-    End Function
-
     Private Shared Function Activate(strServerUrl As String) As fLicense
         WriteSettingToRegistry("", "LicenseServerUrl", strServerUrl)
         Dim frm As New fLicense
@@ -229,18 +215,8 @@ Public Class PdfHelperTests
     <Fact>
     Public Sub ActivationRefusedByTheLicenseServerKeepsTheTrial()
         Dim intPort As Integer = FreePort()
-        Using objServer As Process = Process.Start(New ProcessStartInfo("python3", """" & IO.Path.Combine(TestEnv.Root, "stubs", "servers", "license.py") & """ --port " & intPort) With {.UseShellExecute = False})
+        Using objServer As Process = StartServer("license.py", "--port " & intPort, intPort)
             Try
-                For intTry As Integer = 1 To 50
-                    Try
-                        Using New TcpClient("127.0.0.1", intPort)
-                        End Using
-                        Exit For
-                    Catch ex As SocketException
-                        Threading.Thread.Sleep(100)
-                    End Try
-                Next
-
                 Using frm As fLicense = Activate("http://127.0.0.1:" & intPort & "/dbscripts/RegisterProduct2.php")
                     Assert.Equal(LANG_LICENSE_INVALID, Find(Of Label)(frm, "lblWarning").Text)
                     Assert.True(frm.Visible)
