@@ -32,11 +32,4 @@ Public Module mGlobals
     Public Function GetFileTypeInfo(ByVal strFile As String) As String
         Return UCase(GetExtensionNameWithoutDotFromFileName(strFile)) & " File"
     End Function
-
-    ''' <summary>
-    ''' Opens the page where the OCR language data files (*.traineddata) are downloaded.
-    ''' </summary>
-    Public Sub OcrUrl()
-        ExecuteShell("https://github.com/tesseract-ocr/tessdata", "")
-    End Sub
 End Module
