@@ -3,18 +3,14 @@
 ''' </summary>
 Public Module mUpgrade
     ''' <summary>
-    ''' The update server; the setting UpdateUrl replaces it. Asked with the edition's APP_CODE and
-    ''' build, it answers "latest version|release date".
-    ''' </summary>
-    Public Const CONST_UPDATE_URL As String = "https://www.peldenor.com/dbscripts/LatestVersion.php"
-
-    ''' <summary>
-    ''' Offers a newer version in frmUpdates, where Yes opens the download page. Unless blnSilent, a
-    ''' message also tells when this is the latest version or when the server can't be reached.
+    ''' Asks the update server (the setting UpdateUrl; the code names none) with the edition's
+    ''' APP_CODE and build; it answers "latest version|release date". A newer version is offered in
+    ''' frmUpdates, where Yes opens the download page. Unless blnSilent, a message also tells when this
+    ''' is the latest version or when the server can't be asked.
     ''' </summary>
     Public Sub subCheckUpgrade(ByVal blnSilent As Boolean)
 10:     On Error GoTo L0
-20:     Dim arrAnswer() As String = Split(ExecuteUrl(ReadSettingFromRegistry("", "UpdateUrl", CONST_UPDATE_URL) & "?App=" & APP_CODE & "&Build=" & fncAppVersion()), "|")
+20:     Dim arrAnswer() As String = Split(ExecuteUrl(ReadSettingFromRegistry("", "UpdateUrl", "") & "?App=" & APP_CODE & "&Build=" & fncAppVersion()), "|")
 30:     If New Version(Trim(arrAnswer(0))) > New Version(fncAppVersion()) Then
 40:         Using frm As New frmUpdates
 50:             frm.lblProceed.Text = Replace(Replace(frm.lblProceed.Text, "[DATE]", Trim(arrAnswer(1))), "[LF]", "")

@@ -1,8 +1,8 @@
 #!/usr/bin/env python3
-"""Stand-in for the PeldeNor update server (LatestVersion.php), which tells the latest version.
+"""Stand-in for the PeldeNor update server, which tells the latest version.
 
 Every request is answered "<version>|<release date>" with the values given on the command line.
-The PDF tools reach it through their setting UpdateUrl (default: the real server's address).
+The PDF tools reach it through their setting UpdateUrl (the code names no address of its own).
 Usage: updates.py --port N [--version 9.9.0.0] [--date 2026-12-01]   (listens on 127.0.0.1)
 """
 import argparse

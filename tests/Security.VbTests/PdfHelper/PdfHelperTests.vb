@@ -240,4 +240,23 @@ Public Class PdfHelperTests
         End Using
         Assert.False(blnRegistered)
     End Sub
+
+    <Fact>
+    Public Sub UpdateCheckOffersTheUpdateServersNewerVersion()
+        Dim intPort As Integer = FreePort()
+        Using objServer As Process = StartServer("updates.py", "--port " & intPort & " --version 99.0 --date 2026-12-01", intPort)
+            Try
+                WriteSettingToRegistry("", "UpdateUrl", "http://127.0.0.1:" & intPort & "/")
+                Dim strOffer As String = ""
+                Answer(Sub(f)
+                           strOffer = Find(Of Label)(f, "lblProceed").Text
+                           Press(f, "No")
+                       End Sub)
+                subCheckUpgrade(True)
+                Assert.Contains("(2026-12-01)", strOffer)
+            Finally
+                objServer.Kill()
+            End Try
+        End Using
+    End Sub
 End Class
