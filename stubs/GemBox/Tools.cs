@@ -1,6 +1,6 @@
 // Stand-in for GemBox (all components): the outside programs the stand-in works through.
-// Headless LibreOffice converts Office files, qpdf decrypts and re-encrypts loaded PDF files,
-// pdftoppm renders pages, tesseract reads text from scans.
+// Headless LibreOffice converts Office files (LibreOffice.cs of the Office stand-in), qpdf decrypts
+// and re-encrypts loaded PDF files, pdftoppm renders pages, tesseract reads text from scans.
 using System;
 using System.Diagnostics;
 using System.IO;
@@ -54,20 +54,14 @@ namespace GemBox
             try { Directory.Delete(folder, true); } catch (IOException) { } catch (UnauthorizedAccessException) { }
         }
 
-        /// <summary>Converts a file where it lies (so that files it links stay found) with headless LibreOffice, in a fresh profile, and returns the bytes written.</summary>
+        /// <summary>Converts a file with headless LibreOffice (as the Office stand-in does) and returns the bytes written.</summary>
         public static byte[] LibreOfficeConvert(string inputFile, string extension, string filter, string inputFilter = null)
         {
             var folder = NewTempFolder();
             try
             {
-                var input = Path.GetFullPath(inputFile);
-                var arguments = "-env:UserInstallation=file://" + folder + "/profile --headless --norestore"
-                    + (inputFilter == null ? "" : " --infilter=" + Quote(inputFilter))
-                    + " --convert-to " + Quote(filter == null ? extension : extension + ":" + filter)
-                    + " --outdir " + Quote(Path.Combine(folder, "out")) + " " + Quote(input);
-                Run("soffice", arguments, out var log);
-                var output = Path.Combine(folder, "out", Path.GetFileNameWithoutExtension(input) + "." + extension);
-                if (!File.Exists(output)) throw new InvalidOperationException("LibreOffice could not convert " + Path.GetFileName(inputFile) + ": " + log);
+                var output = Path.Combine(folder, "converted." + extension);
+                OfficeStandIn.LibreOffice.Convert(inputFile, output, filter == null ? extension : extension + ":" + filter, inputFilter);
                 return File.ReadAllBytes(output);
             }
             finally { DeleteFolder(folder); }

@@ -1,6 +1,7 @@
-// Stand-in for the conversion engine behind Word, Excel and PowerPoint automation: headless
-// LibreOffice (Debian's libreoffice-writer-nogui, -calc-nogui, -impress-nogui), run with a fresh
-// profile for each call.
+// Stand-in for the conversion engine behind Word, Excel and PowerPoint automation, and behind the
+// GemBox stand-in's Office conversions (this file is built into both): headless LibreOffice
+// (Debian's libreoffice-writer-nogui, -calc-nogui, -impress-nogui), run with a fresh profile for
+// each call.
 using System;
 using System.Diagnostics;
 using System.IO;
