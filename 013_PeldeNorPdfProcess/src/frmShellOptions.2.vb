@@ -7,6 +7,60 @@ Partial Public Class frmShellOptions
     Inherits Form
 
     ''' <summary>
+    ''' Shows the options of the mode (one file, a zip, a multi-page TIFF, or several files) with
+    ''' the choice saved last time checked, then the queued files, the default templates and the
+    ''' tooltips. The choices are listed in the order SaveUISettings numbers them.
+    ''' </summary>
+    Private Sub frmShellOptions_Load(sender As Object, e As EventArgs) Handles Me.Load
+10:     On Error GoTo ErrorHandler
+20:     Dim panelMode As Panel
+30:     Dim optChoices() As RadioButton
+40:     Dim intChoice As Integer
+
+50:     If blnSingleFileMode And blnMultiPagesTiffFileGlobal Then
+60:         mSettings.objUISettings.ReadUITiffFile()
+70:         panelMode = panelTIFF
+80:         optChoices = {optMultipleSeparatePDFSameFolderTIFF, optMultipleSeparateXSubFolderTIFF, optMultipleSeparateEmailAttachmentTIFF, optMultipleSeparateCustomFolderTIFF,
+                          optMultipleOnePDFSameFolderTIFF, optMultipleOnePDFXSubfolderTIFF, optMultipleOnePDFEmailAttachmentTIFF, optMultipleOnePDFCustomFolderTIFF}
+90:         intChoice = mSettings.objUISettings.TiffFile_Choice
+100:    ElseIf blnSingleFileMode And blnZipFile Then
+110:        mSettings.objUISettings.ReadUIZipFile()
+120:        panelMode = panelZip
+130:        optChoices = {optMultipleSeparatePDFSameFolderZIP, optMultipleSeparateXSubFolderZIP, optMultipleSeparateEmailAttachmentZIP, optMultipleSeparateCustomFolderZIP,
+                          optMultipleOnePDFSameFolderZIP, optMultipleOnePDFXSubfolderZIP, optMultipleOnePDFEmailAttachmentZIP, optMultipleOnePDFCustomFolderZIP}
+140:        intChoice = mSettings.objUISettings.ZipFile_Choice
+150:    ElseIf blnSingleFileMode Then
+160:        mSettings.objUISettings.ReadUISingleFile()
+170:        panelMode = panelSingleFile
+180:        optChoices = {optSingleSameFolder, optSingleConvertedSubFolder, optSingleXSubFolder, optSingleCustomFolder, optSingleAsEmailAttachment}
+190:        intChoice = mSettings.objUISettings.SingleFile_Choice
+200:    Else
+210:        mSettings.objUISettings.ReadUIMultipleFiles()
+220:        panelMode = panelMultipleFiles
+230:        optChoices = {optMultipleSeparatePDFSameFolder, optMultipleSeparateConvertedSubFolder, optMultipleSeparateEmailAttachment, optMultipleSeparateCustomFolder,
+                          optMultipleOnePDFSameFolder, optMultipleOnePDFConvertedSubfolder, optMultipleOnePDFEmailAttachment, optMultipleOnePDFCustomFolder}
+240:        intChoice = mSettings.objUISettings.MultipleFiles_Choice
+250:        tbOnePDFName.Text = mSettings.objUISettings.MultipleFiles_MergedDocName
+260:        chkShowOutput.Checked = mSettings.objUISettings.intShow_Output_Folder <> 0
+270:    End If
+
+280:    For Each panelOption As Panel In {panelSingleFile, panelMultipleFiles, panelZip, panelTIFF}
+290:        panelOption.Visible = panelOption Is panelMode
+300:    Next
+310:    panelMode.Location = New Point(0, 0)
+320:    If intChoice >= 0 And intChoice < optChoices.Length Then optChoices(intChoice).Checked = True
+
+330:    If mSettings.PDFParameters.dicFiles.Count > 0 Then strChosenFilePathTT = mSettings.PDFParameters.dicFiles.First.Key
+340:    ShowFiles()
+350:    tsQueue.Text = GetFilesDisplay()
+360:    ApplyDefaultTemplatesToPDFParameters()
+370:    SetupCaptions()
+380:    Exit Sub
+ErrorHandler:
+390:    subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmShellOptions.frmShellOptions_Load")
+    End Sub
+
+    ''' <summary>
     ''' Tooltip texts are built once, from strChosenFilePathTT and the current text of the PDF name
     ''' boxes. If a name box or the chosen path changes afterwards, this must run again or the
     ''' tooltips show the old names. For example, with a chosen file in C:\Docs named Report.docx,
@@ -40,34 +94,34 @@ Partial Public Class frmShellOptions
 270:        .SetToolTip(lblPurchase, "Click to purchase a License of " + TOOLBARNAME)
 280:        .SetToolTip(optSingleSameFolder, "Choose this to output the PDF '" & mFileHandling.EnsurePDFExtension(tbSinglePDFName.Text) & "' in the same folder '" & strFolderDir & "'")
 290:        .SetToolTip(tbSinglePDFName, "Customize the PDF output file name")
-300:        .SetToolTip(optSingleConvertedSubFolder, "Choose this to output the PDF '" & mFileHandling.EnsurePDFExtension(tbSinglePDFName.Text) & "' in '" & mPDFMerger.fncClearEndSlash(strFolderDir) & "\Converted' subfolder")
-310:        .SetToolTip(optSingleXSubFolder, "Choose this to output the PDF '" & mFileHandling.EnsurePDFExtension(tbSinglePDFName.Text) & "' in '" & mPDFMerger.fncClearEndSlash(strFolderDir) & "\" & strFileName & "' subfolder")
+300:        .SetToolTip(optSingleConvertedSubFolder, "Choose this to output the PDF '" & mFileHandling.EnsurePDFExtension(tbSinglePDFName.Text) & "' in '" & fncClearEndSlash(strFolderDir) & "\Converted' subfolder")
+310:        .SetToolTip(optSingleXSubFolder, "Choose this to output the PDF '" & mFileHandling.EnsurePDFExtension(tbSinglePDFName.Text) & "' in '" & fncClearEndSlash(strFolderDir) & "\" & strFileName & "' subfolder")
 320:        .SetToolTip(optSingleCustomFolder, "Choose this to output the PDF in a Custom folder location of your choosing")
 330:        .SetToolTip(optSingleAsEmailAttachment, "Choose this to Email '" & mFileHandling.EnsurePDFExtension(tbSinglePDFName.Text) & "' as Attachment")
 340:        .SetToolTip(optMultipleSeparatePDFSameFolder, "Choose this to output the PDF of each of chosen file in the same folder '" & strFolderDir & "'")
-350:        .SetToolTip(optMultipleSeparateConvertedSubFolder, "Choose this to output the PDF of each of chosen file in the  '" & mPDFMerger.fncClearEndSlash(strFolderDir) & "\Converted' subfolder")
+350:        .SetToolTip(optMultipleSeparateConvertedSubFolder, "Choose this to output the PDF of each of chosen file in the  '" & fncClearEndSlash(strFolderDir) & "\Converted' subfolder")
 360:        .SetToolTip(optMultipleSeparateEmailAttachment, "Choose this to Email each of the chosen file as PDF attachments")
 370:        .SetToolTip(optMultipleSeparateCustomFolder, "Choose this to output the PDFs of all the chosen files to a Custom folder location of your choosing")
 380:        .SetToolTip(optMultipleOnePDFSameFolder, "Choose this to output One PDF '" & mFileHandling.EnsurePDFExtension(tbOnePDFName.Text) & "' file in the same folder '" & strFolderDir & "'")
-390:        .SetToolTip(optMultipleOnePDFConvertedSubfolder, "Choose this to output One PDF '" & mFileHandling.EnsurePDFExtension(tbOnePDFName.Text) & "' file in '" & mPDFMerger.fncClearEndSlash(strFolderDir) & "\Converted' subfolder")
+390:        .SetToolTip(optMultipleOnePDFConvertedSubfolder, "Choose this to output One PDF '" & mFileHandling.EnsurePDFExtension(tbOnePDFName.Text) & "' file in '" & fncClearEndSlash(strFolderDir) & "\Converted' subfolder")
 400:        .SetToolTip(optMultipleOnePDFEmailAttachment, "Choose this to Email One PDF '" & mFileHandling.EnsurePDFExtension(tbOnePDFName.Text) & "' file as Attachment")
 410:        .SetToolTip(optMultipleOnePDFCustomFolder, "Choose this to output the One PDF file in a Custom folder location of your choosing")
 420:        .SetToolTip(tbOnePDFName, "Customize the One PDF output file name")
 430:        .SetToolTip(optMultipleSeparatePDFSameFolderZIP, "Choose this to output the PDF of each of the file of the ZIP in the same folder '" & strFolderDir & "'")
-440:        .SetToolTip(optMultipleSeparateXSubFolderZIP, "Choose this to output the PDF of each of the file of the ZIP in the  '" & mPDFMerger.fncClearEndSlash(strFolderDir) & "\" & strFileName & "' subfolder")
+440:        .SetToolTip(optMultipleSeparateXSubFolderZIP, "Choose this to output the PDF of each of the file of the ZIP in the  '" & fncClearEndSlash(strFolderDir) & "\" & strFileName & "' subfolder")
 450:        .SetToolTip(optMultipleSeparateEmailAttachmentZIP, "Choose this to Email each of the file of the ZIP as PDF attachments")
 460:        .SetToolTip(optMultipleSeparateCustomFolderZIP, "Choose this to output the PDFs of all the files of the ZIP to a Custom folder location of your choosing")
 470:        .SetToolTip(optMultipleOnePDFSameFolderZIP, "Choose this to output One PDF '" & mFileHandling.EnsurePDFExtension(tbOnePDFNameZIP.Text) & "' file of the ZIP in the same folder '" & strFolderDir & "'")
-480:        .SetToolTip(optMultipleOnePDFXSubfolderZIP, "Choose this to output One PDF '" & mFileHandling.EnsurePDFExtension(tbOnePDFNameZIP.Text) & "' file of the ZIP in '" & mPDFMerger.fncClearEndSlash(strFolderDir) & "\" & strFileName & "' subfolder")
+480:        .SetToolTip(optMultipleOnePDFXSubfolderZIP, "Choose this to output One PDF '" & mFileHandling.EnsurePDFExtension(tbOnePDFNameZIP.Text) & "' file of the ZIP in '" & fncClearEndSlash(strFolderDir) & "\" & strFileName & "' subfolder")
 490:        .SetToolTip(optMultipleOnePDFEmailAttachmentZIP, "Choose this to Email One PDF '" & mFileHandling.EnsurePDFExtension(tbOnePDFNameZIP.Text) & "' file of the ZIP as Attachment")
 500:        .SetToolTip(optMultipleOnePDFCustomFolderZIP, "Choose this to output the One PDF file of the ZIP in a Custom folder location of your choosing")
 510:        .SetToolTip(tbOnePDFNameZIP, "Customize the One PDF output file name of the ZIP")
 520:        .SetToolTip(optMultipleSeparatePDFSameFolderTIFF, "Choose this to output the PDF of each of the TIFF page in the same folder '" & strFolderDir & "'")
-530:        .SetToolTip(optMultipleSeparateXSubFolderTIFF, "Choose this to output the PDF of each of the TIFF page in the  '" & mPDFMerger.fncClearEndSlash(strFolderDir) & "\" & strFileName & "' subfolder")
+530:        .SetToolTip(optMultipleSeparateXSubFolderTIFF, "Choose this to output the PDF of each of the TIFF page in the  '" & fncClearEndSlash(strFolderDir) & "\" & strFileName & "' subfolder")
 540:        .SetToolTip(optMultipleSeparateEmailAttachmentTIFF, "Choose this to Email each of the TIFF page as PDF attachments")
 550:        .SetToolTip(optMultipleSeparateCustomFolderTIFF, "Choose this to output the PDFs of all the TIFF pages to a Custom folder location of your choosing")
 560:        .SetToolTip(optMultipleOnePDFSameFolderTIFF, "Choose this to output One PDF '" & mFileHandling.EnsurePDFExtension(tbOnePDFNameTIFF.Text) & "' file of the TIFF in the same folder '" & strFolderDir & "'")
-570:        .SetToolTip(optMultipleOnePDFXSubfolderTIFF, "Choose this to output One PDF '" & mFileHandling.EnsurePDFExtension(tbOnePDFNameTIFF.Text) & "' file of the TIFF in '" & mPDFMerger.fncClearEndSlash(strFolderDir) & "\" & strFileName & "' subfolder")
+570:        .SetToolTip(optMultipleOnePDFXSubfolderTIFF, "Choose this to output One PDF '" & mFileHandling.EnsurePDFExtension(tbOnePDFNameTIFF.Text) & "' file of the TIFF in '" & fncClearEndSlash(strFolderDir) & "\" & strFileName & "' subfolder")
 580:        .SetToolTip(optMultipleOnePDFEmailAttachmentTIFF, "Choose this to Email One PDF '" & mFileHandling.EnsurePDFExtension(tbOnePDFNameTIFF.Text) & "' file of the TIFF as Attachment")
 590:        .SetToolTip(optMultipleOnePDFCustomFolderTIFF, "Choose this to output the One PDF file of the TIFF in a Custom folder location of your choosing")
 600:        .SetToolTip(tbOnePDFNameTIFF, "Customize the One PDF output file name of the TIFF")
