@@ -96,32 +96,6 @@ Partial Public Module mFileHandling
         Return Left(strPath, Len(strPath) - Len(GetExtensionNameFromFileName(strPath)))
     End Function
 
-    ''' <summary>
-    ''' strFile with strExtension (".docx") at its end, added unless it is already there in any case.
-    ''' </summary>
-    Public Function EnsureFileFExtension(ByVal strFile As String, ByVal strExtension As String) As String
-        If LCase(Right(strFile, Len(strExtension))) = LCase(strExtension) Then Return strFile
-        Return strFile & strExtension
-    End Function
-
-    Public Function EnsurePDFExtension(ByVal strFile As String) As String
-        Return EnsureFileFExtension(strFile, ".pdf")
-    End Function
-
-    Public Function EnsurePDFExtensionInFileNameOrPath(ByVal strFileNameOrPath As String) As String
-        Return EnsurePDFExtension(strFileNameOrPath)
-    End Function
-
-    ''' <summary>
-    ''' The file name of the one PDF that several files are merged into: the typed name made valid,
-    ''' "MergedDocuments.pdf" when it is blank. The count of merged files takes no part in it.
-    ''' </summary>
-    Public Function EnsureOnePDFFileName(ByVal strName As String, ByVal intFiles As Integer) As String
-        strName = Trim(GetValidWindowsFileName(strName))
-        If strName = "" Then Return "MergedDocuments.pdf"
-        Return EnsurePDFExtension(strName)
-    End Function
-
     Public Function GenerateGUID() As String
         Return Guid.NewGuid().ToString
     End Function
