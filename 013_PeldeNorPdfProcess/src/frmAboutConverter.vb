@@ -9,6 +9,7 @@ Public Class frmAboutConverter
         Me.Text = "About " & APP_TITLE
         lblTitle.Text = APP_TITLE
         lblVersion.Text = "Version " & fncAppVersion()
+        subGetLicense()
         If blnRegistered Then
             lblLicense.Text = "Licensed to " & strRegisteredEmail
         Else
