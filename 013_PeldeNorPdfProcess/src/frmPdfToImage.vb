@@ -566,10 +566,16 @@ L0:
 50:             Dim encoderParams As New EncoderParameters(1)
 60:             Dim parameter As New EncoderParameter(param, jpegQualityValue)
 70:             encoderParams.Param(0) = parameter
-80:             image.Save(filename, codec, encoderParams)
+                ' Written through a stream, so that a path with "\" works under Mono, whose GDI+
+                ' opens files by their name as given.
+                Using objStream As IO.Stream = IO.File.Create(filename)
+80:                 image.Save(objStream, codec, encoderParams)
+                End Using
             End If
 90:     Else
-100:        image.Save(filename, format)
+            Using objStream As IO.Stream = IO.File.Create(filename)
+100:            image.Save(objStream, format)
+            End Using
 110:    End If
 120:    Exit Sub
 L0:
