@@ -472,7 +472,8 @@ namespace GemBox.Pdf
         {
             image.SetResolution((float)DpiX, (float)DpiY);
             var formats = new[] { ImageFormat.Png, ImageFormat.Jpeg, ImageFormat.Bmp, ImageFormat.Gif, ImageFormat.Tiff };
-            image.Save(path, formats[(int)Format]);
+            // Through a stream: Mono's GDI+ takes a file name as given, without MONO_IOMAP's "\" mapping.
+            using (var stream = File.Create(path)) image.Save(stream, formats[(int)Format]);
         }
     }
 
