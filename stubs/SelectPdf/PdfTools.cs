@@ -69,8 +69,17 @@ namespace SelectPdf
         /// <summary>JPEG gives JPEG pages; anything else PNG.</summary>
         public ImageFormat ImagesFormat { get; set; } = ImageFormat.Png;
 
+        /// <summary>Plain bitmaps, copied out of the page files: Mono's PictureBox draws nothing for an image still read from its file's stream.</summary>
         public Image[] ConvertToImages() => Rasterize(ImageFormat.Jpeg.Equals(ImagesFormat) ? "-jpeg" : "-png",
-            files => files.Select(file => Image.FromStream(new MemoryStream(File.ReadAllBytes(file)))).ToArray());
+            files => files.Select(file =>
+            {
+                using (var page = Image.FromStream(new MemoryStream(File.ReadAllBytes(file))))
+                {
+                    var image = new Bitmap(page);
+                    image.SetResolution(page.HorizontalResolution, page.VerticalResolution);
+                    return (Image)image;
+                }
+            }).ToArray());
 
         /// <summary>All pages of the range as one multi-page TIFF file, joined by libtiff's tiffcp.</summary>
         public byte[] ConvertToTiff() => Rasterize("-tiff", files =>
