@@ -904,8 +904,9 @@ Err_Handler:
 
 
     ''' <summary>
-    ''' Reads from the "PdfPrinter" section. Print_Copies and Print_CloseDialogBox default to 1, the
-    ''' other numbers to 0, and Print_Printer to an empty string.
+    ''' Reads from the "PdfPrinter" section. Print_CloseDialogBox defaults to 1, the other numbers to
+    ''' 0 (Print_Copies is the index of the copies list, so 0 is one copy), and Print_Printer to an
+    ''' empty string.
     ''' </summary>
     Public Sub ReadPrinterSettings()
 
@@ -917,7 +918,7 @@ Err_Handler:
 
 40:     Print_BothSidesOfPaper = ReadSettingFromRegistry("PdfPrinter", "Print_BothSidesOfPaper", "0")
 
-50:     Print_Copies = ReadSettingFromRegistry("PdfPrinter", "Print_Copies", "1")
+50:     Print_Copies = ReadSettingFromRegistry("PdfPrinter", "Print_Copies", "0")
 
 60:     Print_Collate = ReadSettingFromRegistry("PdfPrinter", "Print_Collate", "0")
 
