@@ -25,19 +25,6 @@ namespace GemBox.Pdf.Security
     {
     }
 
-    /// <summary>The encryption a loaded file had; qpdf gives it back when the file is saved.</summary>
-    internal sealed class PdfLoadedEncryption : PdfEncryption
-    {
-        public readonly byte[] Source;
-        public readonly string Password;
-
-        public PdfLoadedEncryption(byte[] source, string password)
-        {
-            Source = source;
-            Password = password;
-        }
-    }
-
     public enum PdfEncryptionAlgorithm
     {
         Rc4,
@@ -83,6 +70,17 @@ namespace GemBox.Pdf.Security
         internal PdfPasswordEncryption()
         {
         }
+
+        /// <summary>The encryption a loaded file had, with its permissions; qpdf gives it back when the file is saved.</summary>
+        internal PdfPasswordEncryption(byte[] source, string password)
+        {
+            Source = source;
+            SourcePassword = password;
+            Permissions = Tools.QpdfPermissions(source, password);
+        }
+
+        internal readonly byte[] Source;
+        internal readonly string SourcePassword;
 
         public string DocumentOpenPassword { get; set; }
         public string PermissionsPassword { get; set; }

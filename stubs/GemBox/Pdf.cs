@@ -82,7 +82,7 @@ namespace GemBox.Pdf
                     password = request.Password;
                 }
                 if (plain == null) throw new InvalidPdfPasswordException("The password is missing or incorrect: " + Path.GetFileName(path));
-                document.SaveOptions.Encryption = new PdfLoadedEncryption(bytes, password);
+                document.SaveOptions.Encryption = new PdfPasswordEncryption(bytes, password);
                 bytes = plain;
             }
             document.Open(bytes);
@@ -143,16 +143,18 @@ namespace GemBox.Pdf
         {
             var bytes = Plain();
             var signature = Form.TakeSignature();
-            if (options.Encryption is PdfPasswordEncryption || signature != null)
+            var encryption = options.Encryption as PdfPasswordEncryption;
+            var loaded = encryption?.Source != null ? encryption : null;
+            if ((encryption != null && loaded == null) || signature != null)
             {
                 var output = PdfReader.Open(new MemoryStream(bytes), PdfDocumentOpenMode.Modify);
-                (options.Encryption as PdfPasswordEncryption)?.Apply(output);
+                if (loaded == null) encryption?.Apply(output);
                 signature?.Apply(output);
                 var stream = new MemoryStream();
                 output.Save(stream, false);
                 bytes = stream.ToArray();
             }
-            if (options.Encryption is PdfLoadedEncryption loaded) bytes = Tools.QpdfCopyEncryption(bytes, loaded.Source, loaded.Password);
+            if (loaded != null) bytes = Tools.QpdfCopyEncryption(bytes, loaded.Source, loaded.SourcePassword);
             File.WriteAllBytes(path, bytes);
         }
 

@@ -4,7 +4,9 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using System.Text;
+using GemBox.Pdf.Security;
 using PdfSharp.Fonts;
 
 namespace GemBox
@@ -122,6 +124,23 @@ namespace GemBox
                 if ((code != 0 && code != 3) || !File.Exists(output)) throw new InvalidOperationException("qpdf: " + log);
                 return File.ReadAllBytes(output);
             }));
+        }
+
+        /// <summary>The permissions of an encrypted file, from the P value qpdf shows (PDF 32000-1, table 22).</summary>
+        public static PdfUserAccessPermissions QpdfPermissions(byte[] encryptedSource, string password)
+        {
+            var output = "";
+            WithTempFile(encryptedSource, ".pdf", file => { Run("qpdf", "--show-encryption --password=" + Quote(password) + " " + Quote(file), out output); return null; });
+            var line = output.Split('\n').FirstOrDefault(text => text.StartsWith("P = "));
+            var p = line == null ? -1 : int.Parse(line.Substring(4).Trim());
+            var bits = new[] { 4, 8, 16, 32, 256, 512, 1024, 2048 };
+            var permissions = new[] { PdfUserAccessPermissions.Printing, PdfUserAccessPermissions.ModifyingContents, PdfUserAccessPermissions.ExtractingContent,
+                PdfUserAccessPermissions.AnnotatingAndFormFilling, PdfUserAccessPermissions.FillingFormFields, PdfUserAccessPermissions.AccessibilitySupport,
+                PdfUserAccessPermissions.AssemblyDocument, PdfUserAccessPermissions.GoodQualityPrinting };
+            PdfUserAccessPermissions result = 0;
+            for (var index = 0; index < bits.Length; index++)
+                if ((p & bits[index]) != 0) result |= permissions[index];
+            return result;
         }
 
         private static bool fontResolverSet;
