@@ -1144,7 +1144,11 @@ L0:
 
 110:    originalPdfDoc.Save(strTempFile, saveOptions)
 
-120:    frmView.picPage.Image = Drawing.Image.FromFile(strTempFile)
+        ' Read through a stream (Mono's GDI+ opens files by their name as given, "\" and all) and
+        ' shown from a copy, which holds no lock on the file.
+        Using objStream As IO.Stream = IO.File.OpenRead(strTempFile), objImage As Image = Drawing.Image.FromStream(objStream)
+120:        frmView.picPage.Image = New Bitmap(objImage)
+        End Using
 
 130:    frmView.picPage.SizeMode = PictureBoxSizeMode.AutoSize
 
@@ -1157,8 +1161,7 @@ L0:
 190:    On Error Resume Next
 
 200:    DeleteFileIOWithoutConfirmation(strTempFile)
-        ' The image is disposed before deletion because Image.FromFile keeps the file locked until
-        ' disposal. Delete errors are ignored.
+        ' Delete errors are ignored.
         Err.Clear()
         Exit Sub
 L0:
