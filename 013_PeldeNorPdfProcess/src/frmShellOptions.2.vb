@@ -8,8 +8,9 @@ Partial Public Class frmShellOptions
 
     ''' <summary>
     ''' Shows the options of the mode (one file, a zip, a multi-page TIFF, or several files) with
-    ''' the choice saved last time checked, then the queued files, the default templates and the
-    ''' tooltips. The choices are listed in the order SaveUISettings numbers them.
+    ''' the choice saved last time checked, then the queued files, the default templates, the
+    ''' tooltips and the licence state. The choices are listed in the order SaveUISettings numbers
+    ''' them.
     ''' </summary>
     Private Sub frmShellOptions_Load(sender As Object, e As EventArgs) Handles Me.Load
 10:     On Error GoTo ErrorHandler
@@ -42,6 +43,10 @@ Partial Public Class frmShellOptions
 240:        intChoice = mSettings.objUISettings.MultipleFiles_Choice
 250:        tbOnePDFName.Text = mSettings.objUISettings.MultipleFiles_MergedDocName
 260:        chkShowOutput.Checked = mSettings.objUISettings.intShow_Output_Folder <> 0
+262:        colFileName.Width = mSettings.objUISettings.MultipleFiles_Col_Name
+264:        colSize.Width = mSettings.objUISettings.MultipleFiles_Col_Size
+266:        colModified.Width = mSettings.objUISettings.MultipleFiles_Col_Modified
+268:        colFolder.Width = mSettings.objUISettings.MultipleFiles_Col_Folder
 270:    End If
 
 280:    For Each panelOption As Panel In {panelSingleFile, panelMultipleFiles, panelZip, panelTIFF}
@@ -55,6 +60,9 @@ Partial Public Class frmShellOptions
 350:    tsQueue.Text = GetFilesDisplay()
 360:    ApplyDefaultTemplatesToPDFParameters()
 370:    SetupCaptions()
+        ' As after the licence dialog: converting needs the licence or the trial.
+372:    cmdSave.Enabled = blnEval
+374:    lblPurchase.Visible = Not blnRegistered
 380:    Exit Sub
 ErrorHandler:
 390:    subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmShellOptions.frmShellOptions_Load")
