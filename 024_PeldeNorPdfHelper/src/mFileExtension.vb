@@ -85,10 +85,12 @@ Public Module mFileExtension
     End Function
 
     ''' <summary>
-    ''' The files Word can't open: PDF, spreadsheets, presentations, images and email containers.
+    ''' The files that no converter opens: PDF, taken as it is, and zip, unpacked first. The callers
+    ''' convert spreadsheets, presentations, images and emails in the branch for the other files
+    ''' (013 FileToPDF, 005 attachments).
     ''' </summary>
     Public Function IsWordUnfriendlyFileFormat(ByVal strFile As String) As Boolean
-        Return IsPdfFile(strFile) Or IsExcelDocs(strFile) Or IsPowerPointDocs(strFile) Or IsImageDocs(strFile) Or HasExtension(strFile, EMAIL_EXTENSIONS)
+        Return HasExtension(strFile, "pdf zip")
     End Function
 
     ''' <summary>
