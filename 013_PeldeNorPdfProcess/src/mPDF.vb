@@ -492,13 +492,13 @@ L0:
     End Sub
 
     ''' <summary>
-    ''' The image or text choice is read from PDFParameters.PDFWatermark, not from the argument. The
-    ''' argument supplies only the content drawn. Errors return False through the handler.
+    ''' Draws the image or the text of PDFWatermark, as its type says. Errors return False through the
+    ''' handler.
     ''' </summary>
     Public Function AddWatermarkToPdf(ByRef document As PdfDocument, ByVal PDFWatermark As cWatermark) As Boolean
 10:     On Error GoTo L0
 20:     Dim blnResult As Boolean = False
-30:     If PDFParameters.PDFWatermark.WatermarkType = enWatermarkType.Image Then
+30:     If PDFWatermark.WatermarkType = enWatermarkType.Image Then
 40:         blnResult = AddWatermarkImageToPdf(document, PDFWatermark)
 50:     Else
 60:         blnResult = AddWatermarkTextToPdf(document, PDFWatermark)
