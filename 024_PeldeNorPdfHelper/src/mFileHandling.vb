@@ -339,7 +339,13 @@ L0:
     ''' </summary>
     Public Sub ExecuteShell(ByVal strFile As String, Optional ByVal strArguments As String = "")
         On Error Resume Next
-        Process.Start(New ProcessStartInfo(strFile, strArguments) With {.UseShellExecute = True})
+        If Type.GetType("Mono.Runtime") IsNot Nothing And strArguments = "" Then
+            ' Mono's shell start opens no web address: the desktop's opener is asked instead, with
+            ' the path as the system writes it.
+            Process.Start(New ProcessStartInfo("xdg-open", """" & Replace(strFile, "\", "/") & """") With {.UseShellExecute = False})
+        Else
+            Process.Start(New ProcessStartInfo(strFile, strArguments) With {.UseShellExecute = True})
+        End If
         Err.Clear()
     End Sub
 
@@ -349,11 +355,16 @@ L0:
     ''' </summary>
     Public Sub subExecute(ByVal strFile As String, ByVal strArguments As String, ByVal strWorkingFolder As String)
         On Error GoTo L0
-        Dim strProgram As String = fncClearEndSlash(GetAppFolderPath()) & "\" & strFile & ".exe"
+        ' Path.Combine joins with the system's separator: Mono takes the program's folder, where it
+        ' finds the libraries, from the path as given.
+        Dim strProgram As String = Path.Combine(GetAppFolderPath(), strFile & ".exe")
         If Not File.Exists(strProgram) Then
             ExecuteShell(strFile, strArguments)
         ElseIf Type.GetType("Mono.Runtime") IsNot Nothing Then
-            Process.Start(New ProcessStartInfo("mono", """" & strProgram & """ " & strArguments) With {.UseShellExecute = False, .WorkingDirectory = strWorkingFolder})
+            ' The program with slashes, so that mono finds its libraries beside it; Mono splits the
+            ' arguments as a shell does, where a backslash escapes the next character, so each
+            ' backslash of the arguments is doubled.
+            Process.Start(New ProcessStartInfo("mono", """" & Replace(strProgram, "\", "/") & """ " & Replace(strArguments, "\", "\\")) With {.UseShellExecute = False, .WorkingDirectory = strWorkingFolder})
         Else
             Process.Start(New ProcessStartInfo(strProgram, strArguments) With {.WorkingDirectory = strWorkingFolder})
         End If
