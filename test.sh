@@ -7,7 +7,8 @@ export MONO_IOMAP=all
 dotnet build Security.sln -nologo -v:q || { echo "0 passed, 1 failed"; exit 1; }
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 mkdir -p tests/results
-xvfb-run -a mono "$runner" tests/Security.Tests/bin/Security.Tests.dll tests/Security.VbTests/bin/Security.VbTests.dll \
+# A run that hangs gets a thread dump (SIGQUIT) after 45 minutes and ends 30 seconds later.
+xvfb-run -a timeout -s QUIT -k 30 2700 mono "$runner" tests/Security.Tests/bin/Security.Tests.dll tests/Security.VbTests/bin/Security.VbTests.dll \
   -parallel none -noshadow -xml tests/results/results.xml
 python3 - <<'PY'
 import xml.etree.ElementTree as ET, sys

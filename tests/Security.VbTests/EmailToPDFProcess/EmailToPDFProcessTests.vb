@@ -170,8 +170,12 @@ Namespace EmailToPDFProcess
                 AddHandler frm.Shown, Sub() frm.cmdCancel.PerformClick()
                 frm.ShowDialog()
                 Dim objWorker = frm.BackgroundWorker1
-                ' The worker ends through the window's message loop, which must keep running.
+                ' The worker ends through the window's message loop, which must keep running. A file
+                ' the cancel removed under the worker ends it in its error report, closed here.
                 While objWorker.IsBusy
+                    For Each objReport As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Name = "frmErrorReport").ToList()
+                        objReport.BeginInvoke(New MethodInvoker(AddressOf objReport.Close))
+                    Next
                     FormsDriver.Wait(200)
                 End While
             End Using
