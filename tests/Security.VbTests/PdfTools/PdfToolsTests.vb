@@ -36,19 +36,17 @@ Public Class PdfToolsTests
 
     <Fact>
     Public Sub LicenceActivationRefusedByTheServerKeepsTheTrial()
-        Dim objListener As New TcpListener(IPAddress.Loopback, 0)
-        objListener.Start()
-        Dim intPort As Integer = CType(objListener.LocalEndpoint, IPEndPoint).Port
-        objListener.Stop()
+        Dim intPort As Integer = FreePort()
         WriteSettingToRegistry("", "LicenseServerUrl", "http://127.0.0.1:" & intPort & "/RegisterProduct2.php")
         Dim strWarning As String = ""
-        Using objServer As Process = Process.Start(New ProcessStartInfo("python3", """" & Path.Combine(Root, "stubs", "servers", "license.py") & """ --port " & intPort) With {.UseShellExecute = False})
-            Threading.Thread.Sleep(1000)
+        Using objServer As Process = StartServer("license.py", "--port " & intPort, intPort)
             RunAction("ShowLicenseForm", Nothing, SetText("txtRegisteredEmail", "someone@example.com"), SetText("txtCode", "ABCD-1234-EFGH"), Click("cmdActivate"),
                       Function(f)
                           strWarning = f.Controls.Find("lblWarning", True).First().Text
+                          ' The trial screen has no Exit button: the window is closed.
+                          If strWarning <> "" Then f.BeginInvoke(New Action(AddressOf f.Close))
                           Return strWarning <> ""
-                      End Function, Click("cmdExit"))
+                      End Function)
             objServer.Kill()
         End Using
 

@@ -27,13 +27,6 @@ Namespace VelmeTix
             Return Convert.ToBase64String(New System.Security.Cryptography.DESCryptoServiceProvider().CreateEncryptor(key, key).TransformFinalBlock(plain, 0, plain.Length))
         End Function
 
-        Private Shared Function FreePort() As Integer
-            Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-            listener.Start()
-            FreePort = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-            listener.Stop()
-        End Function
-
         ''' <summary>
         ''' Installs localVersion, serves version 2 with an update zip holding bin/notes.txt "new", runs the updater
         ''' and checks that it started the program; returns the install folder.
@@ -46,17 +39,8 @@ Namespace VelmeTix
                 zip.AddEntry("bin/notes.txt", "new")
                 zip.Save(zipPath)
             End Using
-            Dim script = IO.Path.Combine(TestEnv.Root, "stubs", "servers", "update.py")
-            Using server = Process.Start(New ProcessStartInfo("python3", $"{script} --port {port} --version 2 --zip {zipPath} --user updater --password s3cret") With {.UseShellExecute = False})
+            Using server = TestEnv.StartServer("update.py", $"--port {port} --version 2 --zip {zipPath} --user updater --password s3cret", port)
                 Try
-                    For i = 1 To 100
-                        Try
-                            Call New Net.Sockets.TcpClient("127.0.0.1", port).Close()
-                            Exit For
-                        Catch ex As Net.Sockets.SocketException
-                            Threading.Thread.Sleep(100)
-                        End Try
-                    Next
                     Assert.Contains("MoSignature.exe started from " & install, TestEnv.Run(IO.Path.Combine(install, "VelmeTix.exe"), "", workDir:=install).Item2)
                     Return install
                 Finally
