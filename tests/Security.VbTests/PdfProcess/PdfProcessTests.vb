@@ -104,8 +104,8 @@ Public Class PdfProcessTests
     End Function
 
     ''' <summary>The first shown window whose title starts with strTitle, once there is one.</summary>
-    Private Shared Function WaitWindow(strTitle As String) As String
-        For intTry As Integer = 1 To 240
+    Private Shared Function WaitWindow(strTitle As String, Optional intTries As Integer = 240) As String
+        For intTry As Integer = 1 To intTries
             Dim strId As String = Xdotool("search --onlyvisible --name ""^" & strTitle & """").Split(CChar(vbLf)).First()
             If strId <> "" Then Threading.Thread.Sleep(1500) : Return strId
             Threading.Thread.Sleep(500)
@@ -117,9 +117,19 @@ Public Class PdfProcessTests
         Xdotool("mousemove --window " & WaitWindow(strTitle) & " " & x & " " & y & " click 1")
     End Sub
 
-    ''' <summary>Types into the file name box of the file dialog strTitle and presses Enter.</summary>
-    Private Shared Sub ChooseFile(strTitle As String, strFile As String)
-        WaitWindow(strTitle)
+    ''' <summary>
+    ''' Clicks the button at x, y of the window strTitle, again while its file dialog strDialog has not
+    ''' opened (a click before the window takes input is lost), then types the file name and presses Enter.
+    ''' </summary>
+    Private Shared Sub ChooseFile(strTitle As String, x As Integer, y As Integer, strDialog As String, strFile As String)
+        For intTry As Integer = 1 To 5
+            Click(strTitle, x, y)
+            Try
+                WaitWindow(strDialog, 20)
+                Exit For
+            Catch ex As TimeoutException When intTry < 5
+            End Try
+        Next
         Xdotool("type --delay 10 """ & strFile & """")
         Xdotool("key Return")
     End Sub
@@ -148,10 +158,8 @@ Public Class PdfProcessTests
         Dim strPhoto As String = ImageFile("photo.png", Color.LightBlue)
 
         Dim p As Process = Start("")
-        Click("PeldeNor PDF Converter", 440, 41)
-        ChooseFile("Open", strText)
-        Click("PeldeNor PDF Converter", 440, 41)
-        ChooseFile("Open", strPhoto)
+        ChooseFile("PeldeNor PDF Converter", 440, 41, "Open", strText)
+        ChooseFile("PeldeNor PDF Converter", 440, 41, "Open", strPhoto)
         Click("PeldeNor PDF Converter", 41, 192)
         Click("PeldeNor PDF Converter", 276, 330)
         Finish(p)
@@ -189,8 +197,7 @@ Public Class PdfProcessTests
         Dim strCombined As String = Path.Combine(strDir, "Combined.pdf")
 
         Dim p As Process = Start("""" & strText & """ """ & strPhoto & """ 3")
-        Click("Combine into One PDF", 418, 172)
-        ChooseFile("Save As", strCombined)
+        ChooseFile("Combine into One PDF", 418, 172, "Save As", strCombined)
         Finish(p)
 
         Dim lstPages As List(Of Bitmap) = PageImages(strCombined)
@@ -208,8 +215,7 @@ Public Class PdfProcessTests
         Dim strText As String = TextFile("notes.txt", "Quarterly report")
 
         p = Start("""" & strText & """ 4")
-        Click("Append to PDF", 398, 197)
-        ChooseFile("Open", strExisting)
+        ChooseFile("Append to PDF", 398, 197, "Open", strExisting)
         Finish(p)
 
         Dim lstPages As List(Of Bitmap) = PageImages(strExisting)
