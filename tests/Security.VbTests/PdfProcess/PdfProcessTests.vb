@@ -56,19 +56,6 @@ Public Class PdfProcessTests
         Return strFile
     End Function
 
-    Private Shared Function Tool(strProgram As String, strArguments As String) As String
-        Dim psi As New ProcessStartInfo(strProgram, strArguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using p As Process = Process.Start(psi)
-            Dim strOutput As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return strOutput
-        End Using
-    End Function
-
-    Private Shared Function PdfText(strPdf As String, Optional strPassword As String = "") As String
-        Return Tool("pdftotext", If(strPassword = "", "", "-upw " & strPassword & " ") & """" & strPdf & """ -")
-    End Function
-
     ''' <summary>The pages of the PDF as images, 20 dpi.</summary>
     Private Function PageImages(strPdf As String) As List(Of Bitmap)
         Dim strPrefix As String = Path.Combine(NewTempDir(), "page")

@@ -121,10 +121,6 @@ Public Module ActionRunner
                End Function
     End Function
 
-    Private Function AllControls(objParent As Control) As IEnumerable(Of Control)
-        Return objParent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(AllControls(c)))
-    End Function
-
     Public Function Tool(strProgram As String, strArguments As String) As String
         Dim psi As New ProcessStartInfo(strProgram, strArguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         Using p As Process = Process.Start(psi)
@@ -135,7 +131,7 @@ Public Module ActionRunner
         End Using
     End Function
 
-    Public Function PdfText(strPdf As String) As String
-        Return Tool("pdftotext", """" & strPdf & """ -")
+    Public Function PdfText(strPdf As String, Optional strPassword As String = "") As String
+        Return Tool("pdftotext", If(strPassword = "", "", "-upw " & strPassword & " ") & """" & strPdf & """ -")
     End Function
 End Module

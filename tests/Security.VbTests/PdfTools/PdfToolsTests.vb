@@ -1,7 +1,5 @@
 Imports System.Drawing
 Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports PeldeNor.PdfHelper
