@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' The part of mWordAutomation that the email and the PDF tools share: the Word instance, the
 ''' clean-up of temporary files and the email container checks.

@@ -1,5 +1,3 @@
-Imports System.Text.RegularExpressions
-
 ''' <summary>
 ''' The email tools' part of mWordAutomation: the name of an output format and the pictures of an
 ''' HTML page that Word converts.

@@ -1,5 +1,3 @@
-Imports FreeImageAPI
-
 ''' <summary>
 ''' The FreeImage format of an image file, from its extension.
 ''' </summary>

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.IO.Pipes
-
 ''' <summary>
 ''' Listens on the named pipe for the messages of the PDF tools (mInterProcess.subSendMessage) and
 ''' shows each one in a balloon of the tray icon. UPDATE_SETTINGS, sent when the settings are saved,

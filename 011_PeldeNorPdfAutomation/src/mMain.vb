@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' The PDF automation: while it runs, each active automation folder of the settings is watched, and
 ''' every new file with one of its extensions (any file when it has none) is handed to the PDF

@@ -1,5 +1,3 @@
-Imports PeldeNor.PdfHelper
-
 ''' <summary>
 ''' The About box of the edition that runs (APP_TITLE): its version and licence state.
 ''' </summary>

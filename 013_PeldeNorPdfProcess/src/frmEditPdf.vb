@@ -1,7 +1,3 @@
-Imports GemBox.Pdf
-Imports GemBox.Pdf.Security
-Imports PeldeNor.PdfHelper
-
 ''' <summary>
 ''' Organizes the pages of PdfFile: moves and deletes pages, inserts the pages of other documents
 ''' (frmAddOfficeDocs) or of a web page (frmInsertFromUrl), shows the PDF's permissions

@@ -1,5 +1,3 @@
-Imports PeldeNor.PdfHelper
-
 ''' <summary>
 ''' Saves the text of PdfFile's pages as text or HTML files in a chosen folder: one file for the
 ''' whole document, or one file per page. OpenPdfFile must succeed before the form is shown.

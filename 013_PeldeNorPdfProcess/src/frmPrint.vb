@@ -1,6 +1,3 @@
-Imports System.Drawing.Printing
-Imports PeldeNor.PdfHelper
-
 ''' <summary>
 ''' Shows the pages of PdfFile one at a time and prints them with the printer, copies, range,
 ''' orientation, paper and colour chosen in frmQuickPrint. OpenPdfFile must succeed before the form

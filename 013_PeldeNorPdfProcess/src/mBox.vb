@@ -1,6 +1,3 @@
-Imports System.IO
-Imports PeldeNor.PdfHelper
-
 ''' <summary>
 ''' Converts e-mail files to PDF: a mail (.msg or .eml) is saved as an HTML page with its headers
 ''' through Redemption, and Word converts the page. An mbox file holds many mails, one after another,

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports PeldeNor.PdfHelper
-
 ''' <summary>
 ''' Merges the converted PDFs into one, embeds files into a PDF, and stamps and protects an output
 ''' PDF. Lists of files are separated by vbCrLf. A path ending in ".PASSWORD" names a PDF that may

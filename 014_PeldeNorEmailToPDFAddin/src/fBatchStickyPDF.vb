@@ -1,5 +1,3 @@
-Imports Outlook = Microsoft.Office.Interop.Outlook
-
 ''' <summary>
 ''' Attaches the PDF of each selected item back to it (Sticky PDF). The caller sets ePDFStickyType
 ''' and the text of lblSelected before it is shown.

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.IO.Pipes
-
 ''' <summary>
 ''' The add-in's hidden window: it holds the file dialogs of the add-in and receives the messages
 ''' of the email process (mInterProcess.subSendMessage, one text per connection) on the pipe

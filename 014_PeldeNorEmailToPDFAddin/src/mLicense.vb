@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Xml.Linq
-
 ''' <summary>
 ''' The add-in's licence. Without a registered key it runs for CONST_TRIAL_DAYS days from its first
 ''' run on this computer (subMarkItem); a key is registered only when the licence server accepts it

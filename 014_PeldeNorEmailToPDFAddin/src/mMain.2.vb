@@ -1,5 +1,3 @@
-Imports Outlook = Microsoft.Office.Interop.Outlook
-
 Partial Public Module mMain
 
     ''' <summary>

@@ -1,6 +1,3 @@
-Imports System.ComponentModel
-Imports GemBox.Pdf.Ocr
-
 ''' <summary>
 ''' Runs the queue (objFilesCollection): each file is read by OCR in SelectedOcrLanguage and saved
 ''' into DestinationFolder under its own name as a PDF, Word or text file (OCRType). Cancel stops

@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 'To retrieve shell icon sizes
 Public Enum ShellIconSize As UInteger
     ''' <summary>

@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' The settings of the PDF tools, kept in the registry through WriteSettingToRegistry. Each plain
 ''' field is stored under its own name, a Boolean as -1 or 0; a missing value keeps the field's

@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' File and folder helpers of the PDF and email tools. Paths may use "\" or "/" as separator. The
 ''' temporary files of every tool go under %TEMP%\EPO.

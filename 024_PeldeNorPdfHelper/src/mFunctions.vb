@@ -1,5 +1,3 @@
-Imports System.Globalization
-
 ''' <summary>
 ''' General helpers of the PDF and email tools.
 ''' </summary>

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.IO.Pipes
-
 ''' <summary>
 ''' Messages from a tool to the running program of the product, which listens on the named pipe
 ''' PIPE_NAME of mGlobal.

@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Xml.Linq
-
 ''' <summary>
 ''' The licence of the PDF tools. Without a registered key the tools run for CONST_TRIAL_DAYS days
 ''' from their first run; an extended-trial key ("...DX") gives the same days again from its

@@ -1,5 +1,3 @@
-Imports System.Collections
-
 ''' <summary>
 ''' Sorting a details list view by a clicked column.
 ''' </summary>

@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 ''' <summary>
 ''' The Outlook application the tools mail through, reached late bound by its ProgID.
 ''' </summary>

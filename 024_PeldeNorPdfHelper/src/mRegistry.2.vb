@@ -1,5 +1,3 @@
-Imports Microsoft.Win32
-
 ''' <summary>
 ''' The product's settings under HKEY_CURRENT_USER\Software\PeldeNor\&lt;helper&gt;, one subkey per
 ''' section; the section "" is the key itself.

@@ -1,7 +1,3 @@
-Imports System.Globalization
-Imports System.Security.Cryptography
-Imports System.Text
-
 Public Module mStringHandling
 
     ''' <summary>

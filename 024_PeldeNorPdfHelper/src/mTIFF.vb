@@ -1,5 +1,3 @@
-Imports System.Drawing.Imaging
-
 ''' <summary>
 ''' Multi-page TIFF files: counting, splitting into one file per page and joining. Files are read
 ''' and written through streams, so that paths with "\" work under Mono, whose GDI+ opens files
@@ -53,16 +51,16 @@ L0:
             Dim objPage As Image = Image.FromFile(strFile)
             If objFirst Is Nothing Then
                 objFirst = objPage
-                objParameters.Param(0) = New EncoderParameter(Encoder.SaveFlag, EncoderValue.MultiFrame)
+                objParameters.Param(0) = New EncoderParameter(Imaging.Encoder.SaveFlag, EncoderValue.MultiFrame)
                 objFirst.Save(strOutputFile, objEncoder, objParameters)
             Else
-                objParameters.Param(0) = New EncoderParameter(Encoder.SaveFlag, EncoderValue.FrameDimensionPage)
+                objParameters.Param(0) = New EncoderParameter(Imaging.Encoder.SaveFlag, EncoderValue.FrameDimensionPage)
                 objFirst.SaveAdd(objPage, objParameters)
                 objPage.Dispose()
             End If
         Next
         If objFirst IsNot Nothing Then
-            objParameters.Param(0) = New EncoderParameter(Encoder.SaveFlag, EncoderValue.Flush)
+            objParameters.Param(0) = New EncoderParameter(Imaging.Encoder.SaveFlag, EncoderValue.Flush)
             objFirst.SaveAdd(objParameters)
             objFirst.Dispose()
         End If

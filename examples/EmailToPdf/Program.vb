@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.IO.Pipes
-Imports System.Xml
-
 ''' <summary>
 ''' The add-in's part for mail files (.eml, .msg): each mail is opened through Redemption, its
 ''' page written as HTML and its attachments saved to a folder (002's ReplaceinlineImageCIDToFilePath
