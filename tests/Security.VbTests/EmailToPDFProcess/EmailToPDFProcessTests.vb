@@ -91,10 +91,6 @@ Namespace EmailToPDFProcess
             Return Tool("pdftotext", If(strPassword = "", "", "-upw " & strPassword & " ") & """" & strPdf & """ -")
         End Function
 
-        Private Shared Function PdfPages(ByVal strPdf As String) As Integer
-            Return CInt(Text.RegularExpressions.Regex.Match(Tool("pdfinfo", """" & strPdf & """"), "Pages:\s+(\d+)").Groups(1).Value)
-        End Function
-
         Private Shared Function EmbeddedFiles(ByVal strPdf As String) As String
             Return Tool("pdfdetach", "-list """ & strPdf & """")
         End Function
@@ -123,7 +119,7 @@ Namespace EmailToPDFProcess
 
             Dim strPdf As String = Path.Combine(strOut, "mail.pdf")
             Assert.Contains("message: DOC_GENERATED|PDF|", strOutput)
-            Assert.Equal(5, PdfPages(strPdf))
+            Assert.Equal(5, PageCount(strPdf))
             Dim strText As String = PdfText(strPdf)
             Assert.True(strText.IndexOf("Hello Bob") < strText.IndexOf("Quarterly Report") And strText.IndexOf("Quarterly Report") < strText.IndexOf("Terms and conditions"), strText)
             Assert.Contains("zip notes inside", strText)
@@ -136,7 +132,7 @@ Namespace EmailToPDFProcess
 
             Dim strFolder As String = Path.Combine(strOut, "plain_PDFs")
             Assert.Contains("Second line of the note.", PdfText(Path.Combine(strFolder, "plain.pdf")))
-            Assert.Equal(1, PdfPages(Path.Combine(strFolder, "photo.png.pdf")))
+            Assert.Equal(1, PageCount(Path.Combine(strFolder, "photo.png.pdf")))
             Assert.True(RedShare(Path.Combine(strFolder, "photo.png.pdf"), 1) > 0.01)
         End Sub
 
@@ -146,7 +142,7 @@ Namespace EmailToPDFProcess
 
             Dim strPdf As String = Path.Combine(strOut, "merged.pdf")
             Assert.Contains("message: PDF_GENERATED|", strOutput)
-            Assert.Equal(7, PdfPages(strPdf))
+            Assert.Equal(7, PageCount(strPdf))
             Dim strText As String = PdfText(strPdf)
             Assert.True(strText.IndexOf("Hello Bob") < strText.IndexOf("zip notes inside") And strText.IndexOf("zip notes inside") < strText.IndexOf("Plain note"), strText)
         End Sub
@@ -192,7 +188,7 @@ Namespace EmailToPDFProcess
 
             EmailToPdf("append " & CInt(enPDFExportMode.enPDF_AddOrReorderPdfPage) & " " & strPdf & " 0 " & objMails.HtmlMail)
 
-            Assert.Equal(2, PdfPages(strPdf))
+            Assert.Equal(2, PageCount(strPdf))
             Dim strText As String = PdfText(strPdf)
             Assert.True(strText.IndexOf("Terms and conditions") < strText.IndexOf("Hello Bob"), strText)
             Assert.Contains("4 embedded files", EmbeddedFiles(strPdf))
@@ -203,7 +199,7 @@ Namespace EmailToPDFProcess
             EmailToPdf("save " & CInt(enPDFExportMode.FilesToPDFsWithAttachments) & " " & objMails.HtmlMail & " " & Path.Combine(strOut, "embedded"))
 
             Dim strPdf As String = Path.Combine(strOut, "embedded.pdf")
-            Assert.Equal(1, PdfPages(strPdf))
+            Assert.Equal(1, PageCount(strPdf))
             Dim strEmbedded As String = EmbeddedFiles(strPdf)
             Assert.Contains("report.docx", strEmbedded)
             Assert.Contains("bundle.zip", strEmbedded)
@@ -256,7 +252,7 @@ Namespace EmailToPDFProcess
 
             Dim strFields As String() = Split(MessageIndex(strOutput, "ATTACH_PDFS_TO_FORWARD_MAIL"), "|")
             Assert.Contains("Second line of the note.", PdfText(strFields(0).Replace("\", "/")))
-            Assert.Equal(1, PdfPages(strFields(1).Trim().Replace("\", "/")))
+            Assert.Equal(1, PageCount(strFields(1).Trim().Replace("\", "/")))
             Assert.Equal("Plain note", strFields(2))
         End Sub
 

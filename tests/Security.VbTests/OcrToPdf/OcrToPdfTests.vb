@@ -69,12 +69,6 @@ Public Class OcrToPdfTests
         Return strFile
     End Function
 
-    Private Shared Function PdfText(strPdf As String) As String
-        Using p As Process = Process.Start(New ProcessStartInfo("pdftotext", """" & strPdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Return p.StandardOutput.ReadToEnd()
-        End Using
-    End Function
-
     Private Shared Function Queue(frm As fMain) As ListView
         Return Find(Of ListView)(frm, "lvFiles")
     End Function

@@ -134,4 +134,8 @@ Public Module ActionRunner
     Public Function PdfText(strPdf As String, Optional strPassword As String = "") As String
         Return Tool("pdftotext", If(strPassword = "", "", "-upw " & strPassword & " ") & """" & strPdf & """ -")
     End Function
+
+    Public Function PageCount(strPdf As String) As Integer
+        Return Split(Tool("pdfinfo", """" & strPdf & """"), vbLf).Where(Function(l) l.StartsWith("Pages:")).Select(Function(l) CInt(Mid(l, 7))).Single()
+    End Function
 End Module

@@ -28,10 +28,6 @@ Public Class PdfToolsTests
         Return Tool("pdftotext", If(strPassword = "", "", "-upw " & strPassword & " ") & "-f " & intPage & " -l " & intPage & " """ & strPdf & """ -")
     End Function
 
-    Private Shared Function PageCount(strPdf As String) As Integer
-        Return Split(Tool("pdfinfo", """" & strPdf & """"), vbLf).Where(Function(l) l.StartsWith("Pages:")).Select(Function(l) CInt(Mid(l, 7))).Single()
-    End Function
-
     <Fact>
     Public Sub LicenceActivationRefusedByTheServerKeepsTheTrial()
         Dim intPort As Integer = FreePort()
