@@ -1,6 +1,6 @@
-// Stand-in for GemBox.Document: headless LibreOffice turns the file into DOCX (PDF files through its
-// PDF import), the Open XML SDK sets page size, orientation, margins, headers, footers and picture
-// sizes on it, and LibreOffice writes the PDF (conformance level and image resolution as asked).
+// Stand-in for GemBox.Document: headless LibreOffice turns the file into DOCX (PDF files page by page through
+// its PDF import), the Open XML SDK sets page size, orientation, margins, headers, footers and picture sizes
+// on it, and LibreOffice writes the PDF (conformance level and image resolution as asked).
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -9,6 +9,7 @@ using System.Linq;
 using DocumentFormat.OpenXml;
 using DocumentFormat.OpenXml.Packaging;
 using W = DocumentFormat.OpenXml.Wordprocessing;
+using DW = DocumentFormat.OpenXml.Drawing.Wordprocessing;
 
 namespace GemBox.Document
 {
@@ -172,11 +173,60 @@ namespace GemBox.Document
             {
                 var bytes = File.ReadAllBytes(path);
                 if (!string.IsNullOrEmpty(pdf.Password)) bytes = Tools.QpdfDecrypt(bytes, pdf.Password) ?? throw new InvalidDataException("The password does not open " + Path.GetFileName(path));
-                return new DocumentModel(Tools.WithTempFile(bytes, ".pdf", file => Tools.LibreOfficeConvert(file, "docx", null, "writer_pdf_import")));
+                // LibreOffice's PDF import anchors each page's frames to its page, which DOCX cannot hold (all
+                // would stand on the first page): each page is imported alone and joined as a section of its own.
+                DocumentModel document = null;
+                Tools.WithTempFile(bytes, ".pdf", file =>
+                {
+                    if (Tools.Run("qpdf", "--split-pages " + Tools.Quote(file) + " " + Tools.Quote(file + "-page.pdf"), out var log) == 2) throw new InvalidDataException("qpdf: " + log);
+                    foreach (var page in Directory.GetFiles(Path.GetDirectoryName(file), Path.GetFileName(file) + "-page-*.pdf").OrderBy(name => name, StringComparer.Ordinal))
+                    {
+                        var docx = Tools.LibreOfficeConvert(page, "docx", null, "writer_pdf_import");
+                        if (document == null) document = new DocumentModel(docx);
+                        else document.AppendSection(docx);
+                    }
+                    return null;
+                });
+                // Its DOCX export keeps the frames' places on the page but measures them from the margins.
+                foreach (var position in document.Main.Document.Body.Descendants<DW.HorizontalPosition>()) position.RelativeFrom = DW.HorizontalRelativePositionValues.Page;
+                foreach (var position in document.Main.Document.Body.Descendants<DW.VerticalPosition>()) position.RelativeFrom = DW.VerticalRelativePositionValues.Page;
+                return document;
             }
             if (string.Equals(Path.GetExtension(path), ".docx", StringComparison.OrdinalIgnoreCase)) return new DocumentModel(File.ReadAllBytes(path));
             return new DocumentModel(Tools.LibreOfficeConvert(path, "docx", "MS Word 2007 XML"));
         }
+
+        /// <summary>Ends the last section at its last paragraph and adds the body of docx, pictures too, after it (drawings numbered anew: their ids must differ).</summary>
+        private void AppendSection(byte[] docx)
+        {
+            using (var stream = new MemoryStream(docx))
+            using (var added = WordprocessingDocument.Open(stream, false))
+            {
+                var ids = new Dictionary<string, string>();
+                foreach (var image in added.MainDocumentPart.Parts.Where(pair => pair.OpenXmlPart is ImagePart).GroupBy(pair => pair.OpenXmlPart))
+                {
+                    var id = Main.GetIdOfPart(Main.AddPart(image.Key));
+                    foreach (var pair in image) ids[pair.RelationshipId] = id;
+                }
+                var body = Main.Document.Body;
+                var properties = body.GetFirstChild<W.SectionProperties>();
+                properties.Remove();
+                var last = body.Elements<W.Paragraph>().Last();
+                (last.ParagraphProperties ?? last.PrependChild(new W.ParagraphProperties())).SectionProperties = properties;
+                foreach (var element in added.MainDocumentPart.Document.Body.ChildElements)
+                {
+                    var copy = element.CloneNode(true);
+                    foreach (var node in copy.Descendants().Prepend(copy))
+                        foreach (var reference in node.GetAttributes().Where(attribute => attribute.NamespaceUri == RelationshipsNamespace && ids.ContainsKey(attribute.Value)))
+                            node.SetAttribute(new OpenXmlAttribute(reference.Prefix, reference.LocalName, reference.NamespaceUri, ids[reference.Value]));
+                    body.Append(copy);
+                }
+                var number = 0U;
+                foreach (var drawing in body.Descendants<DW.DocProperties>()) drawing.Id = ++number;
+            }
+        }
+
+        private const string RelationshipsNamespace = "http://schemas.openxmlformats.org/officeDocument/2006/relationships";
 
         /// <summary>Sections end at each paragraph that holds section properties; the body's own properties close the last one.</summary>
         public SectionCollection Sections

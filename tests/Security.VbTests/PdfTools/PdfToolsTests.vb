@@ -92,11 +92,15 @@ Public Class PdfToolsTests
     End Sub
 
     <Fact>
-    Public Sub PdfToWordWritesTheTextIntoADocx()
+    Public Sub PdfToWordWritesEachPageOnAPageOfTheDocx()
         Dim strPdf As String = objPdfs.CopyOf("Sample.pdf")
         RunAction("OpenSavePdfToDocx", strPdf)
 
-        Assert.Contains("Text of chapter Four.", Tool("unzip", "-p """ & strPdf & ".docx"" word/document.xml"))
+        ' The DOCX laid out by LibreOffice: Sample.pdf.pdf.
+        Dim strFolder As String = Path.GetDirectoryName(strPdf)
+        Tool("soffice", "-env:UserInstallation=file://" & strFolder & "/profile --headless --convert-to pdf --outdir """ & strFolder & """ """ & strPdf & ".docx""")
+        Assert.Equal(4, PageCount(strPdf & ".pdf"))
+        Assert.Contains("Text of chapter Four.", PageText(strPdf & ".pdf", 4))
     End Sub
 
     <Fact>
