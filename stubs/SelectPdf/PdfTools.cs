@@ -10,6 +10,7 @@ using System.Net;
 using System.Text;
 using UglyToad.PdfPig;
 using UglyToad.PdfPig.Content;
+using UglyToad.PdfPig.DocumentLayoutAnalysis;
 
 namespace SelectPdf
 {
@@ -151,7 +152,7 @@ namespace SelectPdf
         /// <summary>Words grouped into lines by baseline, each word at its column (by the page's mean letter width).</summary>
         string PageText(Page page)
         {
-            var words = page.GetWords().Where(word => !ClipText || word.BoundingBox.Left >= 0 && word.BoundingBox.Right <= page.Width && word.BoundingBox.Bottom >= 0 && word.BoundingBox.Top <= page.Height).ToList();
+            var words = Words(page).Where(word => !ClipText || word.BoundingBox.Left >= 0 && word.BoundingBox.Right <= page.Width && word.BoundingBox.Bottom >= 0 && word.BoundingBox.Top <= page.Height).ToList();
             if (words.Count == 0)
                 return "";
             var letterWidth = words.Sum(word => word.BoundingBox.Width) / Math.Max(1, words.Sum(word => word.Text.Length));
@@ -176,6 +177,28 @@ namespace SelectPdf
                 text.AppendLine(row.ToString());
             }
             return text.ToString();
+        }
+
+        /// <summary>
+        /// The letters in the order the content shows them, cut into words at each space and where the pen jumps
+        /// (a fifth of the letter's size or more): an OCR layer's words lie along the scan's slant, so letters
+        /// sorted by place (PdfPig's GetWords) mix neighbouring words.
+        /// </summary>
+        static IEnumerable<Word> Words(Page page)
+        {
+            var letters = new List<Letter>();
+            foreach (var letter in page.Letters)
+            {
+                if (letters.Count > 0 && (string.IsNullOrWhiteSpace(letter.Value) || Distances.Euclidean(letters.Last().EndBaseLine, letter.StartBaseLine) >= letter.PointSize / 5))
+                {
+                    yield return new Word(letters);
+                    letters = new List<Letter>();
+                }
+                if (!string.IsNullOrWhiteSpace(letter.Value))
+                    letters.Add(letter);
+            }
+            if (letters.Count > 0)
+                yield return new Word(letters);
         }
     }
 }

@@ -5,7 +5,8 @@ Imports System.IO
 ''' The PDFs the tool tests work on, made once: Sample.pdf has four pages, one bookmark per page
 ''' ("Chapter One" to "Chapter Four", each page's text naming its chapter) and a red picture on page
 ''' 1 and a green one on page 2; Attached.pdf is Sample.pdf with note.txt attached; Locked.pdf needs
-''' the password "secret"; Scan.pdf is a picture of the words "Scanned invoice 4711", without text.
+''' the password "secret"; Scan.pdf is a picture of the words "Scanned invoice 4711", turned by a
+''' degree as scans are, without text.
 ''' </summary>
 Public Class SamplePdfs
     Public ReadOnly Folder As String = NewTempDir()
@@ -19,6 +20,7 @@ Public Class SamplePdfs
         Next
         Using objScan As New Bitmap(560, 100), g As Graphics = Graphics.FromImage(objScan), objFont As New Font("DejaVu Sans", 24)
             g.Clear(Color.White)
+            g.RotateTransform(1)
             g.DrawString("Scanned invoice 4711", objFont, Brushes.Black, 10, 30)
             objScan.Save(Path.Combine(Folder, "scan.png"), Imaging.ImageFormat.Png)
         End Using
