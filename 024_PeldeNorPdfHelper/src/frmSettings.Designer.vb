@@ -3440,7 +3440,7 @@ Partial Class frmSettings
         Me.chkNewUpdate.TabIndex = 3
         Me.chkNewUpdate.TabStop = True
         Me.chkNewUpdate.Text = "Check for New Update"
-        Me.chkNewUpdate.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.chkNewUpdate.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
         'lvMains
         '

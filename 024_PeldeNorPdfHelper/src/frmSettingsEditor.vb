@@ -1969,7 +1969,7 @@ Partial Public Class frmSettingsEditor
         Me.chkNewUpdate.TabIndex = 3
         Me.chkNewUpdate.TabStop = True
         Me.chkNewUpdate.Text = "Check for New Update"
-        Me.chkNewUpdate.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.chkNewUpdate.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
         'lvMains
         '

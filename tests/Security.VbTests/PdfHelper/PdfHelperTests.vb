@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports PeldeNor.PdfHelper
@@ -241,19 +242,39 @@ Public Class PdfHelperTests
         Assert.False(blnRegistered)
     End Sub
 
+    ''' <summary>
+    ''' The link "Check for New Update" of the settings window of each edition is drawn, and a click
+    ''' where it is drawn asks the update server, whose newer version is offered.
+    ''' </summary>
     <Fact>
-    Public Sub UpdateCheckOffersTheUpdateServersNewerVersion()
+    Public Sub CheckForNewUpdateOfBothSettingsWindowsOffersTheUpdateServersNewerVersion()
         Dim intPort As Integer = FreePort()
         Using objServer As Process = StartServer("updates.py", "--port " & intPort & " --version 99.0 --date 2026-12-01", intPort)
             Try
                 WriteSettingToRegistry("", "UpdateUrl", "http://127.0.0.1:" & intPort & "/")
-                Dim strOffer As String = ""
-                Answer(Sub(f)
-                           strOffer = Find(Of Label)(f, "lblProceed").Text
-                           Press(f, "No")
-                       End Sub)
-                subCheckUpgrade(True)
-                Assert.Contains("(2026-12-01)", strOffer)
+                For Each frm As Form In {New frmSettings, New frmSettingsEditor}
+                    Dim strOffer As String = ""
+                    frm.Show()
+                    frm.Location = Point.Empty
+                    Wait(1000)
+                    Dim objLink As LinkLabel = Find(Of LinkLabel)(frm, "chkNewUpdate")
+                    Dim objArea As Rectangle = objLink.RectangleToScreen(objLink.ClientRectangle)
+                    Dim x As Integer
+                    Using objShot As New Bitmap(objArea.Width, objArea.Height), g As Graphics = Graphics.FromImage(objShot)
+                        g.CopyFromScreen(objArea.Location, Point.Empty, objArea.Size)
+                        ' The first column with a pixel of the link's blue.
+                        x = Enumerable.Range(0, objArea.Width).ToList().FindIndex(Function(i) Enumerable.Range(0, objArea.Height).Any(Function(y) CInt(objShot.GetPixel(i, y).B) - objShot.GetPixel(i, y).R > 100))
+                    End Using
+                    Assert.True(x >= 0, frm.Name & ": the link is not drawn")
+                    Answer(Sub(f)
+                               strOffer = Find(Of Label)(f, "lblProceed").Text
+                               Press(f, "No")
+                           End Sub)
+                    Tool("xdotool", "mousemove " & objArea.X + x + 3 & " " & objArea.Y + objArea.Height \ 2 & " click 1")
+                    Wait(3000)
+                    frm.Close()
+                    Assert.Contains("(2026-12-01)", strOffer)
+                Next
             Finally
                 objServer.Kill()
             End Try
