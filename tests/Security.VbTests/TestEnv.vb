@@ -45,6 +45,18 @@ Public Module TestEnv
         Return server
     End Function
 
+    ''' <summary>
+    ''' Puts an xdg-open first on the PATH of this process and of the programs it starts from now on:
+    ''' it opens nothing, but writes each path it is given into the file returned.
+    ''' </summary>
+    Public Function RecordOpened() As String
+        Dim dir = NewTempDir()
+        IO.File.WriteAllText(IO.Path.Combine(dir, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$@"" >> " & IO.Path.Combine(dir, "opened.txt") & vbLf)
+        Process.Start("chmod", "+x " & IO.Path.Combine(dir, "xdg-open")).WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", dir & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Return IO.Path.Combine(dir, "opened.txt")
+    End Function
+
     ''' <summary>Runs a program of bin/ under Mono and returns its exit code and output.</summary>
     Public Function Run(program As String, arguments As String, Optional timeoutMs As Integer = 120000, Optional workDir As String = Nothing) As Tuple(Of Integer, String)
         Dim exe = IO.Path.Combine(Bin, program)

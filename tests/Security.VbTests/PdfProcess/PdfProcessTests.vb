@@ -259,6 +259,22 @@ Public Class PdfProcessTests
     End Sub
 
     <Fact>
+    Public Sub HelpOfTheSettingsOpensTheConvertersManualBesideTheProgram()
+        Dim strOpened As String = RecordOpened()
+        Dim p As Process = Start("Settings")
+        For intTry As Integer = 1 To 5
+            Click("PDF Output Settings", 320, 534)
+            Threading.Thread.Sleep(2000)
+            If File.Exists(strOpened) Then Exit For
+        Next
+        p.Kill()
+
+        Dim strManual As String = File.ReadAllText(strOpened).Trim()
+        Assert.Equal(Path.Combine(Bin, "PDFConverterManual.pdf"), strManual)
+        Assert.Contains("Combine to One Pdf", PdfText(strManual))
+    End Sub
+
+    <Fact>
     Public Sub AfterTheTrialTheLicenceDialogOpensAndNothingIsConverted()
         WriteSettingToRegistry("", "linfo", fncEncrypt("<License FirstRun=""" & Today.AddDays(-CONST_TRIAL_DAYS - 1).ToString("yyyy-MM-dd") & """ />"))
         Registry.CurrentUser.OpenSubKey("Software\PeldeNor\PdfHelper").Flush()

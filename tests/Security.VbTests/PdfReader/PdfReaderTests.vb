@@ -205,6 +205,20 @@ Public Class PdfReaderTests
     End Sub
 
     <Fact>
+    Public Sub HelpManualOpensTheReadersManualBesideIt()
+        Dim strOpened As String = RecordOpened()
+        PeldeNor.PdfHelper.HELPCHM = "PdfReaderManual.pdf"
+        OpenViewer(MakePdf("report.pdf"))
+
+        Item(frm, "HelpManualToolStripMenuItem").PerformClick()
+        Wait(1000)
+
+        Dim strManual As String = File.ReadAllText(strOpened).Trim()
+        Assert.Equal(Path.Combine(PeldeNor.PdfHelper.GetAppFolderPath(), "PdfReaderManual.pdf"), strManual)
+        Assert.Contains("Help Manual", PdfText(strManual))
+    End Sub
+
+    <Fact>
     Public Sub ErrorReportShowsWhereTheErrorHappened()
         Dim strReport As String = ""
 
