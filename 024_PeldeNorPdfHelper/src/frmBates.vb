@@ -226,6 +226,7 @@ L0:
                 .FontName = cboFonts.Text
                 '470:
                 .batesFontSize = CDbl(cboSize.Text)
+                .batesPlacement = objGlobalSettings.Bates.dicList(TemplateNameToEdit).batesPlacement
                 '480:
                 .BatesTemplateName = TemplateNameToEdit
                 '490:

@@ -183,11 +183,12 @@ Public Class PdfToolsTests
     End Sub
 
     <Fact>
-    Public Sub BatesNumbersCountThePages()
+    Public Sub BatesNumbersCountThePagesAtTheChosenPlace()
         Dim strPdf As String = objPdfs.CopyOf("Sample.pdf")
-        RunAction("OpenInsertBatesToPdf", strPdf, SetText("cboTemplates", "Court"), Click("cmdSave"))
+        RunAction("OpenInsertBatesToPdf", strPdf, SetText("cboTemplates", "Court"), Check("optBottomRight"), Click("cmdSave"))
 
-        Assert.Contains("COMPANY_0003_FILE", PageText(strPdf, 3))
+        ' The text of the lower right part of page 3 (in points from its top left corner).
+        Assert.Contains("COMPANY_0003_FILE", Tool("pdftotext", "-f 3 -l 3 -x 300 -y 400 -W 400 -H 500 """ & strPdf & """ -"))
     End Sub
 
     <Fact>
