@@ -78,7 +78,7 @@ errHand:
 60:         For i As Integer = 0 To objBookmarks.Count - 1
 70:             Dim objBookmark As PdfOutline = objBookmarks(i)
 80:             Dim intPageNumber As Integer = dictOrigPageDetails.Item(objBookmark.Destination.Page)
-90:             dicBookmarks.Add(intPageNumber + 1, objBookmark.Title)
+90:             dicBookmarks(intPageNumber + 1) = objBookmark.Title
 
                 ' With children included, only the direct children of each top-level bookmark are
                 ' read, not deeper levels. A child pointing at a page that already has an entry

@@ -60,6 +60,7 @@ Public Class PdfToolsTests
         Assert.Equal("Trial version: " & CONST_TRIAL_DAYS & " days remaining", strLicense)
     End Sub
 
+    ''' <summary>Page 1 has two bookmarks: it starts one PDF.</summary>
     <Fact>
     Public Sub SplitByBookmarksMakesOnePdfPerChapter()
         Dim strPdf As String = objPdfs.CopyOf("Sample.pdf")

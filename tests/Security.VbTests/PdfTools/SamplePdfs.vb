@@ -3,9 +3,10 @@ Imports System.IO
 
 ''' <summary>
 ''' The PDFs the tool tests work on, made once: Sample.pdf has four pages, one bookmark per page
-''' ("Chapter One" to "Chapter Four", each page's text naming its chapter) and a red picture on page
-''' 1 and a green one on page 2; Attached.pdf is Sample.pdf with note.txt attached; Locked.pdf needs
-''' the password "secret"; Scan.pdf is a picture of the words "Scanned invoice 4711", without text.
+''' ("Chapter One" to "Chapter Four", each page's text naming its chapter; page 1 has a second
+''' bookmark, "Contents", above its chapter) and a red picture on page 1 and a green one on page 2;
+''' Attached.pdf is Sample.pdf with note.txt attached; Locked.pdf needs the password "secret";
+''' Scan.pdf is a picture of the words "Scanned invoice 4711", without text.
 ''' </summary>
 Public Class SamplePdfs
     Public ReadOnly Folder As String = NewTempDir()
@@ -22,7 +23,7 @@ Public Class SamplePdfs
             g.DrawString("Scanned invoice 4711", objFont, Brushes.Black, 10, 30)
             objScan.Save(Path.Combine(Folder, "scan.png"), Imaging.ImageFormat.Png)
         End Using
-        HtmlToPdf("Sample", String.Join("<p style=""page-break-before:always""></p>", {"One", "Two", "Three", "Four"}.Select(Function(c, i) "<h1>Chapter " & c & "</h1><p>Text of chapter " & c & ".</p>" & If(i < 2, "<img src=""" & {"red", "green"}(i) & ".png"">", ""))))
+        HtmlToPdf("Sample", "<h1>Contents</h1>" & String.Join("<p style=""page-break-before:always""></p>", {"One", "Two", "Three", "Four"}.Select(Function(c, i) "<h1>Chapter " & c & "</h1><p>Text of chapter " & c & ".</p>" & If(i < 2, "<img src=""" & {"red", "green"}(i) & ".png"">", ""))))
         HtmlToPdf("Scan", "<img src=""scan.png"">")
         File.WriteAllText(Path.Combine(Folder, "note.txt"), "Note inside")
         Tool("qpdf", """" & Sample & """ --add-attachment """ & Path.Combine(Folder, "note.txt") & """ -- """ & Path.Combine(Folder, "Attached.pdf") & """")
