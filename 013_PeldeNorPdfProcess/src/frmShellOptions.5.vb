@@ -66,8 +66,8 @@ Partial Public Class frmShellOptions
                         ' SourceFolder holds the archive's folder, not the temporary folder where
                         ' SourceFile lives. For example, with D:\In\Docs.zip and the separate
                         ' same-folder option, an extracted Report.docx gets the output
-                        ' D:\In\Report.pdf.tmp. Files that differ only by extension get the same
-                        ' OutputFile.
+                        ' D:\In\Report.pdf.tmp. Files that differ only by extension keep it:
+                        ' Report.docx and Report.txt give Report.docx.pdf.tmp and Report.txt.pdf.tmp.
                         fileInfo.SourceFolder = fncClearEndSlash(mFileHandling.fncGetFolderPath(strZipFile))
                         ' Only the first entry per extracted path is kept, so Add is never called
                         ' twice with the same key.
@@ -91,6 +91,7 @@ Partial Public Class frmShellOptions
 
 470:            For Each strFile In mSettings.PDFParameters.dicFiles.Keys
 480:                strTempFile = fncClearEndSlash(strSourceFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(strFile) & ".pdf.tmp"
+                    If System.IO.Directory.GetFiles(strTempZipFolder, mFileHandling.GetFileNameWithoutExtension(strFile) & ".*").Length > 1 Then strTempFile = fncClearEndSlash(strSourceFolder) & "\" & mFileHandling.fncGetFileName(strFile) & ".pdf.tmp"
 490:                fileInfo = mSettings.PDFParameters.dicFiles(strFile)
 500:                fileInfo.OutputFile = strTempFile
 510:            Next
@@ -106,6 +107,7 @@ Partial Public Class frmShellOptions
 560:            For Each strFile In mSettings.PDFParameters.dicFiles.Keys
 570:                strTempFileNoExt = mFileHandling.GetFileNameWithoutExtension(strFile)
 580:                strTempFile = fncClearEndSlash(strTempFolder) & "\" & strTempFileNoExt & ".pdf.tmp"
+                    If System.IO.Directory.GetFiles(strTempZipFolder, mFileHandling.GetFileNameWithoutExtension(strFile) & ".*").Length > 1 Then strTempFile = fncClearEndSlash(strTempFolder) & "\" & mFileHandling.fncGetFileName(strFile) & ".pdf.tmp"
 590:                fileInfo = mSettings.PDFParameters.dicFiles(strFile)
 600:                fileInfo.OutputFile = strTempFile
 610:            Next
@@ -132,6 +134,7 @@ Partial Public Class frmShellOptions
 760:                For Each strFile In mSettings.PDFParameters.dicFiles.Keys
 770:                    strTempFileNoExt = mFileHandling.GetFileNameWithoutExtension(strFile)
 780:                    strTempFile = fncClearEndSlash(strTempFolder) & "\" & strTempFileNoExt & ".pdf.tmp"
+                        If System.IO.Directory.GetFiles(strTempZipFolder, mFileHandling.GetFileNameWithoutExtension(strFile) & ".*").Length > 1 Then strTempFile = fncClearEndSlash(strTempFolder) & "\" & mFileHandling.fncGetFileName(strFile) & ".pdf.tmp"
 790:                    fileInfo = mSettings.PDFParameters.dicFiles(strFile)
 800:                    fileInfo.OutputFile = strTempFile
 810:                Next
@@ -151,6 +154,7 @@ Partial Public Class frmShellOptions
 
 910:            For Each strFile In mSettings.PDFParameters.dicFiles.Keys
 920:                strTempFile = fncClearEndSlash(strTempFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(strFile) & ".pdf.tmp"
+                    If System.IO.Directory.GetFiles(strTempZipFolder, mFileHandling.GetFileNameWithoutExtension(strFile) & ".*").Length > 1 Then strTempFile = fncClearEndSlash(strTempFolder) & "\" & mFileHandling.fncGetFileName(strFile) & ".pdf.tmp"
 930:                fileInfo = mSettings.PDFParameters.dicFiles(strFile)
 940:                fileInfo.OutputFile = strTempFile
 950:            Next
@@ -176,7 +180,7 @@ Partial Public Class frmShellOptions
 1030:           strTempOutputFolder = mFileHandling.GetTempPDFSubFolder(strTempZipFolder)
 
 1040:           For Each strFile In mSettings.PDFParameters.dicFiles.Keys
-1050:               strTempFile = fncClearEndSlash(strTempOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(strFile) & ".pdf.tmp"
+1050:               strTempFile = fncClearEndSlash(strTempOutputFolder) & "\" & mFileHandling.fncGetFileName(strFile) & ".pdf.tmp"
 1060:               fileInfo = mSettings.PDFParameters.dicFiles(strFile)
 1070:               If fileInfo IsNot Nothing Then
 1080:                   fileInfo.OutputFile = strTempFile
@@ -199,7 +203,7 @@ Partial Public Class frmShellOptions
 1180:           strTempOutputFolder = mFileHandling.GetTempPDFSubFolder(strTempZipFolder)
 
 1190:           For Each strFile In mSettings.PDFParameters.dicFiles.Keys
-1200:               strTempFile = fncClearEndSlash(strTempOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(strFile) & ".pdf.tmp"
+1200:               strTempFile = fncClearEndSlash(strTempOutputFolder) & "\" & mFileHandling.fncGetFileName(strFile) & ".pdf.tmp"
 1210:               fileInfo = mSettings.PDFParameters.dicFiles(strFile)
 1220:               If fileInfo IsNot Nothing Then
 1230:                   fileInfo.OutputFile = strTempFile
@@ -232,7 +236,7 @@ Partial Public Class frmShellOptions
 1350:               strTempOutputFolder = mFileHandling.GetTempPDFSubFolder(strTempZipFolder)
 
 1360:               For Each strFile In mSettings.PDFParameters.dicFiles.Keys
-1370:                   strTempOutputFile = fncClearEndSlash(strTempOutputFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(strFile) & ".pdf.tmp"
+1370:                   strTempOutputFile = fncClearEndSlash(strTempOutputFolder) & "\" & mFileHandling.fncGetFileName(strFile) & ".pdf.tmp"
 1380:                   fileInfo = mSettings.PDFParameters.dicFiles(strFile)
 1390:                   If fileInfo IsNot Nothing Then
 1400:                       fileInfo.OutputFile = strTempOutputFile
@@ -258,7 +262,7 @@ Partial Public Class frmShellOptions
 1520:           mSettings.PDFParameters.ParentPDFPath = strTempFile
 
 1530:           For Each strFile In mSettings.PDFParameters.dicFiles.Keys
-1540:               strTempFile = fncClearEndSlash(strTempFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(strFile) & ".pdf.tmp"
+1540:               strTempFile = fncClearEndSlash(strTempFolder) & "\" & mFileHandling.fncGetFileName(strFile) & ".pdf.tmp"
 1550:               fileInfo = mSettings.PDFParameters.dicFiles(strFile)
 1560:               If fileInfo IsNot Nothing Then
 1570:                   fileInfo.OutputFile = strTempFile

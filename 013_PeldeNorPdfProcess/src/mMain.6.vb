@@ -364,6 +364,7 @@ ErrorHandler:
 700:                                BackgroundWorker1.ReportProgress(intCurrentFileCount, New mFileHandling.ControlWithText(strProgressMessage, intTotalFilesInfoCount, True))
 
 710:                                strCurrentSourceFileDestinationPDFPath = fncClearEndSlash(strZipDestinationFolder) & "\" & mFileHandling.GetFileNameWithoutExtension(strCurrentFileInProcess) & ".pdf.tmp"
+                                If currentSourceFolder.GetFiles(mFileHandling.GetFileNameWithoutExtension(strCurrentFileInProcess) & ".*").Length > 1 Then strCurrentSourceFileDestinationPDFPath = fncClearEndSlash(strZipDestinationFolder) & "\" & strCurrentSourceFileName & ".pdf.tmp"
 
 720:                                If mFileExtension.IsSupportedSourceFileFormat(strCurrentFileInProcess) Then
 730:                                    If strParentFileName <> "" Then

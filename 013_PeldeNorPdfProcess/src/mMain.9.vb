@@ -357,7 +357,7 @@ ErrorHandler:
 
 
 530:                For Each strSourceFile In PDFParameters.dicFiles.Keys
-540:                    strOutputFile = fncClearEndSlash(strTempPDFFileFolder) & "\" & GetFileNameWithoutExtension(strSourceFile) & ".pdf.tmp"
+540:                    strOutputFile = fncClearEndSlash(strTempPDFFileFolder) & "\" & fncGetFileName(strSourceFile) & ".pdf.tmp"
 550:                    objFileInfo = PDFParameters.dicFiles.Item(strSourceFile)
 
 560:                    If objFileInfo IsNot Nothing Then
@@ -384,7 +384,7 @@ ErrorHandler:
 660:                strTempPDFFileFolder = GetTempPDFSubFolder(strZIPTempExtractFolder)
 
 670:                For Each strSourceFile In PDFParameters.dicFiles.Keys
-680:                    strOutputFile = fncClearEndSlash(strTempPDFFileFolder) & "\" & GetFileNameWithoutExtension(strSourceFile) & ".pdf.tmp"
+680:                    strOutputFile = fncClearEndSlash(strTempPDFFileFolder) & "\" & fncGetFileName(strSourceFile) & ".pdf.tmp"
 690:                    objFileInfo = PDFParameters.dicFiles.Item(strSourceFile)
 
 700:                    If objFileInfo IsNot Nothing Then

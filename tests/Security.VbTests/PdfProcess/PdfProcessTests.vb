@@ -135,6 +135,24 @@ Public Class PdfProcessTests
         Assert.True(HasColor(PageImages(Path.Combine(strDir, "scan_002.pdf")).Single(), Color.Pink))
     End Sub
 
+    ''' <summary>
+    ''' The zip holds a text and a picture of the same name; the PDF beside it has a page of each.
+    ''' </summary>
+    <Fact>
+    Public Sub QuickPdfOfAZipConvertsEachEntry()
+        Dim strZip As String = Path.Combine(strDir, "pack.zip")
+        Using objZip As IO.Compression.ZipArchive = IO.Compression.ZipFile.Open(strZip, IO.Compression.ZipArchiveMode.Create)
+            IO.Compression.ZipFileExtensions.CreateEntryFromFile(objZip, TextFile("inzip.txt", "Quarterly report"), "inzip.txt")
+            IO.Compression.ZipFileExtensions.CreateEntryFromFile(objZip, ImageFile("inzip.png", Color.LightBlue), "inzip.png")
+        End Using
+
+        Finish(Start("""" & strZip & """ 1"))
+
+        Dim strPdf As String = Path.Combine(strDir, "pack.pdf")
+        Assert.Equal(1, Enumerable.Count(Split(PdfText(strPdf), "Quarterly report")) - 1)
+        Assert.Contains(PageImages(strPdf), Function(p) HasColor(p, Color.LightBlue))
+    End Sub
+
     <Fact>
     Public Sub ShellOptionsConvertAddedFilesIntoOnePdfWithTheDefaultWatermark()
         Dim objWatermark As New cWatermark With {.TemplateName = "Draft", .WatermarkType = enWatermarkType.Text, .watermarkText = {"DRAFT"}, .watermarkFontOpacity = 50, .FontName = "Helvetica"}
