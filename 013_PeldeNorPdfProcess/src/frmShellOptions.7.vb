@@ -34,6 +34,7 @@ Partial Public Class frmShellOptions
 160:            End If
 
 170:            PDFParameters.PDFWatermark.watermarkText = Split(.tbTexts.Text, vbNewLine)
+180:            PDFParameters.PDFWatermark.watermarkRotation = .PDFWatermark.watermarkRotation
 
 190:            PDFParameters.PDFWatermark.watermarkFontSize = CSng(.cboSize.Text)
 

@@ -121,7 +121,7 @@ ErrorHandler:
 110:            If .WatermarkType = enWatermarkType.Image Then
 120:                blnChanged = AddWatermarkImageSelectPdf(objDocument, .WatermarkImagePath, .watermarkFontOpacity) Or blnChanged
 130:            Else
-140:                blnChanged = AddWatermarkTextSelectPdf(objDocument, .watermarkText, .watermarkFontOpacity) Or blnChanged
+140:                blnChanged = AddWatermarkTextSelectPdf(objDocument, .watermarkText, .watermarkFontOpacity, .watermarkRotation) Or blnChanged
 150:            End If
 160:        End If
 170:    End With

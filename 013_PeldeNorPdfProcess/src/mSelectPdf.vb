@@ -422,11 +422,11 @@ err_Renamed:
 
 
     ''' <summary>
-    ''' Text watermark: the lines are joined with CRLF and drawn in 48pt Helvetica through a
-    ''' foreground document template sized from page 0. A Nothing colour leaves the colour to the
-    ''' library.
+    ''' Text watermark: the lines are joined with CRLF and drawn in 48pt Helvetica, turned by
+    ''' watermarkRotation degrees, through a foreground document template sized from page 0. A
+    ''' Nothing colour leaves the colour to the library.
     ''' </summary>
-    Public Function AddWatermarkTextSelectPdf(ByRef doc As SelectPdf.PdfDocument, watermarkText() As String, Optional watermarkFontOpacity As Single = 40.0!) As Boolean
+    Public Function AddWatermarkTextSelectPdf(ByRef doc As SelectPdf.PdfDocument, watermarkText() As String, Optional watermarkFontOpacity As Single = 40.0!, Optional watermarkRotation As Single = 0) As Boolean
 10:     On Error GoTo err_Renamed
 
         Dim pdfColorObject As SelectPdf.PdfColor = Nothing
@@ -442,6 +442,7 @@ err_Renamed:
 170:    Dim template As SelectPdf.PdfTemplate = doc.AddTemplate(doc.Pages(0).ClientRectangle)
 180:    Dim element As SelectPdf.PdfTextElement = New SelectPdf.PdfTextElement(0.0F, 0.0F, doc.Pages(0).ClientRectangle.Width, doc.Pages(0).ClientRectangle.Height, strWatermarkText, font, pdfColorObject)
 190:    element.Transparency = CInt(watermarkFontOpacity)
+200:    element.Direction = watermarkRotation
         ' Height is one font line however many lines were joined. posY adds 10 before halving,
         ' moving the text 5pt down: with an 842pt area and a 55pt line, posY = (842 - 55 + 10) / 2
         ' = 398.5.

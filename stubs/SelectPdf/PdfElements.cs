@@ -116,6 +116,9 @@ namespace SelectPdf
         public PdfFont Font { get; set; }
         public PdfColor ForeColor { get; set; }
 
+        /// <summary>Degrees the text is turned about its middle, counter-clockwise on the page.</summary>
+        public float Direction { get; set; }
+
         internal override void Draw(XGraphics graphics, RectangleF area, int pageNumber, int totalPages)
         {
             var color = ForeColor?.Color ?? Color.Black;
@@ -123,7 +126,11 @@ namespace SelectPdf
             var width = Width > 0 ? Width : area.Width - X;
             var height = Height > 0 ? Height : area.Height - Y;
             var value = text.Replace("{page_number}", pageNumber.ToString()).Replace("{total_pages}", totalPages.ToString());
+            var state = graphics.Save();
+            var size = graphics.MeasureString(value, Font.XFont);
+            graphics.RotateAtTransform(-Direction, new XPoint(area.X + X + size.Width / 2, area.Y + Y + size.Height / 2));
             new XTextFormatter(graphics).DrawString(value, Font.XFont, brush, new XRect(area.X + X, area.Y + Y, Math.Max(width, 1), Math.Max(height, 1)));
+            graphics.Restore(state);
         }
     }
 

@@ -153,6 +153,29 @@ Public Class PdfProcessTests
         Assert.Contains(PageImages(strPdf), Function(p) HasColor(p, Color.LightBlue))
     End Sub
 
+    ''' <summary>
+    ''' A watermark chosen with the Watermark button, at the dialog's -45 degrees: its grey letters
+    ''' climb down over a band much taller than one line.
+    ''' </summary>
+    <Fact>
+    Public Sub ShellOptionsWatermarkIsTurnedAsTheDialogSays()
+        Dim strText As String = TextFile("notes.txt", "Quarterly report")
+
+        Dim p As Process = Start("""" & strText & """ """ & TextFile("other.txt", "Other") & """ 2")
+        ' Watermark..., a profile name, Confirm; Subfolder 'Converted', Continue.
+        Click("PeldeNor PDF Converter", 200, 277)
+        Click("PDF Watermark", 296, 46)
+        Xdotool("type --delay 10 Stamp")
+        Click("PDF Watermark", 513, 560)
+        Click("PeldeNor PDF Converter", 41, 89)
+        Click("PeldeNor PDF Converter", 276, 330)
+        Finish(p)
+
+        Dim objPage As Bitmap = PageImages(Path.Combine(strDir, "Converted", "notes.pdf")).Single()
+        Dim lstRows As List(Of Integer) = Enumerable.Range(objPage.Height \ 4, objPage.Height \ 2).Where(Function(y) Enumerable.Range(0, objPage.Width).Any(Function(x) objPage.GetPixel(x, y).R < 230)).ToList()
+        Assert.True(lstRows.Last - lstRows.First > objPage.Height \ 5, lstRows.First & "-" & lstRows.Last)
+    End Sub
+
     <Fact>
     Public Sub ShellOptionsConvertAddedFilesIntoOnePdfWithTheDefaultWatermark()
         Dim objWatermark As New cWatermark With {.TemplateName = "Draft", .WatermarkType = enWatermarkType.Text, .watermarkText = {"DRAFT"}, .watermarkFontOpacity = 50, .FontName = "Helvetica"}
