@@ -135,6 +135,47 @@ Public Class PdfProcessTests
         Assert.True(HasColor(PageImages(Path.Combine(strDir, "scan_002.pdf")).Single(), Color.Pink))
     End Sub
 
+    ''' <summary>
+    ''' The zip holds a text and a picture of the same name; the PDF beside it has a page of each.
+    ''' </summary>
+    <Fact>
+    Public Sub QuickPdfOfAZipConvertsEachEntry()
+        Dim strZip As String = Path.Combine(strDir, "pack.zip")
+        Using objZip As IO.Compression.ZipArchive = IO.Compression.ZipFile.Open(strZip, IO.Compression.ZipArchiveMode.Create)
+            IO.Compression.ZipFileExtensions.CreateEntryFromFile(objZip, TextFile("inzip.txt", "Quarterly report"), "inzip.txt")
+            IO.Compression.ZipFileExtensions.CreateEntryFromFile(objZip, ImageFile("inzip.png", Color.LightBlue), "inzip.png")
+        End Using
+
+        Finish(Start("""" & strZip & """ 1"))
+
+        Dim strPdf As String = Path.Combine(strDir, "pack.pdf")
+        Assert.Equal(1, Enumerable.Count(Split(PdfText(strPdf), "Quarterly report")) - 1)
+        Assert.Contains(PageImages(strPdf), Function(p) HasColor(p, Color.LightBlue))
+    End Sub
+
+    ''' <summary>
+    ''' A watermark chosen with the Watermark button, at the dialog's -45 degrees: its grey letters
+    ''' climb down over a band much taller than one line.
+    ''' </summary>
+    <Fact>
+    Public Sub ShellOptionsWatermarkIsTurnedAsTheDialogSays()
+        Dim strText As String = TextFile("notes.txt", "Quarterly report")
+
+        Dim p As Process = Start("""" & strText & """ """ & TextFile("other.txt", "Other") & """ 2")
+        ' Watermark..., a profile name, Confirm; Subfolder 'Converted', Continue.
+        Click("PeldeNor PDF Converter", 200, 277)
+        Click("PDF Watermark", 296, 46)
+        Xdotool("type --delay 10 Stamp")
+        Click("PDF Watermark", 513, 560)
+        Click("PeldeNor PDF Converter", 41, 89)
+        Click("PeldeNor PDF Converter", 276, 330)
+        Finish(p)
+
+        Dim objPage As Bitmap = PageImages(Path.Combine(strDir, "Converted", "notes.pdf")).Single()
+        Dim lstRows As List(Of Integer) = Enumerable.Range(objPage.Height \ 4, objPage.Height \ 2).Where(Function(y) Enumerable.Range(0, objPage.Width).Any(Function(x) objPage.GetPixel(x, y).R < 230)).ToList()
+        Assert.True(lstRows.Last - lstRows.First > objPage.Height \ 5, lstRows.First & "-" & lstRows.Last)
+    End Sub
+
     <Fact>
     Public Sub ShellOptionsConvertAddedFilesIntoOnePdfWithTheDefaultWatermark()
         Dim objWatermark As New cWatermark With {.TemplateName = "Draft", .WatermarkType = enWatermarkType.Text, .watermarkText = {"DRAFT"}, .watermarkFontOpacity = 50, .FontName = "Helvetica"}
