@@ -26,6 +26,7 @@ Partial Public Class frmShellOptions
 110:    Dim strDefaultOutputFolder As String = ""
 
 120:    If blnSingleFileMode Then
+125:        mSettings.ActionType = mSettings.enActionType.Convert
 
 130:        strPrevFilePath = mSettings.PDFParameters.dicFiles.First().Key
 140:        strFileNameOnly = mFileHandling.GetFileNameWithoutExtension(strPrevFilePath)

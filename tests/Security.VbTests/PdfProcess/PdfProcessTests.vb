@@ -218,6 +218,16 @@ Public Class PdfProcessTests
         Assert.True(File.Exists(Path.Combine(strDir, "Converted", "photo.pdf")))
     End Sub
 
+    ''' <summary>Explorer's action 2 on one file: Continue with the default Source Folder.</summary>
+    <Fact>
+    Public Sub ShellOptionsWithOneFileSaveItsPdfBesideIt()
+        Dim p As Process = Start("""" & TextFile("notes.txt", "Quarterly report") & """ 2")
+        Click("PeldeNor PDF Converter", 276, 330)
+        Finish(p)
+
+        Assert.Contains("Quarterly report", PdfText(Path.Combine(strDir, "notes.pdf")))
+    End Sub
+
     <Fact>
     Public Sub CombineMergesTheFilesIntoTheChosenPdf()
         Dim strText As String = TextFile("notes.txt", "Quarterly report")
