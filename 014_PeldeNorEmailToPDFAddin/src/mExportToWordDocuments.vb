@@ -74,7 +74,7 @@ L0:
 190:            strStoreID = GetItemStoreID(ouiItem)
             End If
 200:        subExecute("PeldeNor.EmailToPDFProcess", EncodeFriendlyCommandParameter(strPagePath) & "|" & EncodeFriendlyCommandParameter(strFilePath) & "|" & intFormat & "|" & CInt(blnForward) & "|" &
-                       CInt(intPDFType) & "|" & EncodeFriendlyCommandParameter(strAttachmentTempFolder) & "|" & CInt(blnAdvancedMode) & "|" & EncodeFriendlyCommandParameter(CStr(ouiItem.Subject)) & "|" &
+                       CInt(intAttachmentsType) & "|" & EncodeFriendlyCommandParameter(strAttachmentTempFolder) & "|" & CInt(blnAdvancedMode) & "|" & EncodeFriendlyCommandParameter(CStr(ouiItem.Subject)) & "|" &
                        CInt(blnAutoMode) & "|" & EncodeFriendlyCommandParameter(strPrefix) & "|" & strEntryID & "|" & strStoreID & "|", "")
         End If
 210:    Return strPagePath

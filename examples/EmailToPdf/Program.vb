@@ -19,6 +19,8 @@ Module Program
             Case "settings"
                 strCommand = "Settings|0|"
             Case "save", "forward", "sticky"
+                ' -1 is the saved mode, which the add-in works out before it saves the attachments and starts the process.
+                If args(0) <> "sticky" And args(1) = "-1" Then args(1) = CStr(CInt(objGlobalSettings.intAttachmentsPDF))
                 Dim objMail As Object = CreateObject("Redemption.RDOSession").GetMessageFromMsgFile(args(2))
                 Dim strPage As String = SaveMailPage(objMail)
                 Dim strAttachments As String = SaveAttachments(objMail, CInt(args(1)), args(0) = "sticky")

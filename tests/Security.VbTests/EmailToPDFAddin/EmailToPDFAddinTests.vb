@@ -98,11 +98,14 @@ Namespace EmailToPDFAddin
         End Function
 
         <Fact>
-        Public Sub SaveAsPdfWritesTheSelectedMail()
-            Host("folder Inbox", "select 1", "answer Save file=" & WindowsPath(Out & "/report.pdf"), "click cmdSaveAsPDF", "wait " & Out & "/report.pdf 240")
-            Dim strText = PdfText(Path.Combine(Out, "report.pdf"))
+        Public Sub SaveAsPdfWritesTheSelectedMailAndItsAttachmentsInTheSavedMode()
+            ' The saved mode combines the attachments into a PDF of their own; no message is shown.
+            Settings("peldenor/emailtopdfhelper", "HidePopupMessage", "1")
+            Host("folder Inbox", "select 1", "answer Save file=" & WindowsPath(Out & "/report.pdf"), "click cmdSaveAsPDF", "wait " & Out & "/report_PDFs/report_AttachmentsMerged.pdf 240")
+            Dim strText = PdfText(Path.Combine(Out, "report_PDFs", "report.pdf"))
             Assert.Contains("Subject: Quarterly report", strText)
             Assert.Contains("The Quarterly report of the week.", strText)
+            Assert.Contains("Figures of the Quarterly report", PdfText(Path.Combine(Out, "report_PDFs", "report_AttachmentsMerged.pdf")))
         End Sub
 
         <Fact>
