@@ -193,7 +193,11 @@ namespace SelectPdf
         readonly List<PdfPortfolioFile> files;
         internal readonly List<PdfPortfolioFile> Added = new List<PdfPortfolioFile>();
 
-        internal PdfPortfolioFilesCollection(List<PdfPortfolioFile> files) => this.files = files;
+        /// <summary>
+        /// The files the document holds are written again with those added: PDFsharp puts a new
+        /// EmbeddedFiles tree in place of the one it loaded.
+        /// </summary>
+        internal PdfPortfolioFilesCollection(List<PdfPortfolioFile> files) => Added.AddRange(this.files = files);
 
         public int Count => files.Count;
 

@@ -186,12 +186,12 @@ Namespace EmailToPDFProcess
             Dim strPdf As String = Path.Combine(strOut, "existing.pdf")
             File.Copy(Path.Combine(objMails.Folder, "terms.pdf"), strPdf)
 
-            EmailToPdf("append " & CInt(enPDFExportMode.enPDF_AddOrReorderPdfPage) & " " & strPdf & " 0 " & objMails.HtmlMail)
+            EmailToPdf("append " & CInt(enPDFExportMode.enPDF_AddOrReorderPdfPage) & " " & strPdf & " 0 " & objMails.HtmlMail & " " & objMails.PlainMail)
 
-            Assert.Equal(2, PageCount(strPdf))
+            Assert.Equal(3, PageCount(strPdf))
             Dim strText As String = PdfText(strPdf)
-            Assert.True(strText.IndexOf("Terms and conditions") < strText.IndexOf("Hello Bob"), strText)
-            Assert.Contains("4 embedded files", EmbeddedFiles(strPdf))
+            Assert.True(strText.IndexOf("Terms and conditions") < strText.IndexOf("Hello Bob") And strText.IndexOf("Hello Bob") < strText.IndexOf("Second line of the note."), strText)
+            Assert.Contains("5 embedded files", EmbeddedFiles(strPdf))
         End Sub
 
         <Fact>
