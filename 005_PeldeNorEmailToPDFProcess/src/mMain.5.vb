@@ -7,6 +7,7 @@ Partial Module mMain
 
     ''' <summary>
     ''' Converts every attachment in strAttachmentFolderPath and returns either the merged PDF path
+    ''' (none when they are merged into the email's own PDF, which the caller holds already)
     ''' or, in IndividualFiles mode, the produced PDF paths joined by CRLF. Order comes from
     ''' ReorderList.txt when it has entries. Otherwise every file in the folder is used except
     ''' ExtLst.txt and ReorderList.txt; those two still count in the progress totals.
@@ -342,7 +343,7 @@ Partial Module mMain
 
 1810:   strSourceFilesInFolder = strEmailPurposeSummary
 
-1820:   ConvertAttachmentsToPDF = strMergedAttachmentsFilePath
+1820:   ConvertAttachmentsToPDF = IIf(blnCreateConsolidatedAttachments, "", strMergedAttachmentsFilePath)
 
 1830:   Exit Function
 ' Any error in the numbered body jumps here. Erl reports the numeric line label last passed, so

@@ -117,6 +117,12 @@ Namespace EmailToPDFAddin
         End Sub
 
         <Fact>
+        Public Sub ForwardingMailAndAttachmentsInOnePdfAttachesThatPdfOnce()
+            Host("folder Inbox", "select 2", "click cmdForwardCombineAllIntoOnePDF", "wait " & Outbox & "/*.eml 240")
+            Assert.Contains("Figures of the Meeting notes", PdfText(AttachedPdfs(Directory.GetFiles(Outbox, "*.eml").Single()).Single()))
+        End Sub
+
+        <Fact>
         Public Sub ForwardingSeveralMailsAttachesTheirPdfsToOneNewMail()
             Host("folder Inbox", "select 1,2", "answer Batch optNamingGeneric=true txtGenericName=Mail press=cmdProcess", "click cmdForwardAsPDF", "wait " & Outbox & "/*.eml 300")
             Dim arrPdfs = AttachedPdfs(Directory.GetFiles(Outbox, "*.eml").Single())
