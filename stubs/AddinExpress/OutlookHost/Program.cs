@@ -245,7 +245,7 @@ namespace OutlookHost
         }
 
         /// <summary>Prints each new window; fills the next answered one; closes a message box or
-        /// dialog that is left unanswered.</summary>
+        /// dialog that is left unanswered, once no dialog over it keeps it disabled.</summary>
         private static void AnswerWindows()
         {
             foreach (Form form in Application.OpenForms.Cast<Form>().Where(form => form.Visible).ToList())
@@ -265,7 +265,7 @@ namespace OutlookHost
                     windows[form] = DateTime.MaxValue;
                     form.BeginInvoke(new Action(() => Fill(form, answer.Skip(1))));
                 }
-                else if (form.Modal && DateTime.Now - windows[form] > TimeSpan.FromSeconds(3))
+                else if (form.Modal && form.Enabled && DateTime.Now - windows[form] > TimeSpan.FromSeconds(3))
                 {
                     windows[form] = DateTime.MaxValue;
                     Console.WriteLine("closed unanswered: " + form.Text);

@@ -25,12 +25,12 @@ Namespace EmailToPDFAddin
             Process.Start("chmod", "+x " & Path.Combine(Dir, "bin", "xdg-open")).WaitForExit()
         End Sub
 
-        Private Shared Sub WriteMail(strFile As String, strSubject As String, intNumber As Integer)
+        Private Shared Sub WriteMail(strFile As String, strSubject As String, intNumber As Integer, Optional intAttachments As Integer = 1)
             File.WriteAllText(strFile, "From: Alice <alice@example.org>" & vbLf & "To: Bob <bob@example.org>" & vbLf & "Subject: " & strSubject & vbLf &
                 "Date: Mon, 01 Dec 2025 10:0" & intNumber & ":00 +0000" & vbLf & "MIME-Version: 1.0" & vbLf & "Content-Type: multipart/mixed; boundary=b" & vbLf & vbLf &
                 "--b" & vbLf & "Content-Type: text/html; charset=utf-8" & vbLf & vbLf & "<html><body><p>The " & strSubject & " of the week.</p></body></html>" & vbLf &
-                "--b" & vbLf & "Content-Type: text/plain; name=figures" & intNumber & ".txt" & vbLf & "Content-Disposition: attachment; filename=figures" & intNumber & ".txt" & vbLf & vbLf &
-                "Figures of the " & strSubject & vbLf & "--b--" & vbLf)
+                String.Concat(Enumerable.Range(intNumber, intAttachments).Select(Function(i) "--b" & vbLf & "Content-Type: text/plain; name=figures" & i & ".txt" & vbLf &
+                "Content-Disposition: attachment; filename=figures" & i & ".txt" & vbLf & vbLf & "Figures of the " & strSubject & vbLf)) & "--b--" & vbLf)
         End Sub
 
         ''' <summary>Values of a key under HKEY_CURRENT_USER\Software, in Mono's registry of the home.</summary>
@@ -99,8 +99,9 @@ Namespace EmailToPDFAddin
 
         <Fact>
         Public Sub SaveAsPdfWritesTheSelectedMailAndItsAttachmentsInTheSavedMode()
-            ' The saved mode combines the attachments into a PDF of their own; no message is shown.
-            Settings("peldenor/emailtopdfhelper", "HidePopupMessage", "1")
+            ' The saved mode combines the two attachments into a PDF of their own; the add-in tells of it
+            ' in two messages, the second over the first, which the host closes as the user does.
+            WriteMail(Path.Combine(Store, "Inbox", "01 Quarterly report.eml"), "Quarterly report", 1, 2)
             Host("folder Inbox", "select 1", "answer Save file=" & WindowsPath(Out & "/report.pdf"), "click cmdSaveAsPDF", "wait " & Out & "/report_PDFs/report_AttachmentsMerged.pdf 240")
             Dim strText = PdfText(Path.Combine(Out, "report_PDFs", "report.pdf"))
             Assert.Contains("Subject: Quarterly report", strText)
