@@ -13,11 +13,18 @@ Public Class frmPopupMessage
         objListener.Start()
     End Sub
 
+    ''' <summary>
+    ''' The next instance of the pipe is made as soon as a sender connects, before its message is
+    ''' read, so a sender that comes meanwhile waits for it instead of being lost.
+    ''' </summary>
     Private Sub ListenForMessages()
+        Dim objNext As NamedPipeServerStream = Nothing
         Do
             Try
-                Using objPipe As New NamedPipeServerStream(PIPE_NAME, PipeDirection.In)
+                Using objPipe As NamedPipeServerStream = If(objNext, New NamedPipeServerStream(PIPE_NAME, PipeDirection.In, NamedPipeServerStream.MaxAllowedServerInstances))
+                    objNext = Nothing
                     objPipe.WaitForConnection()
+                    objNext = New NamedPipeServerStream(PIPE_NAME, PipeDirection.In, NamedPipeServerStream.MaxAllowedServerInstances)
                     Using objReader As New StreamReader(objPipe)
                         BeginInvoke(New Action(Of String)(AddressOf ProcessMessage), objReader.ReadToEnd())
                     End Using
