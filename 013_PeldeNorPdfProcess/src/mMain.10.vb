@@ -148,7 +148,7 @@ errHandler:
                 strOutputFileName = strBaseZipName & "---" & strFileFirst60Characters
 
 290:            If strOutputFileName <> "" Then
-300:                strOutputFilePath = Path.Combine(strOutputFolder, strOutputFileName)
+300:                strOutputFilePath = Path.GetFullPath(Path.Combine(strOutputFolder, strOutputFileName))
 310:                entry.ExtractToFile(strOutputFilePath, False)
 
 320:                If My.Computer.FileSystem.FileExists(strOutputFilePath) Then

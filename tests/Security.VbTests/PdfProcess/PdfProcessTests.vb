@@ -56,6 +56,17 @@ Public Class PdfProcessTests
         Return strFile
     End Function
 
+    ''' <summary>A zip holding the files under their names.</summary>
+    Private Function ZipOf(strName As String, ParamArray strFiles() As String) As String
+        Dim strZip As String = Path.Combine(strDir, strName)
+        Using objZip As IO.Compression.ZipArchive = IO.Compression.ZipFile.Open(strZip, IO.Compression.ZipArchiveMode.Create)
+            For Each strFile As String In strFiles
+                IO.Compression.ZipFileExtensions.CreateEntryFromFile(objZip, strFile, Path.GetFileName(strFile))
+            Next
+        End Using
+        Return strZip
+    End Function
+
     ''' <summary>The pages of the PDF as images, 20 dpi.</summary>
     Private Function PageImages(strPdf As String) As List(Of Bitmap)
         Dim strPrefix As String = Path.Combine(NewTempDir(), "page")
@@ -140,11 +151,7 @@ Public Class PdfProcessTests
     ''' </summary>
     <Fact>
     Public Sub QuickPdfOfAZipConvertsEachEntry()
-        Dim strZip As String = Path.Combine(strDir, "pack.zip")
-        Using objZip As IO.Compression.ZipArchive = IO.Compression.ZipFile.Open(strZip, IO.Compression.ZipArchiveMode.Create)
-            IO.Compression.ZipFileExtensions.CreateEntryFromFile(objZip, TextFile("inzip.txt", "Quarterly report"), "inzip.txt")
-            IO.Compression.ZipFileExtensions.CreateEntryFromFile(objZip, ImageFile("inzip.png", Color.LightBlue), "inzip.png")
-        End Using
+        Dim strZip As String = ZipOf("pack.zip", TextFile("inzip.txt", "Quarterly report"), ImageFile("inzip.png", Color.LightBlue))
 
         Finish(Start("""" & strZip & """ 1"))
 
@@ -226,6 +233,19 @@ Public Class PdfProcessTests
         Finish(p)
 
         Assert.Contains("Quarterly report", PdfText(Path.Combine(strDir, "notes.pdf")))
+    End Sub
+
+    ''' <summary>Action 2 on one zip, Combine All to One PDF in Source Folder: a page for each entry, once.</summary>
+    <Fact>
+    Public Sub ShellOptionsWithOneZipCombineEachEntryOnce()
+        Dim strZip As String = ZipOf("pack.zip", TextFile("memo.txt", "Quarterly report"), ImageFile("blue.png", Color.LightBlue))
+
+        Dim p As Process = Start("""" & strZip & """ 2")
+        Click("PeldeNor PDF Converter", 40, 188)
+        Click("PeldeNor PDF Converter", 276, 330)
+        Finish(p)
+
+        Assert.Equal(2, PageImages(Path.Combine(strDir, "MergedDocuments.pdf")).Count)
     End Sub
 
     <Fact>
