@@ -54,7 +54,7 @@ Partial Public Class frmShellOptions
             dirInfo = My.Computer.FileSystem.GetDirectoryInfo(strWorkingFolder)
             If Not dirInfo Is Nothing Then
                 ' Store image path'
-                For Each fleInfo In dirInfo.GetFiles
+                For Each fleInfo In dirInfo.GetFiles.OrderBy(Function(f) f.Name)
                     strSourceFile = fleInfo.FullName
                     objSingleFileInfo = New mSettings.cFileInfo
                     objSingleFileInfo.SourceFile = strSourceFile

@@ -248,6 +248,19 @@ Public Class PdfProcessTests
         Assert.Equal(2, PageImages(Path.Combine(strDir, "MergedDocuments.pdf")).Count)
     End Sub
 
+    ''' <summary>Action 2 on one multi-page TIFF, Combine All to One PDF in Source Folder: the pages in their order.</summary>
+    <Fact>
+    Public Sub ShellOptionsWithOneTiffCombineThePagesInOrder()
+        Dim p As Process = Start("""" & ImageFile("scan.tif", Color.Yellow, Color.Pink) & """ 2")
+        Click("PeldeNor PDF Converter", 40, 186)
+        Click("PeldeNor PDF Converter", 276, 330)
+        Finish(p)
+
+        Dim lstPages As List(Of Bitmap) = PageImages(Path.Combine(strDir, "MergedDocuments.pdf"))
+        Assert.True(HasColor(lstPages(0), Color.Yellow))
+        Assert.True(HasColor(lstPages(1), Color.Pink))
+    End Sub
+
     <Fact>
     Public Sub CombineMergesTheFilesIntoTheChosenPdf()
         Dim strText As String = TextFile("notes.txt", "Quarterly report")
