@@ -462,7 +462,7 @@ L0:
 1000:           strOutputFile = GetOutputFileName(strSourceFile, fncClearEndSlash(strOutputFolder), strParentFolderNamePrefix)
 
 1060:           FileInfo.OutputFile = strOutputFile
-1070:           FileInfo.AttachmentsFolder = ExtractFilesFromZIP2(strSourceFile, PDFParameters.PDFExportMode, -1, False, True)
+1070:           FileInfo.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, PDFParameters.PDFExportMode, -1, True)
 
 1110:       End If
 

@@ -458,7 +458,7 @@ ErrorHandler:
 740:                strOutputFile = fncClearEndSlash(tmpOutputFolder) & "\" & GetFileNameWithoutExtension(strSourceFile) & ".pdf.tmp"
 750:                objInputFile = PDFParameters.dicFiles.Item(strSourceFile)
 810:                objInputFile.OutputFile = strOutputFile
-820:                objInputFile.AttachmentsFolder = ExtractFilesFromZIP2(strSourceFile, PDFParameters.PDFExportMode, -1, False, False)
+820:                objInputFile.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, PDFParameters.PDFExportMode, -1, False, "")
 860:            Next
 870:        ElseIf objGlobalSettings.intEmailChoice = 1 Then
 880:            PDFParameters.PDFExportMode = enPDFExportMode.MergeAll
@@ -474,7 +474,7 @@ ErrorHandler:
 960:                objInputFile = PDFParameters.dicFiles.Item(strSourceFile)
 970:                If (objInputFile IsNot Nothing) Then
 1030:                   objInputFile.OutputFile = strOutputFile
-1040:                   objInputFile.AttachmentsFolder = ExtractFilesFromZIP2(strSourceFile, PDFParameters.PDFExportMode, -1, False, False)
+1040:                   objInputFile.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, PDFParameters.PDFExportMode, -1, False, "")
 1080:               End If
 1090:           Next
 1100:       Else

@@ -97,6 +97,14 @@ Public Class PdfProcessTests
         Assert.True(blnExited, "The program didn't end")
     End Sub
 
+    ''' <summary>A new folder, where the Office stand-in writes the new mails.</summary>
+    Private Shared Function NewOutbox() As String
+        Dim strOutbox As String = NewTempDir()
+        Registry.SetValue("HKEY_CURRENT_USER\Software\OfficeStandIn", "Outbox", strOutbox)
+        Registry.CurrentUser.OpenSubKey("Software\OfficeStandIn").Flush()
+        Return strOutbox
+    End Function
+
     Private Shared Function Xdotool(strArguments As String) As String
         Return Tool("xdotool", strArguments).Trim()
     End Function
@@ -297,9 +305,7 @@ Public Class PdfProcessTests
 
     <Fact>
     Public Sub EmailAttachesThePdfsToANewMail()
-        Dim strOutbox As String = NewTempDir()
-        Registry.SetValue("HKEY_CURRENT_USER\Software\OfficeStandIn", "Outbox", strOutbox)
-        Registry.CurrentUser.OpenSubKey("Software\OfficeStandIn").Flush()
+        Dim strOutbox As String = NewOutbox()
         Dim strText As String = TextFile("notes.txt", "Quarterly report")
 
         Finish(Start("""" & strText & """ """ & ImageFile("photo.png", Color.LightBlue) & """ 5"))
@@ -308,6 +314,21 @@ Public Class PdfProcessTests
         Assert.Contains("filename=notes.pdf", strMail)
         Assert.Contains("filename=photo.pdf", strMail)
         Assert.False(File.Exists(Path.Combine(strDir, "notes.pdf")))
+    End Sub
+
+    ''' <summary>
+    ''' Action 5 on a zip and a text: the zip's entries in the one PDF of the zip (the zip setting's
+    ''' default), each once, and the text's PDF.
+    ''' </summary>
+    <Fact>
+    Public Sub EmailOfAZipAttachesThePdfOfItsEntries()
+        Dim strOutbox As String = NewOutbox()
+        Dim strZip As String = ZipOf("pack.zip", TextFile("memo.txt", "Quarterly report"), ImageFile("blue.png", Color.LightBlue))
+
+        Finish(Start("""" & strZip & """ """ & TextFile("notes.txt", "Meeting notes") & """ 5"))
+
+        Dim objMail As MimeKit.MimeMessage = MimeKit.MimeMessage.Load(Directory.GetFiles(strOutbox, "*.eml").Single())
+        Assert.Equal({"notes.pdf", "pack.pdf"}, objMail.Attachments.Select(Function(a) a.ContentDisposition.FileName).OrderBy(Function(n) n))
     End Sub
 
     <Fact>
