@@ -449,7 +449,7 @@ ErrorHandler:
 
 240:        If dirTempSplitTIFFFolder IsNot Nothing Then
 
-250:            For Each filTempSplitTIFF In dirTempSplitTIFFFolder.GetFiles()
+250:            For Each filTempSplitTIFF In dirTempSplitTIFFFolder.GetFiles.OrderBy(Function(f) f.Name)
 
 260:                strSourceFile = filTempSplitTIFF.FullName
 270:                objFileInfo = New cFileInfo

@@ -331,16 +331,20 @@ Public Class PdfProcessTests
         Assert.Equal({"notes.pdf", "pack.pdf"}, objMail.Attachments.Select(Function(a) a.ContentDisposition.FileName).OrderBy(Function(n) n))
     End Sub
 
+    ''' <summary>A two-page TIFF with the TIFF setting's one PDF: its pages in their order.</summary>
     <Fact>
     Public Sub AutomationModeConvertsIntoTheOutputFolderOfTheWatchedFolder()
         Dim strOutput As String = NewTempDir()
         Dim objAutomation As New cAutomation With {.SourceFolder = strDir, .OutputFolder = strOutput}
         objGlobalSettings.objAutomationList.dicList.Add(strDir, objAutomation)
+        objGlobalSettings.intTiFFChoice = 1
         SaveSettings()
 
-        Finish(Start("""" & TextFile("new.txt", "Scanned letter") & """ 7"))
+        Finish(Start("""" & ImageFile("new.tif", Color.Yellow, Color.Pink) & """ 7"))
 
-        Assert.Contains("Scanned letter", PdfText(Path.Combine(strOutput, "new.pdf")))
+        Dim lstPages As List(Of Bitmap) = PageImages(Path.Combine(strOutput, "new.pdf"))
+        Assert.True(HasColor(lstPages(0), Color.Yellow))
+        Assert.True(HasColor(lstPages(1), Color.Pink))
     End Sub
 
     ''' <summary>
