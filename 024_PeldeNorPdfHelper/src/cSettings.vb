@@ -67,8 +67,8 @@ Public Class cSettings
     Public intMSGChoice As Integer
     Public intMboxChoice As Integer
     Public intEmailChoice As Integer
-    Public EmailOnePDFName As String = CONST_MERGED_DOCUMENTS_TITLE
-    Public EmailPortfolioName As String = "Portfolio.pdf"
+    Public EmailOnePDFName As String = "MergedDocuments"
+    Public EmailPortfolioName As String = "Portfolio"
 
     'Where watermark, security, Bates and signature apply
     Public intWatermarkPdfFileSystem As Integer = 1

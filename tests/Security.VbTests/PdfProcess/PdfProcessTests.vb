@@ -317,18 +317,25 @@ Public Class PdfProcessTests
     End Sub
 
     ''' <summary>
-    ''' Action 5 on a zip and a text: the zip's entries in the one PDF of the zip (the zip setting's
-    ''' default), each once, and the text's PDF.
+    ''' Action 5 on a zip and a text with the email setting's one PDF: one attachment, named by the
+    ''' setting's default, with the zip's entries (each once) and the text.
     ''' </summary>
     <Fact>
     Public Sub EmailOfAZipAttachesThePdfOfItsEntries()
         Dim strOutbox As String = NewOutbox()
+        objGlobalSettings.intEmailChoice = 1
+        SaveSettings()
         Dim strZip As String = ZipOf("pack.zip", TextFile("memo.txt", "Quarterly report"), ImageFile("blue.png", Color.LightBlue))
 
         Finish(Start("""" & strZip & """ """ & TextFile("notes.txt", "Meeting notes") & """ 5"))
 
         Dim objMail As MimeKit.MimeMessage = MimeKit.MimeMessage.Load(Directory.GetFiles(strOutbox, "*.eml").Single())
-        Assert.Equal({"notes.pdf", "pack.pdf"}, objMail.Attachments.Select(Function(a) a.ContentDisposition.FileName).OrderBy(Function(n) n))
+        Dim objPdf As MimeKit.MimePart = objMail.Attachments.OfType(Of MimeKit.MimePart).Single()
+        Assert.Equal("MergedDocuments.pdf", objPdf.FileName)
+        Using objFile As FileStream = File.Create(Path.Combine(strDir, "attached.pdf"))
+            objPdf.Content.DecodeTo(objFile)
+        End Using
+        Assert.Equal(3, PageCount(Path.Combine(strDir, "attached.pdf")))
     End Sub
 
     ''' <summary>A two-page TIFF with the TIFF setting's one PDF: its pages in their order.</summary>
