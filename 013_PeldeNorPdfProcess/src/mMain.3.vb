@@ -453,7 +453,7 @@ L0:
 830:        If Not mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.Portfolio Then
 850:            strOutputFile = GetOutputFileName(strSourceFile, fncClearEndSlash(strTempFolder), strParentFolderNamePrefix)
 910:            FileInfo.OutputFile = strOutputFile
-920:            FileInfo.AttachmentsFolder = ExtractFilesFromZIP2(strSourceFile, mGlobal.enPDFExportMode.MergeAll, -1, False, True)
+920:            FileInfo.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, mGlobal.enPDFExportMode.MergeAll, -1, True)
 960:        End If
 
 970:    ElseIf mSettings.ActionType = mSettings.enActionType.PdfEmail Then

@@ -206,7 +206,7 @@ Error_Handler:
 420:            If mWordAutomation.IsZipFile(strFile) Then
                     'Extract files in sub folder to avoid clashing with output
 430:                strTempFolder = fncClearEndSlash(GetWindowsTempEpoSubFolder())
-440:                ExtractZipFile(strFile, strTempFolder, enPDFExportMode.MergeAll, False, enPDFExportMode.None, False, "")
+440:                ExtractZipFile3(strFile, strTempFolder, enPDFExportMode.MergeAll, False, enPDFExportMode.None, "")
 450:                objFileInfo.AttachmentsFolder = strTempFolder
                 End If
             End If

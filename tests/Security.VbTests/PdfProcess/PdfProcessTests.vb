@@ -303,6 +303,23 @@ Public Class PdfProcessTests
         Assert.Contains("Quarterly report", PdfText(strExisting))
     End Sub
 
+    ''' <summary>Action 4 on one zip, As PDF Pages: the existing page, then a page for each entry, once.</summary>
+    <Fact>
+    Public Sub AppendOfAZipAddsEachEntryOnce()
+        Dim strExisting As String = Path.Combine(strDir, "existing.pdf")
+        Finish(Start("""" & ImageFile("photo.png", Color.Yellow) & """ 1"))
+        File.Move(Path.Combine(strDir, "photo.pdf"), strExisting)
+        Dim strZip As String = ZipOf("pack.zip", TextFile("memo.txt", "Quarterly report"), ImageFile("blue.png", Color.LightBlue))
+
+        Dim p As Process = Start("""" & strZip & """ 4")
+        ChooseFile("Append to PDF", 398, 197, "Open", strExisting)
+        Finish(p)
+
+        Assert.Equal(3, PageCount(strExisting))
+        Assert.True(HasColor(PageImages(strExisting)(0), Color.Yellow))
+        Assert.Contains("Quarterly report", PdfText(strExisting))
+    End Sub
+
     <Fact>
     Public Sub EmailAttachesThePdfsToANewMail()
         Dim strOutbox As String = NewOutbox()
