@@ -13,6 +13,8 @@ Public Class PdfProcessTests
     Implements IDisposable
 
     Private ReadOnly strDir As String = NewTempDir()
+    ''' <summary>The programs this test started; one still open when it ends is closed, so its window can't take the next test's clicks.</summary>
+    Private Shared ReadOnly lstStarted As New List(Of Process)
 
     Public Sub New()
         Registry.CurrentUser.DeleteSubKeyTree("Software\PeldeNor\PdfHelper", False)
@@ -20,6 +22,11 @@ Public Class PdfProcessTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        For Each p As Process In lstStarted.Where(Function(objProcess) Not objProcess.HasExited)
+            p.Kill()
+            p.WaitForExit(10000)
+        Next
+        lstStarted.Clear()
         Registry.CurrentUser.DeleteSubKeyTree("Software\PeldeNor\PdfHelper", False)
         Registry.CurrentUser.DeleteSubKeyTree("Software\OfficeStandIn", False)
     End Sub
@@ -88,11 +95,26 @@ Public Class PdfProcessTests
         Dim psi As New ProcessStartInfo("mono", """" & If(strExe, Path.Combine(Bin, "PeldeNor.PdfProcess.exe")) & """ " & strArguments) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = Bin}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Return Process.Start(psi)
+        lstStarted.Add(Process.Start(psi))
+        Return lstStarted.Last
+    End Function
+
+    ''' <summary>
+    ''' The program started last. On a busy machine Mono's WinForms now and then can't open the X
+    ''' display and the program ends at once ("Could not open display"); it is then started again and
+    ''' the new one is given.
+    ''' </summary>
+    Private Shared Function Restarted() As Process
+        Dim p As Process = lstStarted.Last
+        If p.HasExited AndAlso p.ExitCode <> 0 AndAlso p.StandardError.ReadToEnd().Contains("Could not open display") Then lstStarted.Add(Process.Start(p.StartInfo))
+        Return lstStarted.Last
     End Function
 
     Private Shared Sub Finish(p As Process, Optional intTimeout As Integer = 240000)
-        Dim blnExited As Boolean = p.WaitForExit(intTimeout)
+        Do
+            p = lstStarted.Last
+        Loop Until Not p.WaitForExit(intTimeout) OrElse Restarted() Is p
+        Dim blnExited As Boolean = p.HasExited
         If Not blnExited Then p.Kill()
         Assert.True(blnExited, "The program didn't end")
     End Sub
@@ -114,6 +136,7 @@ Public Class PdfProcessTests
         For intTry As Integer = 1 To intTries
             Dim strId As String = Xdotool("search --onlyvisible --name ""^" & strTitle & """").Split(CChar(vbLf)).First()
             If strId <> "" Then Threading.Thread.Sleep(1500) : Return strId
+            If lstStarted.Count > 0 Then Restarted()
             Threading.Thread.Sleep(500)
         Next
         Throw New TimeoutException(strTitle)
@@ -131,7 +154,7 @@ Public Class PdfProcessTests
         For intTry As Integer = 1 To 5
             Click(strTitle, x, y)
             Try
-                WaitWindow(strDialog, 20)
+                WaitWindow(strDialog, 60)
                 Exit For
             Catch ex As TimeoutException When intTry < 5
             End Try
