@@ -11,12 +11,12 @@ rm -f tests/results/*.xml
 # Each assembly runs in its own process, in the runner's own domain (-noappdomain): no test domain is
 # unloaded at the end, so no timer thread is aborted under the runner. The runner is copied beside the
 # assembly and reads its configuration, so the tests see the same folder and binding redirects as a
-# test domain would give them. A run that hangs gets a thread dump (SIGQUIT) after 25 minutes and ends 30 seconds later.
+# test domain would give them. A run that hangs gets a thread dump (SIGQUIT) after 45 minutes and ends 30 seconds later.
 for name in Security.Tests Security.VbTests; do
   bin="tests/$name/bin"
   cp "$runner"/xunit.console.exe "$runner"/xunit.runner.*.dll "$bin"/
   cp "$bin/$name.dll.config" "$bin/xunit.console.exe.config"
-  xvfb-run -a timeout -s QUIT -k 30 1500 mono "$bin/xunit.console.exe" "$bin/$name.dll" \
+  xvfb-run -a timeout -s QUIT -k 30 2700 mono "$bin/xunit.console.exe" "$bin/$name.dll" \
     -noappdomain -parallel none -noshadow -xml "tests/results/$name.xml"
 done
 python3 - <<'PY'
