@@ -111,10 +111,11 @@ Public Class PdfProcessTests
     End Function
 
     Private Shared Sub Finish(p As Process, Optional intTimeout As Integer = 240000)
-        Do
+        Dim blnExited As Boolean = p.WaitForExit(intTimeout)
+        Do While blnExited AndAlso Restarted() IsNot p
             p = lstStarted.Last
-        Loop Until Not p.WaitForExit(intTimeout) OrElse Restarted() Is p
-        Dim blnExited As Boolean = p.HasExited
+            blnExited = p.WaitForExit(intTimeout)
+        Loop
         If Not blnExited Then p.Kill()
         Assert.True(blnExited, "The program didn't end")
     End Sub
