@@ -19,6 +19,13 @@ Public Module mMain
     ''' </summary>
     Public Sub subMain()
         SubPauseAutomation()
+        ' The Help Manual is that of the edition, which the PDF process takes from the plug-in DLL
+        ' beside the programs: the Converter's first, then the Editor's, the Studio's; with none the
+        ' Converter. Here the last match wins, so the order is reversed.
+        HELPCHM = "PDFConverterManual.pdf"
+        For Each strEdition As String In {"Studio", "Editor", "Converter"}
+            If File.Exists(Path.Combine(GetAppFolderPath(), "PeldeNor.Pdf" & strEdition & "Plugin.dll")) Then HELPCHM = "PDF" & strEdition & "Manual.pdf"
+        Next
         objGlobalSettings = New cSettings
         objGlobalSettings.ReadSettings()
         If Not subGetLicense(True) Then Exit Sub

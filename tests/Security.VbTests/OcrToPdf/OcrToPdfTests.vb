@@ -149,6 +149,21 @@ Public Class OcrToPdfTests
     End Sub
 
     <Fact>
+    Public Sub HelpManualOpensTheOcrToolsManualBesideIt()
+        Dim strOpened As String = RecordOpened()
+        Answer(Sub(f)
+                   Item(f, "HelpManualToolStripMenuItem").PerformClick()
+                   f.Close()
+               End Sub)
+        PeldeNor.OcrToPdf.mMain.Main()
+        Wait(1000)
+
+        Dim strManual As String = File.ReadAllText(strOpened).Trim()
+        Assert.Equal(Path.Combine(GetAppFolderPath(), "OcrToPdfManual.pdf"), strManual)
+        Assert.Contains("Perform OCR", PdfText(strManual))
+    End Sub
+
+    <Fact>
     Public Sub SingleFileIsBrowsedByPageAndReadInTheChosenLanguage()
         Dim strOutput As String = Path.Combine(strDir, "letter.ocr.pdf")
         Dim frm As frmOCR = Shown(Of frmOCR)(Sub(f) f.SourceFile = ScannedPdf("letter.pdf", "Dear customer", "Yours sincerely"))

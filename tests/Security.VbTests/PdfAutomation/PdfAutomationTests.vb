@@ -93,6 +93,28 @@ Public Class PdfAutomationTests
     End Sub
 
     <Fact>
+    Public Sub HelpManualOpensTheManualOfTheEditionBesideIt()
+        Dim strOpened As String = RecordOpened()
+        ' The Editor's plug-in alone beside the programs, as the Editor's installer places it.
+        Dim strPlugin As String = Path.Combine(GetAppFolderPath(), "PeldeNor.PdfEditorPlugin.dll")
+        File.WriteAllText(strPlugin, "")
+        Try
+            Using frm As New frmSilentClient
+                frm.Show()
+                DirectCast(GetType(frmSilentClient).GetField("_cmdHelpManual", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), ToolStripItem).PerformClick()
+                Wait(1000)
+                DirectCast(GetType(frmSilentClient).GetField("_objNI", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), NotifyIcon).Dispose()
+            End Using
+        Finally
+            File.Delete(strPlugin)
+        End Try
+
+        Dim strManual As String = File.ReadAllText(strOpened).Trim()
+        Assert.Equal(Path.Combine(GetAppFolderPath(), "PDFEditorManual.pdf"), strManual)
+        Assert.Contains("Split into multiple Pdf files", PdfText(strManual))
+    End Sub
+
+    <Fact>
     Public Sub MenuItemsStartTheScreensOfThePdfProcess()
         startAppp(enumStartApps.startExplorer)
         startAppp(enumStartApps.startSetOutputOptions)
