@@ -418,7 +418,7 @@ Partial Public Class frmShellOptions
 3690:   mSettings.PDFParameters.blnContinue = True
 
 3700:   If blnSuccess Then
-3710:       If chkShowOutput.Visible = True Then
+3710:       If chkShowOutput.Visible = True And chkShowOutput.Checked = True Then
                 'Important, the parent always has to be updated AFTER the file customization part
 3720:           If Not strDefaultOutputFolder = "" Then
 3730:               mSettings.PDFParameters.OutputFolderPath = strDefaultOutputFolder

@@ -257,14 +257,17 @@ Public Class PdfProcessTests
         Assert.True(File.Exists(Path.Combine(strDir, "Converted", "photo.pdf")))
     End Sub
 
-    ''' <summary>Explorer's action 2 on one file: Continue with the default Source Folder.</summary>
+    ''' <summary>Explorer's action 2 on one file: Continue with the default Source Folder, Show Output Folder left unchecked opens no folder.</summary>
     <Fact>
     Public Sub ShellOptionsWithOneFileSaveItsPdfBesideIt()
+        Dim strOpened As String = RecordOpened()
         Dim p As Process = Start("""" & TextFile("notes.txt", "Quarterly report") & """ 2")
         Click("PeldeNor PDF Converter", 276, 330)
         Finish(p)
+        Threading.Thread.Sleep(5000)
 
         Assert.Contains("Quarterly report", PdfText(Path.Combine(strDir, "notes.pdf")))
+        Assert.False(File.Exists(strOpened))
     End Sub
 
     ''' <summary>Action 2 on one zip, Combine All to One PDF in Source Folder: a page for each entry, once.</summary>
