@@ -349,6 +349,7 @@ L0:
                             ' forward messages are not sent.
                             destinationPath = mFileHandling.GetTruncatedFullFilePath(destinationPath)
 1260:                       My.Computer.FileSystem.MoveFile(OriginDestinationFile, destinationPath)
+                            If strFileName = OriginDestinationFile Then strFileName = destinationPath
 1270:                       OriginDestinationFile = destinationPath
 1280:                   End If
 1290:               End If

@@ -337,7 +337,7 @@ Partial Module mMain
 
 1780:   Else
 
-1790:       strMergedAttachmentsFilePath = strPDFFileList
+1790:       strMergedAttachmentsFilePath = Replace(strPDFFileList, ".PASSWORD", "")
 
 1800:   End If
 

@@ -206,6 +206,14 @@ Namespace EmailToPDFProcess
         End Sub
 
         <Fact>
+        Public Sub SavingWithTheOriginalAttachmentsNamesThePdfWhereItLies()
+            Dim strOutput As String = EmailToPdf("save " & CInt(enPDFExportMode.EmbedAttachmentsIntoEMailPdf) & " " & objMails.PlainMail & " " & Path.Combine(strOut, "beta"))
+
+            Dim strPdf As String = Text.RegularExpressions.Regex.Match(strOutput, "message: DOC_GENERATED\|PDF\|([^|]+)\|").Groups(1).Value.Replace("\", "/")
+            Assert.Contains("Second line of the note.", PdfText(strPdf))
+        End Sub
+
+        <Fact>
         Public Sub CombinesMailsIntoAPortfolio()
             EmailToPdf("merge " & CInt(enPDFExportMode.MergedAttachments) & " " & Path.Combine(strOut, "portfolio") & " 0 " & objMails.HtmlMail & " " & objMails.PlainMail)
 
@@ -254,6 +262,14 @@ Namespace EmailToPDFProcess
             Assert.Contains("Second line of the note.", PdfText(strFields(0).Replace("\", "/")))
             Assert.Equal(1, PageCount(strFields(1).Trim().Replace("\", "/")))
             Assert.Equal("Plain note", strFields(2))
+        End Sub
+
+        <Fact>
+        Public Sub ForwardInSeparatePdfsHandsOnThePdfAttachments()
+            Dim strOutput As String = EmailToPdf("forward 0 " & objMails.HtmlMail)
+
+            Dim strPdfs As String() = Split(Split(MessageIndex(strOutput, "ATTACH_PDFS_TO_FORWARD_MAIL"), "|")(1), vbCrLf)
+            Assert.Contains("Terms and conditions", PdfText(strPdfs.Single(Function(strPdf) strPdf.EndsWith("terms.pdf")).Replace("\", "/")))
         End Sub
 
         <Fact>
