@@ -282,7 +282,7 @@ Partial Public Class frmShellOptions
 2410:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 2420:               isZipMsgEml = False
 
-2440:               strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+2440:               strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.fncGetFileName(strPrevFilePath) & ".pdf.tmp"
 2450:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 2460:               If Not File Is Nothing Then
 
@@ -318,7 +318,7 @@ Partial Public Class frmShellOptions
 2730:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 2740:               isZipMsgEml = False
 
-2760:               strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+2760:               strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.fncGetFileName(strPrevFilePath) & ".pdf.tmp"
 2770:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 2780:               If Not File Is Nothing Then
 2790:                   If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then
@@ -356,7 +356,7 @@ Partial Public Class frmShellOptions
 3090:               For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 3100:                   isZipMsgEml = False
 
-3120:                   strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+3120:                   strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.fncGetFileName(strPrevFilePath) & ".pdf.tmp"
 3130:                   File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 3140:                   If Not File Is Nothing Then
 3150:                       If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then
@@ -393,7 +393,7 @@ Partial Public Class frmShellOptions
 3440:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 3450:               isZipMsgEml = False
 
-3470:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+3470:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.fncGetFileName(strPrevFilePath) & ".pdf.tmp"
 3480:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 3490:               If Not File Is Nothing Then
 3500:                   If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then

@@ -375,9 +375,10 @@ Err_Handler:
 
           For Each SourceFile In PDFParameters.dicFiles.Keys
 
-            ' Each extracted file gets a temporary output, e.g. "a.docx" becomes
-            ' "<temp>\a.pdf.tmp"; the merged result goes to MergeFileOutput set above.
-            CurrentFileOutput = fncClearEndSlash(TempPdfFileName) & "\" & GetFileNameWithoutExtension(SourceFile) & ".pdf.tmp"
+            ' Each extracted file gets a temporary output named with its extension, e.g. "a.docx"
+            ' becomes "<temp>\a.docx.pdf.tmp", so a.docx and a.txt keep apart; the merged result
+            ' goes to MergeFileOutput set above.
+            CurrentFileOutput = fncClearEndSlash(TempPdfFileName) & "\" & fncGetFileName(SourceFile) & ".pdf.tmp"
 
             objFileInfo = PDFParameters.dicFiles(SourceFile)
 

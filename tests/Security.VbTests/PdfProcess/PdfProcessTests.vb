@@ -164,15 +164,17 @@ Public Class PdfProcessTests
         Xdotool("key Return")
     End Sub
 
+    ''' <summary>notes.txt and notes.png share a name without extension: their PDFs keep the extension.</summary>
     <Fact>
     Public Sub QuickPdfPutsOnePdfBesideEachFile()
         Dim strText As String = TextFile("notes.txt", "Quarterly report")
         Dim strPhoto As String = ImageFile("photo.png", Color.LightBlue)
         Dim strScan As String = ImageFile("scan.tif", Color.Yellow, Color.Pink)
 
-        Finish(Start("""" & strText & """ """ & strPhoto & """ """ & strScan & """ 1"))
+        Finish(Start("""" & strText & """ """ & ImageFile("notes.png", Color.LightGreen) & """ """ & strPhoto & """ """ & strScan & """ 1"))
 
-        Assert.Contains("Quarterly report", PdfText(Path.Combine(strDir, "notes.pdf")))
+        Assert.Contains("Quarterly report", PdfText(Path.Combine(strDir, "notes.txt.pdf")))
+        Assert.True(HasColor(PageImages(Path.Combine(strDir, "notes.png.pdf")).Single(), Color.LightGreen))
         Assert.True(HasColor(PageImages(Path.Combine(strDir, "photo.pdf")).Single(), Color.LightBlue))
         Assert.True(HasColor(PageImages(Path.Combine(strDir, "scan_001.pdf")).Single(), Color.Yellow))
         Assert.True(HasColor(PageImages(Path.Combine(strDir, "scan_002.pdf")).Single(), Color.Pink))
@@ -190,6 +192,20 @@ Public Class PdfProcessTests
         Dim strPdf As String = Path.Combine(strDir, "pack.pdf")
         Assert.Equal(1, Enumerable.Count(Split(PdfText(strPdf), "Quarterly report")) - 1)
         Assert.Contains(PageImages(strPdf), Function(p) HasColor(p, Color.LightBlue))
+    End Sub
+
+    ''' <summary>Action 3 on a zip whose text and picture share a name: the chosen PDF has a page of each.</summary>
+    <Fact>
+    Public Sub CombineOfAZipConvertsEachEntry()
+        Dim strZip As String = ZipOf("pack.zip", TextFile("inzip.txt", "Quarterly report"), ImageFile("inzip.png", Color.LightBlue))
+        Dim strCombined As String = Path.Combine(strDir, "Combined.pdf")
+
+        Dim p As Process = Start("""" & strZip & """ 3")
+        ChooseFile("Combine into One PDF", 418, 172, "Save As", strCombined)
+        Finish(p)
+
+        Assert.Contains("Quarterly report", PdfText(strCombined))
+        Assert.Contains(PageImages(strCombined), Function(objPage) HasColor(objPage, Color.LightBlue))
     End Sub
 
     ''' <summary>
@@ -215,6 +231,7 @@ Public Class PdfProcessTests
         Assert.True(lstRows.Last - lstRows.First > objPage.Height \ 5, lstRows.First & "-" & lstRows.Last)
     End Sub
 
+    ''' <summary>The text and the picture share a name without extension: each gives its page.</summary>
     <Fact>
     Public Sub ShellOptionsConvertAddedFilesIntoOnePdfWithTheDefaultWatermark()
         Dim objWatermark As New cWatermark With {.TemplateName = "Draft", .WatermarkType = enWatermarkType.Text, .watermarkText = {"DRAFT"}, .watermarkFontOpacity = 50, .FontName = "Helvetica"}
@@ -222,7 +239,7 @@ Public Class PdfProcessTests
         objGlobalSettings.DefaultTemplateWatermark = "Draft"
         SaveSettings()
         Dim strText As String = TextFile("notes.txt", "Quarterly report")
-        Dim strPhoto As String = ImageFile("photo.png", Color.LightBlue)
+        Dim strPhoto As String = ImageFile("notes.png", Color.LightBlue)
 
         Dim p As Process = Start("")
         ChooseFile("PeldeNor PDF Converter", 440, 41, "Open", strText)
@@ -344,17 +361,19 @@ Public Class PdfProcessTests
         Assert.Contains("Quarterly report", PdfText(strExisting))
     End Sub
 
+    ''' <summary>notes.txt and notes.png share a name without extension: their PDFs keep the extension.</summary>
     <Fact>
     Public Sub EmailAttachesThePdfsToANewMail()
         Dim strOutbox As String = NewOutbox()
         Dim strText As String = TextFile("notes.txt", "Quarterly report")
 
-        Finish(Start("""" & strText & """ """ & ImageFile("photo.png", Color.LightBlue) & """ 5"))
+        Finish(Start("""" & strText & """ """ & ImageFile("notes.png", Color.LightBlue) & """ """ & ImageFile("photo.png", Color.LightBlue) & """ 5"))
 
         Dim strMail As String = File.ReadAllText(Directory.GetFiles(strOutbox, "*.eml").Single())
-        Assert.Contains("filename=notes.pdf", strMail)
+        Assert.Contains("filename=notes.txt.pdf", strMail)
+        Assert.Contains("filename=notes.png.pdf", strMail)
         Assert.Contains("filename=photo.pdf", strMail)
-        Assert.False(File.Exists(Path.Combine(strDir, "notes.pdf")))
+        Assert.False(File.Exists(Path.Combine(strDir, "notes.txt.pdf")))
     End Sub
 
     ''' <summary>
