@@ -133,10 +133,10 @@ ErrorHandler:
         'Get Source File Name without extension
 
 70:     strFileName = GetFileNameWithoutExtension(strSourceFile)
-        ' A file that shares its name without extension with another in its folder keeps the
-        ' extension, as the zip entries do: notes.txt and notes.png give notes.txt.pdf and
-        ' notes.png.pdf (scheme 1 keeps it anyway).
-        If objGlobalSettings.intNamingScheme <> 1 AndAlso System.IO.Directory.GetFiles(fncGetFolderPath(strSourceFile), strFileName & ".*").Length > 1 Then strFileName = fncGetFileName(strSourceFile)
+        ' A file that shares its name without extension with another file of its folder (PDFs, such
+        ' as an earlier run's output, aside) keeps the extension, as the zip entries do: notes.txt
+        ' and notes.png give notes.txt.pdf and notes.png.pdf (scheme 1 keeps it anyway).
+        If objGlobalSettings.intNamingScheme <> 1 AndAlso System.IO.Directory.GetFiles(fncGetFolderPath(strSourceFile), strFileName & ".*").Count(Function(f) Not IsPdfFile(f)) > 1 Then strFileName = fncGetFileName(strSourceFile)
 
         ' The prefix is joined before the naming scheme runs, so in schemes 4 and 5 it ends up
         ' after the date, as in date_prefixname.

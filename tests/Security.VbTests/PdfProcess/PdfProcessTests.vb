@@ -261,17 +261,17 @@ Public Class PdfProcessTests
         objGlobalSettings.DefaultTemplateSecurity = "Locked"
         SaveSettings()
         Dim strText As String = TextFile("notes.txt", "Quarterly report")
-        Dim strPhoto As String = ImageFile("photo.png", Color.LightBlue)
+        Dim strPhoto As String = ImageFile("notes.png", Color.LightBlue)
 
         Dim p As Process = Start("""" & strText & """ """ & strPhoto & """ 2")
         Click("PeldeNor PDF Converter", 41, 89)
         Click("PeldeNor PDF Converter", 276, 330)
         Finish(p)
 
-        Dim strPdf As String = Path.Combine(strDir, "Converted", "notes.pdf")
+        Dim strPdf As String = Path.Combine(strDir, "Converted", "notes.txt.pdf")
         Assert.DoesNotContain("Quarterly report", PdfText(strPdf))
         Assert.Contains("Quarterly report", PdfText(strPdf, "open123"))
-        Assert.True(File.Exists(Path.Combine(strDir, "Converted", "photo.pdf")))
+        Assert.True(File.Exists(Path.Combine(strDir, "Converted", "notes.png.pdf")))
     End Sub
 
     ''' <summary>Explorer's action 2 on one file: Continue with the default Source Folder.</summary>
