@@ -145,6 +145,7 @@ Partial Public Class frmShellOptions
 1170:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 1180:               isZipMsgEml = False
 1200:               strNewFilePath = mFileHandling.GetFilePathWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+                    If System.IO.Directory.GetFiles(mFileHandling.fncGetFolderPath(strPrevFilePath), mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".*").Count(Function(f) Not IsPdfFile(f)) > 1 Then strNewFilePath = strPrevFilePath & ".pdf.tmp"
 1210:               If strDefaultOutputFolder = "" Then strDefaultOutputFolder = mFileHandling.fncGetFolderPath(strNewFilePath)
 1220:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
@@ -173,6 +174,7 @@ Partial Public Class frmShellOptions
 1450:                   strFolderPath = mFileHandling.GetConvertedSubFolder(strPrevFilePath)
 1460:               End If
 1470:               strFileNameOnly = mFileHandling.GetFileNameWithoutExtension(strPrevFilePath)
+                    If System.IO.Directory.GetFiles(mFileHandling.fncGetFolderPath(strPrevFilePath), mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".*").Count(Function(f) Not IsPdfFile(f)) > 1 Then strFileNameOnly = mFileHandling.fncGetFileName(strPrevFilePath)
 1480:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
 1490:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
@@ -215,6 +217,7 @@ Partial Public Class frmShellOptions
 1810:                   isZipMsgEml = False
 
 1830:                   strFileNameOnly = mFileHandling.GetFileNameWithoutExtension(strPrevFilePath)
+                        If System.IO.Directory.GetFiles(mFileHandling.fncGetFolderPath(strPrevFilePath), mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".*").Count(Function(f) Not IsPdfFile(f)) > 1 Then strFileNameOnly = mFileHandling.fncGetFileName(strPrevFilePath)
 1840:                   strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
 1850:                   File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
@@ -248,6 +251,7 @@ Partial Public Class frmShellOptions
 2110:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 2120:               isZipMsgEml = False
 2140:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+                    If System.IO.Directory.GetFiles(mFileHandling.fncGetFolderPath(strPrevFilePath), mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".*").Count(Function(f) Not IsPdfFile(f)) > 1 Then strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.fncGetFileName(strPrevFilePath) & ".pdf.tmp"
 2150:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
 2160:               If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then
@@ -282,7 +286,7 @@ Partial Public Class frmShellOptions
 2410:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 2420:               isZipMsgEml = False
 
-2440:               strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+2440:               strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.fncGetFileName(strPrevFilePath) & ".pdf.tmp"
 2450:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 2460:               If Not File Is Nothing Then
 
@@ -318,7 +322,7 @@ Partial Public Class frmShellOptions
 2730:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 2740:               isZipMsgEml = False
 
-2760:               strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+2760:               strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.fncGetFileName(strPrevFilePath) & ".pdf.tmp"
 2770:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 2780:               If Not File Is Nothing Then
 2790:                   If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then
@@ -356,7 +360,7 @@ Partial Public Class frmShellOptions
 3090:               For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 3100:                   isZipMsgEml = False
 
-3120:                   strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+3120:                   strNewFilePath = fncClearEndSlash(strWinXPSubfolderFileName) & "\" & mFileHandling.fncGetFileName(strPrevFilePath) & ".pdf.tmp"
 3130:                   File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 3140:                   If Not File Is Nothing Then
 3150:                       If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then
@@ -393,7 +397,7 @@ Partial Public Class frmShellOptions
 3440:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 3450:               isZipMsgEml = False
 
-3470:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
+3470:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.fncGetFileName(strPrevFilePath) & ".pdf.tmp"
 3480:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 3490:               If Not File Is Nothing Then
 3500:                   If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then
