@@ -21,10 +21,10 @@ Public Module mMain
         SubPauseAutomation()
         ' The Help Manual is that of the edition, which the PDF process takes from the plug-in DLL
         ' beside the programs: the Converter's first, then the Editor's, the Studio's; with none the
-        ' Converter. Here the last match wins, so the order is reversed.
+        ' Converter.
         HELPCHM = "PDFConverterManual.pdf"
-        For Each strEdition As String In {"Studio", "Editor", "Converter"}
-            If File.Exists(Path.Combine(GetAppFolderPath(), "PeldeNor.Pdf" & strEdition & "Plugin.dll")) Then HELPCHM = "PDF" & strEdition & "Manual.pdf"
+        For Each strEdition As String In {"Converter", "Editor", "Studio"}
+            If File.Exists(Path.Combine(GetAppFolderPath(), "PeldeNor.Pdf" & strEdition & "Plugin.dll")) Then HELPCHM = "PDF" & strEdition & "Manual.pdf" : Exit For
         Next
         objGlobalSettings = New cSettings
         objGlobalSettings.ReadSettings()

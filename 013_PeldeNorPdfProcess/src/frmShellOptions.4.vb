@@ -145,7 +145,7 @@ Partial Public Class frmShellOptions
 1170:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 1180:               isZipMsgEml = False
 1200:               strNewFilePath = mFileHandling.GetFilePathWithoutExtension(strPrevFilePath) & ".pdf.tmp"
-                    If System.IO.Directory.GetFiles(mFileHandling.fncGetFolderPath(strPrevFilePath), mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".*").Count(Function(f) Not IsPdfFile(f)) > 1 Then strNewFilePath = strPrevFilePath & ".pdf.tmp"
+                    If SharesNameWithoutExtension(strPrevFilePath) Then strNewFilePath = strPrevFilePath & ".pdf.tmp"
 1210:               If strDefaultOutputFolder = "" Then strDefaultOutputFolder = mFileHandling.fncGetFolderPath(strNewFilePath)
 1220:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
@@ -174,7 +174,7 @@ Partial Public Class frmShellOptions
 1450:                   strFolderPath = mFileHandling.GetConvertedSubFolder(strPrevFilePath)
 1460:               End If
 1470:               strFileNameOnly = mFileHandling.GetFileNameWithoutExtension(strPrevFilePath)
-                    If System.IO.Directory.GetFiles(mFileHandling.fncGetFolderPath(strPrevFilePath), mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".*").Count(Function(f) Not IsPdfFile(f)) > 1 Then strFileNameOnly = mFileHandling.fncGetFileName(strPrevFilePath)
+                    If SharesNameWithoutExtension(strPrevFilePath) Then strFileNameOnly = mFileHandling.fncGetFileName(strPrevFilePath)
 1480:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
 1490:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
@@ -217,7 +217,7 @@ Partial Public Class frmShellOptions
 1810:                   isZipMsgEml = False
 
 1830:                   strFileNameOnly = mFileHandling.GetFileNameWithoutExtension(strPrevFilePath)
-                        If System.IO.Directory.GetFiles(mFileHandling.fncGetFolderPath(strPrevFilePath), mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".*").Count(Function(f) Not IsPdfFile(f)) > 1 Then strFileNameOnly = mFileHandling.fncGetFileName(strPrevFilePath)
+                        If SharesNameWithoutExtension(strPrevFilePath) Then strFileNameOnly = mFileHandling.fncGetFileName(strPrevFilePath)
 1840:                   strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
 1850:                   File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
@@ -251,7 +251,7 @@ Partial Public Class frmShellOptions
 2110:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 2120:               isZipMsgEml = False
 2140:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
-                    If System.IO.Directory.GetFiles(mFileHandling.fncGetFolderPath(strPrevFilePath), mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".*").Count(Function(f) Not IsPdfFile(f)) > 1 Then strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.fncGetFileName(strPrevFilePath) & ".pdf.tmp"
+                    If SharesNameWithoutExtension(strPrevFilePath) Then strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.fncGetFileName(strPrevFilePath) & ".pdf.tmp"
 2150:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
 2160:               If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then

@@ -407,11 +407,11 @@ ErrorHandler:
         ' empty one raises an error and lands in the handler. Output paths go into a fresh temp
         ' subfolder with a ".pdf.tmp" suffix, e.g. "C:\in\Report.docx" becomes "<temp
         ' sub>\Report.pdf.tmp". A source that shares its base name with another file (not a PDF)
-        ' in its folder, such as a.docx beside a.xlsx, keeps the extension: "a.docx.pdf.tmp"; the one PDF's step
-        ' PDFs always keep it. A nonzero intZIPChoice switches a zip source to MergeAllInOnePdf
-        ' before it is extracted, so the extraction uses the final mode. With intEmailChoice 0 or
-        ' 1 every source is extracted if it is a zip. With any other value only the portfolio path
-        ' is set; no per-file output or extraction is prepared.
+        ' in its folder, such as a.docx beside a.xlsx, keeps the extension: "a.docx.pdf.tmp"; the
+        ' one PDF's step PDFs always keep it. A nonzero intZIPChoice switches a zip source to
+        ' MergeAllInOnePdf before it is extracted, so the extraction uses the final mode. With
+        ' intEmailChoice 0 or 1 every source is extracted if it is a zip. With any other value only
+        ' the portfolio path is set; no per-file output or extraction is prepared.
         Dim objInputFile As cFileInfo
 
 210:    If blnSingleFileMode Then
@@ -457,7 +457,7 @@ ErrorHandler:
 
 720:            For Each strSourceFile In PDFParameters.dicFiles.Keys
 740:                strOutputFile = fncClearEndSlash(tmpOutputFolder) & "\" & GetFileNameWithoutExtension(strSourceFile) & ".pdf.tmp"
-                    If System.IO.Directory.GetFiles(fncGetFolderPath(strSourceFile), GetFileNameWithoutExtension(strSourceFile) & ".*").Count(Function(f) Not IsPdfFile(f)) > 1 Then strOutputFile = fncClearEndSlash(tmpOutputFolder) & "\" & fncGetFileName(strSourceFile) & ".pdf.tmp"
+                    If SharesNameWithoutExtension(strSourceFile) Then strOutputFile = fncClearEndSlash(tmpOutputFolder) & "\" & fncGetFileName(strSourceFile) & ".pdf.tmp"
 750:                objInputFile = PDFParameters.dicFiles.Item(strSourceFile)
 810:                objInputFile.OutputFile = strOutputFile
 820:                objInputFile.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, PDFParameters.PDFExportMode, -1, False, "")

@@ -119,6 +119,14 @@ ErrorHandler:
     End Function
 
     ''' <summary>
+    ''' True when another file of strFile's folder has its name without extension, as notes.png beside
+    ''' notes.txt; PDFs, such as an earlier run's output, don't count. Such files' PDFs keep the extension.
+    ''' </summary>
+    Public Function SharesNameWithoutExtension(ByVal strFile As String) As Boolean
+        Return System.IO.Directory.GetFiles(fncGetFolderPath(strFile), GetFileNameWithoutExtension(strFile) & ".*").Count(Function(f) Not IsPdfFile(f)) > 1
+    End Function
+
+    ''' <summary>
     ''' An empty strDestinationFolder puts the output beside the source file. fncClearEndSlash keeps
     ''' a trailing slash on either folder from doubling the separator.
     ''' </summary>
@@ -133,10 +141,9 @@ ErrorHandler:
         'Get Source File Name without extension
 
 70:     strFileName = GetFileNameWithoutExtension(strSourceFile)
-        ' A file that shares its name without extension with another file of its folder (PDFs, such
-        ' as an earlier run's output, aside) keeps the extension, as the zip entries do: notes.txt
-        ' and notes.png give notes.txt.pdf and notes.png.pdf (scheme 1 keeps it anyway).
-        If objGlobalSettings.intNamingScheme <> 1 AndAlso System.IO.Directory.GetFiles(fncGetFolderPath(strSourceFile), strFileName & ".*").Count(Function(f) Not IsPdfFile(f)) > 1 Then strFileName = fncGetFileName(strSourceFile)
+        ' A file that shares its name without extension with another keeps the extension, as the zip
+        ' entries do: notes.txt and notes.png give notes.txt.pdf and notes.png.pdf (scheme 1 keeps it anyway).
+        If objGlobalSettings.intNamingScheme <> 1 AndAlso SharesNameWithoutExtension(strSourceFile) Then strFileName = fncGetFileName(strSourceFile)
 
         ' The prefix is joined before the naming scheme runs, so in schemes 4 and 5 it ends up
         ' after the date, as in date_prefixname.
