@@ -49,6 +49,7 @@ Public Module mRegistry
             If IsDBNull(Value) Then Value = ""
             smusNewKey.SetValue(ValueName, Value)
             Err.Clear()
+            smusNewKey.Close()
 
         End If
 

@@ -59,6 +59,7 @@ Public Module mRegistry
 250:			If IsDBNull(Value) Then Value = ""
 260:			objSubKey.SetValue(ValueName, Value)
 270:			Err.Clear()
+280:			objSubKey.Close()
 
 290:		End If
 300:		Return True

@@ -57,6 +57,15 @@ Public Module TestEnv
         Return IO.Path.Combine(dir, "opened.txt")
     End Function
 
+    ''' <summary>Saves a value under HKEY_CURRENT_USER from a Mono process of its own, as another program does.</summary>
+    Public Sub SaveFromAnotherProcess(key As String, name As String, value As String)
+        Dim script = IO.Path.Combine(NewTempDir(), "save.cs")
+        IO.File.WriteAllText(script, "Microsoft.Win32.Registry.SetValue(@""HKEY_CURRENT_USER\" & key & """, """ & name & """, """ & value & """);")
+        Using p = Process.Start(New ProcessStartInfo("csharp", """" & script & """") With {.UseShellExecute = False})
+            p.WaitForExit()
+        End Using
+    End Sub
+
     ''' <summary>Runs a program of bin/ under Mono and returns its exit code and output.</summary>
     Public Function Run(program As String, arguments As String, Optional timeoutMs As Integer = 120000, Optional workDir As String = Nothing) As Tuple(Of Integer, String)
         Dim exe = IO.Path.Combine(Bin, program)

@@ -293,6 +293,19 @@ Namespace EmailToPDFProcess
             Assert.Contains("report.docx", strFields(3))
         End Sub
 
+        ''' <summary>
+        ''' The add-in marks the trial at its first start; what the settings window, a process of its
+        ''' own, saves after that is what it reads.
+        ''' </summary>
+        <Fact>
+        Public Sub SettingSavedByAnotherProgramAfterTheTrialWasMarkedIsRead()
+            objGlobalSettings = New cSettings
+            objGlobalSettings.WriteRegLicense("<License FirstRun=""" & Today.ToString("yyyy-MM-dd") & """ />")
+            SaveFromAnotherProcess(SETTINGS_KEY, "intAttachmentsPDF", "0")
+            objGlobalSettings.ReadSettings()
+            Assert.Equal(enPDFExportMode.SeparatePDF, objGlobalSettings.intAttachmentsPDF)
+        End Sub
+
         <Fact>
         Public Sub SettingsWindowSavesAndShowsAgainEveryOption()
             InitializeLanguagePhrases()

@@ -192,6 +192,15 @@ Public Class PdfHelperTests
         Assert.Equal(30, intRemainingdays)
     End Sub
 
+    ''' <summary>
+    ''' New marked the trial, as a first run does; a setting another program saves after that is read.
+    ''' </summary>
+    <Fact>
+    Public Sub SettingSavedByAnotherProgramAfterTheTrialWasMarkedIsRead()
+        SaveFromAnotherProcess("Software\PeldeNor\PdfHelper", "strTitleCaption", "Draft")
+        Assert.Equal("Draft", ReadSavedSettings().strTitleCaption)
+    End Sub
+
     <Fact>
     Public Sub LicenseDialogShowsTheDaysLeft()
         StartTrial(12)
