@@ -5,6 +5,7 @@
 ''' </summary>
 Public Module mMain
     Private lstWatchers As New List(Of FileSystemWatcher)
+    Private blnRunning As Boolean
 
     Public Enum enumStartApps
         startExplorer
@@ -29,6 +30,7 @@ Public Module mMain
         objGlobalSettings = New cSettings
         objGlobalSettings.ReadSettings()
         If Not subGetLicense(True) Then Exit Sub
+        blnRunning = True
 
         For Each objAutomation As cAutomation In objGlobalSettings.objAutomationList.dicList.Values
             If objAutomation.IsActive AndAlso Directory.Exists(objAutomation.SourceFolder) Then
@@ -46,13 +48,14 @@ Public Module mMain
             objWatcher.Dispose()
         Next
         lstWatchers.Clear()
+        blnRunning = False
     End Sub
 
     ''' <summary>
-    ''' True while the automation folders are watched.
+    ''' True from a start behind the licence to the next pause, also while no folder is watched.
     ''' </summary>
     Public Function IsAutomationRunning() As Boolean
-        Return lstWatchers.Count > 0
+        Return blnRunning
     End Function
 
     ''' <summary>

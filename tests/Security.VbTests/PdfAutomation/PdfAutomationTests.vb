@@ -92,6 +92,34 @@ Public Class PdfAutomationTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A first start watches nothing; the folder saved in the settings after it is watched once
+    ''' UPDATE_SETTINGS arrives.
+    ''' </summary>
+    <Fact>
+    Public Sub FolderSavedInTheSettingsAfterAStartWithNoneIsWatched()
+        Dim strWatched As String = Path.Combine(strDir, "in")
+        Dim strOutput As String = Path.Combine(strDir, "out")
+        Directory.CreateDirectory(strWatched)
+        Directory.CreateDirectory(strOutput)
+        Using frm As New frmSilentClient
+            frm.Show()
+            Dim objAutomation As New cAutomation With {.SourceFolder = strWatched, .OutputFolder = strOutput}
+            objGlobalSettings.objAutomationList.dicList.Add(strWatched, objAutomation)
+            objGlobalSettings.WriteSettings()
+
+            subSendMessage("UPDATE_SETTINGS")
+            Dim objWatchers = DirectCast(GetType(mMain).GetField("lstWatchers", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), List(Of FileSystemWatcher))
+            Dim dteEnd As Date = Now.AddSeconds(30)
+            Do Until objWatchers.Count > 0 OrElse Now > dteEnd
+                Wait(100)
+            Loop
+            File.WriteAllText(Path.Combine(strWatched, "agenda.txt"), "Agenda of the meeting")
+            Assert.True(Appears(Path.Combine(strOutput, "agenda.pdf"), 120))
+            DirectCast(GetType(frmSilentClient).GetField("_objNI", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), NotifyIcon).Dispose()
+        End Using
+    End Sub
+
     <Fact>
     Public Sub HelpManualOpensTheManualOfTheEditionBesideIt()
         Dim strOpened As String = RecordOpened()
