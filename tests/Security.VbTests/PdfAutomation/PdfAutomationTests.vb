@@ -12,6 +12,8 @@ Public Class PdfAutomationTests
     Implements IDisposable
 
     Private ReadOnly strDir As String = NewTempDir()
+    Private ReadOnly strWatched As String = Path.Combine(strDir, "in")
+    Private ReadOnly strOutput As String = Path.Combine(strDir, "out")
 
     Public Sub New()
         Registry.CurrentUser.DeleteSubKeyTree("Software\PeldeNor\PdfHelper", False)
@@ -51,17 +53,22 @@ Public Class PdfAutomationTests
         Return dicPrograms
     End Function
 
-    <Fact>
-    Public Sub FileDroppedIntoAWatchedFolderBecomesAPdfUntilPaused()
-        Dim strWatched As String = Path.Combine(strDir, "in")
-        Dim strOutput As String = Path.Combine(strDir, "out")
+    ''' <summary>
+    ''' Saves strWatched, its .txt files into strOutput, as an automation folder of the settings.
+    ''' </summary>
+    Private Sub SaveWatchedFolder()
         Directory.CreateDirectory(strWatched)
         Directory.CreateDirectory(strOutput)
         Dim objAutomation As New cAutomation With {.SourceFolder = strWatched, .OutputFolder = strOutput}
         objAutomation.Extensions.FromString("txt", ",")
-        objGlobalSettings = New cSettings
         objGlobalSettings.objAutomationList.dicList.Add(strWatched, objAutomation)
         objGlobalSettings.WriteSettings()
+    End Sub
+
+    <Fact>
+    Public Sub FileDroppedIntoAWatchedFolderBecomesAPdfUntilPaused()
+        objGlobalSettings = New cSettings
+        SaveWatchedFolder()
 
         subMain()
         File.WriteAllText(Path.Combine(strWatched, "minutes.txt"), "Minutes of the meeting")
@@ -98,15 +105,9 @@ Public Class PdfAutomationTests
     ''' </summary>
     <Fact>
     Public Sub FolderSavedInTheSettingsAfterAStartWithNoneIsWatched()
-        Dim strWatched As String = Path.Combine(strDir, "in")
-        Dim strOutput As String = Path.Combine(strDir, "out")
-        Directory.CreateDirectory(strWatched)
-        Directory.CreateDirectory(strOutput)
         Using frm As New frmSilentClient
             frm.Show()
-            Dim objAutomation As New cAutomation With {.SourceFolder = strWatched, .OutputFolder = strOutput}
-            objGlobalSettings.objAutomationList.dicList.Add(strWatched, objAutomation)
-            objGlobalSettings.WriteSettings()
+            SaveWatchedFolder()
 
             subSendMessage("UPDATE_SETTINGS")
             Dim objWatchers = DirectCast(GetType(mMain).GetField("lstWatchers", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), List(Of FileSystemWatcher))
