@@ -173,8 +173,7 @@ Partial Public Class frmShellOptions
 1440:               If strFolderPath = "" Then
 1450:                   strFolderPath = mFileHandling.GetConvertedSubFolder(strPrevFilePath)
 1460:               End If
-1470:               strFileNameOnly = mFileHandling.GetFileNameWithoutExtension(strPrevFilePath)
-                    If SharesNameWithoutExtension(strPrevFilePath) Then strFileNameOnly = mFileHandling.fncGetFileName(strPrevFilePath)
+1470:               strFileNameOnly = PdfNameOf(strPrevFilePath)
 1480:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
 1490:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
@@ -216,8 +215,7 @@ Partial Public Class frmShellOptions
 1800:               For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 1810:                   isZipMsgEml = False
 
-1830:                   strFileNameOnly = mFileHandling.GetFileNameWithoutExtension(strPrevFilePath)
-                        If SharesNameWithoutExtension(strPrevFilePath) Then strFileNameOnly = mFileHandling.fncGetFileName(strPrevFilePath)
+1830:                   strFileNameOnly = PdfNameOf(strPrevFilePath)
 1840:                   strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & strFileNameOnly & ".pdf.tmp"
 1850:                   File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
@@ -250,8 +248,7 @@ Partial Public Class frmShellOptions
 
 2110:           For Each strPrevFilePath In mSettings.PDFParameters.dicFiles.Keys
 2120:               isZipMsgEml = False
-2140:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.GetFileNameWithoutExtension(strPrevFilePath) & ".pdf.tmp"
-                    If SharesNameWithoutExtension(strPrevFilePath) Then strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & mFileHandling.fncGetFileName(strPrevFilePath) & ".pdf.tmp"
+2140:               strNewFilePath = fncClearEndSlash(strFolderPath) & "\" & PdfNameOf(strPrevFilePath) & ".pdf.tmp"
 2150:               File = mSettings.PDFParameters.dicFiles.Item(strPrevFilePath) 'Important, this session is set first here and it is used in many cases
 
 2160:               If mWordAutomation.IsMsgFile(strPrevFilePath) Or mWordAutomation.IsEmlFile(strPrevFilePath) Then

@@ -456,8 +456,7 @@ ErrorHandler:
 710:            PDFParameters.ParentPDFPath = tmpOutputFolder
 
 720:            For Each strSourceFile In PDFParameters.dicFiles.Keys
-740:                strOutputFile = fncClearEndSlash(tmpOutputFolder) & "\" & GetFileNameWithoutExtension(strSourceFile) & ".pdf.tmp"
-                    If SharesNameWithoutExtension(strSourceFile) Then strOutputFile = fncClearEndSlash(tmpOutputFolder) & "\" & fncGetFileName(strSourceFile) & ".pdf.tmp"
+740:                strOutputFile = fncClearEndSlash(tmpOutputFolder) & "\" & PdfNameOf(strSourceFile) & ".pdf.tmp"
 750:                objInputFile = PDFParameters.dicFiles.Item(strSourceFile)
 810:                objInputFile.OutputFile = strOutputFile
 820:                objInputFile.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, PDFParameters.PDFExportMode, -1, False, "")

@@ -127,6 +127,14 @@ ErrorHandler:
     End Function
 
     ''' <summary>
+    ''' The name of strFile's PDF without ".pdf": the file's name without extension, with it when
+    ''' another file shares that name.
+    ''' </summary>
+    Public Function PdfNameOf(ByVal strFile As String) As String
+        Return If(SharesNameWithoutExtension(strFile), fncGetFileName(strFile), GetFileNameWithoutExtension(strFile))
+    End Function
+
+    ''' <summary>
     ''' An empty strDestinationFolder puts the output beside the source file. fncClearEndSlash keeps
     ''' a trailing slash on either folder from doubling the separator.
     ''' </summary>
