@@ -157,7 +157,15 @@ namespace ShellDriver
                     }
                     foreach (string pid in children)
                     {
-                        string started = File.ReadAllText("/proc/" + pid + "/cmdline");
+                        string started;
+                        try
+                        {
+                            started = File.ReadAllText("/proc/" + pid + "/cmdline");
+                        }
+                        catch (IOException)
+                        {
+                            continue;   // ended and reaped since the list was read (a program killed before)
+                        }
                         if (started == File.ReadAllText("/proc/self/cmdline")) continue;   // forked, not yet run
                         string[] cmdline = started.TrimEnd('\0').Split('\0');
                         int exe = Array.FindIndex(cmdline, a => a.EndsWith(".exe", StringComparison.OrdinalIgnoreCase));

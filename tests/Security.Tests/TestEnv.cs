@@ -4,6 +4,7 @@ using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using System.Threading;
+using System.Threading.Tasks;
 
 namespace Security.Tests
 {
@@ -43,9 +44,11 @@ namespace Security.Tests
             using (var p = Process.Start(psi))
             {
                 var err = p.StandardError.ReadToEndAsync();
-                var output = p.StandardOutput.ReadToEnd();
+                var output = p.StandardOutput.ReadToEndAsync();
                 if (!p.WaitForExit(timeoutMs)) { p.Kill(); throw new TimeoutException(program + " " + arguments); }
-                return (p.ExitCode, output + err.Result);
+                if (!Task.WaitAll(new[] { output, err }, timeoutMs))
+                    throw new TimeoutException(program + " " + arguments + ": a program it started still holds its output open");
+                return (p.ExitCode, output.Result + err.Result);
             }
         }
 
