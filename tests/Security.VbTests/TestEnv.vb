@@ -75,9 +75,10 @@ Public Module TestEnv
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         Using p = Process.Start(psi)
             Dim err = p.StandardError.ReadToEndAsync()
-            Dim output = p.StandardOutput.ReadToEnd()
+            Dim output = p.StandardOutput.ReadToEndAsync()
             If Not p.WaitForExit(timeoutMs) Then p.Kill() : Throw New TimeoutException(program & " " & arguments)
-            Return Tuple.Create(p.ExitCode, output & err.Result)
+            If Not Threading.Tasks.Task.WaitAll({output, err}, timeoutMs) Then Throw New TimeoutException(program & " " & arguments & ": a program it started still holds its output open")
+            Return Tuple.Create(p.ExitCode, output.Result & err.Result)
         End Using
     End Function
 End Module

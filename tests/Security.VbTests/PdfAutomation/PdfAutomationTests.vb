@@ -36,6 +36,13 @@ Public Class PdfAutomationTests
     End Function
 
     ''' <summary>
+    ''' The tray icon of the running program's window.
+    ''' </summary>
+    Private Shared Function TrayIcon(frm As frmSilentClient) As NotifyIcon
+        Return DirectCast(GetType(frmSilentClient).GetField("_objNI", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), NotifyIcon)
+    End Function
+
+    ''' <summary>
     ''' The programs this test process started, with their command lines.
     ''' </summary>
     Private Shared Function StartedPrograms() As Dictionary(Of Integer, String)
@@ -85,7 +92,7 @@ Public Class PdfAutomationTests
     Public Sub MessageSentThroughThePipeIsShownInTheTrayBalloon()
         Using frm As New frmSilentClient
             frm.Show()
-            Dim objIcon As NotifyIcon = DirectCast(GetType(frmSilentClient).GetField("_objNI", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), NotifyIcon)
+            Dim objIcon As NotifyIcon = TrayIcon(frm)
 
             subSendMessage("report.pdf is successfully Encrypted/Protected")
             Dim dteEnd As Date = Now.AddSeconds(10)
@@ -117,7 +124,7 @@ Public Class PdfAutomationTests
             Loop
             File.WriteAllText(Path.Combine(strWatched, "agenda.txt"), "Agenda of the meeting")
             Assert.True(Appears(Path.Combine(strOutput, "agenda.pdf"), 120))
-            DirectCast(GetType(frmSilentClient).GetField("_objNI", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), NotifyIcon).Dispose()
+            TrayIcon(frm).Dispose()
         End Using
     End Sub
 
@@ -132,7 +139,7 @@ Public Class PdfAutomationTests
                 frm.Show()
                 DirectCast(GetType(frmSilentClient).GetField("_cmdHelpManual", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), ToolStripItem).PerformClick()
                 Wait(1000)
-                DirectCast(GetType(frmSilentClient).GetField("_objNI", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), NotifyIcon).Dispose()
+                TrayIcon(frm).Dispose()
             End Using
         Finally
             File.Delete(strPlugin)
