@@ -26,11 +26,14 @@ namespace Mimerex.AssetWebService
             }
             catch (AmWsException ex)
             {
-                // Any other AmWsException type is swallowed and 0 is returned, so callers must
-                // treat 0 as no computer.
+                // Any other AmWsException type is passed on to the caller.
                 if (ex.ExceptionType == AmWsException.Type.ComputerNotFound)
                 {
                     nodeId = Computer.Create(computerName);
+                }
+                else
+                {
+                    throw;
                 }
             }
 
@@ -92,7 +95,7 @@ namespace Mimerex.AssetWebService
                         int nodeIdParent = NodeRepository.FindOrCreateFolderForNewComputers(con, trans);
 
                         // A parent id of 0 skips creation entirely, so nodeId stays 0 and the
-                        // check after the commit throws ComputerNotCreated.
+                        // check before the commit throws ComputerNotCreated.
                         if (nodeIdParent > 0)
                         {
                             // najdi template a classu pro nové počítače
@@ -122,6 +125,9 @@ namespace Mimerex.AssetWebService
                                 NodeRepository.CalculateRequiredPropertyAlert(con, trans, nodeId.ToString());
                             }
                         }
+
+                        if (nodeId < 1)
+                            throw new AmWsException(AmWsException.Type.ComputerNotCreated, computerName);
 
                         trans.Commit();
                     }
