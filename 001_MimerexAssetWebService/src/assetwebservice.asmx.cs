@@ -200,7 +200,7 @@ namespace Mimerex.AssetWebService
 
                     try
                     {
-                        using (var stream = new MemoryStream(data))
+                        using (var stream = new MemoryStream(data, 0, length))
                         {
                             AppendBlobClient blobClient = containerClient.GetAppendBlobClient(blobname);
 
@@ -224,6 +224,7 @@ namespace Mimerex.AssetWebService
                         else
                         {
                             log.Error(ex);
+                            throw;
                         }
                     }
                 }
@@ -292,6 +293,7 @@ namespace Mimerex.AssetWebService
                         else
                         {
                             log.Error(ex);
+                            throw;
                         }
                     }
                 }
@@ -1158,7 +1160,10 @@ order by d.dteRqCreated asc", conn))
            CheckAllowConsoleConnection();
            accessTokenProvider.Validate(accessToken);
            var result = Guid.NewGuid().ToString();
-           AsyncOperations[result] = new CancellationTokenSource();
+           lock (AsyncOperations)
+           {
+               AsyncOperations[result] = new CancellationTokenSource();
+           }
            log.Trace("returning {AsyncOperationId}", result);
            return result;
        }
@@ -1170,7 +1175,14 @@ order by d.dteRqCreated asc", conn))
             CheckAllowConsoleConnection();
             accessTokenProvider.Validate(accessToken);
 
-            if (!AsyncOperations.TryGetValue(asyncOperationId, out CancellationTokenSource operation))
+            CancellationTokenSource operation;
+            bool found;
+            lock (AsyncOperations)
+            {
+                found = AsyncOperations.TryGetValue(asyncOperationId, out operation);
+            }
+
+            if (!found)
             {
                 string errorMessage = $"Unknown AsyncOperationId: {asyncOperationId}";
                 log.Error(errorMessage);
@@ -1181,14 +1193,20 @@ order by d.dteRqCreated asc", conn))
             {
                 var connectionString = ConnectionStringHelper.ConnectionString;
                 var result = Task.Run(async () => await new MimerexRs().GetDataAsync(connectionString, query, operation.Token)).GetAwaiter().GetResult();
-                AsyncOperations.Remove(asyncOperationId);
+                lock (AsyncOperations)
+                {
+                    AsyncOperations.Remove(asyncOperationId);
+                }
                 return result;
             }
             catch (Exception e)
             {
-                AsyncOperations.Remove(asyncOperationId);
+                lock (AsyncOperations)
+                {
+                    AsyncOperations.Remove(asyncOperationId);
+                }
 
-                if (IsOperationCancelledTypeException(e))
+                if (operation.IsCancellationRequested && IsOperationCancelledTypeException(e))
                 {
                     log.Info("Async operation {Id} canceled by user.", asyncOperationId);
                     throw new AmWsException(AmWsException.Type.GetDataAsyncCanceled);
@@ -1222,10 +1240,13 @@ order by d.dteRqCreated asc", conn))
             CheckAllowConsoleConnection();
             accessTokenProvider.Validate(accessToken);
 
-            if (AsyncOperations.TryGetValue(asyncOperationId, out CancellationTokenSource operation))
+            lock (AsyncOperations)
             {
-                operation.Cancel();
-                AsyncOperations.Remove(asyncOperationId);
+                if (AsyncOperations.TryGetValue(asyncOperationId, out CancellationTokenSource operation))
+                {
+                    operation.Cancel();
+                    AsyncOperations.Remove(asyncOperationId);
+                }
             }
         }
 
