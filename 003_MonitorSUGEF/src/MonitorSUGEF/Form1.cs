@@ -151,6 +151,7 @@ namespace MonitorSUGEF
                 // filter.
                 _lotes = null;
                 treeLotes.Nodes.Clear();
+                ClearLoteSelectionDetails();
                 txtLoteNombre.Text = "";
                 txtLoteEstadoActual.Text = "";
                 txtLoteFechaHora.Text = "";
