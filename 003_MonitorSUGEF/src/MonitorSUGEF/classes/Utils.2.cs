@@ -70,10 +70,10 @@ namespace MonitorSUGEF.classes
                 {
                     AddLog("CICOC Selenium V2: boton ValidarFormularioDeAutorizacion no encontrado.", serialNumber);
                     Thread.Sleep(500);
-                    // After a miss, a page containing "Error" is sent back to the
+                    // After a miss, a page on the portal's error address is sent back to the
                     // new-authorization page so the next try can find the button; the uploaded
                     // file is not sent again in this loop.
-                    if (driver.PageSource.Contains("Error", StringComparison.OrdinalIgnoreCase))
+                    if (driver.Url.Contains("https://cic.sugef.fi.cr/CICOC/Error/", StringComparison.OrdinalIgnoreCase))
                     {
                         driver.Navigate().GoToUrl("https://cic.sugef.fi.cr/CICOC/Autorizaciones/IncluirNuevaAutorizacion");
                     }
@@ -476,11 +476,12 @@ namespace MonitorSUGEF.classes
             while (stopwatch.Elapsed < TimeSpan.FromSeconds(seconds))
             {
                 select = new SelectElement(element);
-                // The value is matched without regard to case, but SelectByValue then needs an
-                // exact match.
-                if (select.Options.Any(x => string.Equals(x.GetAttribute("value"), value, StringComparison.OrdinalIgnoreCase)))
+                // The value is matched without regard to case, and the page's own value of the
+                // matching option is passed to SelectByValue, which needs an exact match.
+                var opcionEncontrada = select.Options.FirstOrDefault(x => string.Equals(x.GetAttribute("value"), value, StringComparison.OrdinalIgnoreCase));
+                if (opcionEncontrada != null)
                 {
-                    select.SelectByValue(value);
+                    select.SelectByValue(opcionEncontrada.GetAttribute("value"));
                     ((IJavaScriptExecutor)driver).ExecuteScript(
                         "arguments[0].dispatchEvent(new Event('change', { bubbles: true }));" +
                         "arguments[0].dispatchEvent(new Event('blur', { bubbles: true }));",
