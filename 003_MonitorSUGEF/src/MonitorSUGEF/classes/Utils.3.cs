@@ -465,7 +465,7 @@ namespace MonitorSUGEF.classes
             {
                 return;
             }
-            var mail = new MailMessage();
+            using var mail = new MailMessage();
             mail.From = new MailAddress(ConfigurationClient.Instance.EmailRemitenteDireccion, ConfigurationClient.Instance.EmailRemitenteNombre);
             var recipientsSource = string.IsNullOrWhiteSpace(recipient) ? ConfigurationClient.Instance.CorreoEnvioReportes : recipient;
             var recipients = recipientsSource.Split(';', StringSplitOptions.RemoveEmptyEntries);
@@ -493,7 +493,7 @@ namespace MonitorSUGEF.classes
 
             try
             {
-                var smtp = new SmtpClient();
+                using var smtp = new SmtpClient();
                 smtp.UseDefaultCredentials = ConfigurationClient.Instance.EmailUseDefaultCredentials;
                 smtp.Port = ConfigurationClient.Instance.EmailPort;
                 smtp.Host = ConfigurationClient.Instance.EmailHost;
