@@ -115,14 +115,14 @@ namespace MonitorSUGEF.classes
                 // fresh driver and logs it in again.
                 try
                 {
-                    drivers[timerId].Close();
+                    try { drivers[timerId].Close(); } catch (Exception) { }
                     drivers[timerId].Quit();
-                    drivers[timerId] = null;
                 }
                 catch (Exception)
                 {
 
                 }
+                drivers[timerId] = null;
                 return false;
             }
         }
