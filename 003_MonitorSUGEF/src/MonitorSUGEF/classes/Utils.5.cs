@@ -37,7 +37,7 @@ namespace MonitorSUGEF.classes
         /// </summary>
         private static string CombineStorageFilePath(string baseFolder, string fileName)
         {
-            var path = Path.Combine(baseFolder, fileName);
+            var path = Path.Combine(baseFolder ?? string.Empty, fileName);
             // The root is normalized to an absolute path so the prefix check below compares like
             // with like.
             var root = Path.GetFullPath(string.IsNullOrEmpty(baseFolder) ? "." : baseFolder);
@@ -1368,10 +1368,9 @@ namespace MonitorSUGEF.classes
                     }
 
                     stopwatch.Stop();
-                    // Unlike the other failures, this path always sets status 1, whatever the
-                    // value of Processing, so content that was not found is retried with no limit
-                    // here.
-                    o_reqhdr.Status = 1;
+                    // Like the other failures, content that was not found is retried while
+                    // Processing is below 10 and cancelled from then on.
+                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
                     if (!string.IsNullOrWhiteSpace(msgFinal))
                     {
                         o_reqhdr.Resultado = $"ERR PARSE: {SafeShort(msgFinal)} - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
