@@ -403,7 +403,7 @@ namespace MonitorSUGEF.classes
         public static string GetSerialNumberFromCert(X509Certificate2 cert)
         {            
             // Patterns are tried in order and the first match wins; the captured value runs to the
-            // next comma and is trimmed. With no match, or on any error, the certificate's
+            // next comma or plus sign and is trimmed. With no match, or on any error, the certificate's
             // issuer-assigned serial number is returned instead of the subject attribute. A null
             // cert throws from that fallback.
             try
@@ -415,9 +415,9 @@ namespace MonitorSUGEF.classes
                 // "... OID.2.5.4.5=1-1234-1234, ..."
                 // "... 2.5.4.5=1-1234-1234+OU=..." (parsers antiguos; sin prefijo OID.)
                 string[] patterns = {
-                    @"(?:^|,\s*)SERIALNUMBER\s*=\s*(?<serial>[^,]+)",
-                    @"(?:^|,\s*)OID\.2\.5\.4\.5\s*=\s*(?<serial>[^,]+)",
-                    @"(?:^|,\s*)2\.5\.4\.5\s*=\s*(?<serial>[^,]+)",
+                    @"(?:^|,\s*)SERIALNUMBER\s*=\s*(?<serial>[^,+]+)",
+                    @"(?:^|,\s*)OID\.2\.5\.4\.5\s*=\s*(?<serial>[^,+]+)",
+                    @"(?:^|,\s*)2\.5\.4\.5\s*=\s*(?<serial>[^,+]+)",
                 };
 
                 foreach (var pattern in patterns)
@@ -716,7 +716,7 @@ namespace MonitorSUGEF.classes
                     {
                         if (!String.IsNullOrEmpty(process.ProcessName))
                         {
-                            if ((clientConfiguration.RutaFirmador + "\\" + firmadorEXE).ToUpper() == process.MainModule.FileName.ToUpper())
+                            if (Path.Combine(clientConfiguration.RutaFirmador ?? string.Empty, firmadorEXE).ToUpper() == process.MainModule.FileName.ToUpper())
                             {
                                 firmadorEncontrado = true;
                                 break;
