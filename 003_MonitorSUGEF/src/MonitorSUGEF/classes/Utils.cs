@@ -635,18 +635,18 @@ internal partial class Utils
 
                 var amount = driver.FindElement(By.Id("montoCredito"));
                 amount.Clear();
-                // "F0" with InvariantCulture rounds to a whole number with no grouping. For
-                // example 1500000.75 is typed as "1500001" and a rate of 12.5 as "12", so
-                // fractional rates never reach the form.
-                amount.SendKeys(request.Amount.ToString("F0", CultureInfo.InvariantCulture));
+                // Amount and rates are typed with InvariantCulture, keeping their decimals with a
+                // '.' separator and no grouping. For example 1500000.75 is typed as "1500000.75"
+                // and a rate of 12.5 as "12.5".
+                amount.SendKeys(request.Amount.ToString(CultureInfo.InvariantCulture));
 
                 var effective = driver.FindElement(By.Id("tasaEfectiva"));
                 effective.Clear();
-                effective.SendKeys(request.EffectiveRate.ToString("F0", CultureInfo.InvariantCulture));
+                effective.SendKeys(request.EffectiveRate.ToString(CultureInfo.InvariantCulture));
 
                 var nominal = driver.FindElement(By.Id("tasaNominal"));
                 nominal.Clear();
-                nominal.SendKeys(request.NominalRate.ToString("F0", CultureInfo.InvariantCulture));
+                nominal.SendKeys(request.NominalRate.ToString(CultureInfo.InvariantCulture));
 
                 var periods = driver.FindElement(By.Id("plazoEnMeses"));
                 periods.Clear();
