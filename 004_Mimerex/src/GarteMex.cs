@@ -13,9 +13,10 @@ namespace Mimerex
             using (SqlCommand cmd = new SqlCommand("SELECT * FROM tDb", con))
             using (SqlDataReader reader = cmd.ExecuteReader())
             {
-                reader.Read();
-                // Only the first row of tDb is read. An iDbVersion that is DBNull or not an int
-                // becomes 0, so it fails the check with version "0".
+                // Only the first row of tDb is read; with no row the version stays "". An
+                // iDbVersion that is DBNull or not an int becomes 0, so it fails the check with
+                // version "0".
+                if (reader.Read())
                 switch ((reader["iDbVersion"] as int?) ?? 0)
                 {
                     case 100:
