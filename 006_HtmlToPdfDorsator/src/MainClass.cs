@@ -49,8 +49,14 @@ namespace HtmlToPdfDorsator
                 // The PDF goes next to the source with only the extension swapped, overwriting any
                 // existing file of that name.
                 pdf = Path.ChangeExtension(ahtml, ".pdf");
-                pdffile.Save(pdf);
-                pdffile.Close();
+                try
+                {
+                    pdffile.Save(pdf);
+                }
+                finally
+                {
+                    pdffile.Close();
+                }
             }
             catch (Exception)
             {
