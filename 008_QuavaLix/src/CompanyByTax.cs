@@ -31,7 +31,7 @@ namespace QuavaLix
             }
             else
             {
-                GetWSSelf();
+                if (!GetWSSelf() && string.IsNullOrEmpty(_message)) _message = "No response from service";
             }
         }
 
@@ -109,7 +109,7 @@ namespace QuavaLix
                 JObject company = JObject.Parse(jsonResponse);
                 // The success flag is compared as text: JToken "True" against bool.ToString()
                 // "True". A missing "isSuccess" throws and lands in the catch; an unsuccessful
-                // reply still returns true, leaving the fields at their previous values.
+                // reply sets the message and returns false, leaving the fields at their previous values.
                 if (company["isSuccess"].ToString() == true.ToString())
                 {
                     // Any missing key under "data" throws, and fields assigned before it keep
@@ -119,12 +119,16 @@ namespace QuavaLix
                     phone = company["data"]["phone"].ToString();
                     email = company["data"]["email"].ToString();
                 }
+                else
+                {
+                    _message = "Lookup unsuccessful";
+                    return false;
+                }
                 return true;
             }
             catch (Exception ex)
             {
-                // The exception text becomes the message for GetMessage; GetInfo does not report
-                // the bool result.
+                // The exception text becomes the message for GetMessage.
                 _message = ex.Message;
                 return false;
             }
