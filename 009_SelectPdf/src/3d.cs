@@ -66,8 +66,9 @@ public sealed class KeyValueStore : System.Collections.IEnumerable
             // and no store is touched.
             if (key != StringResolver.Decode(-75526426) && key != StringResolver.Decode(-75526413) && key != StringResolver.Decode(-75526513) && key != "name" && key != "namespaceCss" && key != "parentNamespace" && key != "parentNamespaceCss" && key != "relativeSrc" && key != "fileAbsoluteUri")
             {
-                // add to object
-                this.entries[key] = value;
+                // add to object, under the getter's "@" mapping, so the key reads back by the name
+                // it was set with
+                this.entries[key.Replace("@", "atCharacter")] = value;
 
                 // The value is wrapped in a new TextValue, so the log holds a PDF string object
                 // and not the raw .NET string.
