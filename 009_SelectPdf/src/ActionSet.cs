@@ -232,9 +232,13 @@ public sealed class ActionSet
             }
             if (GetBottomBorder() != null && GetBottomBorder().Visibility() != Visibility.Hidden)
             {
-                // Unlike the other sides, the bottom pen is always built from the bottom border's
-                // own color, with no black fallback.
-                pen = new Pen2(GetBottomBorder().Color());
+                // As for the other sides, the bottom pen falls back to black when the bottom
+                // border's color is empty.
+                pen = ColorBrushCache2.BlackBrush();
+                if (!GetBottomBorder().Color().IsEmpty())
+                {
+                    pen = new Pen2(GetBottomBorder().Color());
+                }
                 if (GetBottomBorder().LineWidth() > 0)
                 {
                     pen.DashScale(GetBottomBorder().LineWidth());
@@ -731,7 +735,7 @@ public sealed class ActionSet
 
     /// <summary>
     /// Builds a new instance from an element in the same way as ReadXml, with these differences: a
-    /// single child is read whatever its name, the width is neither preset nor forced, visibility
+    /// single border child is read even when empty, the width is neither preset nor forced, visibility
     /// comes only from the attribute, no defaults are applied, and only a solid fill is read,
     /// without the AreAbsoluteValues check.
     /// </summary>
@@ -784,7 +788,7 @@ public sealed class ActionSet
         {
             // The single child's color, style and width become box-wide values; its visibility is
             // not copied.
-            if (children.Count == 1)
+            if (children.Count == 1 && children[0].Name == StringResolver.Decode(-75951938))
             {
                 BorderFormat border = new BorderFormat();
                 border.ReadFrom(children[0], border);
@@ -908,11 +912,12 @@ public sealed class ActionSet
                 // that position.
                 if (GetBottomBorder() != null)
                 {
+                    borderNodes.Clear();
                     foreach (object child in node.ChildNodes)
                     {
                         if (((System.Xml.XmlNode)child).Name == StringResolver.Decode(-75951938))
                         {
-                            borderNodes.Add(node);
+                            borderNodes.Add((System.Xml.XmlNode)child);
                         }
                     }
                     if (borderNodes.Count > 2)
@@ -937,11 +942,12 @@ public sealed class ActionSet
                 // bottom border elements for whichever of those is not set.
                 if (GetTopBorder() != null)
                 {
+                    borderNodes.Clear();
                     foreach (object child in node.ChildNodes)
                     {
                         if (((System.Xml.XmlNode)child).Name == StringResolver.Decode(-75951938))
                         {
-                            borderNodes.Add(node);
+                            borderNodes.Add((System.Xml.XmlNode)child);
                         }
                     }
                     if (borderNodes.Count > 3)
