@@ -158,6 +158,7 @@ internal struct AffineTransform
     public AffineTransform Translate(double offsetX, double offsetY)
 
     {
+        this.UpdateKind();
         if (kind == TransformKind.Identity)
         {
             this.SetElements(1.0, 0.0, 0.0, 1.0, offsetX, offsetY, TransformKind.Translation);
@@ -543,6 +544,7 @@ internal sealed class ChoiceField3 : AnnotationBase2
         if (value != null && options.Contains(value))
         {
             selectedValue = value;
+            selectedIndex = options.IndexOf(value);
         }
         else
         {
@@ -609,12 +611,12 @@ internal sealed class ChoiceField3 : AnnotationBase2
                 }
             }
 
-            if (node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)][StringResolver.Decode(-75591752)] != null)
+            if (node[StringResolver.Decode(-75950881)] != null && node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)] != null && node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)][StringResolver.Decode(-75591752)] != null)
             {
                 LoadAction((System.Xml.XmlNode)node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)][StringResolver.Decode(-75591752)], false);
             }
 
-            if (node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)][StringResolver.Decode(-75951048)] != null)
+            if (node[StringResolver.Decode(-75950881)] != null && node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)] != null && node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)][StringResolver.Decode(-75951048)] != null)
             {
                 padding = new Margins();
                 this.ApplyLayoutAttributes((System.Xml.XmlNode)node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)][StringResolver.Decode(-75951048)], padding);
@@ -683,7 +685,7 @@ internal sealed class ChoiceField3 : AnnotationBase2
                             selectedValue = match.FirstChild.InnerText;
                         }
 
-                        if (!options.Contains(selectedValue) && labels.Contains(selectedValue))
+                        if (!options.Contains(selectedValue) && labels.Contains(selectedValue) && labels.IndexOf(selectedValue) < options.Count)
                         {
                             selectedValue = options[labels.IndexOf(selectedValue)];
                         }
@@ -789,7 +791,7 @@ internal sealed class ChoiceField3 : AnnotationBase2
 
         if (this.GetAction() != null)
         {
-            if (Node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)][StringResolver.Decode(-75591752)] != null)
+            if (Node[StringResolver.Decode(-75950881)] != null && Node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)] != null && Node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)][StringResolver.Decode(-75591752)] != null)
             {
                 this.GetAction().SaveToXml((System.Xml.XmlNode)Node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)][StringResolver.Decode(-75591752)]);
             }
@@ -803,7 +805,14 @@ internal sealed class ChoiceField3 : AnnotationBase2
                 {
                     System.Xml.XmlNode actionNode = Node.OwnerDocument.CreateNode(System.Xml.XmlNodeType.Element, StringResolver.Decode(-75591752), string.Empty);
                     this.GetAction().SaveToXml(actionNode);
-                    Node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)].AppendChild(actionNode);
+                    if (Node[StringResolver.Decode(-75950881)] != null && Node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)] != null)
+                    {
+                        Node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951061)].AppendChild(actionNode);
+                    }
+                    else
+                    {
+                        Node.AppendChild(actionNode);
+                    }
                 }
             }
         }
