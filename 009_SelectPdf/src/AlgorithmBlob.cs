@@ -19,8 +19,10 @@ internal sealed class AlgorithmBlob : EncodableSequence
 	internal AlgorithmBlob(string contentType, byte[] content)
 	{
 		ObjectIdentifierValue oid = new ObjectIdentifierValue(contentType);
-		this.GetItemList().Add(new ValueNode(oid, BinaryChunk.reg));
+		this.algorithm = new ValueNode(oid, BinaryChunk.reg);
+		this.GetItemList().Add(this.algorithm);
 		this.GetItemList().Add(EncodedValue.FromBytes(content));
+		this.keyBytes = content;
 	}
 
 	/// <summary>
