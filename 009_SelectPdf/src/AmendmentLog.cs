@@ -18,6 +18,7 @@ internal sealed partial class AmendmentLog
     /// Set by every add or remove and cleared only at the end of FlushAsync.
     /// </summary>
     private bool _updated;
+    private int _version;
     private readonly object _lock = new object();
     private readonly List<string> _amendments = new List<string>();
 
@@ -29,6 +30,7 @@ internal sealed partial class AmendmentLog
         {
             _amendments.Add(amendment);
             _updated = true;
+            _version++;
         }
     }
 
@@ -40,6 +42,7 @@ internal sealed partial class AmendmentLog
             // Set even when the string was not present. List.Remove drops only the first equal
             // entry, so duplicates need one call each.
             _updated = true;
+            _version++;
         }
     }
 
@@ -57,10 +60,12 @@ internal sealed partial class AmendmentLog
     public async Task FlushAsync(Func<string, Task> inject, bool force)
     {
         bool update;
+        int version;
         lock (_lock)
         {
             // Non-short-circuit OR of the dirty flag and force, read under the lock.
             update = _updated | force;
+            version = _version;
         }
 
         if (update)
@@ -71,7 +76,10 @@ internal sealed partial class AmendmentLog
 
         lock (_lock)
         {
-            _updated = false;
+            if (_version == version)
+            {
+                _updated = false;
+            }
         }
     }
 
