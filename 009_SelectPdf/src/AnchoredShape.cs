@@ -244,6 +244,7 @@ internal sealed class AnchoredShape : CollectionItem, IDisposable, IDeserializat
             {
                 rfH = this.Bounds;
                 height = rfH.Height + (sief.Height - sfG.Height);
+                height = (height < 0f ? 0f : height);
             }
         }
         else if (bottom)
@@ -318,7 +319,7 @@ internal sealed class AnchoredShape : CollectionItem, IDisposable, IDeserializat
         }
         // For rectangle and single-point kinds, a named shape then has slot 1 of the working copy
         // replaced by the value its owner resolves for the name.
-        if (this.HasName())
+        if (this.HasName() && num >= 0)
         {
             this.GetCurrentValues()[num] = this.ComputeValue();
         }
