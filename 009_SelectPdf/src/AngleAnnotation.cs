@@ -589,7 +589,7 @@ internal sealed class AngleAnnotation : ContentElement {
                     this.RegisterAppearance(this.ParentDocument(), this);
                 } else {
                     PdfStream2 stream = (PdfStream2) form.stream;
-                    this.ParentDocument().GetResources().Register(form.filter, this.ParentLayout().GetHandle());
+                    this.ParentLayout().GetResources().Register(form.filter, this.ParentLayout().GetHandle());
                     stream.GetEntries().Clear();
                     ValueReference reference = new ValueReference((PdfObject2) stream);
                     this.ParentLayout().GetOrCreateContainer().Add((PdfObject2) reference);
