@@ -312,6 +312,26 @@ public sealed class Annotation2 : ISource
                             // the size becomes the larger coordinate of each pair rather than
                             // their difference.
                             RectangleF bounds = new RectangleF(Math.Min(cropLeft, cropRight), Math.Min(cropBottom, cropTop), Math.Max(cropLeft, cropRight), Math.Max(cropBottom, cropTop));
+                            if (bounds.Width <= 0f || bounds.Height <= 0f)
+                            {
+                                if (cropLeft < 0f)
+                                {
+                                    cropLeft = 0f - cropLeft;
+                                }
+                                else if (cropRight < 0f)
+                                {
+                                    cropRight = 0f - cropRight;
+                                }
+                                if (cropBottom < 0f)
+                                {
+                                    cropBottom = 0f - cropBottom;
+                                }
+                                else if (cropTop < 0f)
+                                {
+                                    cropTop = 0f - cropTop;
+                                }
+                                bounds.Size = new SizeF(Math.Max(cropLeft, cropRight), Math.Max(cropBottom, cropTop));
+                            }
                             canvas = new PageCanvas(new SizeF(bounds.Width, bounds.Height), factory, contentStream);
                             sized = true;
                         }
