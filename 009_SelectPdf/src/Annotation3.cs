@@ -274,9 +274,9 @@ internal class Annotation3 : SerializableNode
 		vals[2] = new NumericValue(a.X + a.Width);
 		vals[3] = new NumericValue(pageHeight - a.Y);
 		PropertyBag3 propertyBag = GetProperties();
-		// When this node has no rectangle entry, the write goes to the scope found by
-		// FindParentScope, matching where ReadBounds reads it from.
-		if (!propertyBag.ContainsKey2(StringResolver.Decode(-75575781)))
+		// When this node has no rectangle entry, or has the parent key that ReadBounds checks
+		// first, the write goes to the scope found by FindParentScope.
+		if (!propertyBag.ContainsKey2(StringResolver.Decode(-75575781)) || propertyBag.ContainsKey2(StringResolver.Decode(-75619268)))
 		{
 			propertyBag = FindParentScope(GetProperties(), GetResolver());
 		}
@@ -558,9 +558,8 @@ internal class Annotation3 : SerializableNode
 				PropertyBag3 style = GetProperties().GetValue(StringResolver.Decode(-75575025)) as PropertyBag3;
 				if (style != null && style.ContainsKey2(StringResolver.Decode(-75685414)))
 				{
-					// The inline branch reads the width with IntValue, while the reference branch
-					// uses FloatValue.
-					float width = (style.GetValue(StringResolver.Decode(-75685414)) as NumericValue).IntValue();
+					// The inline branch reads the width with FloatValue, like the reference branch.
+					float width = (style.GetValue(StringResolver.Decode(-75685414)) as NumericValue).FloatValue();
 					border = new ColorSource2();
 					border.SetBlue(width);
 					border.SetRed(width);
@@ -821,6 +820,7 @@ internal class Annotation3 : SerializableNode
 		}
 		// The stroked arcs are drawn with this much extra sweep beyond the fill arcs.
 		float overlap = 19.098593f;
+		graphicsPath.Dispose();
 		graphicsPath = new GraphicsPath();
 		for (int n = 0; n < arcs.Count; n++)
 		{
@@ -846,6 +846,7 @@ internal class Annotation3 : SerializableNode
 		}
 		// The fill runs before the stroke, so the outline is painted on top.
 		canvas.StrokePath(pen, path);
+		graphicsPath.Dispose();
 	}
 
 	protected void ClampToPage()
