@@ -79,14 +79,13 @@ public sealed partial class AnnotationCollection : ISource, IEnumerable
 			throw new IndexOutOfRangeException();
 		}
 		// CreateReference throws ArgumentException if the item is already referenced in kids. The
-		// reference is inserted at the index, shifting later entries, but the list only gains the
-		// item at its end, and only if it is not already there.
+		// reference replaces the entry at the index, and the list entry at the same index is
+		// replaced with the item, whose parent becomes this collection.
 		ValueReference reference = this.CreateReference(annotation);
 		this.kids.Insert(index, reference);
-		if (!this.annotations.Contains(annotation))
-		{
-			this.annotations.Add(annotation);
-		}
+		this.kids.RemoveAt(index + 1);
+		this.annotations[index] = annotation;
+		annotation.SetParent(this);
 	}
 
 	public bool Contains(ShapeContainer annotation)
