@@ -437,7 +437,7 @@ public class AnnotationCollection2 : ObjectCollection2, ISource
             throw new ArgumentNullException(StringResolver.Decode(-75576639));
         }
 
-        // RemoveCore finds the position in the item list and removes that same position from the
+        // RemoveCore finds the position in the item list and removes the item's reference from the
         // store.
         this.RemoveCore(a);
     }
@@ -657,8 +657,8 @@ public class AnnotationCollection2 : ObjectCollection2, ISource
     /// <param name="a">The index.</param>
     protected virtual void RemoveAtCore(int a)
     {
-        // The same position is removed from both lists.
-        this.store.RemoveAt(a);
+        // The item at the position is removed from both lists, from the store by its reference.
+        this.store.Remove(new ValueReference((ContentElement)this.GetItems()[a]));
         this.GetItems()
         .RemoveAt(a);
     }
@@ -669,10 +669,10 @@ public class AnnotationCollection2 : ObjectCollection2, ISource
     /// <param name="a">The annotation.</param>
     protected virtual void RemoveCore(ContentElement a)
     {
-        // The index is looked up in the item list and applied to both lists.
+        // The index is looked up in the item list; the store entry is removed by its reference.
         var index = this.GetItems()
         .IndexOf(a);
-        this.store.RemoveAt(index);
+        this.store.Remove(new ValueReference(a));
         this.GetItems()
         .RemoveAt(index);
     }
