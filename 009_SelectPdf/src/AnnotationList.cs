@@ -639,7 +639,7 @@ public sealed class AnnotationList : AnnotationCollection2
         }
         // A loop that runs off the end leaves index at the last position; that case becomes -1
         // unless the last item's text is an exact match.
-        if (index == GetItems().Count - 1 && (GetItems()[GetItems().Count - 1] as SerializableNode).Text() != name)
+        if (index != -1 && index == GetItems().Count - 1 && (GetItems()[GetItems().Count - 1] as SerializableNode).Text() != name)
         {
             index = -1;
         }
@@ -680,11 +680,11 @@ public sealed class AnnotationList : AnnotationCollection2
             // receive as bounds.
             RectangleF rect = vect.GetBounds();
 
-            // Stays empty when there is no C entry; when C is present, its value is read as a text
-            // value.
+            // Stays empty when there is no C entry or C is not a text value; otherwise it is read
+            // as a text value.
             string color = string.Empty;
 
-            if (page.ContainsKey2("C"))
+            if (page.ContainsKey2("C") && page.GetValue("C") is TextValue)
             {
                 color = (page.GetValue("C") as TextValue).GetText().ToString();
             }
@@ -1132,7 +1132,7 @@ public sealed class AnnotationList : AnnotationCollection2
                         ObjectArray2 vect = page.GetValue("Rect") as ObjectArray2;
 
                         bool hasNoBorder = IsEmptyTree(vect);
-                        if (subtype.GetName().ToString() == "FWLinkAnnotation")
+                        if (subtype != null && subtype.GetName().ToString() == "FWLinkAnnotation")
                         {
                             if (!hasNoBorder)
                             {
@@ -1143,15 +1143,15 @@ public sealed class AnnotationList : AnnotationCollection2
                                 result = AnnotationSubtype.TextWebLinkAnnotation;
                             }
                         }
-                        else if (subtype.GetName().ToString() == "FWFragment")
+                        else if (subtype != null && subtype.GetName().ToString() == "FWFragment")
                         {
                             result = AnnotationSubtype.FileLinkAnnotation;
                         }
-                        else if (subtype.GetName().ToString() == "NextGroup")
+                        else if (subtype != null && subtype.GetName().ToString() == "NextGroup")
                         {
                             result = AnnotationSubtype.LinkAnnotation;
                         }
-                        else if (subtype.GetName().ToString() == "NextDoc")
+                        else if (subtype != null && subtype.GetName().ToString() == "NextDoc")
                         {
                             result = AnnotationSubtype.DocumentLinkAnnotation;
                         }
@@ -1599,6 +1599,7 @@ public sealed class AnnotationList : AnnotationCollection2
                 ownerPage.ReplaceObject(annotation);
             }
         }
+        base.ClearCore();
     }
 
     /// <summary>
@@ -1682,8 +1683,8 @@ public sealed class AnnotationList : AnnotationCollection2
     }
 
     /// <summary>
-    /// Swaps two entries of the page's Annots array and returns that array. A right position above
-    /// the count becomes 0, while a position equal to the count is kept. A left position at or past
+    /// Swaps two entries of the page's Annots array and returns that array. A right position at or
+    /// past the count becomes 0. A left position at or past
     /// the count is replaced by documentpage's index in the page's extra array. The swap happens
     /// only when the left entry's key is documentpage, or the P entry of the dictionary it points
     /// to refers to documentpage; otherwise the array comes back unchanged.
@@ -1692,7 +1693,7 @@ public sealed class AnnotationList : AnnotationCollection2
     {
         ObjectArray2 tmparray = ownerPage.GetDocument().WriteObject(ownerPage.GetDocumentNode().GetValue("Annots")) as ObjectArray2;
 
-        if (rightPageNumber > tmparray.GetCount())
+        if (rightPageNumber >= tmparray.GetCount())
         {
             rightPageNumber = 0;
         }
