@@ -732,7 +732,6 @@ public sealed class AnnotationList2 : ObjectCollection2
 		{
 			Annotation2 annotation = this[num];
 			Detach(annotation);
-			document = null;
 			num++;
 		}
 		GetItems().Clear();
@@ -1006,6 +1005,28 @@ public sealed class AnnotationList2 : ObjectCollection2
 			(doc as PageElement).GetHost().rowRefs.Remove(annotation.GetAction());
 			(doc as PageElement).GetHost().tokenIndex--;
 		}
+		else if ((doc as PageElement).GetHost().rowRefs != null && annotation.GetAction() != null)
+		{
+			// A layer added in hidden mode sits in a nested array inside rowRefs.
+			foreach (PdfObject2 entry in (doc as PageElement).GetHost().rowRefs)
+			{
+				ObjectArray2 nested = entry as ObjectArray2;
+				if (nested != null && nested.Contains(annotation.GetAction()))
+				{
+					nested.Remove(annotation.GetAction());
+					if ((object)nested == (doc as PageElement).GetHost().nameRefs)
+					{
+						(doc as PageElement).GetHost().lastIndex--;
+					}
+					if (nested.GetCount() == 0)
+					{
+						(doc as PageElement).GetHost().rowRefs.Remove(nested);
+						(doc as PageElement).GetHost().tokenIndex--;
+					}
+					break;
+				}
+			}
+		}
 		if (annotation.GetVisible())
 		{
 			if ((doc as PageElement).GetHost().visibleRefs != null && annotation.GetAction() != null && (doc as PageElement).GetHost().visibleRefs.Contains(annotation.GetAction()))
@@ -1035,6 +1056,28 @@ public sealed class AnnotationList2 : ObjectCollection2
 		{
 			(doc as PdfPage4).GetRootContent().rowRefs.Remove(annotation.GetAction());
 			(doc as PdfPage4).GetRootContent().tokenIndex--;
+		}
+		else if ((doc as PdfPage4).GetRootContent().rowRefs != null && annotation.GetAction() != null)
+		{
+			// A layer added in hidden mode sits in a nested array inside rowRefs.
+			foreach (PdfObject2 entry in (doc as PdfPage4).GetRootContent().rowRefs)
+			{
+				ObjectArray2 nested = entry as ObjectArray2;
+				if (nested != null && nested.Contains(annotation.GetAction()))
+				{
+					nested.Remove(annotation.GetAction());
+					if ((object)nested == (doc as PdfPage4).GetRootContent().nameRefs)
+					{
+						(doc as PdfPage4).GetRootContent().lastIndex--;
+					}
+					if (nested.GetCount() == 0)
+					{
+						(doc as PdfPage4).GetRootContent().rowRefs.Remove(nested);
+						(doc as PdfPage4).GetRootContent().tokenIndex--;
+					}
+					break;
+				}
+			}
 		}
 		if (annotation.GetVisible())
 		{
