@@ -285,7 +285,7 @@ internal sealed class ArchiveEntry : IDisposable
         }
         if (_method == global::CompressionMethod.Aes && _archive.GetComment() != null)
         {
-            _flags = GeneralFlags.Encrypted;
+            _flags |= GeneralFlags.Encrypted;
         }
         output.Write(BitConverter.GetBytes((short)_flags), 0, 2);
         output.Write(BitConverter.GetBytes((short)_method), 0, 2);
@@ -312,7 +312,7 @@ internal sealed class ArchiveEntry : IDisposable
         output.Write(BitConverter.GetBytes((int)_uncompressedSize), 0, 4);
 
         Encoding encoding = (_flags & GeneralFlags.Unicode) != 0 ? Encoding.UTF8 : Encoding.GetEncoding(GetOemCodePage());
-        if (_flags != GeneralFlags.Unicode && HasLatinCharacters(_name))
+        if ((_flags & GeneralFlags.Unicode) == 0 && HasLatinCharacters(_name))
         {
             encoding = Encoding.GetEncoding(GetFallbackCodePage());
         }
@@ -344,7 +344,7 @@ internal sealed class ArchiveEntry : IDisposable
 
     private int ToDosDateTime(DateTime value)
     {
-        value = value.ToLocalTime();
+        value = value.Kind == DateTimeKind.Utc ? value.ToLocalTime() : value;
         ushort date = (ushort)((value.Day & 31) | ((value.Month << 5) & 480) | (((value.Year - 1980) << 9) & 65024));
         ushort time = (ushort)((value.Second / 2 & 31) | ((value.Minute << 5) & 2016) | ((value.Hour << 11) & 63488));
         return (date << 16) | time;
@@ -361,7 +361,7 @@ internal sealed class ArchiveEntry : IDisposable
         ushort month = (ushort)((date & 480u) >> 5);
         ushort year = (ushort)(((date & 65024u) >> 9) + 1980u);
         if (year > 0 && year <= 9999 && month > 0 && month <= 12 && day > 0 && IsValidDate(year, month, day)
-            && hours <= 24 && minutes <= 60 && seconds <= 60)
+            && hours < 24 && minutes < 60 && seconds < 60)
         {
             return new DateTime(year, month, day, hours, minutes, seconds);
         }
@@ -412,14 +412,14 @@ internal sealed class ArchiveEntry : IDisposable
     {
         input.Position += 4L;
         _flags = (GeneralFlags)ZipArchive.ReadInt16(input);
-        if (_flags == GeneralFlags.Encrypted)
+        if ((_flags & GeneralFlags.Encrypted) != 0)
         {
             if (_archive.GetComment() == null)
             {
                 throw new Exception(StringResolver.Decode(-75758208));
             }
         }
-        if (_flags == GeneralFlags.Encrypted)
+        if ((_flags & GeneralFlags.Encrypted) != 0)
         {
             _archive.SetCommentEncoding(CipherSettings.ZipCrypto);
         }
@@ -444,7 +444,7 @@ internal sealed class ArchiveEntry : IDisposable
         Encoding encoding = (_flags & GeneralFlags.Unicode) != 0 ? Encoding.UTF8 : Encoding.GetEncoding(GetOemCodePage());
         _name = encoding.GetString(nameBytes, 0, nameBytes.Length);
         _name = _name.Replace('\\', '/');
-        if (_flags != GeneralFlags.Unicode)
+        if ((_flags & GeneralFlags.Unicode) == 0)
         {
             _name = HasLatinCharacters(_name)
                 ? Encoding.GetEncoding(GetFallbackCodePage()).GetString(nameBytes, 0, nameBytes.Length).Replace('\\', '/')
@@ -682,13 +682,13 @@ internal sealed class ArchiveEntry : IDisposable
         {
             output.Write(BitConverter.GetBytes((short)20), 0, 2);
         }
-        if (!IsOem437Encodable(GetName()))
+        if (!IsOem437Encodable(GetName()) || (HasLatinCharacters(GetName()) && !IsFallbackEncodable(GetName())))
         {
             _flags |= GeneralFlags.Unicode;
         }
         if (_archive.GetComment() != null)
         {
-            _flags = GeneralFlags.Encrypted;
+            _flags |= GeneralFlags.Encrypted;
             CipherSettings cipher = _archive.GetCommentEncoding();
             if (cipher == CipherSettings.Aes128 || cipher == CipherSettings.Aes192 || cipher == CipherSettings.Aes256)
             {
@@ -721,7 +721,7 @@ internal sealed class ArchiveEntry : IDisposable
         output.Write(BitConverter.GetBytes((int)_uncompressedSize), 0, 4);
 
         Encoding encoding = (_flags & GeneralFlags.Unicode) != 0 ? Encoding.UTF8 : Encoding.GetEncoding(GetOemCodePage());
-        if (_flags != GeneralFlags.Unicode && HasLatinCharacters(_name))
+        if ((_flags & GeneralFlags.Unicode) == 0 && HasLatinCharacters(_name))
         {
             encoding = Encoding.GetEncoding(GetFallbackCodePage());
         }
@@ -916,6 +916,13 @@ internal sealed class ArchiveEntry : IDisposable
         }
         Encoding encoding = Encoding.GetEncoding(437);
         byte[] bytes = encoding.GetBytes(value.ToCharArray());
+        return encoding.GetString(bytes, 0, bytes.Length) == value;
+    }
+
+    private static bool IsFallbackEncodable(string value)
+    {
+        Encoding encoding = Encoding.GetEncoding(GetFallbackCodePage());
+        byte[] bytes = encoding.GetBytes(value);
         return encoding.GetString(bytes, 0, bytes.Length) == value;
     }
 
