@@ -16,7 +16,7 @@ internal sealed class ArrayFormatHandler : PathBuilder2
                 interpreter.Operands().Push(3);
                 break;
 
-            case 0:
+            case 2:
                 interpreter.Operands().Push(interpreter.Pending().Pop());
                 interpreter.Operands().Push(interpreter.Pending().Pop());
                 break;
