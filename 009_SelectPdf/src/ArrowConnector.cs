@@ -522,7 +522,7 @@ internal sealed class ArrowConnector : ContentElement {
 					AttachToDocument((DocumentCanvas)ParentDocument(), this);
 				} else {
 					PdfStream2 STV = template.content;
-					ParentDocument().GetFilterManager().ApplyFilter(template.filter, ParentLayout().GetDocumentWriter());
+					ParentLayout().GetFilterManager().ApplyFilter(template.filter, ParentLayout().GetDocumentWriter());
 					STV.GetEntries().Clear();
 					ValueReference dN = new ValueReference((PdfObject2)STV);
 					ParentLayout().GetOrCreateContainer().Add((PdfObject2)dN);
