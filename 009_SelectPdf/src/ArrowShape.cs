@@ -340,9 +340,13 @@ internal sealed class ArrowShape : ContentElement
                 float pageHeight = (this.ParentDocument() != null) ? this.ParentDocument().GetSize().Height : this.ParentLayout().GetSize().Height;
                 PointF[] linePoints = null;
 
-                // Two points give a two-slot array and any other count three slots, since at most
-                // three points are converted.
-                if (this.GetPoints().Length == 2)
+                // Two points give a two-slot array, fewer than two none, and more three slots,
+                // since at most three points are converted.
+                if (this.GetPoints().Length < 2)
+                {
+                    linePoints = new PointF[0];
+                }
+                else if (this.GetPoints().Length == 2)
                 {
                     linePoints = new PointF[this.GetPoints().Length];
                 }
@@ -678,7 +682,7 @@ internal sealed class ArrowShape : ContentElement
 
     /// <summary>
     /// Stores four gaps between the text box and the outer rectangle, each made non-negative: box
-    /// (100, -702, 200, -40) against outer (98, 700, 204, 44) gives 2, 2, 4 and 2.
+    /// (100, -702, 200, -40) against outer (98, 700, 204, 44) gives 2, 2, 2 and 2.
     /// </summary>
     private void SetRectangleDifferences(RectangleF box)
     {
@@ -688,7 +692,7 @@ internal sealed class ArrowShape : ContentElement
         {
             box.X - outer.X,
             -box.Y - outer.Y,
-            box.Width - outer.Width,
+            outer.X + outer.Width - (box.X + box.Width),
             -box.Y - outer.Y + -box.Height - outer.Height
         };
 
