@@ -11,6 +11,9 @@ internal sealed class Ascii85Decoder
 	public byte[] Decode(byte[] a)
 	{
 		this.length = a.Length;
+		this.zeroGroupCount = 0;
+		this.lineBreakCount = 0;
+		this.outputIndex = 0;
 		for (int i = 0; i < this.length; i++)
 		{
 			if (a[i] == 122)
