@@ -158,6 +158,10 @@ internal sealed partial class AssetDownloader
                     {
                         contentStream.Close();
                     }
+                    if (fileStream != null)
+                    {
+                        fileStream.Close();
+                    }
                 }
             }
             catch (Exception exc)
