@@ -95,7 +95,11 @@ internal sealed class AudioSourceStream : Annotation3
         string name = string.Empty;
         if (GetProperties().ContainsKey2(StringResolver.Decode(-75576315)))
         {
-            name = ((writer.WriteObject(GetProperties().GetValue(StringResolver.Decode(-75576315))) as PropertyBag3).GetValue(StringResolver.Decode(-75685771)) as TextValue).acky().ToString();
+            TextValue fileName = (writer.WriteObject(GetProperties().GetValue(StringResolver.Decode(-75576315))) as PropertyBag3).GetValue(StringResolver.Decode(-75685771)) as TextValue;
+            if (fileName != null)
+            {
+                name = fileName.acky().ToString();
+            }
         }
 
         return name;
