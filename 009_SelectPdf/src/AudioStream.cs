@@ -196,6 +196,10 @@ internal sealed class AudioStream : ActionBase, eqd, ActionReference
         ObjectUri encoding = new ObjectUri(DrawingHelpers.EnumToName(Codec()));
         // The rate, channels, bits and encoding are added as named items on the loader itself, not
         // on this action, so they travel with the audio data.
+        if (soundStream == null)
+        {
+            return;
+        }
         soundStream.AddNamedItem(StringResolver.Decode(-75685821), rate);
         soundStream.AddNamedItem(StringResolver.Decode(-75684922), channels);
         soundStream.AddNamedItem(StringResolver.Decode(-75685317), bits);
