@@ -166,6 +166,7 @@ public sealed class BezierPath : BaseTargetResolver
         {
             coordinates.Add(curvePoints[index].X);
             coordinates.Add(curvePoints[index].Y);
+            pending++;
             if (pending == 4)
             {
                 appendingCurve = true;
@@ -181,6 +182,7 @@ public sealed class BezierPath : BaseTargetResolver
         {
             appendingCurve = true;
             AddPoints(coordinates, PathPointType.Bezier);
+            appendingCurve = false;
         }
     }
     public void AddEllipse(RectangleF rect)
