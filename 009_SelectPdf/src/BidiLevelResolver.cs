@@ -80,8 +80,8 @@ internal sealed partial class BidiLevelResolver {
 
         while (i < checked(glyphs.Length))
         {
-            // A glyph whose code point is zero or less is classified by its first char.
-            int codePoint = checked((ushort)(glyphs[i].GetCodePoint() > 0 ? glyphs[i].GetCodePoint() : glyphs[i].GetChars()[0]));
+            // A glyph whose code point is zero or less, or above the basic plane, is classified by its first char.
+            int codePoint = checked((ushort)(glyphs[i].GetCodePoint() > 0 && glyphs[i].GetCodePoint() <= char.MaxValue ? glyphs[i].GetCodePoint() : glyphs[i].GetChars()[0]));
 
             char character = (char)codePoint;
 
