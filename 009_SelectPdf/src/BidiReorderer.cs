@@ -277,7 +277,7 @@ sealed class BidiReorderer
 
         verticalAlternatives.Add((char)10795, (char)10796);
         verticalAlternatives.Add((char)10796, (char)10795);
-        verticalAlternatives.Add((char)10797, (char)10796);
+        verticalAlternatives.Add((char)10797, (char)10798);
         verticalAlternatives.Add((char)10798, (char)10797);
         verticalAlternatives.Add((char)10804, (char)10805);
         verticalAlternatives.Add((char)10805, (char)10804);
