@@ -787,7 +787,7 @@ internal sealed class BindableGrid : CanvasElement2
 	{
 		ItemList5 list = GetColumns();
 		string[] array = (adapter != null) ? adapter.GetColumnCaptions() : null;
-		for (int i = 0; i < adapter.GetFieldCount(); i++)
+		for (int i = 0; adapter != null && i < adapter.GetFieldCount(); i++)
 		{
 			if (list[i].GetText() != null)
 			{
