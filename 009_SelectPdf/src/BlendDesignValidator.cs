@@ -78,7 +78,7 @@ internal sealed class BlendDesignValidator : SignalState
                 }
 
                 bool rowMixed = false;
-                for (int column = 1; column < ColumnCount; column++)
+                for (int column = 1; column < 3; column++)
                 {
                     if (rowValues[column] != rowValues[0])
                     {
@@ -207,7 +207,7 @@ internal sealed class BlendDesignValidator : SignalState
                     }
 
                     bool mixed = false;
-                    for (int column = 1; column < ColumnCount; column++)
+                    for (int column = 1; column < 3; column++)
                     {
                         if (values[column] != values[0])
                         {
