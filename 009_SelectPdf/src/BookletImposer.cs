@@ -92,9 +92,23 @@ internal sealed class BookletImposer
         {
             throw new Exception(StringResolver.Decode(-75902788));
         }
-        Document2 result = Impose(new Document2(sourcePath), pageSize, alternate);
-        result.Save(targetPath);
-        result.Dispose3();
+        Document2 source = new Document2(sourcePath);
+        try
+        {
+            Document2 result = Impose(source, pageSize, alternate);
+            try
+            {
+                result.Save(targetPath);
+            }
+            finally
+            {
+                result.Dispose3();
+            }
+        }
+        finally
+        {
+            source.Dispose3();
+        }
     }
 
     public static void ImposeFile(string sourcePath, string targetPath, SizeF pageSize)
