@@ -20,8 +20,8 @@ internal sealed class BorderRenderer : Annotation3
     /// </summary>
     private DocumentWriter2 document;
     /// <summary>
-    /// Filled once, from the first dash array ReadBorder sees, and never refreshed afterwards; Draw
-    /// also hands it to the pen as a dash pattern.
+    /// Filled first from the dash array ReadBorder sees, and refreshed by Draw from each freshly
+    /// read dash array before that pattern is handed to the pen.
     /// </summary>
     private float[] cachedDashes;
     /// <summary>
@@ -161,13 +161,14 @@ internal sealed class BorderRenderer : Annotation3
                     }
                 }
 
-                // Only the first dash value survives: the array is cleared and refilled as two
-                // copies of it, so [3, 2] becomes [3, 3] with dash length 3, in the stored
-                // dictionary as well.
+                // The array is cleared and refilled with its first two values (a lone value is
+                // repeated), so [3, 2] stays [3, 2] with dash length 3, in the stored dictionary
+                // as well.
                 int w = (dashArray[0] as NumericValue).IntValue();
+                int gap = dashArray.GetCount() > 1 ? (dashArray[1] as NumericValue).IntValue() : w;
                 dashArray.Clear();
                 dashArray.Insert(0, new NumericValue(w));
-                dashArray.Insert(1, new NumericValue(w));
+                dashArray.Insert(1, new NumericValue(gap));
                 border.SetDashLength(w);
             }
         }
@@ -337,7 +338,7 @@ internal sealed class BorderRenderer : Annotation3
                         temppdfDictionary = this.GetProperties().GetEntries()[new PdfName(StringResolver.Decode(-75575025))] as PropertyBag3;
                     }
 
-                    if (temppdfDictionary.ContainsKey2(StringResolver.Decode(-75684883)))
+                    if (transparentEdge != null && temppdfDictionary.ContainsKey2(StringResolver.Decode(-75684883)))
                     {
                         ObjectArray2 dashArray = temppdfDictionary.GetEntries()[new PdfName(StringResolver.Decode(-75684883))] as ObjectArray2;
                         // cached dashes
@@ -348,12 +349,12 @@ internal sealed class BorderRenderer : Annotation3
                         }
 
                         // The dashed style is switched on only when the border dictionary carries
-                        // a dash array; the pattern is first set from the freshly read values and
-                        // then from cachedDashes.
+                        // a dash array; the pattern is set from the freshly read values, which
+                        // also refresh cachedDashes.
                         transparentEdge.DashStyle(DashKind.Dash);
                         transparentEdge.dashPatternScaled = true;
                         transparentEdge.DashPattern(dashes);
-                        transparentEdge.DashPattern(this.cachedDashes);
+                        this.cachedDashes = dashes;
                     }
                 }
 
@@ -377,7 +378,8 @@ internal sealed class BorderRenderer : Annotation3
                         this.rqx(this.__ncce2382315a208291b92788f(), (PdfPage4)null, this.aenj());
                         // An effect intensity of exactly 1 gives a cloud width of 5; any other
                         // value gives 10.
-                        float orginalWidthOfEdge = (((this.GetProperties()[new PdfName(StringResolver.Decode(-75519971))] as PropertyBag3).GetEntries()[new PdfName(StringResolver.Decode(-75685020))] as NumericValue).FloatValue() == 1f) ? 5f : 10f;
+                        var effectEntry = this.GetProperties()[new PdfName(StringResolver.Decode(-75519971))];
+                        float orginalWidthOfEdge = ((((effectEntry is ValueReference ? (effectEntry as ValueReference).GetValue() : effectEntry) as PropertyBag3).GetEntries()[new PdfName(StringResolver.Decode(-75685020))] as NumericValue).FloatValue() == 1f) ? 5f : 10f;
                         if (orginalWidthOfEdge > 0f)
                         {
                             GraphicsPath gp = new GraphicsPath();
@@ -387,7 +389,6 @@ internal sealed class BorderRenderer : Annotation3
                             if (gp.PathPoints[0].Y > gp.PathPoints[gp.PathPoints.Length - 1].Y)
                             {
                                 gp.Reverse();
-                                this.BuildOutline(parent, labelBrush, transparentEdge, orginalWidthOfEdge, 0.833f, gp.PathPoints, false);
                             }
 
                             if (g != null)
@@ -439,7 +440,8 @@ internal sealed class BorderRenderer : Annotation3
                     if (this.GetProperties().ContainsKey2(StringResolver.Decode(-75519971)))
                     {
                         this.rqx(this.__ncce2382315a208291b92788f(), (PdfPage4)null, this.aenj());
-                        float orginalWidthOfEdge = (((this.GetProperties()[new PdfName(StringResolver.Decode(-75519971))] as PropertyBag3).GetEntries()[new PdfName(StringResolver.Decode(-75685020))] as NumericValue).FloatValue() == 1f) ? 5f : 10f;
+                        var effectEntry = this.GetProperties()[new PdfName(StringResolver.Decode(-75519971))];
+                        float orginalWidthOfEdge = ((((effectEntry is ValueReference ? (effectEntry as ValueReference).GetValue() : effectEntry) as PropertyBag3).GetEntries()[new PdfName(StringResolver.Decode(-75685020))] as NumericValue).FloatValue() == 1f) ? 5f : 10f;
 
                         GraphicsPath gp = new GraphicsPath();
                         gp.AddPolygon(this.GetPolygonPoints());
