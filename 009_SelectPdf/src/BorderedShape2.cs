@@ -94,12 +94,13 @@ internal sealed class BorderedShape2 : Annotation3 {
                     originalDashArray = dashArray.CopyFor(GetResolver()) as ObjectArray2;
                     dashArrayCopied = true;
                 }
-                // The array becomes two equal entries of its first length, e.g. [3 2] becomes [3
-                // 3] while originalDashArray keeps [3 2].
+                // The array keeps its first two entries (a lone length is repeated), e.g. [3 2]
+                // stays [3 2], so a later pass copies the same pattern.
                 int dashLength = (dashArray[0] as NumericValue).IntValue();
+                int gapLength = dashArray.GetCount() > 1 ? (dashArray[1] as NumericValue).IntValue() : dashLength;
                 dashArray.Clear();
                 dashArray.Insert(0, new NumericValue(dashLength));
-                dashArray.Insert(1, new NumericValue(dashLength));
+                dashArray.Insert(1, new NumericValue(gapLength));
                 border.SetDashLength(dashLength);
             }
         }
