@@ -30,21 +30,21 @@ internal sealed class BoundsOrderComparer : IComparer
 		RectangleF rightBounds = right.GetBounds();
 		if (leftBounds.Y != rightBounds.Y)
 		{
-			// The float difference is truncated to an int and its sign sets the order: top edges
-			// 10.0 and 4.0 give 6, so the left item sorts after the right one.
-			return (int)(leftBounds.Y - rightBounds.Y);
+			// The float values are compared directly and the sign of the result sets the order: top
+			// edges 10.0 and 4.0 give a positive result, so the left item sorts after the right one.
+			return leftBounds.Y.CompareTo(rightBounds.Y);
 		}
 		if (leftBounds.X != rightBounds.X)
 		{
-			return (int)(leftBounds.X - rightBounds.X);
+			return leftBounds.X.CompareTo(rightBounds.X);
 		}
 		if (leftBounds.Height != rightBounds.Height)
 		{
-			return (int)(leftBounds.Height - rightBounds.Height);
+			return leftBounds.Height.CompareTo(rightBounds.Height);
 		}
 		if (leftBounds.Width != rightBounds.Width)
 		{
-			return (int)(leftBounds.Width - rightBounds.Width);
+			return leftBounds.Width.CompareTo(rightBounds.Width);
 		}
 		return -1;
 	}
