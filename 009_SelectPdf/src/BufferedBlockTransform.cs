@@ -139,7 +139,11 @@ internal class BufferedBlockTransform : BufferWriter2
             return 0;
         }
         int blockSize = __nf6d2e743fc917c105eeedfee();
-        __nf6d2e743fc917c105eeedfee(length);
+        int outputSize = __nf6d2e743fc917c105eeedfee(length);
+        if (outputSize > 0 && (output == null || outputOffset + outputSize > output.Length))
+        {
+            throw new Exception("Output buffer too short");
+        }
         int written = 0;
         // Example with block 16, 5 pending and 30 input bytes: the gap of 11 fills the buffer,
         // which is emitted; 19 bytes remain, so one block goes straight from input to output; the
