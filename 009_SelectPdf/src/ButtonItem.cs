@@ -82,7 +82,7 @@ internal sealed class ButtonItem : AnnotationBase2
         {
             this.LoadFromXml(this.Node);
 
-            if (node["input_attrs"]["choiceField"] != null)
+            if (node["input_attrs"] != null && node["input_attrs"]["choiceField"] != null)
             {
                 System.Xml.XmlAttributeCollection attributes = node["input_attrs"]["choiceField"].Attributes;
 
@@ -149,13 +149,13 @@ internal sealed class ButtonItem : AnnotationBase2
                 this.hasTechName = true;
             }
 
-            // The lookup path starts as the parent's full name joined to this item's text by a dot
-            // and two spaces, or as the text alone when that name is empty.
+            // The lookup path starts as the parent's full name joined to this item's text by a dot,
+            // or as the text alone when that name is empty.
             this.FullName = this.Parent.FullName;
             string text2 = string.Empty;
             if (this.FullName != string.Empty)
             {
-                text2 = this.FullName + ".  " + this.GetText();
+                text2 = this.FullName + "." + this.GetText();
             }
             else
             {
@@ -252,7 +252,7 @@ internal sealed class ButtonItem : AnnotationBase2
     internal void SyncAttributes()
     {
         this.SaveToXml();
-        if (this.Node["input_attrs"]["choiceField"] != null)
+        if (this.Node["input_attrs"] != null && this.Node["input_attrs"]["choiceField"] != null)
         {
             System.Xml.XmlAttributeCollection attributes = this.Node["input_attrs"]["choiceField"].Attributes;
             if (attributes["type"] != null)
