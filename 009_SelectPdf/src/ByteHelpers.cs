@@ -448,10 +448,10 @@ internal sealed partial class Scanner
                     break;
                 }
         }
-        // Kind 10 is positive, so it also reaches this branch after its case above. A Kind whose
+        // Kind 10 is described by its case above and skips this branch. A Kind whose
         // words entry is 8 shows fixed text plus Word, and any other shows the character with that
         // code in single quotes.
-        if(Kind > 0)
+        if(Kind > 0 && Kind != 10)
         { if(words[Kind] == 8)
             { buf.Append(StringResolver.Decode(-75997427));
                 buf.Append(Word);
