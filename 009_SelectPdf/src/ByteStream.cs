@@ -67,7 +67,7 @@ internal sealed class ByteStream
             {
                 buffer[i] = ReadByte();
             }
-            catch (ArgumentOutOfRangeException)
+            catch (IndexOutOfRangeException)
             {
                 return false;
             }
