@@ -68,7 +68,7 @@ internal sealed class ByteUtilities
     internal static byte[] GetBytesUInt32BigEndian(uint n)
     {
         byte[] bs = new byte[4];
-        WriteUInt32LittleEndian(n, bs, 0);
+        WriteUInt32BigEndian(n, bs, 0);
         return bs;
     }
 
