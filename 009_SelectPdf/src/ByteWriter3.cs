@@ -152,7 +152,7 @@ internal sealed class ByteWriter3
             }
             else if (wordSize == 2)
             {
-                bytes.Add((byte)BitHelpers.ToBits(wInt));
+                bytes.AddRange(BitHelpers.ToBytes(wInt).Skip(2));
             }
             else
             {
