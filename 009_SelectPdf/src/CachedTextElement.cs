@@ -77,6 +77,7 @@ internal abstract class CachedTextElement : ReferenceResolver
                 SizeF size = this.GetEffectiveSize();
                 entry.GetPage().ResizeTo(size);
                 entry.GetPage().GetOrCreateWriter().DrawString(text, this.GetStrokeOrDefault(), this.GetTransform(), this.GetFormatOrDefault(), new RectangleF(PointF.Empty, size), this.GetLayout());
+                this.cache[canvas] = new CacheEntry2(entry.GetPage(), text);
                 return;
             }
         }
