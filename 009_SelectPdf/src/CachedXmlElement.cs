@@ -374,10 +374,10 @@ internal sealed class TiledView : PlaneSourceBase, ITransform, IBounds
 			this.tileOriginX += (this.imageX - this.tileOriginX) / this.tileWidth * this.tileWidth;
 		if (this.imageY - this.tileOriginY >= this.tileHeight)
 			this.tileOriginY += (this.imageY - this.tileOriginY) / this.tileHeight * this.tileHeight;
-		// Counts tiles from coordinate 0 to the image's far edge, rounding up. With imageX 100,
-		// Right() 200 and width 32, ceil(300/32) = 10.
-		this.tilesAcross = (int)System.Math.Ceiling((double)(this.imageX + ((IBounds)_cross).Right()) / (double)this.tileWidth);
-		this.tilesDown = (int)System.Math.Ceiling((double)(this.imageY + ((IBounds)_cross).Bottom()) / (double)this.tileHeight);
+		// Counts tiles from the tile origin to the image's far edge, rounding up. With imageX 100,
+		// origin 74, Right() 200 and width 32, ceil(226/32) = 8.
+		this.tilesAcross = (int)System.Math.Ceiling((double)(this.imageX + ((IBounds)_cross).Right() - this.tileOriginX) / (double)this.tileWidth);
+		this.tilesDown = (int)System.Math.Ceiling((double)(this.imageY + ((IBounds)_cross).Bottom() - this.tileOriginY) / (double)this.tileHeight);
 	}
 
 	public override int MinX()
