@@ -106,8 +106,8 @@ internal sealed partial class CalibratedColor : ContextHolder
     /// <returns></returns>
     internal override Brush Parse(string[] values, PropertyBag properties)
     {
-        // Builds a Pen from the parsed colour and returns that pen's Brush.
-        Brush brush = new Pen(Parse(values)).Brush;
+        // Builds a solid Brush from the parsed colour and returns it.
+        Brush brush = new SolidBrush(Parse(values));
 
         return brush;
     }
