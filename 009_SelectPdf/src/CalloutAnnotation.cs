@@ -64,13 +64,13 @@ internal sealed class CalloutAnnotation : Annotation3
     private bool isEditing;
     /// <summary>
     /// Collects decoded appearance bytes, each batch followed by a separator. Both reading methods
-    /// append to it and neither resets it.
+    /// clear it before appending the current stream.
     /// </summary>
     private MemoryStream appearanceStream;
     private ChildList2 contentChildren;
     /// <summary>
-    /// Built once from the bytes collected at its first use; later calls run Parse again on this
-    /// same parser.
+    /// Rebuilt from the collected bytes on every read, so Parse always sees the current
+    /// appearance stream.
     /// </summary>
     private ContentParser contentParser;
 
@@ -157,12 +157,14 @@ internal sealed class CalloutAnnotation : Annotation3
 
     public DeviceColor GetTextColor()
     {
-        // Reading has a side effect: the colour is re-read first, and the style entry is then
-        // rewritten with it and with GetFont's name and size. The stored string therefore matches
-        // the value returned here.
+        // Reading has a side effect: the colour is re-read first, and when a font is found the
+        // style entry is then rewritten with it and with GetFont's name and size. The stored
+        // string therefore matches the value returned here.
         this.textColor = this.ReadTextColor();
         Color color = Color.FromArgb((int)this.textColor.GetRedByte(), (int)this.textColor.GetGreenByte(), (int)this.textColor.GetBlueByte());
-        this.GetProperties().SetEntry(StringResolver.Decode(-75574993), (PdfObject2)new TextValue(string.Format(StringResolver.Decode(-75575004), (object)this.GetFont().GetText(), (object)this.GetFont().GetBaseSize(), (object)ColorTranslator.ToHtml(color))));
+        MeasuredText textFont = this.GetFont();
+        if (textFont != null)
+            this.GetProperties().SetEntry(StringResolver.Decode(-75574993), (PdfObject2)new TextValue(string.Format(StringResolver.Decode(-75575004), (object)textFont.GetText(), (object)textFont.GetBaseSize(), (object)ColorTranslator.ToHtml(color))));
         return this.textColor;
     }
 
@@ -173,7 +175,9 @@ internal sealed class CalloutAnnotation : Annotation3
         // the rich text.
         this.textColorSet = true;
         Color color = Color.FromArgb((int)this.textColor.GetRedByte(), (int)this.textColor.GetGreenByte(), (int)this.textColor.GetBlueByte());
-        this.GetProperties().SetEntry(StringResolver.Decode(-75574993), (PdfObject2)new TextValue(string.Format(StringResolver.Decode(-75575004), (object)this.GetFont().GetText(), (object)this.GetFont().GetBaseSize(), (object)ColorTranslator.ToHtml(color))));
+        MeasuredText textFont = this.GetFont();
+        if (textFont != null)
+            this.GetProperties().SetEntry(StringResolver.Decode(-75574993), (PdfObject2)new TextValue(string.Format(StringResolver.Decode(-75575004), (object)textFont.GetText(), (object)textFont.GetBaseSize(), (object)ColorTranslator.ToHtml(color))));
     }
 
     public PointF[] GetPoints() => this.ReadPoints();
@@ -598,11 +602,11 @@ internal sealed class CalloutAnnotation : Annotation3
                         mv.ApplyFilterChain();
                         if (this.appearanceStream == null)
                             this.appearanceStream = new MemoryStream();
+                        this.appearanceStream.SetLength(0);
                         mv.GetStream().WriteTo((Stream)this.appearanceStream);
                         this.appearanceStream.Write(bytes, 0, bytes.Length);
-                        // The parser is created from the buffer only when none exists yet.
-                        if (this.contentParser == null)
-                            this.contentParser = new ContentParser(this.appearanceStream.ToArray());
+                        // The parser is created from the current buffer on every call.
+                        this.contentParser = new ContentParser(this.appearanceStream.ToArray());
                         this.contentChildren = this.contentParser.Parse();
                         if (this.contentChildren != null)
                         {
@@ -703,10 +707,10 @@ internal sealed class CalloutAnnotation : Annotation3
         mv.ApplyFilterChain();
         if (this.appearanceStream == null)
             this.appearanceStream = new MemoryStream();
+        this.appearanceStream.SetLength(0);
         mv.GetStream().WriteTo((Stream)this.appearanceStream);
         this.appearanceStream.Write(bytes, 0, bytes.Length);
-        if (this.contentParser == null)
-            this.contentParser = new ContentParser(this.appearanceStream.ToArray());
+        this.contentParser = new ContentParser(this.appearanceStream.ToArray());
         this.contentChildren = this.contentParser.Parse();
         if (this.contentChildren == null)
             return;
@@ -987,13 +991,16 @@ internal sealed class CalloutAnnotation : Annotation3
     {
         // The rectangle is outlined through BuildOutline only when an effect dictionary is
         // present. Its numeric entry selects 4 when it equals exactly 1, and 9 otherwise.
-        GraphicsPath path = new GraphicsPath();
-        path.AddRectangle(a);
         PropertyBag3 effect = this.GetProperties()[new PdfName(StringResolver.Decode(-75519971))] as PropertyBag3;
         if (effect == null)
             return;
-        double num = (double)((effect.GetEntries()[new PdfName(StringResolver.Decode(-75685020))] as NumericValue).FloatValue() == 1.0 ? 4 : 9);
-        this.BuildOutline(c, e.GetPrevious(), e.GetLayout(), (float)num, 0.833f, path.PathPoints, true);
+        NumericValue intensity = effect.ContainsKey2(StringResolver.Decode(-75685020)) ? effect.GetEntries()[new PdfName(StringResolver.Decode(-75685020))] as NumericValue : (NumericValue)null;
+        double num = (double)(intensity != null && intensity.FloatValue() == 1.0 ? 4 : 9);
+        using (GraphicsPath path = new GraphicsPath())
+        {
+            path.AddRectangle(a);
+            this.BuildOutline(c, e.GetPrevious(), e.GetLayout(), (float)num, 0.833f, path.PathPoints, true);
+        }
     }
 
     private RectangleF ApplyBorderStyle(Pen2 a, RectangleF c, float e, RenderState2 i)
@@ -1183,7 +1190,7 @@ internal sealed class CalloutAnnotation : Annotation3
         {
             a.X - rectangleF.X,
             -a.Y - rectangleF.Y,
-            a.Width - rectangleF.Width,
+            rectangleF.X + rectangleF.Width - (a.X + a.Width),
             -a.Y - rectangleF.Y + -a.Height - rectangleF.Height
         };
         for (int index = 0; index < 4; ++index)
