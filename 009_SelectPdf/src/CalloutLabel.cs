@@ -152,7 +152,7 @@ using System.Drawing;
 						// Centres the text on the full-width line: for an area 100 wide and text
 						// 30 wide, x = 50 - 15 = 35.
 						float x = rect2.Width / 2 - sizeF.Width / 2;
-						canvas.DrawLine(state.GetLayout(), new PointF(0f, -rect2.Height / 2), new PointF(rect2.Right, -rect2.Height / 2));
+						canvas.DrawLine(state.GetLayout(), new PointF(0f, -rect2.Height / 2), new PointF(rect2.Width, -rect2.Height / 2));
 						canvas.MoveTo(x, -(rect2.Height / 2) - GetLabelFont().MeasureHeight());
 						canvas.aonl(width.ToString("#,##0.##") + "/" + unitName, GetLabelFont(), state.GetPrevious(), 0f, 0f);
 						canvas.PopState();
@@ -164,7 +164,7 @@ using System.Drawing;
 						// The line runs from the centre to the right edge, and the text is centred
 						// on that half: area 100 and text 30 give x = 50 + 25 - 15 = 60.
 						float x7 = rect2.Width / 2 + (rect2.Width / 4) - sizeF.Width / 2;
-						canvas.DrawLine(state.GetLayout(), new PointF(rect2.Width / 2, -rect2.Height / 2), new PointF(rect2.Right, -rect2.Height / 2));
+						canvas.DrawLine(state.GetLayout(), new PointF(rect2.Width / 2, -rect2.Height / 2), new PointF(rect2.Width, -rect2.Height / 2));
 						canvas.MoveTo(x7, -(rect2.Height / 2) - GetLabelFont().MeasureHeight());
 						canvas.aonl(width.ToString("#,##0.##") + "/" + unitName, GetLabelFont(), state.GetPrevious(), 0f, 0f);
 						canvas.PopState();
