@@ -236,17 +236,19 @@ public abstract class CanvasElement2 : ShapePainter
     {
         // Nothing is raised when no handler is subscribed, and the sender passed on is this
         // element.
-        if (_changedHandler != null)
+        NodeHandler changedHandler = _changedHandler;
+        if (changedHandler != null)
         {
-            _changedHandler.Invoke(this, context);
+            changedHandler.Invoke(this, context);
         }
     }
 
     internal void OnSelected(BoundedElement2 element)
     {
-        if (_selectedHandler != null)
+        ContentChangedHandler selectedHandler = _selectedHandler;
+        if (selectedHandler != null)
         {
-            _selectedHandler.Invoke(this, element);
+            selectedHandler.Invoke(this, element);
         }
     }
 
