@@ -388,11 +388,11 @@ internal sealed class Cell {
 			}
 		}
 		TextLayout3 result = null;
-		// useBorderSides undoes a column span. The next colSpan siblings are cleared of merged and
+		// useBorderSides undoes a column span. The colSpan - 1 siblings it covers are cleared of merged and
 		// covered, and the span collapses to 1, all before the skip check below.
 		if (useBorderSides) {
 			int cellIndex = this.GetRow().GetChildren().amca(this);
-			for (int i = cellIndex + 1; i <= cellIndex + this.colSpan; i++) {
+			for (int i = cellIndex + 1; i < cellIndex + this.colSpan; i++) {
 				this.GetRow().GetChildren()[i].SetMerged(false);
 				this.GetRow().GetChildren()[i].SetCovered(false);
 			}
@@ -704,6 +704,7 @@ internal sealed class Cell {
 					this.GetRow().SetWeight(resss.Bounds().Height);
 				}
 			}
+			canvas.PopState();
 		} 
 		
 		// Borders are drawn after the content so they sit on top, and only when a BackBrush pen is
@@ -953,10 +954,11 @@ internal sealed class Cell {
 			inw = zzz.Convert(inw,MeasureUnit2.Point, MeasureUnit2.Pixel);
 			if (z.Text != string.Empty) {
 				var iiit = RtfImageRenderer.RenderToImage(z.Rtf, inw, -1, ImageFormatKind.Metafile);
-				z.Dispose();
 				padt = zzz.FromBase(iiit.Height, MeasureUnit2.Point);
+				iiit.Dispose();
 				padt += (this.GetStyle().GetInputOptions().GetLineBrush().DashScale() + this.GetStyle().GetInputOptions().GetGridBrush().DashScale())*2;
 			}
+			z.Dispose();
 		}
 		if (this.GetContent() is LabelElement) {
 			var atable = this.GetContent() as LabelElement;
@@ -1301,7 +1303,7 @@ internal sealed class Cell {
 	/// </summary>
 	private Cell FindNextCell() {
 		int thisIndx = row.GetChildren().amca(this);
-		if (thisIndx + 1 <= row.GetChildren().ambz()) {
+		if (thisIndx + 1 < row.GetChildren().ambz()) {
 			return row.GetChildren()[thisIndx + 1];
 		} else {
 			return null;
@@ -1473,12 +1475,12 @@ internal sealed class Cell {
 			rs += this.GetRow().GetContainer().GetColumnLayout()[tah + i101].yoj();
 		}
 		// In an auto-width nested table whose row is taller than the parent's row, the width is
-		// replaced by the parent's first parentColSpan column widths split evenly over this row's
+		// replaced by the widths of the columns the parent cell spans, split evenly over this row's
 		// cells. For example, 90 and 60 over three cells gives 50.
 		if ((this.parentCell != null && this.parentCell.GetRow().GetCachedHeight() > 0f && this.GetRow().GetContainer().GetAutoWidth() && this.parentCell != null && this.GetRow().GetCachedHeight() > this.parentCell.GetRow().GetCachedHeight())) {
 			rs = 0f;
 			for (int i101 = 0; i101 < this.parentCell.GetColSpan(); i101 = i101 + 1) {
-				rs += this.parentCell.GetRow().GetContainer().GetColumnLayout()[i101].yoj();
+				rs += this.parentCell.GetRow().GetContainer().GetColumnLayout()[this.parentCell.GetRow().GetChildren().amca(this.parentCell) + i101].yoj();
 			}
 			rs /= this.GetRow().GetChildren().ambz();
 		}
