@@ -37,10 +37,9 @@ internal sealed partial class Certificate
 	private DateTime validFrom;
 
 	/// <summary>
-	/// This field is static, so every instance shares it. Each constructor that assigns it replaces
-	/// the value seen by all other instances.
+	/// Each instance holds its own certificate, assigned by the constructor that creates it.
 	/// </summary>
-	private static System.Security.Cryptography.X509Certificates.X509Certificate2 x509Certificate;
+	private System.Security.Cryptography.X509Certificates.X509Certificate2 x509Certificate;
 
 	internal fdz certificateInfo;
 
@@ -69,7 +68,7 @@ internal sealed partial class Certificate
 		}
 		// The X509Certificate2 constructor throws if the file or password is rejected. That
 		// happens outside the try, so such a failure is not sent to the fallback.
-		Certificate.x509Certificate = new System.Security.Cryptography.X509Certificates.X509Certificate2(file, password);
+		this.x509Certificate = new System.Security.Cryptography.X509Certificates.X509Certificate2(file, password);
 		try
 		{
 			this.LoadKeyStore(this.ReadBytes(file), password.ToCharArray());
@@ -95,7 +94,7 @@ internal sealed partial class Certificate
 		// The stream is rewound so loading starts from its first byte, whatever the caller left
 		// its position at.
 		data.Position = 0L;
-		Certificate.x509Certificate = new System.Security.Cryptography.X509Certificates.X509Certificate2(this.ReadBytes(data), password);
+		this.x509Certificate = new System.Security.Cryptography.X509Certificates.X509Certificate2(this.ReadBytes(data), password);
 		try
 		{
 			this.LoadKeyStore(this.ReadBytes(data), password.ToCharArray());
@@ -128,7 +127,7 @@ internal sealed partial class Certificate
 		// The option is converted by name: its ToString text is parsed as X509KeyStorageFlags, so
 		// a name with no match there makes Enum.Parse throw ArgumentException.
 		System.Security.Cryptography.X509Certificates.X509KeyStorageFlags keyStorageFlags = (System.Security.Cryptography.X509Certificates.X509KeyStorageFlags)System.Enum.Parse(typeof(System.Security.Cryptography.X509Certificates.X509KeyStorageFlags), flag.ToString());
-		Certificate.x509Certificate = new System.Security.Cryptography.X509Certificates.X509Certificate2(file, password, keyStorageFlags);
+		this.x509Certificate = new System.Security.Cryptography.X509Certificates.X509Certificate2(file, password, keyStorageFlags);
 		try
 		{
 			this.LoadKeyStore(this.ReadBytes(file), password.ToCharArray());
@@ -152,7 +151,7 @@ internal sealed partial class Certificate
 		}
 		data.Position = 0L;
 		System.Security.Cryptography.X509Certificates.X509KeyStorageFlags keyStorageFlags = (System.Security.Cryptography.X509Certificates.X509KeyStorageFlags)System.Enum.Parse(typeof(System.Security.Cryptography.X509Certificates.X509KeyStorageFlags), flag.ToString());
-		Certificate.x509Certificate = new System.Security.Cryptography.X509Certificates.X509Certificate2(this.ReadBytes(data), password, keyStorageFlags);
+		this.x509Certificate = new System.Security.Cryptography.X509Certificates.X509Certificate2(this.ReadBytes(data), password, keyStorageFlags);
 		try
 		{
 			this.LoadKeyStore(this.ReadBytes(data), password.ToCharArray());
@@ -179,7 +178,7 @@ internal sealed partial class Certificate
 	{
 		// This path never calls LoadKeyStore, so isKeyStoreParsed stays false.
 		fromX509Certificate = true;
-		Certificate.x509Certificate = raw;
+		this.x509Certificate = raw;
 		subjectName = this.GetName(StringResolver.Decode(-75938298), CertificateNameType.Subject);
 		issuerName = this.GetName(StringResolver.Decode(-75938298), CertificateNameType.Issuer);
 		validFrom = raw.NotBefore;
@@ -187,15 +186,17 @@ internal sealed partial class Certificate
 		version = raw.Version;
 		serialNumber = raw.GetSerialNumber();
 		BinaryObjectReader verCert = new BinaryObjectReader();
-		var certChain = new System.Security.Cryptography.X509Certificates.X509Chain();
-		// X509Chain lists elements leaf first. Each element is copied even when Build reports the
-		// chain as not valid.
-		certChain.Build(raw);
-		chain = new Record[certChain.ChainElements.Count];
-		for (int i = 0; i < certChain.ChainElements.Count; i++)
+		using (var certChain = new System.Security.Cryptography.X509Certificates.X509Chain())
 		{
-			// Each element's DER bytes are parsed into a Record by BinaryObjectReader.
-			chain[i] = verCert.ReadFromBytes(certChain.ChainElements[i].Certificate.RawData);
+			// X509Chain lists elements leaf first. Each element is copied even when Build reports the
+			// chain as not valid.
+			certChain.Build(raw);
+			chain = new Record[certChain.ChainElements.Count];
+			for (int i = 0; i < certChain.ChainElements.Count; i++)
+			{
+				// Each element's DER bytes are parsed into a Record by BinaryObjectReader.
+				chain[i] = verCert.ReadFromBytes(certChain.ChainElements[i].Certificate.RawData);
+			}
 		}
 	}
 }
