@@ -30,9 +30,9 @@ internal sealed class CertificateChainValidator
         if (this.status != CertificateStatus.Good)
         {
             onlineResponse = this.RequestResponse(certificate, issuer);
-            this.status = this.CheckResponse(onlineResponse, certificate, issuer, signingTime);
+            current = this.CheckResponse(onlineResponse, certificate, issuer, signingTime);
             this.MergeStatus(current);
-            this.status = this.CheckResponse(onlineResponse, certificate, issuer, now);
+            current = this.CheckResponse(onlineResponse, certificate, issuer, now);
             this.MergeStatus(current);
         }
         return this.status;
