@@ -168,7 +168,15 @@ private bool m_disposed;
         // while SignerInfo carries the [0] (0xA0) form.
         var signedAttributes = TLV_(0x31, attributeBytes);
         var authenticatedAttributes = TLV_(0xA0, attributeBytes);
-        var signature = Sign(m_x509, signedAttributes);
+        byte[] signature;
+        try
+        {
+            signature = Sign(m_x509, signedAttributes);
+        }
+        finally
+        {
+            m_x509.Dispose();
+        }
 
         byte[] issuer, serial;
         // Copies the complete issuer Name and serial INTEGER encodings out of the certificate to
@@ -257,9 +265,9 @@ private bool m_disposed;
             prov_name = get_provider_params(hProv, 6U);
             var key_info = new byte[4];
             var key_infoSize = 4U;
-            // Bit 32 in the value read for parameter 28 selects the machine key store; a failed
+            // Bit 32 in the value read for parameter 27 selects the machine key store; a failed
             // read counts as the user store.
-            isMachineKeyStore = CryptGetProvParam(hProv, 28U, key_info, ref key_infoSize, 0U) &&
+            isMachineKeyStore = CryptGetProvParam(hProv, 27U, key_info, ref key_infoSize, 0U) &&
                 (BitConverter.ToUInt32(key_info, 0) & 32U) != 0;
         }
         finally
@@ -278,13 +286,15 @@ private bool m_disposed;
         if (isMachineKeyStore)
             x509Feisty.Flags |= CspProviderFlags.UseMachineKeyStore;
 
-        var feisty = new RSACryptoServiceProvider(x509Feisty);
-        // Keeps the existing key in its container when this provider object is disposed or
-        // finalized.
-        feisty.PersistKeyInCsp = true;
+        using (var feisty = new RSACryptoServiceProvider(x509Feisty))
+        {
+            // Keeps the existing key in its container when this provider object is disposed or
+            // finalized.
+            feisty.PersistKeyInCsp = true;
 
-        // Signs with SHA-256 and PKCS#1 v1.5 padding, matching the first path.
-        return feisty.SignData(toBeSigned, "SHA256");
+            // Signs with SHA-256 and PKCS#1 v1.5 padding, matching the first path.
+            return feisty.SignData(toBeSigned, "SHA256");
+        }
     }
 
     [SecuritySafeCritical]
@@ -606,6 +616,7 @@ private bool m_disposed;
         // The result is not checked; if conversion fails, the fields stay zero and the DateTime
         // constructor throws on year 0.
         Kernel32.FileTimeToSystemTime(ftPtr, ref stUniversalTime);
+        Marshal.FreeCoTaskMem(ftPtr);
 
         // The resulting DateTime holds UTC values but has an unspecified Kind.
         return new DateTime(
@@ -659,11 +670,15 @@ private bool m_disposed;
 
         // Zero RDNs leave the default attribute with no data, which makes the result null.
         if (arrayData.Length == 0)
+        {
+            Marshal.FreeHGlobal(ptr);
             return null;
+        }
 
         string stringData = null;
 
         Marshal.Copy(rdnAttr9.Value.pbData, arrayData, 0, arrayData.Length);
+        Marshal.FreeHGlobal(ptr);
 
         // Value type 4 is read byte per character as Latin-1 and type 12 as UTF-16LE; any other
         // type returns null.
