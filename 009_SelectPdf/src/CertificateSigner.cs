@@ -95,12 +95,14 @@ internal sealed class CertificateSigner
                         }
                         else
                         {
-                            var rsaCsp2 = new RSACryptoServiceProvider();
-                            rsaCsp2.ImportParameters(parms);
-                            // SignData computes the digest of the given bytes with
-                            // _digestAlgorithm itself before signing.
-                            var signedHashValue = rsaCsp2.SignData(hash, _digestAlgorithm);
-                            return signedHashValue;
+                            using (var rsaCsp2 = new RSACryptoServiceProvider())
+                            {
+                                rsaCsp2.ImportParameters(parms);
+                                // SignData computes the digest of the given bytes with
+                                // _digestAlgorithm itself before signing.
+                                var signedHashValue = rsaCsp2.SignData(hash, _digestAlgorithm);
+                                return signedHashValue;
+                            }
                         }
                     }
 
