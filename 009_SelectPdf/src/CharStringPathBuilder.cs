@@ -88,7 +88,7 @@ internal sealed class CharStringPathBuilder
 					}
 					double shortDouble = (double)integerPart;
 					double longDouble = (double)((b0[i0 + 3] << 8) + b0[i0 + 4]);
-					result = shortDouble + (longDouble / 65536.00);
+					result = ((sbyte)b0[i0 + 1] < 0) ? shortDouble - (longDouble / 65536.00) : shortDouble + (longDouble / 65536.00);
 
 					if ((sbyte)b0[i0 + 1] < 0)
 					{
@@ -280,6 +280,7 @@ internal sealed class CharStringPathBuilder
 		curvePoints[1] = (float)currentY;
 
 		currentX += operandStack[5];
+		currentY -= operandStack[2];
 		curvePoints[2] = (float)currentX;
 		curvePoints[3] = (float)currentY;
 
@@ -316,6 +317,7 @@ internal sealed class CharStringPathBuilder
 		curvePoints[3] = (float)currentY;
 
 		currentX += operandStack[8];
+		currentY -= operandStack[1] + operandStack[3] + operandStack[7];
 		curvePoints[4] = (float)currentX;
 		curvePoints[5] = (float)currentY;
 		CurveTo(new string[] { curvePoints[0].ToString(), curvePoints[1].ToString(), curvePoints[2].ToString(), curvePoints[3].ToString(), curvePoints[4].ToString(), curvePoints[5].ToString() });
@@ -618,7 +620,6 @@ internal sealed class CharStringPathBuilder
 			curvePoints[5] = (float)currentY;
 
 			argIndex += 4;
-			abH = !abH;
 			CurveTo(new string[] { curvePoints[0].ToString(), curvePoints[1].ToString(), curvePoints[2].ToString(), curvePoints[3].ToString(), curvePoints[4].ToString(), curvePoints[5].ToString() });
 		}
 	}
