@@ -102,7 +102,7 @@ internal sealed class CheckableItem : MarkerControl, ISource
         {
             // Without a PdfPage4, the option is recorded in the AcroForm array of the document
             // node, which starts out empty when that entry is absent.
-            PageElement element = group.__nbd3c38190abe05eacd06bcb7() as PageElement;
+            PageElement element = (group == null ? this.radioGroup : group).__nbd3c38190abe05eacd06bcb7() as PageElement;
             documentNode = element.GetDocumentNode();
             ObjectArray2 fields = null;
             if (documentNode.ContainsKey2("AcroForm"))
@@ -137,7 +137,7 @@ internal sealed class CheckableItem : MarkerControl, ISource
             }
 
             // The array is written back so that a newly created one becomes the AcroForm entry.
-            group.__nbd3c38190abe05eacd06bcb7().GetDocumentNode().SetEntry("AcroForm", fields);
+            documentNode.SetEntry("AcroForm", fields);
         }
 
         this.radioGroup = group;
