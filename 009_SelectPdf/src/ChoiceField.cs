@@ -134,15 +134,18 @@ internal sealed class ChoiceField: ChoiceControlBase {
                                 index = i;
                             }
                             // The scan ends at the first option that has a state entry and a real
-                            // value, whether or not that option matched. So at most that one
-                            // option can be reported; otherwise -1 is returned.
-                            break;
+                            // value matching that option. When no option matches, -1 is returned.
+                            if (index == i) {
+                                break;
+                            }
                         }
                         if (pdfText != null && pdfText.GetText().ToLower() != "null") {
                             if (state.GetName() == pdfText.GetText() || option.GetLocale() == pdfText.GetText()) {
                                 index = i;
                             }
-                            break;
+                            if (index == i) {
+                                break;
+                            }
                         }
                     }
                 }
