@@ -118,7 +118,7 @@ internal sealed class ChunkReader
 		catch (EndOfStreamException)
 		{
 		}
-		int count = this.offsets.Count;
+		int count = (this.offsets == null) ? 0 : this.offsets.Count;
 	}
 
 	/// <summary>
