@@ -49,14 +49,15 @@ internal sealed partial class CidFont : FontBase
     }
 
     /// <summary>
-    /// Only the stored font kind changes here; entry, chosen by the parameterless Configure, keeps
-    /// its earlier slot until that method runs again.
+    /// When the font kind changes, the parameterless Configure runs again so entry is chosen
+    /// for the new kind.
     /// </summary>
     public void Configure(CjkFontInfo font)
     {
         if (fontInfo != font)
         {
             fontInfo = font;
+            Configure();
         }
     }
 
