@@ -68,6 +68,8 @@ internal sealed class CipherRegistry
 		algorithmTypes[StringResolver.Decode(-75937668)] = StringResolver.Decode(-75937728);
 		algorithmTypes[StringResolver.Decode(-75937775)] = StringResolver.Decode(-75937728);
 		algorithmTypes[StringResolver.Decode(-75936309)] = StringResolver.Decode(-75937728);
+		algorithmTypes[StringResolver.Decode(-75936448)] = StringResolver.Decode(-75937728);
+		algorithmTypes[StringResolver.Decode(-75937067)] = StringResolver.Decode(-75937728);
 		algorithmTypes[StringResolver.Decode(-75937154)] = StringResolver.Decode(-75937728);
 		algorithmTypes[StringResolver.Decode(-75936890)] = StringResolver.Decode(-75937728);
 		algorithmTypes[StringResolver.Decode(-75937015)] = StringResolver.Decode(-75937728);
@@ -135,6 +137,10 @@ internal sealed class CipherRegistry
 	internal ByteSource2 CreateCipher(string name, char[] password, bool wrongPkcs12Zero, DerEncodableBase parameters)
 	{
 		string algorithm = (string)algorithmAliases[name.ToUpperInvariant()];
+		if (algorithm == null)
+		{
+			throw new ArgumentException("Unknown algorithm name: " + name, nameof(name));
+		}
 		byte[] passwordBytes = null;
 		byte[] salt = null;
 		int iterationCount = 0;
@@ -259,6 +265,10 @@ internal sealed class CipherRegistry
 	internal object CreateDefaultParameter(string name)
 	{
 		string algorithm = (string)algorithmAliases[name.ToUpperInvariant()];
+		if (algorithm == null)
+		{
+			return null;
+		}
 		if (algorithm.StartsWith(StringResolver.Decode(-75937526)) || algorithm.StartsWith(StringResolver.Decode(-75937509)) || algorithm.StartsWith(StringResolver.Decode(-75937294)) || algorithm.StartsWith(StringResolver.Decode(-75937453)))
 		{
 			// Two suffixes share one parameter kind. The next two suffixes are the same ones
