@@ -246,11 +246,11 @@ internal sealed partial class Code11Encoder : GlyphTextRenderer
     {
         string text = GetText();
         int pass = 0;
-        // weight is not reset between passes, so the second pass continues from where the first
-        // stopped.
+        // weight is reset at the start of each pass, so every pass starts from 1.
         int weight = 1;
         while (pass != -1)
         {
+            weight = 1;
             int[] weights = new int[text.Length];
             for (int index = text.Length - 1; index >= 0; index--)
             {
