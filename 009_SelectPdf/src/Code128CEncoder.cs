@@ -126,7 +126,7 @@ internal sealed class Code128CEncoder : GlyphTextRenderer
             agbr = true;
             if (GetCaption().Equals(string.Empty))
             {
-                result = GetText();
+                result = text;
                 foreach (char c in checksum)
                 {
                     result = result + c;
