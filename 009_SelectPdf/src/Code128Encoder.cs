@@ -132,7 +132,12 @@ internal sealed class Code128Encoder : GlyphTextRenderer
         string encoded = string.Empty;
         // Each two-digit pair becomes one character: values below 95 are shifted by 32 and the
         // rest by 37, so 42 becomes 'J' (74) and 99 becomes code 136. The loop removes two
-        // characters per step, so the text must have an even length.
+        // characters per step, so odd-length text gets the padding prefix first.
+        if (text.Length % 2 == 1)
+        {
+            text = StringResolver.Decode(-75684773) + text;
+        }
+
         for (; text.Length > 0; text = text.Remove(0, 2))
         {
             int value = int.Parse(text.Substring(0, 2));
@@ -251,12 +256,16 @@ internal sealed class Code128Encoder : GlyphTextRenderer
             while (rest.Length > 0)
             {
                 // A lone last character cannot form a pair, so it is taken from the character
-                // table after the switch glyph.
+                // table, after the switch glyph when leaving digit mode.
                 if (rest.Length == 1)
                 {
                     char last = rest[0];
-                    rows.Add(codeC.GetGlyphsByName()[StringResolver.Decode(-75511246)].Data());
-                    sum += weight++ * codeC.GetGlyphsByName()[StringResolver.Decode(-75511246)].Index();
+                    if (!inCharMode)
+                    {
+                        rows.Add(codeC.GetGlyphsByName()[StringResolver.Decode(-75511246)].Data());
+                        sum += weight++ * codeC.GetGlyphsByName()[StringResolver.Decode(-75511246)].Index();
+                    }
+
                     rows.Add(charTable.GetGlyphsByChar()[last].Data());
                     sum += weight++ * charTable.GetGlyphsByChar()[last].Index();
                     inCharMode = true;
