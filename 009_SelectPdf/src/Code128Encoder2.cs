@@ -5,7 +5,7 @@
  * adds a check glyph from a weighted checksum modulo 103 and finishes with a stop glyph. In
  * compact mode PrepareText calls GetCheckCharacters, which temporarily replaces the text with pair
  * glyph codes and returns one check character; PrepareText then restores the original text and
- * appends that character. The static pairMode flag is shared by every instance.
+ * appends that character. The pairMode flag is static and kept per thread.
  */
 using System;
 using System.Collections.Generic;
@@ -17,10 +17,10 @@ using System.Runtime.CompilerServices;
 internal sealed class Code128Encoder2 : GlyphTextRenderer
 {
     /// <summary>
-    /// Because the field is static, it carries over between calls and instances until GetGlyphRows
-    /// resets it. It records that a pair glyph was emitted, so a switch glyph is inserted before
-    /// later single characters.
+    /// The field is kept per thread, and GetGlyphRows resets it when an encoding starts. It records
+    /// that a pair glyph was emitted, so a switch glyph is inserted before later single characters.
     /// </summary>
+    [ThreadStatic]
     private static bool pairMode;
 
     #region Constructors
@@ -172,11 +172,11 @@ internal sealed class Code128Encoder2 : GlyphTextRenderer
 
         checksumAdded = true;
 
-        // With no caption, the returned result is rebuilt from the stored text plus the check
+        // With no caption, the returned result is rebuilt from the original text plus the check
         // characters.
         if (GetCaption().Equals(string.Empty))
         {
-            result = GetText();
+            result = originalText;
             foreach (char item in checksumChars)
             {
                 result += item.ToString();
@@ -242,6 +242,7 @@ internal sealed class Code128Encoder2 : GlyphTextRenderer
     protected override List<byte[]> GetGlyphRows()
     {
         string text = GetText();
+        pairMode = false;
 
         CharSymbolTable symbols = new CharSymbolTable();
         Code128CEncoder codeSet = new Code128CEncoder();
@@ -273,12 +274,12 @@ internal sealed class Code128Encoder2 : GlyphTextRenderer
         while (remaining.Length > 0)
         {
             // A lone final character is always encoded as a single glyph, preceded by the switch
-            // glyph if pairs were emitted before it.
+            // glyph if it directly follows pair glyphs.
             if (remaining.Length == 1)
             { // we have the last
                 char last = remaining[0];
 
-                if (pairMode)
+                if (!charMode && pairMode)
                 {
                     result.Add(codeSet.GetGlyphsByName()[StringResolver.Decode(-75511246)].Data());
                     checksum += (p++) * codeSet.GetGlyphsByName()[StringResolver.Decode(-75511246)].Index();
