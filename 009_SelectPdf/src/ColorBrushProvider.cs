@@ -22,6 +22,9 @@ internal sealed class ColorBrushProvider : ColorParser
     }
     internal override Brush Parse(string[] values, PropertyBag properties)
     {
-        return new Pen(this.Parse(values)).Brush;
+        using (Pen pen = new Pen(this.Parse(values)))
+        {
+            return pen.Brush;
+        }
     }
 }
