@@ -152,12 +152,12 @@ using System;
 		}
 
 		/// <summary>
-		/// Components 0 to 2, mode 0 and bypass all delegate to source.MergeState; only components
-		/// 3 and up in an active mode go through CombineState.
+		/// Components 3 and up, mode 0 and bypass all delegate to source.MergeState; only components
+		/// 0 to 2 in an active mode go through CombineState.
 		/// </summary>
 		public PixelFormat2 MergeState(PixelFormat2 block, int component)
 		{
-			if (component < 3 || mode == 0 || bypass)
+			if (component >= 3 || mode == 0 || bypass)
 			{
 				return source.MergeState(block, component);
 			}
