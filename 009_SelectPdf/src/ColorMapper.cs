@@ -41,7 +41,10 @@ internal sealed class ColorMapper : ColorParser
         var a = this;
         // The brush is the one of a Pen built from the mapped colour, so it is a solid fill of
         // that colour.
-        return new System.Drawing.Pen(a.Parse(values)).Brush;
+        using (var p = new System.Drawing.Pen(a.Parse(values)))
+        {
+            return p.Brush;
+        }
     }
     private double[] ToDoubles(string[] values)
     {
