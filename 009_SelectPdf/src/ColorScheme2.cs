@@ -72,7 +72,8 @@ internal sealed class ColorScheme2 : ContextHolder
 
 	internal override System.Drawing.Brush Parse(string[] decode, PropertyBag renderingIntent)
 	{
-		return new System.Drawing.Pen(Parse(decode)).Brush;
+		using var pen = new System.Drawing.Pen(Parse(decode));
+		return pen.Brush;
 	}
 
 	private double[] ComputeComponents(string[] decode)
