@@ -29,7 +29,10 @@ public sealed class ColorSource2 : ISource
 
     public ColorSource2( float first, float second, float third )
     {
-        Initialize( first, second, third );
+        red = first;
+        green = second;
+        blue = third;
+        Initialize( third, first, second );
     }
 
     public float Red()
