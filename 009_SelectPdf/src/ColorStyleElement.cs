@@ -144,7 +144,7 @@ internal class ColorStyleElement : ElementProxy
             style.SetColor(color);
             properties[StringResolver.Decode(-75519733)] = new TextValue(style.ToString());
         }
-        else
+        else if (properties != null)
         {
             TextStyle3 style = new TextStyle3();
             style.SetFamily(this.GetRegion().GetText());
@@ -207,7 +207,7 @@ internal class ColorStyleElement : ElementProxy
         // A default colour is returned when the node has no nested dictionary or that dictionary
         // has no component array.
         DeviceColor color = default(DeviceColor);
-        if (properties.ContainsKey2(StringResolver.Decode(-75577383)))
+        if (properties != null && properties.ContainsKey2(StringResolver.Decode(-75577383)))
         {
             PropertyBag3 characteristics = this.GetCachedType().WriteObject(properties.GetValue(StringResolver.Decode(-75577383))) as PropertyBag3;
             if (characteristics.ContainsKey2(StringResolver.Decode(-75575274)))
