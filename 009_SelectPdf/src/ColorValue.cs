@@ -481,7 +481,7 @@ internal struct ColorValue
         {
             if (other.IsEmpty())
             {
-                differs = true;
+                return true;
             }
         }
 
