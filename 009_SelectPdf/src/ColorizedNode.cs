@@ -88,7 +88,7 @@ internal abstract class ColorizedNode : BrushBase
 			// A direct dictionary is used as is; otherwise the entry is resolved as a reference.
 			// Null is returned when the key is absent or the entry resolves to something other
 			// than a dictionary.
-			PropertyBag3 result = (properties.GetEntries()[new PdfName(StringResolver.Decode(-75622504))] as PropertyBag3) ?? ((properties.GetEntries()[new PdfName(StringResolver.Decode(-75622504))] as ValueReference).GetValue() as PropertyBag3);
+			PropertyBag3 result = (properties.GetEntries()[new PdfName(StringResolver.Decode(-75622504))] as PropertyBag3) ?? ((properties.GetEntries()[new PdfName(StringResolver.Decode(-75622504))] as ValueReference)?.GetValue() as PropertyBag3);
 			if (result != null)
 			{
 				return result;
