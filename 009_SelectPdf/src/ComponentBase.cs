@@ -120,12 +120,21 @@ internal sealed class ComponentBase : NamedObjectTable {
 
 	/// <summary>
 	/// The reference check skips the merge when the same instance is set again. A null value
-	/// reaches SetBagByName and throws. If the key already exists, value's entries are merged into
-	/// the stored table, while the field then refers to value itself.
+	/// reaches SetBagByName and throws. If the key already exists, value's entries are merged with
+	/// the stored table's into value, which then replaces the stored table, and the field refers to it.
 	/// </summary>
 	public void SetOwner(BlockWriter2 value) {
 		if (!ReferenceEquals(owner, value)) {
-			SetBagByName(StringResolver.Decode(-75622437), value);
+			string name = StringResolver.Decode(-75622437);
+			SetBagByName(name, value);
+			NamedObjectTable existing = GetItem(name) as NamedObjectTable;
+			if (existing != null && !ReferenceEquals(existing, value)) {
+				foreach (FormEntry entry in existing) {
+					value[entry.GetKey()] = entry.GetValue();
+				}
+				base[name] = value;
+				tertiaryBag = null;
+			}
 			owner = value;
 		}
 	}
@@ -162,6 +171,9 @@ internal sealed class ComponentBase : NamedObjectTable {
 			if (!ContainsName(StringResolver.Decode(-75622437))) {
 				ObjectUri key = ToKey(StringResolver.Decode(-75622437));
 				AddItem(key, tertiaryBag);
+			}
+			else {
+				tertiaryBag = Unwrap(GetItem(StringResolver.Decode(-75622437))) as NamedObjectTable ?? tertiaryBag;
 			}
 		}
 		return tertiaryBag;
