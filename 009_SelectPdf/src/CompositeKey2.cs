@@ -2,7 +2,8 @@
 /// Key whose hash mixes its byte data with the parent and owner hashes. The hash starts at
 /// length+1. It then walks the bytes from last to first, multiplying by 257 and XOR-ing each byte
 /// in. For example, data {1,2} gives 3, then 3*257^2 = 769, then 769*257^1 = 197632. Equals
-/// compares the byte arrays element by element and the owners through IsEquivalentTo. Two null
+/// compares the byte arrays element by element, the parents through Equals and the owners
+/// through IsEquivalentTo. Two null
 /// arrays, or two null owners, count as equal.
 /// </summary>
 internal sealed class CompositeKey2 : ParameterSet
@@ -37,7 +38,8 @@ internal sealed class CompositeKey2 : ParameterSet
         if (other == null) {
             return false;
         }
-        return AreEqual(GetData(), other.GetData()) && AreEqual(GetOwner(), other.GetOwner());
+        return AreEqual(GetData(), other.GetData()) && object.Equals(GetParent(), other.GetParent())
+            && AreEqual(GetOwner(), other.GetOwner());
     }
     private bool AreEqual(DistinguishedName first, DistinguishedName second)
     {
