@@ -207,7 +207,7 @@ internal sealed class CompressingWriter : global::System.IO.TextWriter, global::
         }
         // Copies the whole buffer to the caller's non-seekable stream and then closes only the
         // buffer. The target itself stays open.
-        if (this.targetStream != null && this.isExternalStream)
+        if (this.targetStream != null && this.isExternalStream && this.stream != null)
         {
             ((global::System.IO.MemoryStream)this.stream).WriteTo(this.targetStream);
             this.stream.Close();
