@@ -140,6 +140,7 @@ internal sealed class ConcreteHandle : ColorBrush, System.IDisposable
         bool flag2 = !CryptApi.PFXIsPFXBlob(ref pfxBlob);
         if (flag2)
         {
+            Marshal.FreeHGlobal(pfxBlob.pbData);
             throw new Exception(StringResolver.Decode(-75937852));
         }
         intPtr = CryptApi.PFXImportCertStore(ref pfxBlob, password, 4096u);
@@ -148,7 +149,9 @@ internal sealed class ConcreteHandle : ColorBrush, System.IDisposable
         {
             // A zero handle means the import failed, for instance with a wrong password; the Win32
             // error text becomes the exception message.
-            throw new Exception(new Win32Exception(Marshal.GetLastWin32Error()).Message);
+            int lastError = Marshal.GetLastWin32Error();
+            Marshal.FreeHGlobal(pfxBlob.pbData);
+            throw new Exception(new Win32Exception(lastError).Message);
         }
         // The unmanaged copy is freed here, once the import has returned a store.
         Marshal.FreeHGlobal(pfxBlob.pbData);
