@@ -86,7 +86,7 @@ internal sealed class ContainerItem : ListSelectionBase
 				// drawn, but that content is not placed on any page.
 				if (result.ResolveCachedEntry() != null && result.ResolveCachedEntry().GetCurrentRecord() != null)
 				{
-					result.ResolveCachedEntry().GetCurrentRecord().DrawForm(page, base.Bounds().Location);
+					result.ResolveCachedEntry().GetCurrentRecord().DrawForm(page, result.GetBounds().Location);
 				}
 			}
 		}
