@@ -356,6 +356,7 @@ internal sealed partial class ContentInterpreter2
 			if (style.Text() != null)
 			{
 				result = style.Height();
+				break;
 			}
 		}
 		return result;
@@ -1037,7 +1038,7 @@ internal sealed partial class ContentInterpreter2
 					case 'e':
 						if (op == StringResolver.Decode(-75526144))
 						{
-							if (renderMode == 3 && savedHighlightBrush != null && savedHighlightBrush != null)
+							if (renderMode == 3 && savedHighlightBrush != null && savedShadowBrush != null)
 							{
 								CurrentStyle().SetShadowBrush(savedShadowBrush);
 								CurrentStyle().SetHighlightBrush(savedHighlightBrush);
@@ -1257,8 +1258,8 @@ internal sealed partial class ContentInterpreter2
 		}
 		else if (item.GetValues() == null && item.GetData() != null)
 		{
-			string @string = Encoding.Default.GetString(item.GetData());
-			byte[] bytes2 = Encoding.Default.GetBytes(@string);
+			string @string = Encoding.GetEncoding(28591).GetString(item.GetData());
+			byte[] bytes2 = Encoding.GetEncoding(28591).GetBytes(@string);
 			output.AppendBytes(bytes2);
 			output.AppendString(StringResolver.Decode(-75665965));
 		}
@@ -1499,6 +1500,8 @@ internal sealed partial class ContentInterpreter2
 		}
 		catch (Exception)
 		{
+			hasReplacement = false;
+			return text;
 		}
 		hasReplacement = true;
 		string result = string.Empty;
@@ -2046,6 +2049,7 @@ internal sealed partial class ContentInterpreter2
 			}
 			Font measureFont = new Font(GetFontName(), height);
 			SizeF sizeF = graphics.MeasureString(rendered, measureFont);
+			measureFont.Dispose();
 			AffineTransform position = GetAnchor() * GetPivot();
 			if (GetPivot().M12() != 0.0 && GetPivot().M21() != 0.0)
 			{
@@ -2451,6 +2455,7 @@ internal sealed partial class ContentInterpreter2
 			float height = (float)GetPivot().M11() * GetFontSize();
 			Font measureFont = new Font(GetFontName(), height);
 			SizeF sizeF = graphics.MeasureString(rendered, measureFont);
+			measureFont.Dispose();
 			AffineTransform position = GetAnchor() * GetPivot();
 			position *= new AffineTransform(1.0, 0.0, 0.0, 1.0, 0.0, 0f - offset);
 			textOrigin = new PointF((float)position.M31(), 0f - ((float)position.M32() + height));
@@ -2505,7 +2510,7 @@ internal sealed partial class ContentInterpreter2
 					}
 					else if (font.GetStringMap() != null && font.GetStringMap().Count > 0)
 					{
-						part = font.ResolveEscapes(part);
+						part = font.ResolveEscapes(list[i].Substring(0, list[i].Length - 1));
 					}
 					else
 					{
@@ -2652,7 +2657,7 @@ internal sealed partial class ContentInterpreter2
 				{
 					List<string> single2 = new List<string>();
 					single2.Add(item2);
-					lastTextWidth = drawer.Render(graphics, new PointF(textPosition.X, textPosition.Y - GetFontSize()), single2, widths, horizontalScaling, glyphIndexMap, font.GetHeightScale(), font.SymbolTable, font.GetStringMap(), font.GlyphWidths, out glyphMatrix);
+					lastTextWidth += drawer.Render(graphics, new PointF(textPosition.X, textPosition.Y - GetFontSize()), single2, widths, horizontalScaling, glyphIndexMap, font.GetHeightScale(), font.SymbolTable, font.GetStringMap(), font.GlyphWidths, out glyphMatrix);
 					renderedTexts.Add(CollectTitles(drawer.Elements, start2));
 					start2 = drawer.Elements.Count;
 				}
@@ -2707,6 +2712,7 @@ internal sealed partial class ContentInterpreter2
 		}
 		Font measureFont = new Font(GetFontName(), height);
 		SizeF sizeF = graphics.MeasureString(rendered, measureFont);
+		measureFont.Dispose();
 		AffineTransform position = GetAnchor() * GetPivot();
 		if (GetPivot().M12() != 0.0 && GetPivot().M21() != 0.0)
 		{
@@ -3320,7 +3326,7 @@ internal sealed partial class ContentInterpreter2
 		int count = contours.Count;
 		for (int index = 0; index < count; index++)
 		{
-			MoveTo(first[0], first[1]);
+			MoveTo(contours[index][0], contours[index][1]);
 			List<int> contour = contours[index];
 			LineTo(contour[0], contour[1]);
 			for (int j = 2; j < contour.Count; j += 2)
