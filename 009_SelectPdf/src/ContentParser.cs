@@ -128,6 +128,11 @@ internal sealed class ContentParser
                 List<char> following = new List<char>();
                 int count = 0;
                 char first = this.lexer.AdvanceKeepCrlf();
+                if (first == '\uFFFF')
+                {
+                    this.imageData.Clear();
+                    return;
+                }
                 if (first == 'E')
                 {
                     char second = this.lexer.AdvanceRaw();
@@ -203,6 +208,11 @@ internal sealed class ContentParser
         {
             int count = 0;
             char first = this.lexer.AdvanceKeepCrlf();
+            if (first == '\uFFFF')
+            {
+                this.imageData.Clear();
+                return;
+            }
             if (first == 'E')
             {
                 char second = this.lexer.AdvanceRaw();
@@ -228,6 +238,9 @@ internal sealed class ContentParser
                             this.lexer.AdvanceRaw();
                             return;
                         }
+                        this.imageData.Add((byte)first);
+                        this.imageData.Add((byte)second);
+                        this.imageData.Add((byte)third);
                         continue;
                     }
                     // EI followed by a non-whitespace character, as in "EIx", is image data: E, I,
