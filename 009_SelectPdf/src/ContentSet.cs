@@ -30,7 +30,7 @@ internal sealed class ContentSet : DerEncodableBase
 	/// Existing instances and null pass through. A sequence is parsed, and anything else is
 	/// rejected.
 	/// </summary>
-	public ContentSet GetInstance(object obj)
+	public static ContentSet GetInstance(object obj)
 	{
 		if (obj == null || obj is ContentSet) {
 			return (ContentSet)obj;
