@@ -201,10 +201,11 @@ internal static class ContentTokenizer
         toWrite.ReadByte();
 
         // Counts nesting. Inner '(' (40) and ')' (41) are stored as data, and only the ')' that
-        // brings the count to zero ends the loop. For example, "(a(b)c)" yields "a(b)c".
+        // brings the count to zero, or the end of the source, ends the loop. For example,
+        // "(a(b)c)" yields "a(b)c".
         int openParanthesis = 1;
 
-        while (openParanthesis > 0)
+        while (openParanthesis > 0 && !toWrite.IsAtEnd())
         {
             // Escape handling
             if (toWrite.PeekByteAt(0) == 92)
@@ -235,7 +236,7 @@ internal static class ContentTokenizer
 
                     traverseCharCode = new System.Collections.Generic.List<byte>();
 
-                    while (CharRules.IsOctalDigit(toWrite.PeekByteAt(0)))
+                    while (!toWrite.IsAtEnd() && CharRules.IsOctalDigit(toWrite.PeekByteAt(0)))
                     {
                         if ((octalCount <= 0))
                         {
@@ -300,7 +301,10 @@ internal static class ContentTokenizer
         }
 
         // ')'
-        toWrite.ReadByte();
+        if (!toWrite.IsAtEnd())
+        {
+            toWrite.ReadByte();
+        }
 
         return tokenBytes.ToArray();
     }
@@ -392,13 +396,13 @@ internal static class ContentTokenizer
     /// <returns></returns>
     private static bool TryReadHexEscape(CharSource ptr, out string escaped)
     {
-        // Each byte is consumed before it is checked. On failure, escaped holds only the digits
-        // accepted before the check that failed.
+        // Each byte is checked before it is consumed. On failure, escaped holds only the digits
+        // accepted before the check that failed, and the failing byte stays in the source.
         StringBuilder buffer = new System.Text.StringBuilder();
 
         for (int j = 0; j < 2; j++)
         {
-            char c = (char)ptr.ReadByte();
+            char c = ptr.IsAtEnd() ? '\0' : (char)ptr.PeekByteAt(0);
 
             if (ptr.IsAtEnd() || CharRules.IsDelimiter(c) || !CharRules.IsHexDigit(c))
             {
@@ -406,6 +410,8 @@ internal static class ContentTokenizer
 
                 return false;
             }
+
+            ptr.ReadByte();
 
             buffer.Append(c);
         }
