@@ -271,9 +271,10 @@ public sealed class ControlLayout
     {
         if (_side != value)
         {
-            // ApplySide must run before _side is updated. It calls Dock, whose setter accepts a
-            // value only while Side still reports None, so updating _side first would make the
-            // dock change be ignored.
+            // ApplySide must run while _side is None, before it takes the new value. It calls Dock,
+            // whose setter accepts a value only while Side reports None, so setting the new _side
+            // first would make the dock change be ignored.
+            _side = EdgeSide.None;
             ApplySide(value);
             _side = value;
         }
