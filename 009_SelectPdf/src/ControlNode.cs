@@ -74,6 +74,10 @@ public class ControlNode : TreeItemCollection {
 	public virtual void Border(NamedElement3 value) {
 		if ( border != value ) {
 			border = value;
+			if ( border == null ) {
+				GetProperties().Remove("K");
+				return;
+			}
 			PropertyBag3 properties = new PropertyBag3();
 			properties.SetEntry("C", new TextValue(border.Name()));
 			properties.SetEntry("Type", new PdfName("MCR"));
@@ -130,6 +134,10 @@ public class ControlNode : TreeItemCollection {
 	public void Image(NodeBase value) {
 		if ( image != value ) {
 			image = value;
+			if ( image == null ) {
+				GetProperties().Remove("Alt");
+				return;
+			}
 			GetProperties().SetEntry("Alt", new ValueReference((PdfObject2)image.GetObservers()));
 		}
 	}
