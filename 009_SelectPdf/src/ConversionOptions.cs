@@ -200,11 +200,11 @@ internal sealed class ConversionOptions
 			{
 				if (url.StartsWith("file://localhost", StringComparison.InvariantCultureIgnoreCase))
 				{
-					localFilePath = url.Substring(7);
+					localFilePath = url.Substring(16);
 				}
 				else if (url.StartsWith("file://127.0.0.1", StringComparison.InvariantCultureIgnoreCase))
 				{
-					localFilePath = url.Substring(8);
+					localFilePath = url.Substring(16);
 				}
 				else if (url.StartsWith("file://"))
 				{
