@@ -42,7 +42,7 @@ internal sealed partial class CrcEncryptor
     internal void AbsorbText(string text)
     {
         byte[] bytes = Encoding.UTF8.GetBytes(text);
-        for (int i = 0; i < text.Length; i++)
+        for (int i = 0; i < bytes.Length; i++)
         {
             this.UpdateKeys(bytes[i]);
         }
