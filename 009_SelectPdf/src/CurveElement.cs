@@ -121,6 +121,16 @@ internal sealed class CurveElement : Annotation3
     {
         this.borderWidth = value;
         this.paintSettings.SetEntry(StringResolver.Decode(-75685414), new NumericValue(this.borderWidth));
+        this.StorePaintSettings();
+    }
+
+    private void StorePaintSettings()
+    {
+        // Puts the paint bag into the properties when no paint entry is stored yet.
+        if (!this.GetProperties().ContainsKey2(StringResolver.Decode(-75575025)))
+        {
+            this.GetProperties().SetEntry(StringResolver.Decode(-75575025), this.paintSettings);
+        }
     }
 
     public BorderStyle3 GetBorderStyle()
@@ -154,6 +164,7 @@ internal sealed class CurveElement : Annotation3
         {
             this.paintSettings.SetEntry(StringResolver.Decode(-75685778), new PdfName(StringResolver.Decode(-75685872)));
         }
+        this.StorePaintSettings();
     }
 
     public int[] GetDashPattern()
@@ -169,6 +180,7 @@ internal sealed class CurveElement : Annotation3
         this.dashPattern = value;
         ObjectArray2 tempDick = new ObjectArray2(this.dashPattern);
         this.paintSettings.SetEntry(StringResolver.Decode(-75684883), tempDick);
+        this.StorePaintSettings();
     }
 
     private List<float> ReadPoints()
@@ -539,12 +551,11 @@ internal sealed class CurveElement : Annotation3
             //if path and paths are set
             if (this.points != null && this.segments != null)
             {
-                // The comparison is by reference. Each GetSegments call re-reads the properties,
-                // and the list from the second call, which becomes the segments field, receives
-                // points at index 0.
-                if (this.GetSegments()[0] != this.points)
+                // The comparison is by value; the segments field receives points at index 0
+                // unless its first segment already holds the same values.
+                if (this.segments.Count == 0 || !this.segments[0].SequenceEqual(this.points))
                 {
-                    this.GetSegments().Insert(0, this.points);
+                    this.segments.Insert(0, this.points);
                 }
             }
             //path only
