@@ -4,6 +4,7 @@
  * records which marker was enabled.
  */
 using System.Drawing;
+using System.Globalization;
 using System.Xml;
 
 internal sealed class DataSeries : TextElement3
@@ -66,7 +67,7 @@ internal sealed class DataSeries : TextElement3
 			string localName = "clip-path";
 			// The default kind needs axis to be set, or this line throws.
 			float widthLimit = this.axis.GetWidthLimit();
-			xmlWriter.WriteAttributeString(localName, widthLimit.ToString() + StringResolver.Decode(-75575426));
+			xmlWriter.WriteAttributeString(localName, widthLimit.ToString(CultureInfo.InvariantCulture) + StringResolver.Decode(-75575426));
 		}
 		else
 		{
