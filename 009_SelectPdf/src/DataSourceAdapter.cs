@@ -68,7 +68,7 @@ internal sealed class DataSourceAdapter
             DataTable itemTable = new DataTable();
             List<string> values = new List<string>();
             ValueHolder4 holder = new ValueHolder4();
-            PropertyInfo[] properties = null;
+            PropertyInfo[] properties = new PropertyInfo[0];
 
             // The first non-null item defines the columns
             foreach (object item in items)
@@ -100,6 +100,11 @@ internal sealed class DataSourceAdapter
                 {
                     // The property is looked up on each item's own type, so items of different
                     // types that share property names can be mixed.
+                    if (item == null)
+                    {
+                        values.Add(string.Empty);
+                        continue;
+                    }
                     PropertyInfo itemProperty = item.GetType().GetProperty(property.Name);
                     values.Add(Convert.ToString(itemProperty.GetValue(item, null)));
                 }
@@ -348,7 +353,8 @@ internal sealed class DataSourceAdapter
                 }
                 else
                 {
-                    type = source.GetValue(0).GetType();
+                    object first = source.GetValue(0);
+                    type = first != null ? first.GetType() : source.GetType().GetElementType();
                 }
                 break;
             case 2:
@@ -435,7 +441,7 @@ internal sealed class DataSourceAdapter
         {
             case 1:
                 int firstLength = 0;
-                Array inner = source.GetValue(0) as Array;
+                Array inner = source.Length > 0 ? source.GetValue(0) as Array : null;
                 if (inner == null)
                 {
                     // firstLength is still 0 here, so a flat array always reports one column.
@@ -664,6 +670,10 @@ internal sealed class DataSourceAdapter
                 // attached to clear this cache.
                 selectedRows = source.Table.Select();
             }
+            if (row >= selectedRows.Length)
+            {
+                return null;
+            }
             object value = selectedRows[row][source.ColumnName];
             values = new string[] { Convert.ToString(value) };
         }
@@ -694,6 +704,10 @@ internal sealed class DataSourceAdapter
             if (selectedRows == null)
             {
                 selectedRows = source.Select();
+            }
+            if (row >= selectedRows.Length)
+            {
+                return null;
             }
             items = selectedRows[row].ItemArray;
         }
