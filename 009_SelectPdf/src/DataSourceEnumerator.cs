@@ -225,8 +225,9 @@ internal abstract class DataSourceEnumerator : ITextEnumerator, global::System.C
     }
 
     /// <summary>
-    /// Reads one field of the current record. For a DataSet source it reads the column of the
-    /// current DataRow and turns DBNull into null. For a dictionary source it returns the value
+    /// Reads one field of the current record. For a DataSet source, or any source loaded into a
+    /// table, it reads the column of the current DataRow and turns DBNull into null. For a
+    /// dictionary source it returns the value
     /// under that key. Every other source type returns null, and Current throws if there is no
     /// record.
     /// </summary>
@@ -243,7 +244,7 @@ internal abstract class DataSourceEnumerator : ITextEnumerator, global::System.C
             throw new global::System.Exception(StringResolver.Decode(-75891585));
         }
         object result = null;
-        bool flag3 = this.IsDataSet();
+        bool flag3 = this.IsDataSet() || this.GetDataTable() != null;
         if (flag3)
         {
             object obj = (this.Current as DataRow)[fieldName];
@@ -496,8 +497,8 @@ internal abstract class DataSourceEnumerator : ITextEnumerator, global::System.C
     }
 
     /// <summary>
-    /// Builds exactly two rows: row i takes the elements (i, 0) up to (i, GetLength(i) - 1). For a
-    /// 2 × 2 matrix that gives (0,0),(0,1) and (1,0),(1,1).
+    /// Builds one row per index of the first dimension: row i takes the elements (i, 0) up to (i,
+    /// GetLength(1) - 1). For a 2 × 2 matrix that gives (0,0),(0,1) and (1,0),(1,1).
     /// </summary>
     private DataTable FillMatrixRows(DataTable table, Array source)
     {
@@ -511,11 +512,11 @@ internal abstract class DataSourceEnumerator : ITextEnumerator, global::System.C
         {
             throw new global::System.Exception(StringResolver.Decode(-75901179));
         }
-        for (int i = 0; i < 2; i++)
+        for (int i = 0; i < source.GetLength(0); i++)
         {
             global::System.Collections.ArrayList arrayList = new global::System.Collections.ArrayList();
             int num = 0;
-            int length = source.GetLength(i);
+            int length = source.GetLength(1);
             while (num < length)
             {
                 arrayList.Add(source.GetValue(i, num));
@@ -628,7 +629,7 @@ internal abstract class DataSourceEnumerator : ITextEnumerator, global::System.C
     }
 
     /// <summary>
-    /// Looks at elements 0 up to depth - 1 and returns the largest inner length minus one. As soon
+    /// Looks at every element and returns the largest inner length minus one. As soon
     /// as an element is not an array, it returns the outer length minus one instead. For the flat {
     /// 1, 2, 3 } with depth 1, the result is 2.
     /// </summary>
@@ -641,7 +642,7 @@ internal abstract class DataSourceEnumerator : ITextEnumerator, global::System.C
         }
         int num = 0;
         int i = 0;
-        while (i < depth)
+        while (i < source.Length)
         {
             Array array = source.GetValue(i) as Array;
             bool flag2 = array == null;
@@ -700,7 +701,7 @@ internal abstract class DataSourceEnumerator : ITextEnumerator, global::System.C
         {
             // Writes the string form of each value into the column with the same position, so
             // values must not outnumber the columns.
-            dataRow[i] = values.GetValue(i).ToString();
+            dataRow[i] = (values.GetValue(i) != null) ? values.GetValue(i).ToString() : (object)DBNull.Value;
             i++;
         }
         table.Rows.Add(dataRow);
