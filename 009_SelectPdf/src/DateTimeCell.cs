@@ -76,7 +76,9 @@ internal sealed class DateTimeCell : DiagramLayoutBase
             PdfDocument3 dchtFormatDescription = ReferenceResolver.GetCff(dchtSource).GetHost() as PdfDocument3;
 
             // Get the formatted date time string.
-            dchtReturnValue = dchtFormatDescription.GetInfo().GetDate().ToString(_format);
+            if (dchtFormatDescription != null) {
+                dchtReturnValue = dchtFormatDescription.GetInfo().GetDate().ToString(_format);
+            }
         }
 
         // Returns null, or the date text in the current mask's shape.
