@@ -106,7 +106,7 @@ internal sealed class DeflateDecoder
     // returns the remaining input
     protected internal long GetRemainingBitCount()
     {
-        return this.input.Length - this.input.Position + this.bitCount >> 3;
+        return ((this.input.Length - this.input.Position) << 3) + this.bitCount;
     }
 
     // resets the checksum
