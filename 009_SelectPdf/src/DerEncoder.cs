@@ -52,10 +52,13 @@ internal sealed class DerEncoder : TlvWriter
             byte[] bytes = innerEncoder.EncodeSequence(content);
             stream.Write(bytes, 0, bytes.Length);
         }
-        // Two end-of-contents markers (0x00 0x00 each) close the tagged wrapper and the outer
-        // sequence, matching the two 0x80 lengths written above.
-        stream.WriteByte(0x00);
-        stream.WriteByte(0x00);
+        // End-of-contents markers (0x00 0x00 each) close the tagged wrapper, when one was opened,
+        // and the outer sequence, matching the 0x80 lengths written above.
+        if (((EncodableSequence)value)[1] is ResourceKey)
+        {
+            stream.WriteByte(0x00);
+            stream.WriteByte(0x00);
+        }
         stream.WriteByte(0x00);
         stream.WriteByte(0x00);
         // ToArray still returns the written bytes on a closed MemoryStream, but the stream cannot
@@ -119,7 +122,7 @@ internal sealed class DerEncoder : TlvWriter
                 else if (((ResourceKey)item).GetSourceKey() is ResourceKey)
                 {
                     var nestedEncoder = new DerEncoder();
-                    encoded = nestedEncoder.EncodeSequence(((ResourceKey)item).GetSourceKey());
+                    encoded = nestedEncoder.EncodeSequence(EncodableSequence.ParseObject(new List<EncodedValue> { ((ResourceKey)item).GetSourceKey() }));
                 }
                 else if (((ResourceKey)item).GetSourceKey() is OctetStringValue)
                 {
