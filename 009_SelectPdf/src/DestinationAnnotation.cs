@@ -118,7 +118,7 @@ internal sealed class DestinationAnnotation:Annotation3
                     PropertyBag3 pageDict = GetResolver().WriteObject(pageRef) as PropertyBag3;
                     page = (GetResolver().GetDocument() as PdfDocument3).GetPages().mqq(pageDict);
                     PdfName kind = dest[1] as PdfName;
-                    if (kind != null)
+                    if (kind != null && page != null && kind.GetName() == "XYZ")
                     {
                         if (kind.GetName() == "XYZ")
                         {
@@ -138,7 +138,7 @@ internal sealed class DestinationAnnotation:Annotation3
                                 mp.Enabled(false);
                         }
                     }
-                    else if (page != null && kind.GetName() == "Fit")
+                    else if (page != null && kind != null && kind.GetName() == "Fit")
                     {
                         // Fit maps to FitToPage with no coordinates.
                         mp = new PdfDestination2(page);
@@ -149,11 +149,11 @@ internal sealed class DestinationAnnotation:Annotation3
         }
         else if (GetProperties().ContainsKey2("A") && mp == null)
         {
-            // The action dictionary is resolved and its S entry is taken. A reference there is
+            // The action dictionary is resolved and its D entry is taken. A reference there is
             // followed once through GetValue, and the value then gets the same array, name or
             // string handling as Dest.
             PdfObject2 a = GetResolver().WriteObject(GetProperties().GetValue("A"));
-            a = (a as PropertyBag3).GetValue("S");
+            a = (a as PropertyBag3).GetValue("D");
             if (a is ValueReference)
                 a = (a as ValueReference).GetValue();
             ObjectArray2 D = a as ObjectArray2;
@@ -180,7 +180,7 @@ internal sealed class DestinationAnnotation:Annotation3
                     if (tt != null)
                         eff = (GetResolver().GetDocument() as PdfDocument3).GetPages().mqq(tt);
                 }
-                if (eff != null)
+                if (eff != null && D[1] is PdfName)
                 {
                     PdfName the = D[1] as PdfName;
                     // FitH and FitBH carry only a top value in slot 2, which is flipped against
