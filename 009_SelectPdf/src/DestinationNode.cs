@@ -290,18 +290,18 @@ internal sealed class DestinationNode : ControlNode
     }
 
     /// <summary>
-    /// Steps back one place in the list from GetChildren; at index 0 the step gives -1, so the
+    /// Steps back one place in the owner's child list; at index 0 the step gives -1, so the
     /// -75618658 entry is followed instead. A linked entry gets a new node on every call, so two
     /// calls never return the same instance for it.
     /// </summary>
     private ControlNode FindPrevious()
     {
         ControlNode previous = null;
-        int index = GetChildren().IndexOf(this);
+        int index = Owner().GetChildren().IndexOf(this);
         index--;
         if (index >= 0)
         {
-            previous = GetChildren()[index] as ControlNode;
+            previous = Owner().GetChildren()[index] as ControlNode;
         }
         else if (GetProperties().ContainsKey2(StringResolver.Decode(-75618658)))
         {
@@ -324,12 +324,12 @@ internal sealed class DestinationNode : ControlNode
     }
 
     /// <summary>
-    /// Combines the new flags with the ones already stored, so this can add style bits but never
-    /// clears one.
+    /// Stores the new flags in place of the ones already stored, so style bits can be added or
+    /// cleared.
     /// </summary>
     private void WriteStyle(AlignmentMode style)
     {
-        int flags = (int)ReadStyle();
+        int flags = 0;
         flags |= (int)style;
         GetProperties().SetInt(StringResolver.Decode(-75684969), flags);
     }
