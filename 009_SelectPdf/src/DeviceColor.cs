@@ -22,8 +22,8 @@ public struct DeviceColor
 {
     /// <summary>
     /// Caches RGB text keyed by the packed 24-bit RGB value, with 16777216 added for stroke so
-    /// stroke and fill entries never share a key; shared by all instances and locked on itself
-    /// before every read or write.
+    /// stroke and fill entries never share a key, and a per-formatter offset of 33554432 or
+    /// 67108864; shared by all instances and locked on itself before every read or write.
     /// </summary>
     [DebuggerBrowsable(DebuggerBrowsableState.Never)]
     private static Dictionary<int, object> rgbCache = new Dictionary<int, object>();
@@ -78,7 +78,7 @@ public struct DeviceColor
 
     /// <summary>
     /// Written by the float constructor, the copy constructor and SetGrayValue, but GetGrayValue
-    /// computes from RGB instead; Equals is the only reader of this field.
+    /// computes from RGB instead; Equals and the copy constructor are the only readers of this field.
     /// </summary>
     [DebuggerBrowsable(DebuggerBrowsableState.Never)]
     private float gray;
@@ -110,9 +110,8 @@ public struct DeviceColor
         blue = color.GetBlueByte();
         yellow = color.GetBlueValue();
         black = color.GetBlackValue();
-        // The gray field is taken from GetGrayValue, so the copy holds the mean of its RGB bytes
-        // rather than the source's stored gray field.
-        gray = color.GetGrayValue();
+        // The gray field is copied directly, so the copy holds the source's stored gray field.
+        gray = color.gray;
         alpha = color.alpha;
         // Emptiness follows alpha, so a source whose alpha is 0 yields an empty copy even if its
         // own flag was set.
@@ -580,7 +579,7 @@ public struct DeviceColor
         bool different = false;
         if (IsEmpty())
         {
-            if (other.IsEmpty())
+            if (!other.IsEmpty())
             {
                 different = true;
             }
@@ -659,17 +658,16 @@ public struct DeviceColor
     private string FormatRgbCompact(bool stroke)
     {
         // Any channel above 1 sends the call to FormatRgbBytes, so only colors whose bytes are all
-        // 0 or 1 reach the scaling below.
+        // 0 or 1 reach the code below.
         if (GetRedByte() > 1 || GetRedByte() < 0 || GetGreenByte() > 1 || GetGreenByte() < 0 || GetBlueByte() > 1 || GetBlueByte() < 0)
         {
             return FormatRgbBytes(stroke);
         }
-        // A channel of 1 is scaled to 255 and a channel of 0 stays 0, so Convert.ToByte never sees
-        // a value above 255 here.
-        byte redByte = Convert.ToByte(GetRedByte() * 255);
-        byte greenByte = Convert.ToByte(GetGreenByte() * 255);
-        byte blueByte = Convert.ToByte(GetBlueByte() * 255);
-        int key = (redByte << 16) + (greenByte << 8) + blueByte;
+        // Channels of 0 or 1 are kept as bytes and written below as fractions of 255.
+        byte redByte = GetRedByte();
+        byte greenByte = GetGreenByte();
+        byte blueByte = GetBlueByte();
+        int key = (redByte << 16) + (greenByte << 8) + blueByte + 33554432;
         if (stroke)
         {
             key += 16777216;
@@ -702,7 +700,7 @@ public struct DeviceColor
         byte redByte = GetRedByte();
         byte greenByte = GetGreenByte();
         byte blueByte = GetBlueByte();
-        int key = (redByte << 16) + (greenByte << 8) + blueByte;
+        int key = (redByte << 16) + (greenByte << 8) + blueByte + 33554432;
         if (stroke)
         {
             key += 16777216;
@@ -713,11 +711,11 @@ public struct DeviceColor
             {
                 return rgbCache[key].ToString();
             }
-            // The raw 0..255 byte values are formatted, not fractions: (255, 128, 0) is written
-            // with the numbers 255, 128 and 0.
-            float redValue = redByte;
-            float greenValue = greenByte;
-            float blueValue = blueByte;
+            // The byte values are formatted as 0..1 fractions: (255, 128, 0) is written as 1,
+            // about 0.502 and 0.
+            float redValue = redByte / 255f;
+            float greenValue = greenByte / 255f;
+            float blueValue = blueByte / 255f;
             string text = string.Format(CultureInfo.InvariantCulture, StringResolver.Decode(-75621955), new object[5]
             {
                 redValue,
@@ -776,16 +774,16 @@ public struct DeviceColor
 
     private string FormatRgbOperator(bool stroke)
     {
-        // Any channel above 1 is formatted by FormatRgbBytes; only 0-or-1 channels are scaled to
-        // 255 below.
+        // Any channel above 1 is formatted by FormatRgbBytes; only 0-or-1 channels are formatted
+        // below.
         if (GetRedByte() > 1 || GetRedByte() < 0 || GetGreenByte() > 1 || GetGreenByte() < 0 || GetBlueByte() > 1 || GetBlueByte() < 0)
         {
             return FormatRgbBytes(stroke);
         }
-        byte redByte = Convert.ToByte(GetRedByte() * 255);
-        byte greenByte = Convert.ToByte(GetGreenByte() * 255);
-        byte blueByte = Convert.ToByte(GetBlueByte() * 255);
-        int key = (redByte << 16) + (greenByte << 8) + blueByte;
+        byte redByte = GetRedByte();
+        byte greenByte = GetGreenByte();
+        byte blueByte = GetBlueByte();
+        int key = (redByte << 16) + (greenByte << 8) + blueByte + 67108864;
         if (stroke)
         {
             key += 16777216;
@@ -859,14 +857,15 @@ public struct DeviceColor
     private string FormatGrayOperator(bool stroke)
     {
         // Same cache scheme as FormatGrayCompact, with different operator text for stroke and
-        // fill.
+        // fill; cache keys are shifted by -2 so these entries stay apart from the other paths.
         float grayValue = GetGrayValue();
+        float key = grayValue - 2f;
         lock (strokeCache)
         {
             object cached;
             if (stroke)
             {
-                cached = (strokeCache.ContainsKey(grayValue) ? strokeCache[grayValue] : null);
+                cached = (strokeCache.ContainsKey(key) ? strokeCache[key] : null);
                 if (cached != null)
                 {
                     return cached.ToString();
@@ -877,10 +876,10 @@ public struct DeviceColor
                     stroke ? StringResolver.Decode(-75525686) : StringResolver.Decode(-75525696),
                     StringResolver.Decode(-75751888)
                 });
-                strokeCache[grayValue] = text;
+                strokeCache[key] = text;
                 return text;
             }
-            cached = (fillCache.ContainsKey(grayValue) ? fillCache[grayValue] : null);
+            cached = (fillCache.ContainsKey(key) ? fillCache[key] : null);
             if (cached != null)
             {
                 return cached.ToString();
@@ -891,7 +890,7 @@ public struct DeviceColor
                 stroke ? StringResolver.Decode(-75525686) : StringResolver.Decode(-75525696),
                 StringResolver.Decode(-75751888)
             });
-            fillCache[grayValue] = fillText;
+            fillCache[key] = fillText;
             return fillText;
         }
     }
@@ -939,14 +938,15 @@ public struct DeviceColor
     private string FormatGray(bool stroke)
     {
         // Same cache scheme as FormatGrayCompact, with a third pair of stroke and fill operator
-        // texts.
+        // texts; cache keys are shifted by -4 so these entries stay apart from the other paths.
         float grayValue = GetGrayValue();
+        float key = grayValue - 4f;
         lock (strokeCache)
         {
             object cached;
             if (stroke)
             {
-                cached = (strokeCache.ContainsKey(grayValue) ? strokeCache[grayValue] : null);
+                cached = (strokeCache.ContainsKey(key) ? strokeCache[key] : null);
                 if (cached != null)
                 {
                     return cached.ToString();
@@ -957,10 +957,10 @@ public struct DeviceColor
                     stroke ? StringResolver.Decode(-75684942) : StringResolver.Decode(-75684934),
                     StringResolver.Decode(-75751888)
                 });
-                strokeCache[grayValue] = text;
+                strokeCache[key] = text;
                 return text;
             }
-            cached = (fillCache.ContainsKey(grayValue) ? fillCache[grayValue] : null);
+            cached = (fillCache.ContainsKey(key) ? fillCache[key] : null);
             if (cached != null)
             {
                 return cached.ToString();
@@ -971,7 +971,7 @@ public struct DeviceColor
                 stroke ? StringResolver.Decode(-75684942) : StringResolver.Decode(-75684934),
                 StringResolver.Decode(-75751888)
             });
-            fillCache[grayValue] = fillText;
+            fillCache[key] = fillText;
             return fillText;
         }
     }
