@@ -197,7 +197,7 @@ internal sealed class DeviceContext : IDisposable {
 	}
 
 	/// <summary>
-	/// Gets or sets the current path. A replaced path that is not cached is disposed.
+	/// Gets or sets the current path. A replaced path that is not cached or saved is disposed.
 	/// </summary>
 	public GraphicsPath Path {
 		get {
@@ -205,9 +205,9 @@ internal sealed class DeviceContext : IDisposable {
 		}
 		set {
 			if (_graphicsPath != value) {
-				// The old path is disposed unless the cache holds it, because cached paths are
-				// deleted by Cleanup.
-				if (_graphicsPath != null && !ObjectCache.Contains4(_graphicsPath)) {
+				// The old path is disposed unless the cache or a saved state holds it, because cached
+				// paths are deleted by Cleanup.
+				if (_graphicsPath != null && !ObjectCache.Contains4(_graphicsPath) && !IsHeldBySavedState(_graphicsPath)) {
 					_graphicsPath.Dispose();
 				}
 				_graphicsPath = value;
@@ -554,9 +554,11 @@ internal sealed class DeviceContext : IDisposable {
 	/// Pushes a copy of the current state.
 	/// </summary>
 	public void Save() {
-		// The copy gets its own 1 x 1 bitmap but takes over this context's references to the
-		// handle, Graphics, selected objects and state stack.
+		// The copy's own 1 x 1 bitmap is released at once; the copy takes over this context's
+		// references to the handle, Graphics, selected objects and state stack.
 		DeviceContext deviceContext = new DeviceContext();
+		deviceContext._parentBitmap.Dispose();
+		deviceContext._parentBitmap = null;
 
 		CopyTo(deviceContext);
 		GraphicsStack.Push(deviceContext);
@@ -596,7 +598,9 @@ internal sealed class DeviceContext : IDisposable {
 		// Only references are copied. Format, IsTransparent, IsOpaque, the private bitmap and the
 		// resolution are not copied, so a Restore leaves them as they are.
 		gm._objectCache = _objectCache;
-		gm._hdc = _hdc;
+		if (_hdc != IntPtr.Zero) {
+			gm._hdc = _hdc;
+		}
 		gm._font = _font;
 		gm._transform = _transform;
 		gm._brush = _brush;
@@ -604,10 +608,24 @@ internal sealed class DeviceContext : IDisposable {
 		gm._graphicsPath = _graphicsPath;
 		gm._bitmap = _bitmap;
 		gm._graphicsState = _graphicsState;
-		gm._graphics = _graphics;
+		if (_graphics != null) {
+			gm._graphics = _graphics;
+		}
 		gm._currentPathOpen = _currentPathOpen;
 		gm._flatness = _flatness;
 		gm._graphicsStateStack = _graphicsStateStack;
+	}
+
+	private bool IsHeldBySavedState(GraphicsPath path) {
+		if (_graphicsStateStack != null) {
+			foreach (DeviceContext saved in _graphicsStateStack) {
+				if (saved._graphicsPath == path) {
+					return true;
+				}
+			}
+		}
+
+		return false;
 	}
 
 	/// <summary>
