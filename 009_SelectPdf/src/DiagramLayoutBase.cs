@@ -50,6 +50,7 @@ internal abstract class DiagramLayoutBase : ReferenceResolver {
                     // text with the current stroke, transform, format and layout into a rectangle
                     // starting at the origin with the effective size.
                     if (entry.GetKey() != text) {
+                        pageCache[document] = new CacheEntry2(entry.GetPage(), text);
                         System.Drawing.SizeF size = GetEffectiveSize();
                         entry.GetPage().ResizeTo(size);
                         entry.GetPage().GetOrCreateWriter().aonl(text, GetStrokeOrDefault(), GetTransform(), GetFormatOrDefault(), new System.Drawing.RectangleF(System.Drawing.PointF.Empty, size), GetLayout());
@@ -88,6 +89,7 @@ internal abstract class DiagramLayoutBase : ReferenceResolver {
                 if (pageCache.ContainsKey(root)) {
                     CacheEntry2 entry = pageCache[root];
                     if (entry.GetKey() != text) {
+                        pageCache[root] = new CacheEntry2(entry.GetPage(), text);
                         System.Drawing.SizeF size = GetEffectiveSize();
                         entry.GetPage().ResizeTo(size);
                         entry.GetPage().GetOrCreateWriter().aonl(text, GetStrokeOrDefault(), GetTransform(), GetFormatOrDefault(), new System.Drawing.RectangleF(System.Drawing.PointF.Empty, size), GetLayout());
@@ -116,11 +118,12 @@ internal abstract class DiagramLayoutBase : ReferenceResolver {
             }
         } else if (canvas.GetCurrentTarget() is PageElement) {
             base.MeasureText(canvas, location, scaleX, scaleY);
-            PdfDocument3 host = ReferenceResolver.GetCff(canvas).GetHost() as PdfDocument3;
+            Document3 host = ReferenceResolver.GetCff(canvas).GetHost();
             string text = GetText(canvas);
             if (pageCache.ContainsKey(host)) {
                 CacheEntry2 entry = pageCache[host];
                 if (entry.GetKey() != text) {
+                    pageCache[host] = new CacheEntry2(entry.GetPage(), text);
                     System.Drawing.SizeF size = GetEffectiveSize();
                     entry.GetPage().ResizeTo(size);
                     entry.GetPage().GetOrCreateWriter().aonl(text, GetStrokeOrDefault(), GetTransform(), GetFormatOrDefault(), new System.Drawing.RectangleF(System.Drawing.PointF.Empty, size), GetLayout());
