@@ -231,6 +231,10 @@ internal  sealed class DistinguishedName
                     }
                     values.Add(value);
                 }
+                else
+                {
+                    values.Add(pValue.ToString());
+                }
 
                 // The first member of each set gets false and later members get true. This is why
                 // FormatString can count on a builder already existing whenever it meets a true
