@@ -56,8 +56,8 @@ public abstract class Document3
 	internal bool isLoading;
 	/// <summary>
 	/// Append sets this before calling AppendPages so that AppendPages skips building its own
-	/// structure tree and leaves that to MergeStructureTree. Nothing in this class resets it, so
-	/// later direct AppendPages calls skip that step too.
+	/// structure tree and leaves that to MergeStructureTree. Append clears it again once
+	/// AppendPages returns, so later direct AppendPages calls still run that step.
 	/// </summary>
 	private bool isAppending;
 	private LayerCollection layers;
@@ -447,7 +447,18 @@ public abstract class Document3
 			// appended.
 			document.advv(options.GetEnabled());
 			document.advu(target);
-			target.Append(document);
+			try
+			{
+				target.Append(document);
+			}
+			catch
+			{
+				if (owned)
+				{
+					document.Dispose2(true);
+				}
+				throw;
+			}
 			// When the source's AcroForm uses settings, or the source reports advu(), the target's
 			// page contents are marked for refresh and flagged with errors.
 			if (target is PdfDocument2 && (target as PdfDocument2).GetPageContents() != null && document.GetAcroForm() != null)
@@ -530,7 +541,15 @@ public abstract class Document3
 			}
 			document.advv(options.GetEnabled());
 			document.advu((Document3)result);
-			result.Append(document);
+			try
+			{
+				result.Append(document);
+			}
+			catch
+			{
+				document.Dispose2(true);
+				throw;
+			}
 			// The source is disposed right after its pages are appended.
 			document.Dispose2(true);
 		}
@@ -1264,7 +1283,7 @@ public abstract class Document3
 				}
 				else
 				{
-					PropertyBag3 existing = (GetWriter().GetDocument() as PdfDocument2).GetCatalog().GetEntries()[new PdfName(StringResolver.Decode(-75567524))] as PropertyBag3;
+					PropertyBag3 existing = DocumentWriter2.UnwrapIndirect((GetWriter().GetDocument() as PdfDocument2).GetCatalog().GetEntries()[new PdfName(StringResolver.Decode(-75567524))]) as PropertyBag3;
 					MergeStructure(existing, kids, treeInfo);
 				}
 			}
@@ -1274,7 +1293,7 @@ public abstract class Document3
 			}
 			else
 			{
-				PropertyBag3 existing = (GetWriter().GetDocument() as PdfDocument3).GetCatalog().GetEntries()[new PdfName(StringResolver.Decode(-75567524))] as PropertyBag3;
+				PropertyBag3 existing = DocumentWriter2.UnwrapIndirect((GetWriter().GetDocument() as PdfDocument3).GetCatalog().GetEntries()[new PdfName(StringResolver.Decode(-75567524))]) as PropertyBag3;
 				MergeStructure(existing, kids, treeInfo);
 			}
 		}
@@ -1319,7 +1338,14 @@ public abstract class Document3
 		// The counts before and after give the page offset and page count for MergePageLabels.
 		// With 4 pages before and 7 after, the source labels are shifted by 4 and cover 3 pages.
 		int countBefore = GetPdfaValidationCount();
-		AppendPages(source, start, end);
+		try
+		{
+			AppendPages(source, start, end);
+		}
+		finally
+		{
+			isAppending = false;
+		}
 		// The structure tree is merged here, after the pages, because isAppending made AppendPages
 		// skip its own structure step. The names are merged next.
 		MergeStructureTree(source);
@@ -1860,7 +1886,7 @@ public abstract class Document3
 		if (target == null || sourceRoot == null)
 			return;
 		// When both sides have kids arrays, the source's kids are appended to the target's. If
-		// either side lacks the key, the target's entry under it is set to the whole copied root.
+		// only the source has the key, its kids entry is stored on the target.
 		if (target.ContainsKey2(StringResolver.Decode(-75593269)) && sourceRoot.ContainsKey2(StringResolver.Decode(-75593269)))
 		{
 			ObjectArray2 targetKids = DocumentWriter2.UnwrapIndirect(target.GetValue(StringResolver.Decode(-75593269))) as ObjectArray2;
@@ -1870,9 +1896,9 @@ public abstract class Document3
 			else if (sourceKids != null)
 				target.SetEntry(StringResolver.Decode(-75593269), sourceKids);
 		}
-		else
+		else if (sourceRoot.ContainsKey2(StringResolver.Decode(-75593269)))
 		{
-			target.SetEntry(StringResolver.Decode(-75593269), sourceRoot);
+			target.SetEntry(StringResolver.Decode(-75593269), sourceRoot.GetValue(StringResolver.Decode(-75593269)));
 		}
 		if (target.ContainsKey2(StringResolver.Decode(-75684883)) && sourceRoot.ContainsKey2(StringResolver.Decode(-75684883)))
 		{
@@ -1898,7 +1924,7 @@ public abstract class Document3
 			}
 			else if (sourceMap.ContainsKey2(StringResolver.Decode(-75593688)))
 			{
-				targetMap.SetEntry(StringResolver.Decode(-75593688), sourceMap.GetValue(StringResolver.Decode(-75593688)) as PropertyBag3);
+				targetMap.SetEntry(StringResolver.Decode(-75593688), sourceMap.GetValue(StringResolver.Decode(-75593688)));
 			}
 			if (targetMap.ContainsKey2(StringResolver.Decode(-75593692)) && sourceMap.ContainsKey2(StringResolver.Decode(-75593692)))
 			{
@@ -1909,7 +1935,7 @@ public abstract class Document3
 			}
 			else if (sourceMap.ContainsKey2(StringResolver.Decode(-75593692)))
 			{
-				targetMap.SetEntry(StringResolver.Decode(-75593692), sourceMap.GetValue(StringResolver.Decode(-75593692)) as PropertyBag3);
+				targetMap.SetEntry(StringResolver.Decode(-75593692), sourceMap.GetValue(StringResolver.Decode(-75593692)));
 			}
 			if (targetMap.ContainsKey2(StringResolver.Decode(-75593667)) && sourceMap.ContainsKey2(StringResolver.Decode(-75593667)))
 			{
@@ -1920,7 +1946,7 @@ public abstract class Document3
 			}
 			else if (sourceMap.ContainsKey2(StringResolver.Decode(-75593667)))
 			{
-				targetMap.SetEntry(StringResolver.Decode(-75593667), sourceMap.GetValue(StringResolver.Decode(-75593667)) as PropertyBag3);
+				targetMap.SetEntry(StringResolver.Decode(-75593667), sourceMap.GetValue(StringResolver.Decode(-75593667)));
 			}
 			if (targetMap.ContainsKey2(StringResolver.Decode(-75564402)) && sourceMap.ContainsKey2(StringResolver.Decode(-75564402)))
 			{
@@ -1932,7 +1958,7 @@ public abstract class Document3
 				return;
 			}
 			if (sourceMap.ContainsKey2(StringResolver.Decode(-75564402)))
-				targetMap.SetEntry(StringResolver.Decode(-75564402), sourceMap.GetValue(StringResolver.Decode(-75564402)) as PropertyBag3);
+				targetMap.SetEntry(StringResolver.Decode(-75564402), sourceMap.GetValue(StringResolver.Decode(-75564402)));
 		}
 	}
 
