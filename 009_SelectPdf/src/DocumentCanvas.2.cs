@@ -239,7 +239,7 @@ public abstract partial class DocumentCanvas : ISource
             {
                 cropBox = page.GetCropBox();
                 if (cropBox.Width > 0f && cropBox.Height > 0f && cropBox != page.GetMediaBox())
-                    image = new Bitmap((int)((cropBox.Width - cropBox.X) / 100f), (int)((cropBox.Height - cropBox.Y) / 100f));
+                    image = new Bitmap((int)pageHeight / 100, (int)pageWidth / 100);
                 else
                     image = new Bitmap((int)pageHeight / 100, (int)pageWidth / 100);
             }
@@ -247,7 +247,7 @@ public abstract partial class DocumentCanvas : ISource
             {
                 cropBox = page.GetCropBox();
                 if (cropBox.Width != 0f && cropBox.Height != 0f && cropBox != page.GetMediaBox())
-                    image = new Bitmap((int)((cropBox.Width - cropBox.X) / 100f), (int)((cropBox.Height - cropBox.Y - 4f) / 100f));
+                    image = new Bitmap((int)pageWidth / 100, (int)(pageHeight - 4f) / 100);
                 else
                     image = new Bitmap((int)pageWidth / 100, (int)(pageHeight - 4f) / 100);
             }
@@ -298,6 +298,7 @@ public abstract partial class DocumentCanvas : ISource
             // The off-screen surface is released once all operators have run.
             canvas.Dispose();
             graphics2.Dispose();
+            image.Dispose();
 
             // Appending onto null yields just the appended string, so currentText is non-null
             // after this line and is always unescaped.
@@ -447,10 +448,10 @@ public abstract partial class DocumentCanvas : ISource
                                 break;
                             }
 
-                            // next starts at j, or at 1 when j is 0. When charIndex is 0, as a
+                            // next starts at j + 1, or at j when charIndex is 0. When charIndex is 0, as a
                             // completed or failed key leaves it, the check below sets it to 1 and
                             // moves next one glyph on.
-                            int next = j == 0 ? j + 1 : j;
+                            int next = charIndex == 0 ? j : j + 1;
                             while (next < glyphs.Count)
                             {
                                 if (charIndex == 0)
@@ -576,10 +577,9 @@ public abstract partial class DocumentCanvas : ISource
 
                                     runs.Add(new StyledText(key, fontName, fontStyle, fontSize, color, bounds));
                                     found = true;
-                                    // After a multi-character match, startIndex advances by the
-                                    // key's length from its previous value, not to the glyph after
-                                    // next.
-                                    startIndex += key.Length;
+                                    // After a multi-character match, startIndex moves to the
+                                    // glyph after next.
+                                    startIndex = next + 1;
                                     charIndex = 0;
                                     break;
                                 }
@@ -623,6 +623,9 @@ public abstract partial class DocumentCanvas : ISource
         LineCollection result = new LineCollection();
         TextBlock line = null;
 
+        CultureInfo callerCulture = System.Threading.Thread.CurrentThread.CurrentCulture;
+        System.Threading.Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
+
         using (MemoryStream ms = new MemoryStream())
         {
             GetPageList().akvu(ms);
@@ -664,8 +667,8 @@ public abstract partial class DocumentCanvas : ISource
 
                 PageRenderer4 renderer = new PageRenderer4(layout.GetPageData(), layout.GetResourceMap(), canvas, true, new NoOpHelper(), (float)height);
 
-                // Only the rendering runs under the invariant culture here; the parse above runs
-                // under the caller's culture.
+                // The rendering also runs under the invariant culture, and the culture in effect
+                // before it is put back afterwards.
                 CultureInfo oldCulture = System.Threading.Thread.CurrentThread.CurrentCulture;
                 System.Threading.Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
 
@@ -755,12 +758,12 @@ public abstract partial class DocumentCanvas : ISource
                             wordHeight = renderer.assp[glyphIndex].GetSegment().Height();
 
                             // A word whose first and last glyphs differ in Y by 0.001 or more is
-                            // skipped. continue also skips the cursor advance and the aguh update,
-                            // so glyphIndex stays on the word's first glyph.
+                            // not added to the line, but the cursor still moves past its glyphs.
+                            bool sameLine = true;
                             if (renderer.assp[glyphIndex].GetSegment().Y() != renderer.assp[lastGlyph].GetSegment().Y())
                             {
                                 if (!(Math.Abs(renderer.assp[glyphIndex].GetSegment().Y() - renderer.assp[lastGlyph].GetSegment().Y()) < 0.001))
-                                    continue;
+                                    sameLine = false;
                             }
 
                             // When the first glyph lies right of the last, the right edge is taken
@@ -781,7 +784,8 @@ public abstract partial class DocumentCanvas : ISource
                             word.SetFontFamily(run.agua());
                             word.SetFontSize(run.ague());
                             word.SetFontStyle(run.agud());
-                            line.Items().Add(word);
+                            if (sameLine)
+                                line.Items().Add(word);
                         }
 
                         run.aguh(words[w]);
@@ -834,6 +838,7 @@ public abstract partial class DocumentCanvas : ISource
 
         // lines is assigned after the whole walk, so it holds every committed line in page order.
         lines = result;
+        System.Threading.Thread.CurrentThread.CurrentCulture = callerCulture;
         return RenderContent(true);
     }
 
