@@ -351,7 +351,7 @@ public abstract partial class DocumentCanvas : ISource
 					ChildList2 operations = (resources[name] as GraphicsRenderer).CreatePageNode(resources, graphicsStateStack);
 					pageResources = new PropertyBag();
 					Dictionary<string, FontMetricsReader> fonts = new Dictionary<string, FontMetricsReader>();
-					if (content.ContainsKey2(StringResolver.Decode(-75517609)))
+					if (content != null && content.ContainsKey2(StringResolver.Decode(-75517609)))
 					{
 						if (content.GetValue(StringResolver.Decode(-75517609)) is ValueReference)
 						{
@@ -596,7 +596,7 @@ public abstract partial class DocumentCanvas : ISource
 				{
 					xObjects = ResPAge.GetValue(StringResolver.Decode(-75596960)) as PropertyBag3;
 					PropertyBag3 childResources = CollectChildResources((PropertyBag3)GetResourceDictionary());
-					if (childResources != null)
+					if (childResources != null && xObjects != null)
 					{
 						foreach (KeyValuePair<PdfName, PdfObject2> aa in childResources.GetEntries())
 						{
@@ -615,6 +615,7 @@ public abstract partial class DocumentCanvas : ISource
 					PdfObject2 leaf = FindLeafValue(cache);
 					while (true)
 					{
+						parentResources = null;
 						if (leaf != null && leaf is PropertyBag3)
 						{
 							foreach (KeyValuePair<PdfName, PdfObject2> ab in ((PropertyBag3)leaf).GetEntries())
@@ -688,7 +689,7 @@ public abstract partial class DocumentCanvas : ISource
 								PropertyBag3 kid = (ae.Value as ValueReference).GetValue() as PropertyBag3;
 								if (kid.ContainsKey2(StringResolver.Decode(-75517609)))
 								{
-									kid = kid.GetValue(StringResolver.Decode(-75517609)) as PropertyBag3;
+									kid = DocumentWriter2.UnwrapIndirect(kid.GetValue(StringResolver.Decode(-75517609))) as PropertyBag3;
 									if (kid.ContainsKey2(StringResolver.Decode(-75596960)))
 									{
 										entryKeys = new List<PdfName>();
