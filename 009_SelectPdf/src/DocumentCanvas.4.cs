@@ -33,6 +33,8 @@ public abstract partial class DocumentCanvas : ISource
 		// restored before returning.
 		System.Globalization.CultureInfo currentCulture = System.Threading.Thread.CurrentThread.CurrentCulture;
 		System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.InvariantCulture;
+		try
+		{
 		Matrix usedMatrix = null;
 		LayoutInfo = PageMetadataReader.GetInstance().BuildPageData(this);
 		// The bottom of the transform stack is an identity matrix, so top-level commands
@@ -83,9 +85,13 @@ public abstract partial class DocumentCanvas : ISource
 				imageIndex++;
 			}
 		}
-		System.Threading.Thread.CurrentThread.CurrentCulture = currentCulture;
-		IsRendering = false;
 		return images;
+		}
+		finally
+		{
+			System.Threading.Thread.CurrentThread.CurrentCulture = currentCulture;
+			IsRendering = false;
+		}
 	}
 
 	/// <summary>
@@ -362,6 +368,7 @@ public abstract partial class DocumentCanvas : ISource
 					if (Bounds.Contains(imageBounds) && ImageNames.Contains(tile.Label()))
 					{
 						ReplaceImage(image, tile.Label());
+						image.Dispose();
 					}
 					else if (image != null)
 					{
@@ -545,7 +552,7 @@ public abstract partial class DocumentCanvas : ISource
 	/// <summary>
 	/// Finds the first entry with this label and re-encodes the new picture through a MemoryStream
 	/// in its own raw format to make an independent Image. It then disposes and removes the bitmap
-	/// at that index and appends the copy to the end of ImageList.
+	/// at that index and puts the copy at that same index of ImageList.
 	/// </summary>
 	private void ReplaceImage(Image image, string label)
 	{
@@ -560,13 +567,14 @@ public abstract partial class DocumentCanvas : ISource
 				// continues with later entries.
 				if (i >= ImageList.Count || !(ImageList[i] is System.Drawing.Image previous))
 				{
+					copy.Dispose();
 					continue;
 				}
 				previous.Dispose();
 				ImageList.RemoveAt(i);
 				if (copy != null)
 				{
-					ImageList.Add(copy);
+					ImageList.Insert(i, copy);
 					break;
 				}
 			}
