@@ -257,6 +257,8 @@ public abstract partial class DocumentCanvas : ISource {
                 // each set of updates lands on the dictionary the first loop read.
                 PropertyBag3 updates = DocumentWriter2.UnwrapIndirect(collected[key]) as PropertyBag3;
                 PropertyBag3 target = DocumentWriter2.UnwrapIndirect(map[key]) as PropertyBag3;
+                if (target == null)
+                    continue;
                 // Each update overwrites the matching entry of the target dictionary. The member
                 // is then re-stored in its original form, with an indirect member getting a fresh
                 // reference.
@@ -296,9 +298,9 @@ public abstract partial class DocumentCanvas : ISource {
                     page = pages[i] as PropertyBag3;
                 if (page.ContainsKey2(StringResolver.Decode(-75574937)))
                 {
-                    // The direct dictionary under this key is passed on. ResolveLinkedObjects
+                    // The dictionary under this key, direct or indirect, is passed on. ResolveLinkedObjects
                     // edits it in place, so nothing is stored back here.
-                    PropertyBag3 linked = page.GetValue(StringResolver.Decode(-75574937)) as PropertyBag3;
+                    PropertyBag3 linked = DocumentWriter2.UnwrapIndirect(page.GetValue(StringResolver.Decode(-75574937))) as PropertyBag3;
                     ResolveLinkedObjects(linked);
                 }
                 if (page.ContainsKey2(StringResolver.Decode(-75685735)))
@@ -319,7 +321,7 @@ public abstract partial class DocumentCanvas : ISource {
                 }
                 if (page.ContainsKey2(StringResolver.Decode(-75609455)))
                 {
-                    PropertyBag3 resources = (page.GetValue(StringResolver.Decode(-75609455)) as ValueReference).GetValue() as PropertyBag3;
+                    PropertyBag3 resources = DocumentWriter2.UnwrapIndirect(page.GetValue(StringResolver.Decode(-75609455))) as PropertyBag3;
                     if (resources.ContainsKey2(StringResolver.Decode(-75619268)))
                     {
                         // The array read into fonts is rebuilt with its indirect members only,
@@ -334,9 +336,12 @@ public abstract partial class DocumentCanvas : ISource {
                         }
                         resources[StringResolver.Decode(-75619268)] = resolvedFonts;
                     }
-                    // The resources dictionary is always stored back as a new reference, the same
-                    // form it was read in.
-                    page[StringResolver.Decode(-75609455)] = new ValueReference(resources);
+                    // The resources dictionary is stored back in the same form it was read in,
+                    // with an indirect one getting a new reference.
+                    if (page.GetValue(StringResolver.Decode(-75609455)) as ValueReference != null)
+                        page[StringResolver.Decode(-75609455)] = new ValueReference(resources);
+                    else
+                        page[StringResolver.Decode(-75609455)] = resources;
                 }
                 if (page.ContainsKey2(StringResolver.Decode(-75575025)))
                 {
@@ -452,6 +457,8 @@ public abstract partial class DocumentCanvas : ISource {
                     foreach (PdfName key in fields.GetKeys())
                     {
                         PropertyBag3 field = DocumentWriter2.UnwrapIndirect(fields[key]) as PropertyBag3;
+                        if (field == null)
+                            continue;
                         ResolveNodeRefs(field);
                         resolvedFields.GetEntries().Add(key, new ValueReference(field));
                     }
