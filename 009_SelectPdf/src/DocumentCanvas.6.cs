@@ -210,7 +210,7 @@ public abstract partial class DocumentCanvas : ISource
 		// on the node first, so the items added to it later are part of the node.
 		ObjectArray2 target = new ObjectArray2();
 		if (GetDocumentNode().ContainsKey2(StringResolver.Decode(-75575491)))
-			target = GetDocumentNode().GetValue(StringResolver.Decode(-75575491)) as ObjectArray2;
+			target = DocumentWriter2.UnwrapIndirect(GetDocumentNode().GetValue(StringResolver.Decode(-75575491))) as ObjectArray2;
 		else
 			GetDocumentNode()[StringResolver.Decode(-75575491)] = target;
 
