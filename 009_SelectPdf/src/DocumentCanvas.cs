@@ -188,6 +188,8 @@ public abstract partial class DocumentCanvas : ISource {
                 }
             }
             catch(Exception) {
+                ClearCaches();
+                throw;
             }
             // Layout caches are released after every fill attempt, successful or not.
             ClearCaches();
@@ -422,9 +424,8 @@ public abstract partial class DocumentCanvas : ISource {
                             parent = resolved;
                         }
                     PropertyBag3 pending = new PropertyBag3();
-                    // Reassigning parent inside the foreach does not change the collection being
-                    // enumerated; the new parent is only walked on the next pass of the while
-                    // loop.
+                    // FindMatchingEntry searches nested levels itself, so one pass over parent's
+                    // entries is enough; parent then becomes null to end the while loop.
                     while(parent != null && parent != null) {
                         foreach(var item in parent.GetEntries()) {
                             PropertyBag3 element;
@@ -434,18 +435,14 @@ public abstract partial class DocumentCanvas : ISource {
                             // whose stripped key equals the tile label and whose decoded size
                             // equals the tile image size.
                             entry = FindMatchingEntry(entry, tiles[pageIndex].Label(), (SizeF)tiles[pageIndex].Image().Size, out found);
-                            // A reference entry is wrapped in a one-entry dictionary under the
-                            // same key, so parent.GetValue(label) below still yields the
-                            // ValueReference and its object number.
+                            // A reference entry is resolved to its dictionary while parent stays
+                            // the dictionary being walked, so parent.GetValue(label) below still
+                            // yields the ValueReference and its object number.
                             if(entry.Value is ValueReference) {
                                 element = (entry.Value as ValueReference).GetValue() as PropertyBag3;
-                                PropertyBag3 wrapper = new PropertyBag3();
-                                PropertyBag3.PutValue(wrapper, entry.Key.GetName(), entry.Value);
-                                parent = wrapper;
                             }
                             else {
                                 element = entry.Value as PropertyBag3;
-                                parent = element;
                             }
                             // Replacement requires both a match from FindMatchingEntry and a /Type
                             // of /StructElem on the resolved element.
@@ -562,16 +559,17 @@ public abstract partial class DocumentCanvas : ISource {
                                 break;
                             }
                         }
+                        parent = null;
                     }
                 }
             }
         }
         catch(Exception ex) {
-            // Only ArgumentException propagates; other failures are swallowed and the method
-            // returns normally.
+            // Failures propagate to the caller.
             if(ex is ArgumentException) {
                 throw ex;
             }
+            throw;
         }
     }
     /// <summary>
@@ -611,7 +609,7 @@ public abstract partial class DocumentCanvas : ISource {
             // A /StructParent under /K marks the tree as nested; a child with /Type is searched as
             // one element under the current key, otherwise each of its entries is searched until
             // one matches.
-            if(element.ContainsKey2("/StructParent")) {
+            if(element != null && element.ContainsKey2("/StructParent")) {
                 hasNestedEntry = true;
                 PropertyBag3 child = element.GetValue("/StructParent") as PropertyBag3;
                 if(child.ContainsKey2("/Type")) {
@@ -720,6 +718,7 @@ public abstract partial class DocumentCanvas : ISource {
                     PropertyBag3 parent = root;
                     PropertyBag3 pending = new PropertyBag3();
                     while(parent != null && parent != null) {
+                        PropertyBag3 current = parent;
                         foreach(var entry in parent.GetEntries()) {
                             PropertyBag3 element;
                             bool found = false;
@@ -802,13 +801,13 @@ public abstract partial class DocumentCanvas : ISource {
                             // Descends into /K: a /StructParent there becomes the next parent,
                             // walked on the next pass of the while loop, and is recorded in
                             // pending under the current key.
-                            if(element.ContainsKey2("/K")) {
+                            if(!found && element.ContainsKey2("/K")) {
                                 if(element.GetValue("/K") is ValueReference) {
                                     element = (element.GetValue("/K") as ValueReference).GetValue() as PropertyBag3;
                                 }
                                 else
                                     element = element.GetValue("/K") as PropertyBag3;
-                                if(element.ContainsKey2("/StructParent")) {
+                                if(element != null && element.ContainsKey2("/StructParent")) {
                                     parent = element.GetValue("/StructParent") as PropertyBag3;
                                     PropertyBag3.PutValue(pending, entry.Key.GetName(), parent);
                                 }
@@ -818,6 +817,8 @@ public abstract partial class DocumentCanvas : ISource {
                                 break;
                             }
                         }
+                        if(parent == current)
+                            parent = null;
                     }
                 }
             }
@@ -826,6 +827,7 @@ public abstract partial class DocumentCanvas : ISource {
             if(ex is ArgumentException) {
                 throw ex;
             }
+            throw;
         }
     }
     /// <summary>
