@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Text;
 using System.Xml;
@@ -406,7 +407,7 @@ internal sealed class DocumentExporter
             }
         }
 
-        if (dictionary.ContainsKey2(StringResolver.Decode(-75578373)))
+        if (dictionary.ContainsKey2(StringResolver.Decode(-75578373)) && dictionary.GetValue(StringResolver.Decode(-75578373)) is TextValue)
         {
             string richText = (dictionary.GetValue(StringResolver.Decode(-75578373)) as TextValue).GetText();
             int start = richText.IndexOf(StringResolver.Decode(-75590874));
@@ -533,7 +534,7 @@ internal sealed class DocumentExporter
                 {
                     xmlWriter.WriteStartElement(StringResolver.Decode(-75591602));
                     xmlWriter.WriteAttributeString(StringResolver.Decode(-75591471), key);
-                    string sss = Math.Round(number.FloatValue(), 6).ToString();
+                    string sss = Math.Round(number.FloatValue(), 6).ToString(CultureInfo.InvariantCulture);
                     if (!sss.Contains(StringResolver.Decode(-75678977)))
                     {
                         sss = sss + StringResolver.Decode(-75591590);
@@ -632,7 +633,7 @@ internal sealed class DocumentExporter
             else
             {
                 xmlWriter.WriteStartElement(StringResolver.Decode(-75591602));
-                string sss = Math.Round(number.FloatValue(), 6).ToString();
+                string sss = Math.Round(number.FloatValue(), 6).ToString(CultureInfo.InvariantCulture);
                 if (!sss.Contains(StringResolver.Decode(-75678977)))
                 {
                     sss = sss + StringResolver.Decode(-75591590);
@@ -934,7 +935,7 @@ internal sealed class DocumentExporter
         }
         else if (value is NumericValue)
         {
-            text = (value as NumericValue).FloatValue().ToString();
+            text = (value as NumericValue).FloatValue().ToString(CultureInfo.InvariantCulture);
         }
         return text;
     }
