@@ -13,7 +13,10 @@ internal sealed class DocumentFactory
         {
             lock (syncRoot)
             {
-                instance = new DocumentFactory();
+                if (instance == null)
+                {
+                    instance = new DocumentFactory();
+                }
             }
         }
         return instance;
