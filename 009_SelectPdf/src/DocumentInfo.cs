@@ -125,7 +125,7 @@ internal sealed class DocumentInfo
     public IntPtr MarshalLatin1String(string? text, out int length)
     {
       length = 0;
-      byte[] bytes = this.ToLatin1Bytes(text);
+      byte[] bytes = this.ToLatin1Bytes(text ?? string.Empty);
       length = bytes.Length;
       IntPtr ptr = Marshal.AllocHGlobal(length);
       Marshal.Copy(bytes, 0, ptr, length);
