@@ -702,7 +702,7 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
 					}
 					// Layout ends after this slice when the context cannot continue or the frame
 					// is not a page. When the image is done, the next image starts right below the
-					// clip.
+					// slice area.
 					if (!context.CanContinueOnNextPage())
 					{
 						finished = true;
@@ -715,7 +715,7 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
 					}
 					if (placed >= imageLimit)
 					{
-						location = new PointF(clip.X, clip.Y + clip.Height);
+						location = new PointF(area.X, area.Y + area.Height);
 						break;
 					}
 					FlagHolder2 flag = new FlagHolder2();
