@@ -373,8 +373,9 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
         pageSpace = GetScaleFactorStyled(position.Y, context);
         float frameWidth = this.currentFrame.GetSize().Width;
         // total is the requested height, or the layout's own height when the requested one is not
-        // positive, and the first write's band is set to it.
-        target = this; container = this.currentFrame; drawn = 0; total = size.Height <= 0 ? layout.GetSize().Height : size.Height; pageSpace = total;
+        // positive. The first write's band is set to it, or to the space left on the current page
+        // when paging is allowed and that space is smaller.
+        target = this; container = this.currentFrame; drawn = 0; total = size.Height <= 0 ? layout.GetSize().Height : size.Height; pageSpace = (paging && pageSpace < total) ? pageSpace : total;
         // An empty clip takes the current frame's width. The clip is always moved to the draw
         // position and given the current band height.
         clip.Width = clip.IsEmpty ? frameWidth : clip.Width; clip.Height = pageSpace; clip.Location = position;
