@@ -580,7 +580,7 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
             state.Set((ColorValue)fillColor);
         }
 
-        if (borderColor.IsEmpty)
+        if (!borderColor.IsEmpty)
         {
             state.SetStrokeColor((ColorValue)borderColor);
         }
