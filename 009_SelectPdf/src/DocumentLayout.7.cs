@@ -816,7 +816,10 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
 		float by = c.Height / e.__nd39bd7683cd565e477c20a93().Height;
 		y.Scale(@as, by);
 		WriteNameOperator(y);
-		WriteEntryInfo(s.asdh());
+		if(s != null)
+		{
+			WriteEntryInfo(s.asdh());
+		}
 		EndClipIfNeeded(i);
 		Emit();
 	}
