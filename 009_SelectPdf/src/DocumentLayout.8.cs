@@ -927,9 +927,9 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
             }
             else if ((type & PathPointType.CloseSubpath) != 0)
             {
-                if (previousType == PathPointType.Line)
+                if ((type & PathPointType.PathTypeMask) == PathPointType.Line)
                     WritePointOperator(point);
-                else if (previousType == PathPointType.Bezier)
+                else if ((type & PathPointType.PathTypeMask) == PathPointType.Bezier)
                     CollectCurvePoints(point, curvePoints);
 
                 WriteEndPath();
@@ -1081,9 +1081,9 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
 
         width = ConvertToPoints(width);
 
-        // The width in points loses outer Bottom, outer Left, inner Left and inner Bottom. Width
+        // The width in points loses outer Right, outer Left, inner Left and inner Right. Width
         // 100 with each at 2 points gives 92.
-        return width - (ConvertToPoints(outer.Bottom) + ConvertToPoints(outer.Left) + ConvertToPoints(inner.Left) + ConvertToPoints(inner.Bottom));
+        return width - (ConvertToPoints(outer.Right) + ConvertToPoints(outer.Left) + ConvertToPoints(inner.Left) + ConvertToPoints(inner.Right));
     }
 
     private RectangleF GetBoundingBox(PointF[] points)
@@ -1101,12 +1101,14 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
         // The last point repeats the first so the figure is closed.
         closedPoints[closedPoints.Length - 1] = closedPoints[0];
 
-        GraphicsPath path = new GraphicsPath(closedPoints, types);
-        path.CloseFigure();
+        using (GraphicsPath path = new GraphicsPath(closedPoints, types))
+        {
+            path.CloseFigure();
 
-        // GetBounds gives the axis-aligned box. The triangle (0,0), (10,0), (5,8) yields X 0, Y 0,
-        // width 10, height 8.
-        return path.GetBounds();
+            // GetBounds gives the axis-aligned box. The triangle (0,0), (10,0), (5,8) yields X 0, Y 0,
+            // width 10, height 8.
+            return path.GetBounds();
+        }
     }
 
     internal void RaisePaint(InvocationContext invocation)
