@@ -362,7 +362,8 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
 
         // Image.FromFile loads the picture from disk and then hands it to the image overload,
         // which clones it again before measuring.
-        return this.MeasureImageSize(Image.FromFile(path), alignment);
+        using (Image image = Image.FromFile(path))
+            return this.MeasureImageSize(image, alignment);
     }
 
     //--------------------------------------------------------------------------
@@ -417,8 +418,10 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
             throw new Exception(StringResolver.Decode(-75903086));
 
         PointF origin = new PointF(0f, 0f);
-        // The text is measured with the font as passed in, before its size is set to 24 below, so
-        // the scale comes from this first measurement.
+        // Changes the caller's Font2 in place, so the font stays at 24 after this call.
+        font.SetSize(24f);
+        // The text is measured at the size it is drawn at, so the scale comes from this
+        // measurement.
         SizeF textSize = this.MeasureStringStyled(text, font, null);
         float width = this.AvailableWidth();
         float height = this.AvailableHeight();
@@ -431,10 +434,7 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
         float scale = diagonal / textSize.Width;
         // Negative angle worked out from the ratio of view width to diagonal through the shown
         // helper conversions. It is then used as the rotation of the stamp.
-        float angle = (float)(-DrawingHelpers.RadiansToDegrees((float)Math.Cos((float)DrawingHelpers.DegreesToRadians(this.ViewWidth() / diagonal))));
-
-        // Changes the caller's Font2 in place, so the font stays at 24 after this call.
-        font.SetSize(24f);
+        float angle = (float)(-DrawingHelpers.RadiansToDegrees((float)Math.Acos(this.ViewWidth() / diagonal)));
 
         // A fresh graphics state from the document carries gray colour, the rotation and the
         // horizontal scale (vertical scale 1). The text is then drawn from the origin (0, 0).
