@@ -148,6 +148,10 @@ internal sealed partial class DocumentLoader2
         for (int i = 0; i < items.Count; i++)
         {
             ArrangementBase item = (ArrangementBase)items[i];
+            if (item == null)
+            {
+                continue;
+            }
             GlyphFlags header = item.aghp;
             if (header.GetCodeUnit() == 48 && header.GetLineCount() == key)
             {
@@ -166,7 +170,7 @@ internal sealed partial class DocumentLoader2
         for (int i = 0; i < items.Count; i++)
         {
             ArrangementBase item = (ArrangementBase)items[i];
-            if (item.aghp.GetStartOffset() == key)
+            if (item != null && item.aghp.GetStartOffset() == key)
             {
                 return item;
             }
@@ -515,7 +519,10 @@ internal sealed partial class DocumentLoader2
         {
             foreach (ArrangementBase deferredItem in items)
             {
-                deferredItem.Initialize();
+                if (deferredItem != null)
+                {
+                    deferredItem.Initialize();
+                }
             }
         }
     }
