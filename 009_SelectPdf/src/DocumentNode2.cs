@@ -919,7 +919,7 @@ public abstract class DocumentNode2 : PropertyNode
 		if (text == null)
 		{
 			values = value as string[];
-			if (values != null)
+			if (values != null && values.Length > 0)
 			{
 				text = values[0];
 			}
