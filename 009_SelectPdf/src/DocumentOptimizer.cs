@@ -182,9 +182,11 @@ sealed class DocumentOptimizer
     internal void ClearCaches()
     {
         // Empties the font and image key lists so that shared fonts and images are handled again.
-        // compactedStreams, processedForms, usedResourceNames and fontsByHash keep their contents.
+        // fontsByHash is emptied too; compactedStreams, processedForms and usedResourceNames keep
+        // their contents.
         seenResources.Clear();
         processedReferences.Clear();
+        fontsByHash.Clear();
     }
 
     /// <summary>
@@ -463,11 +465,10 @@ sealed class DocumentOptimizer
                 }
                 else if (pageContent.GetValues() == null && pageContent.GetData() != null)
                 {
-                    // An operator with raw data instead of operands has that data round-tripped
-                    // through Encoding.Default, followed by a separator, before the operator name
+                    // An operator with raw data instead of operands has that data copied as it
+                    // is, followed by a separator, before the operator name
                     // is written.
-                    string i = Encoding.Default.GetString(pageContent.GetData());
-                    byte[] b = Encoding.Default.GetBytes(i);
+                    byte[] b = pageContent.GetData();
                     outDocument.AppendBytes(b);
                     outDocument.AppendString(StringResolver.Decode(-75665965));
                 }
@@ -644,8 +645,7 @@ sealed class DocumentOptimizer
                     }
                     else if (pageContent.GetValues() == null && pageContent.GetData() != null)
                     {
-                        string i = Encoding.Default.GetString(pageContent.GetData());
-                        byte[] b = Encoding.Default.GetBytes(i);
+                        byte[] b = pageContent.GetData();
                         outDocument.AppendBytes(b);
                         outDocument.AppendString(StringResolver.Decode(-75665965));
                     }
@@ -822,11 +822,10 @@ sealed class DocumentOptimizer
                 continue;
             }
 
-            // Fonts stored inline rather than by reference are removed outright.
+            // Fonts stored inline rather than by reference are kept as they are.
             ValueReference fontRef = o.Value as ValueReference;
             if (fontRef == null)
             {
-                fonts.Remove(o.Key);
                 continue;
             }
 
@@ -1528,10 +1527,10 @@ sealed class DocumentOptimizer
                 if (missingCount != 0)
                 {
                     // Each glyph the subsetter could not map widens the kept length by 2 bytes in
-                    // the short format or 1 in the long one. Example: length 40 with 3 unmapped
+                    // the short format or 4 in the long one. Example: length 40 with 3 unmapped
                     // glyphs in short format becomes 46. If the table is shorter than that,
                     // nothing is rewritten.
-                    tableLength += missingCount * (shortLoca ? 2 : 1);
+                    tableLength += missingCount * (shortLoca ? 2 : 4);
                     int index = reader.GetTableIndex(StringResolver.Decode(-75516945));
 
                     if (reader.GetTableBytes(index).Length >= tableLength)
@@ -2046,7 +2045,7 @@ sealed class DocumentOptimizer
                     // to 244.
                     int shift = (maxCode + 2) * (shortFormat ? 2 : 4);
                     // Only the low two target bytes are compared on this path, in both formats.
-                    if (shift < seg.Length && byteBuff[2] == seg[shift - 2] && byteBuff[3] == seg[shift - 1])
+                    if (shift <= seg.Length && byteBuff[2] == seg[shift - 2] && byteBuff[3] == seg[shift - 1])
                     {
                         if (shift == seg.Length && !reachedEnd)
                         {
