@@ -419,6 +419,7 @@ internal class DocumentPage : NamedObjectTable, PdfPage2, ILayoutMetrics, PdfOwn
         if (!ReferenceEquals(pageMargins, value)) {
             this.pageMargins.RemoveChangedHandler(new System.EventHandler(this.OnMarginsChanged));
             pageMargins = value;
+            this.pageMargins.AddChangedHandler(new System.EventHandler(this.OnMarginsChanged));
             this.UpdateContentSize();
         }
     }
@@ -692,6 +693,10 @@ internal class DocumentPage : NamedObjectTable, PdfPage2, ILayoutMetrics, PdfOwn
             if (pageMargins != null) {
                 pageMargins.RemoveChangedHandler(new System.EventHandler(this.OnMarginsChanged));
                 pageMargins = null;
+            }
+
+            if (document != null && document.GetPageLayout() != null) {
+                document.GetPageLayout().RemoveChangedHandler(new System.EventHandler(this.OnLayoutChanged));
             }
 
             this.layoutDone = false;
@@ -1029,6 +1034,7 @@ internal class DocumentPage : NamedObjectTable, PdfPage2, ILayoutMetrics, PdfOwn
     private void AttachHandlers() {
         PageLayout3 layout = this.GetDocument().GetPageLayout();
         layout.AddChangedHandler(new System.EventHandler(this.OnLayoutChanged));
+        this.GetPageMargins().RemoveChangedHandler(new System.EventHandler(this.OnMarginsChanged));
         this.GetPageMargins().AddChangedHandler(new System.EventHandler(this.OnMarginsChanged));
     }
 
