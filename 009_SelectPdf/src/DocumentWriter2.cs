@@ -498,7 +498,7 @@ public sealed partial class DocumentWriter2 : IDisposable
             if (reader != null) {
                 resolved = reader.Resolve(value);
             }
-            else if (GetXrefTable().IndexOfKey(reference) == 0) {
+            else if (GetXrefTable().ContainsKey(reference)) {
                 resolved = GetXrefTable().FindItemByKey(reference);
             }
 
@@ -954,9 +954,8 @@ public sealed partial class DocumentWriter2 : IDisposable
 
                 number = next;
                 if (GetContext() != null && GetContext().forceRebuild) {
-                    bool skipped;
+                    bool skipped = false;
                     while (true) {
-                        skipped = false;
                         if (!GetContext().entries.ContainsKey(number)) {
                             break;
                         }
@@ -1010,7 +1009,12 @@ public sealed partial class DocumentWriter2 : IDisposable
             }
 
             if (GetDocument().GetObjectList().entriesByKey.ContainsKey((long) candidate)) {
-                reference = new IKey((long) NextObjectNumber(), 0);
+                number = NextObjectNumber();
+                while (GetDocument().GetObjectList().entriesByKey.ContainsKey(number) || (reader != null && reader.entries != null && reader.entries.ContainsKey(number))) {
+                    number = NextObjectNumber();
+                }
+
+                reference = new IKey(number, 0);
             }
             else
             {
