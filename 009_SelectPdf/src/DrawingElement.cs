@@ -40,6 +40,9 @@ internal sealed class DrawingElement : BufferedPayload, ILayoutMetrics, ContentB
     private object tag;
 
     [DebuggerBrowsable(DebuggerBrowsableState.Never)]
+    private bool clipInserted;
+
+    [DebuggerBrowsable(DebuggerBrowsableState.Never)]
     private ArrayList extras;
 
     [DebuggerBrowsable(DebuggerBrowsableState.Never)]
@@ -309,6 +312,13 @@ internal sealed class DrawingElement : BufferedPayload, ILayoutMetrics, ContentB
     /// </summary>
     private void InsertClipRectangle()
     {
+        if (clipInserted)
+        {
+            return;
+        }
+
+        clipInserted = true;
+
         DocumentLayout obj = GetRenderer() as DocumentLayout;
         SizeF sizeF = GetSize();
 
