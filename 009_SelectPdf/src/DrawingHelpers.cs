@@ -674,18 +674,19 @@ internal sealed class DrawingHelpers
 	}
 
 	/// <summary>
-	/// Scans back from the end while characters are '\0'; the post-increment also counts the first
-	/// non-null character checked, hence the + 1.
+	/// Scans back from the end while characters are '\0'; checkedCount counts only the trailing
+	/// null characters.
 	/// </summary>
 	public static string TrimTrailingNulls(char[] chars)
 	{
 		int checkedCount = 0;
-		// For {'a','b','\0','\0'} the checks hit index 3, 2 and then 1, leaving checkedCount 3, so
-		// the length is 4 - 3 + 1 = 2 and the result is "ab".
-		while (chars[chars.Length - 1 - checkedCount++] == '\0')
+		// For {'a','b','\0','\0'} the checks hit index 3, 2 and then 1, leaving checkedCount 2, so
+		// the length is 4 - 2 = 2 and the result is "ab".
+		while (checkedCount < chars.Length && chars[chars.Length - 1 - checkedCount] == '\0')
 		{
+			checkedCount++;
 		}
-		return new string(chars, 0, chars.Length - checkedCount + 1);
+		return new string(chars, 0, chars.Length - checkedCount);
 	}
 
 	public static float ParseFloatInvariant(string text)
@@ -1276,9 +1277,10 @@ internal sealed class DrawingHelpers
 		// Invalid base64 makes Convert.FromBase64String throw before any image is built.
 		byte[] data = Convert.FromBase64String(base64);
 		Image result = null;
-		using (MemoryStream memoryStream = new MemoryStream())
+		MemoryStream memoryStream = new MemoryStream();
 		{
 			memoryStream.Write(data, 0, data.Length);
+			memoryStream.Position = 0L;
 			result = Image.FromStream(memoryStream);
 		}
 		return result;
