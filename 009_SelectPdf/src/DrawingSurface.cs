@@ -970,7 +970,7 @@ internal sealed class DrawingSurface : IGraphicsContext, ITextRenderer2
             throw new Exception(StringResolver.Decode(-75901179));
         }
         PointF location = new PointF(x, y);
-        DrawTextAtPoint(location, text, font, context, GetClipBounds());
+        DrawTextAtPoint(location, text, font, context, partToDraw);
     }
 
     /// <summary>
@@ -1557,7 +1557,7 @@ internal sealed class DrawingSurface : IGraphicsContext, ITextRenderer2
         {
             throw new Exception(StringResolver.Decode(-75894604));
         }
-        return Render(point, image, SizeF.Empty, context, GetClipBounds());
+        return Render(point, image, SizeF.Empty, context, partToDraw);
     }
 
     public ImageSource DrawBitmapAtStyledClipped(PointF point, ImageSource image, RenderContext2 context, RectangleF partToDraw)
@@ -1566,7 +1566,7 @@ internal sealed class DrawingSurface : IGraphicsContext, ITextRenderer2
         {
             throw new Exception(StringResolver.Decode(-75894604));
         }
-        return DrawImageAt(point, image, SizeF.Empty, context, GetClipBounds());
+        return DrawImageAt(point, image, SizeF.Empty, context, partToDraw);
     }
 
     public ImageSource DrawImageScaledClipped(PointF point, Image image, SizeF size, float scaleX, float scaleY, RenderContext2 context, RectangleF partToDraw)
