@@ -197,11 +197,11 @@ internal class ElementCollection3 : NotifyingList, IItemCollection, ICollection,
         {
             throw new Exception(StringResolver.Decode(-75901179));
         }
-        // Each page goes through AddItem rather than IndexOf, so pages from another document are
-        // stored without being cloned.
+        // Each page goes through IndexOf, so pages from another document are cloned into the
+        // owner before they are stored.
         for (int i = 0, count = pages.Length; i < count; i++)
         {
-            AddItem(pages[i] as PdfObject);
+            IndexOf(pages[i]);
         }
     }
 
