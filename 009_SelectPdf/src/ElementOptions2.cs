@@ -48,14 +48,14 @@ internal sealed class ElementOptions2 : ISource
     }
     public void SetMatrix(float[] value)
     {
-        matrix = value;
-        if (matrix != null) {
+        if (value != null) {
             // Arrays with fewer than 12 values are refused with ArgumentOutOfRangeException. Null
             // is allowed and means no matrix.
-            if (matrix.Length < 12) {
+            if (value.Length < 12) {
                 throw new ArgumentOutOfRangeException(StringResolver.Decode(-75574707), StringResolver.Decode(-75574703));
             }
         }
+        matrix = value;
     }
     internal PropertyBag3 GetAttributes()
     {
