@@ -91,6 +91,11 @@ public sealed class EmbeddedFileCollection:ObjectCollection2,ISource
             {
                 LoadEntries(names);
             }
+            else
+            {
+                names = new ObjectArray2();
+                tree.SetEntry(StringResolver.Decode(-75576731),(PdfObject2)names);
+            }
         }
     }
     /// <summary>
@@ -287,7 +292,7 @@ public sealed class EmbeddedFileCollection:ObjectCollection2,ISource
     }
     /// <summary>
     /// Places the pair at slots 2*index and 2*index+1 and the item at index. The raw path is used
-    /// as the name, and `nameMap` is left unchanged.
+    /// as the name, and `nameMap` is emptied.
     /// </summary>
     public void InsertEntry(int index,DataCompressor file)
     {
@@ -338,8 +343,8 @@ public sealed class EmbeddedFileCollection:ObjectCollection2,ISource
     /// <summary>
     /// A path containing Unicode characters is converted to ASCII with Encoding.Convert, which
     /// replaces characters it cannot map with '?'. For example, "файл.pdf" becomes "????.pdf". The
-    /// item is appended, so the item list keeps insertion order while `names` is kept sorted by
-    /// name.
+    /// item is placed at the position of its name, so the item list follows the order of `names`,
+    /// which is kept sorted by name.
     /// </summary>
     private int AddInternal(DataCompressor file)
     {
@@ -360,7 +365,7 @@ public sealed class EmbeddedFileCollection:ObjectCollection2,ISource
         }
         comparer = System.StringComparer.Ordinal;
         // Seeding happens only when the map is empty and the array already has entries, which
-        // means the first add after loading from a file.
+        // means the first add after loading from a file or after an insert or removal.
         if(nameMap.Count == 0 && names.GetCount() > 0)
         {
             for(position = 0; position < names.GetCount(); position += 2)
@@ -386,6 +391,7 @@ public sealed class EmbeddedFileCollection:ObjectCollection2,ISource
         {
             string uniqueName = name + CreateUniqueSuffix();
             nameMap.Add(uniqueName,new ValueReference((ISource)file));
+            name = uniqueName;
         }
         // An ordinal sort compares UTF-16 code units, so "B.txt" comes before "a.txt".
         sortedNames = new List<string>(nameMap.Keys);
@@ -398,8 +404,9 @@ public sealed class EmbeddedFileCollection:ObjectCollection2,ISource
             names.Add(new TextValue(key));
             names.Add(nameMap[key]);
         }
-        GetItems().Add(file);
-        return GetItems().Count - 1;
+        position = sortedNames.IndexOf(name);
+        GetItems().Insert(position,file);
+        return position;
     }
     /// <summary>
     /// Each digit of the new Guid's text is shifted to a letter, from '0' to 'g' up to '9' to 'p';
@@ -424,14 +431,15 @@ public sealed class EmbeddedFileCollection:ObjectCollection2,ISource
         return builder.ToString();
     }
     /// <summary>
-    /// Only the array and the item list change here. The map and the sort order are left as they
-    /// were.
+    /// The array and the item list change here. The map is emptied so the next add reseeds it from
+    /// the array.
     /// </summary>
     private void InsertInternal(int index,DataCompressor file)
     {
         names.Insert(2 * index,new TextValue(file.Path()));
         names.Insert(2 * index + 1,new ValueReference((ISource)file));
         GetItems().Insert(index,file);
+        nameMap.Clear();
     }
     /// <summary>
     /// After the name at 2*index is removed, the reference shifts into the same slot, so it is read
@@ -451,6 +459,7 @@ public sealed class EmbeddedFileCollection:ObjectCollection2,ISource
             removedSpec = null;
         }
         names.RemoveAt(2 * index);
+        nameMap.Clear();
         GetItems().Remove(file);
     }
     /// <summary>
@@ -468,6 +477,7 @@ public sealed class EmbeddedFileCollection:ObjectCollection2,ISource
             removedSpec = null;
         }
         names.RemoveAt(2 * index);
+        nameMap.Clear();
         GetItems().RemoveAt(index);
     }
     /// <summary>
