@@ -31,10 +31,10 @@ internal sealed partial class EmbeddedFont2
         if (arht)
         {
             // The Font constructor rejects sizes at or below zero, so a negative size is made
-            // positive. A size of exactly zero still makes the constructor throw.
+            // positive. A size of exactly zero builds no font and returns null.
             if (fontSize < 0)
                 cairoFont = new Font(fontName, -fontSize, style, GraphicsUnit.Point);
-            else
+            else if (fontSize > 0)
                 cairoFont = new Font(fontName, fontSize, style, GraphicsUnit.Point);
 
             return cairoFont;
@@ -47,7 +47,7 @@ internal sealed partial class EmbeddedFont2
         {
             cairoFont = new Font(fontName, -fontSize, style, GraphicsUnit.Point);
         }
-        else
+        else if (fontSize > 0)
         {
             cairoFont = new Font(fontName, fontSize, style, GraphicsUnit.Point);
         }
@@ -117,7 +117,7 @@ internal sealed partial class EmbeddedFont2
                     // The position is rewound before the buffer goes to ReadCharMap, whose result
                     // is kept in arhe.
                     mapStream.Position = 0L;
-                    arhe = ReadCharMap(mapStream.GetBuffer());
+                    arhe = ReadCharMap(mapStream.ToArray());
                 }
 
                 descriptor = ResolveFontDescriptor(descriptor);
