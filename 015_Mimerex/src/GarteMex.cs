@@ -18,15 +18,17 @@ namespace Mimerex
             using (SqlCommand oCmd = new SqlCommand(sSql, con))
             using (SqlDataReader oRdr = oCmd.ExecuteReader())
             {
-                // Only the first row of tDb is read; its result is not checked.
-                oRdr.Read();
-                // A missing or non-int iDbVersion column value becomes 0. When it is 100, the real
-                // version is taken from the Version column instead.
-                int iDbVersion = (oRdr["iDbVersion"] as int?) ?? 0;
-                if (iDbVersion == 100)
-                    strDbVer = oRdr["Version"].ToString();
-                else
-                    strDbVer = string.Format("{0}", iDbVersion);
+                // Only the first row of tDb is read; with no row the version stays "".
+                if (oRdr.Read())
+                {
+                    // A missing or non-int iDbVersion column value becomes 0. When it is 100, the
+                    // real version is taken from the Version column instead.
+                    int iDbVersion = (oRdr["iDbVersion"] as int?) ?? 0;
+                    if (iDbVersion == 100)
+                        strDbVer = oRdr["Version"].ToString();
+                    else
+                        strDbVer = string.Format("{0}", iDbVersion);
+                }
             }
             // Plain string comparison, so only exactly "112" passes.
             if (strDbVer != CurrentGarteMex)

@@ -20,16 +20,17 @@ namespace Mimerex
 			{
 				using (var sqlReader = cmd.ExecuteReader())
 				{
-					// Only the first row of tDb is read; if the table is empty, the column reads
-					// below throw.
-					sqlReader.Read();
-					var iDbVersion = sqlReader["iDbVersion"] as int? ?? 0;
-					// A stored value of 100 means the real version is held as text in column
-					// Version; otherwise the number itself is the version.
-					if (iDbVersion == 100)
-						version = sqlReader["Version"].ToString();
-					else
-						version = $"{iDbVersion}";
+					// Only the first row of tDb is read; if the table is empty, the version stays "".
+					if (sqlReader.Read())
+					{
+						var iDbVersion = sqlReader["iDbVersion"] as int? ?? 0;
+						// A stored value of 100 means the real version is held as text in column
+						// Version; otherwise the number itself is the version.
+						if (iDbVersion == 100)
+							version = sqlReader["Version"].ToString();
+						else
+							version = $"{iDbVersion}";
+					}
 				}
 
 			}

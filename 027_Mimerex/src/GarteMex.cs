@@ -18,17 +18,19 @@ namespace Mimerex
             using (SqlCommand oCmd = new SqlCommand(sQuery, con))
             using (SqlDataReader dr = oCmd.ExecuteReader())
             {
-                dr.Read();
-                // A NULL or non-int iDbVersion becomes 0; if tDb returns no row, Read returns
-                // false and this indexer throws.
-                iDbVersion = (dr["iDbVersion"] as int?).GetValueOrDefault();
+                // If tDb returns no row, the version stays "".
+                if (dr.Read())
+                {
+                    // A NULL or non-int iDbVersion becomes 0.
+                    iDbVersion = (dr["iDbVersion"] as int?).GetValueOrDefault();
 
-                // Only at 100 does the Version text column hold the real version; otherwise the
-                // number itself is compared, so a numeric version never matches "111sp1".
-                if(iDbVersion == 100)
-                    sVersion = dr["Version"].ToString();
-                else 
-                    sVersion = $"{iDbVersion}";
+                    // Only at 100 does the Version text column hold the real version; otherwise the
+                    // number itself is compared, so a numeric version never matches "111sp1".
+                    if(iDbVersion == 100)
+                        sVersion = dr["Version"].ToString();
+                    else 
+                        sVersion = $"{iDbVersion}";
+                }
             }
 
 

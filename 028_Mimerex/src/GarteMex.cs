@@ -30,19 +30,21 @@ namespace Mimerex
       {
         using (var reader = cmd.ExecuteReader())
         {
-          reader.Read();
-          // A NULL or non-int iDbVersion becomes 0 instead of throwing. Only the first row of tDb
-          // is read.
-          int iDbVersion = (reader["iDbVersion"] as int?).GetValueOrDefault();
-          // Version 100 keeps its exact label in the Version column; any other number is compared
-          // as plain digits, e.g. 111.
-          if (iDbVersion == 100)
+          if (reader.Read())
           {
-            actualDbVersion = reader["Version"].ToString();
-          }
-          else
-          {
-            actualDbVersion = string.Format("{0}", iDbVersion);
+            // A NULL or non-int iDbVersion becomes 0 instead of throwing. Only the first row of
+            // tDb is read.
+            int iDbVersion = (reader["iDbVersion"] as int?).GetValueOrDefault();
+            // Version 100 keeps its exact label in the Version column; any other number is
+            // compared as plain digits, e.g. 111.
+            if (iDbVersion == 100)
+            {
+              actualDbVersion = reader["Version"].ToString();
+            }
+            else
+            {
+              actualDbVersion = string.Format("{0}", iDbVersion);
+            }
           }
         }
       }

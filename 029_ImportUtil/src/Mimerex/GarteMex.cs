@@ -20,14 +20,17 @@ namespace Mimerex
             {
                 using (SqlDataReader sqlRd = cmd.ExecuteReader())
                 {
-                    sqlRd.Read();
-					// A null or non-int iDbVersion becomes 0, so the message then reports version
-					// 0. Only the value 100 switches to the Version text column.
-					int DbVersion = (sqlRd["iDbVersion"] as int?).GetValueOrDefault();
-					if(DbVersion == 100)
-						sDbVersion = sqlRd["Version"].ToString();	// take string value if exists
-					else
-						sDbVersion = $"{DbVersion}";		// otherwise use number value
+                    // With no row in tDb the version stays "".
+                    if (sqlRd.Read())
+                    {
+						// A null or non-int iDbVersion becomes 0, so the message then reports version
+						// 0. Only the value 100 switches to the Version text column.
+						int DbVersion = (sqlRd["iDbVersion"] as int?).GetValueOrDefault();
+						if(DbVersion == 100)
+							sDbVersion = sqlRd["Version"].ToString();	// take string value if exists
+						else
+							sDbVersion = $"{DbVersion}";		// otherwise use number value
+                    }
                 }
             }
             // The comparison is exact and case-sensitive, so the stored text must match "111sp1"
