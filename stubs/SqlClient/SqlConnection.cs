@@ -155,6 +155,6 @@ namespace Microsoft.Data.SqlClient
 
     public sealed class SqlException : DbException
     {
-        internal SqlException(string message, Exception innerException) : base(message, innerException) { }
+        internal SqlException(string message, Exception innerException) : base(message, innerException) { HResult = unchecked((int)0x80131904); }
     }
 }

@@ -59,6 +59,9 @@ select max(intDetectId) from tblDetect;");
             site.Call("DetectionUploadCancel", ("sessionId", session));
             Assert.StartsWith("InvalidSession", site.Fault("DetectionUploadPart", ("sessionId", session), ("data", Sql("x")), ("length", 1)));
             Assert.Single(Directory.GetFiles(Path.Combine(site.Dir, "autoload")));
+
+            site.Db.Query($"update tblNode set bolHidden = 1 where intNodeId = {node}");
+            Assert.StartsWith("ComputerHidden", site.Fault("NextScheduledDetection", auth, computer));
         }
 
         [Fact]
@@ -130,6 +133,8 @@ select max(intDetectId) from tblDetect;");
             operation = site.Call("GetDataAsyncStart", access).Value;
             site.Call("GetDataAsyncCancel", access, ("asyncOperationId", operation));
             Assert.StartsWith("Unknown: Unknown AsyncOperationId", site.Fault("GetDataAsync", access, query, ("asyncOperationId", operation)));
+            operation = site.Call("GetDataAsyncStart", access).Value;
+            Assert.StartsWith("SqlExecution", site.Fault("GetDataAsync", access, ("query", Sql("select txtName from tblNowhere")), ("asyncOperationId", operation)));
 
             var expired = new JwtSecurityTokenHandler().WriteToken(new JwtSecurityToken(claims: new[] { new Claim("PersonId", "1") }, expires: DateTime.UtcNow.AddMinutes(-10),
                 signingCredentials: new SigningCredentials(new SymmetricSecurityKey(Encoding.UTF8.GetBytes(site.AccessTokenKey)), SecurityAlgorithms.HmacSha256)));

@@ -57,6 +57,8 @@ insert into tblProperty (lintNodeId, lintKindId, txtValue) values (5, 1, 'SN-1')
                 Assert.Equal(1, run.ExitCode);
                 Assert.Contains("Error: Database is version 112, program requires version 111sp1", run.Output);
                 Assert.Contains("Error: Missing parameter 'cols'", TestEnv.Run("ExportUtil.exe", "/csv out.csv /server . /db " + db.Name).Output);
+                db.Query("delete from tDb");
+                Assert.Contains("Error: Database is version , program requires version 111sp1", TestEnv.Run("ExportUtil.exe", "/csv out.csv /server . /db " + db.Name + " /cols @name", workDir: TestEnv.NewTempDir()).Output);
             }
         }
     }

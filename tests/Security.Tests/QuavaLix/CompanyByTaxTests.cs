@@ -37,6 +37,7 @@ namespace Security.Tests.QuavaLix
         {
             Assert.Contains("9999999999:  |  |  |  | Unexpected character", Lookup("YOUR_PASSWORD", "9999999999"));
             Assert.Contains("0101234567:  |  |  |  | Unexpected character", Lookup("wrong", "0101234567"));
+            Assert.Contains("0101234567:  |  |  |  | No response from service", TestEnv.Run("CompanyLookup.exe", "0101234567").Output);
         }
     }
 }
