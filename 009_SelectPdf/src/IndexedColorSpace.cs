@@ -104,8 +104,10 @@ internal sealed class IndexedColorSpace:ColorParser
     }
     internal override System.Drawing.Brush Parse(string[] components,PropertyBag properties)
     {
-        System.Drawing.Brush brush = new System.Drawing.Pen(Parse(components)).Brush;
-        return brush;
+        using (System.Drawing.Pen pen = new System.Drawing.Pen(Parse(components)))
+        {
+            return pen.Brush;
+        }
     }
     /// <summary>
     /// A plain name selects a space by name, and an array that starts with a name is bound to that

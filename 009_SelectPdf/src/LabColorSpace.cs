@@ -77,7 +77,10 @@ internal sealed class LabColorSpace : ContextHolder
 
     internal override Brush Parse(string[] values, PropertyBag properties)
     {
-        return new Pen(Parse(values)).Brush;
+        using (Pen pen = new Pen(Parse(values)))
+        {
+            return pen.Brush;
+        }
     }
 
     private double[] ToRgb(string[] values)

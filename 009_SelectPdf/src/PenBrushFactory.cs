@@ -24,6 +24,9 @@ internal sealed class PenBrushFactory : ColorParser
 
     internal override Brush Parse(string[] rgb, PropertyBag color)
     {
-        return new Pen(Parse(rgb)).Brush;
+        using (Pen pen = new Pen(Parse(rgb)))
+        {
+            return pen.Brush;
+        }
     }
 }

@@ -65,7 +65,10 @@ internal sealed class PenColorSource : ColorParser
     {
         // Wraps the resolved color in a Pen and returns that pen's brush; the graphics state
         // argument is not read.
-        return new Pen(this.Parse(colcomps)).Brush;
+        using (Pen pen = new Pen(this.Parse(colcomps)))
+        {
+            return pen.Brush;
+        }
     }
 
     /// <summary>

@@ -629,7 +629,10 @@ internal sealed class ColorReference : ColorParser
     /// </summary>
     override internal System.Drawing.Brush Parse(System.String[] values, PropertyBag c)
     {
-        return new System.Drawing.Pen(this.Parse(values)).Brush;
+        using (System.Drawing.Pen pen = new System.Drawing.Pen(this.Parse(values)))
+        {
+            return pen.Brush;
+        }
     }
 }
 
