@@ -980,6 +980,8 @@ internal sealed class DocumentTable : CanvasElement2
             {
                 LayoutBox row = new LayoutBox(this);
                 string[] values = _adapter.GetRowValues(ref rowIndex);
+                if (values == null)
+                    break;
                 for (int field = 0; field < _adapter.GetFieldCount(); field++)
                 {
                     Cell cell = new Cell(row);
