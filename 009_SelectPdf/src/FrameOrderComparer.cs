@@ -18,7 +18,7 @@ internal sealed class FrameOrderComparer : IComparer
     if (first.GetSortOrder() > second.GetSortOrder())
       return 1;
     if (first.GetBounds().Y != second.GetBounds().Y)
-      return (int) (first.GetBounds().Y - second.GetBounds().Y);
-    return first.GetBounds().X != second.GetBounds().X ? (int) (first.GetBounds().X - second.GetBounds().X) : -1;
+      return first.GetBounds().Y.CompareTo(second.GetBounds().Y);
+    return first.GetBounds().X != second.GetBounds().X ? first.GetBounds().X.CompareTo(second.GetBounds().X) : -1;
   }
 }
