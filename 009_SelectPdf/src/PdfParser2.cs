@@ -207,14 +207,15 @@ internal static class PdfParser2
     /// <summary>
     /// Depth starts at 1 for the opening parenthesis, which is consumed first. Unescaped '(' and
     /// ')' raise and lower the depth, so balanced inner parentheses stay part of the string. The
-    /// ')' that brings depth to 0 ends the string and is consumed after the loop.
+    /// ')' that brings depth to 0, or the end of the source, ends the string; a ')' is consumed
+    /// after the loop.
     /// </summary>
     public static byte[] ReadLiteralString(ITokenSource source)
     {
         List<byte> list = new List<byte>();
         source.__na8e2ea5a25f0d38f6bcc5f51();
         int depth = 1;
-        while (depth > 0)
+        while (depth > 0 && !source.__nfeff59a10fd578a8d682374e())
         {
             // A backslash starts an escape. A known escape letter maps through UnescapeChar, and a
             // backslash before CR or LF joins lines by skipping that whitespace. An octal run is
@@ -241,7 +242,7 @@ internal static class PdfParser2
                     int remaining = 3;
                     source.__na8e2ea5a25f0d38f6bcc5f51();
                     List<byte> digits = new List<byte>();
-                    while (CharPredicates.IsOctalDigit(source.__nfeff59a10fd578a8d682374e(0)) && remaining > 0)
+                    while (!source.__nfeff59a10fd578a8d682374e() && CharPredicates.IsOctalDigit(source.__nfeff59a10fd578a8d682374e(0)) && remaining > 0)
                     {
                         digits.Add((byte)(source.__na8e2ea5a25f0d38f6bcc5f51() - 48));
                         remaining--;
@@ -279,7 +280,10 @@ internal static class PdfParser2
             }
             list.Add(source.__na8e2ea5a25f0d38f6bcc5f51());
         }
-        source.__na8e2ea5a25f0d38f6bcc5f51();
+        if (!source.__nfeff59a10fd578a8d682374e())
+        {
+            source.__na8e2ea5a25f0d38f6bcc5f51();
+        }
         return list.ToArray();
     }
 
@@ -359,21 +363,23 @@ internal static class PdfParser2
     }
 
     /// <summary>
-    /// Consumes up to two characters. It fails when the source ends or a delimiter or non-hex
-    /// character appears, and returns the digits gathered before that. Otherwise it decodes the
-    /// pair through HexToBytes into one character.
+    /// Checks each of up to two characters before consuming it. It fails when the source ends or a
+    /// delimiter or non-hex character appears, leaving that character in the source, and returns
+    /// the digits gathered before that. Otherwise it decodes the pair through HexToBytes into one
+    /// character.
     /// </summary>
     private static bool TryReadHexEscape(ITokenSource source, out string text)
     {
         StringBuilder stringBuilder = new StringBuilder();
         for (int i = 0; i < 2; i++)
         {
-            char c = (char)source.__na8e2ea5a25f0d38f6bcc5f51();
+            char c = source.__nfeff59a10fd578a8d682374e() ? '\0' : (char)source.__nfeff59a10fd578a8d682374e(0);
             if (source.__nfeff59a10fd578a8d682374e() || (CharPredicates.IsDelimiter(c) || !CharPredicates.IsHexDigit(c)))
             {
                 text = stringBuilder.ToString();
                 return false;
             }
+            source.__na8e2ea5a25f0d38f6bcc5f51();
             stringBuilder.Append(c);
         }
         char decoded = (char)HexToBytes(stringBuilder.ToString())[0];
