@@ -41,15 +41,19 @@ namespace Security.Tests
                 WorkingDirectory = workDir ?? Bin,
             };
             psi.EnvironmentVariables["MONO_IOMAP"] = "all";
-            using (var p = Process.Start(psi))
-            {
-                var err = p.StandardError.ReadToEndAsync();
-                var output = p.StandardOutput.ReadToEndAsync();
-                if (!p.WaitForExit(timeoutMs)) { p.Kill(); throw new TimeoutException(program + " " + arguments); }
-                if (!Task.WaitAll(new[] { output, err }, timeoutMs))
-                    throw new TimeoutException(program + " " + arguments + ": a program it started still holds its output open");
-                return (p.ExitCode, output.Result + err.Result);
-            }
+            for (int attempt = 1; ; attempt++)
+                using (var p = Process.Start(psi))
+                {
+                    var err = p.StandardError.ReadToEndAsync();
+                    var output = p.StandardOutput.ReadToEndAsync();
+                    if (!p.WaitForExit(timeoutMs)) { p.Kill(); throw new TimeoutException(program + " " + arguments); }
+                    if (!Task.WaitAll(new[] { output, err }, timeoutMs))
+                        throw new TimeoutException(program + " " + arguments + ": a program it started still holds its output open");
+                    // On a busy machine Mono's WinForms now and then can't open the X display, and the
+                    // program (or one it started) ends at once; it is then run again.
+                    if (attempt < 3 && p.ExitCode != 0 && (output.Result + err.Result).Contains("Could not open display")) continue;
+                    return (p.ExitCode, output.Result + err.Result);
+                }
         }
 
         public static int FreePort()

@@ -73,12 +73,20 @@ Public Module TestEnv
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True,
             .WorkingDirectory = If(workDir, Bin)}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using p = Process.Start(psi)
-            Dim err = p.StandardError.ReadToEndAsync()
-            Dim output = p.StandardOutput.ReadToEndAsync()
-            If Not p.WaitForExit(timeoutMs) Then p.Kill() : Throw New TimeoutException(program & " " & arguments)
-            If Not Threading.Tasks.Task.WaitAll({output, err}, timeoutMs) Then Throw New TimeoutException(program & " " & arguments & ": a program it started still holds its output open")
-            Return Tuple.Create(p.ExitCode, output.Result & err.Result)
-        End Using
+        Dim result As Tuple(Of Integer, String)
+        Dim attempt As Integer = 0
+        ' On a busy machine Mono's WinForms now and then can't open the X display, and the program (or
+        ' one it started) ends at once; it is then run again.
+        Do
+            attempt += 1
+            Using p = Process.Start(psi)
+                Dim err = p.StandardError.ReadToEndAsync()
+                Dim output = p.StandardOutput.ReadToEndAsync()
+                If Not p.WaitForExit(timeoutMs) Then p.Kill() : Throw New TimeoutException(program & " " & arguments)
+                If Not Threading.Tasks.Task.WaitAll({output, err}, timeoutMs) Then Throw New TimeoutException(program & " " & arguments & ": a program it started still holds its output open")
+                result = Tuple.Create(p.ExitCode, output.Result & err.Result)
+            End Using
+        Loop While attempt < 3 AndAlso result.Item1 <> 0 AndAlso result.Item2.Contains("Could not open display")
+        Return result
     End Function
 End Module
