@@ -256,6 +256,31 @@ public sealed class Annotation2 : ISource
     }
 
     /// <summary>
+    /// For a box on the negative side: the negative coordinate on each axis is negated, and the
+    /// larger value per axis is the size.
+    /// </summary>
+    private static SizeF MirroredSize(ref float left, ref float bottom, ref float right, ref float top)
+    {
+        if (left < 0f)
+        {
+            left = 0f - left;
+        }
+        else if (right < 0f)
+        {
+            right = 0f - right;
+        }
+        if (bottom < 0f)
+        {
+            bottom = 0f - bottom;
+        }
+        else if (top < 0f)
+        {
+            top = 0f - top;
+        }
+        return new SizeF(Math.Max(left, right), Math.Max(bottom, top));
+    }
+
+    /// <summary>
     /// Everything inside the canvas == null block runs once per canvas. The steps after that block
     /// run on every call, and each call pushes a new state that OnStreamChanging later restores.
     /// </summary>
@@ -314,23 +339,7 @@ public sealed class Annotation2 : ISource
                             RectangleF bounds = new RectangleF(Math.Min(cropLeft, cropRight), Math.Min(cropBottom, cropTop), Math.Max(cropLeft, cropRight), Math.Max(cropBottom, cropTop));
                             if (bounds.Width <= 0f || bounds.Height <= 0f)
                             {
-                                if (cropLeft < 0f)
-                                {
-                                    cropLeft = 0f - cropLeft;
-                                }
-                                else if (cropRight < 0f)
-                                {
-                                    cropRight = 0f - cropRight;
-                                }
-                                if (cropBottom < 0f)
-                                {
-                                    cropBottom = 0f - cropBottom;
-                                }
-                                else if (cropTop < 0f)
-                                {
-                                    cropTop = 0f - cropTop;
-                                }
-                                bounds.Size = new SizeF(Math.Max(cropLeft, cropRight), Math.Max(cropBottom, cropTop));
+                                bounds.Size = MirroredSize(ref cropLeft, ref cropBottom, ref cropRight, ref cropTop);
                             }
                             canvas = new PageCanvas(new SizeF(bounds.Width, bounds.Height), factory, contentStream);
                             sized = true;
@@ -366,23 +375,7 @@ public sealed class Annotation2 : ISource
                             if (bounds.Width <= 0f || bounds.Height <= 0f)
                             {
                                 mirrored = true;
-                                if (left < 0f)
-                                {
-                                    left = 0f - left;
-                                }
-                                else if (right < 0f)
-                                {
-                                    right = 0f - right;
-                                }
-                                if (bottom < 0f)
-                                {
-                                    bottom = 0f - bottom;
-                                }
-                                else if (top < 0f)
-                                {
-                                    top = 0f - top;
-                                }
-                                bounds.Size = new SizeF(Math.Max(left, right), Math.Max(bottom, top));
+                                bounds.Size = MirroredSize(ref left, ref bottom, ref right, ref top);
                             }
                             canvas = new PageCanvas(new SizeF(bounds.Width, bounds.Height), factory, contentStream);
                             sized = true;

@@ -1007,25 +1007,7 @@ public sealed class AnnotationList2 : ObjectCollection2
 		}
 		else if ((doc as PageElement).GetHost().rowRefs != null && annotation.GetAction() != null)
 		{
-			// A layer added in hidden mode sits in a nested array inside rowRefs.
-			foreach (PdfObject2 entry in (doc as PageElement).GetHost().rowRefs)
-			{
-				ObjectArray2 nested = entry as ObjectArray2;
-				if (nested != null && nested.Contains(annotation.GetAction()))
-				{
-					nested.Remove(annotation.GetAction());
-					if ((object)nested == (doc as PageElement).GetHost().nameRefs)
-					{
-						(doc as PageElement).GetHost().lastIndex--;
-					}
-					if (nested.GetCount() == 0)
-					{
-						(doc as PageElement).GetHost().rowRefs.Remove(nested);
-						(doc as PageElement).GetHost().tokenIndex--;
-					}
-					break;
-				}
-			}
+			RemoveHiddenLayerReference((doc as PageElement).GetHost(), annotation.GetAction());
 		}
 		if (annotation.GetVisible())
 		{
@@ -1039,6 +1021,32 @@ public sealed class AnnotationList2 : ObjectCollection2
 		{
 			(doc as PageElement).GetHost().sheetRefs.Remove(annotation.GetAction());
 			(doc as PageElement).GetHost().pageCount--;
+		}
+	}
+
+	/// <summary>
+	/// A layer added in hidden mode sits in a nested array inside rowRefs. The action is removed from
+	/// that array, and an array left empty is removed from rowRefs.
+	/// </summary>
+	private static void RemoveHiddenLayerReference(Document3 host, ValueReference action)
+	{
+		foreach (PdfObject2 entry in host.rowRefs)
+		{
+			ObjectArray2 nested = entry as ObjectArray2;
+			if (nested != null && nested.Contains(action))
+			{
+				nested.Remove(action);
+				if ((object)nested == host.nameRefs)
+				{
+					host.lastIndex--;
+				}
+				if (nested.GetCount() == 0)
+				{
+					host.rowRefs.Remove(nested);
+					host.tokenIndex--;
+				}
+				break;
+			}
 		}
 	}
 
@@ -1059,25 +1067,7 @@ public sealed class AnnotationList2 : ObjectCollection2
 		}
 		else if ((doc as PdfPage4).GetRootContent().rowRefs != null && annotation.GetAction() != null)
 		{
-			// A layer added in hidden mode sits in a nested array inside rowRefs.
-			foreach (PdfObject2 entry in (doc as PdfPage4).GetRootContent().rowRefs)
-			{
-				ObjectArray2 nested = entry as ObjectArray2;
-				if (nested != null && nested.Contains(annotation.GetAction()))
-				{
-					nested.Remove(annotation.GetAction());
-					if ((object)nested == (doc as PdfPage4).GetRootContent().nameRefs)
-					{
-						(doc as PdfPage4).GetRootContent().lastIndex--;
-					}
-					if (nested.GetCount() == 0)
-					{
-						(doc as PdfPage4).GetRootContent().rowRefs.Remove(nested);
-						(doc as PdfPage4).GetRootContent().tokenIndex--;
-					}
-					break;
-				}
-			}
+			RemoveHiddenLayerReference((doc as PdfPage4).GetRootContent(), annotation.GetAction());
 		}
 		if (annotation.GetVisible())
 		{
