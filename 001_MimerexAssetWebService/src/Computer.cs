@@ -141,9 +141,6 @@ namespace Mimerex.AssetWebService
             }
 
             // pokud se vse ok povedlo, vratime ObjectId nove vytvoreneho uzlu
-            if (nodeId < 1)
-                throw new AmWsException(AmWsException.Type.ComputerNotCreated, computerName);
-
             return nodeId;
         }
 
