@@ -31,7 +31,7 @@ namespace QuavaLix
             }
             else
             {
-                if (!GetWSSelf() && string.IsNullOrEmpty(_message)) _message = "No response from service";
+                GetWSSelf();
             }
         }
 
@@ -101,7 +101,11 @@ namespace QuavaLix
             string jsonResponse = response.Content;
 
             //Result empty => return false
-            if (string.IsNullOrEmpty(jsonResponse)) return false;
+            if (string.IsNullOrEmpty(jsonResponse))
+            {
+                _message = "No response from service";
+                return false;
+            }
 
             try
             {
