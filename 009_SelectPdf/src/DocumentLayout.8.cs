@@ -906,8 +906,6 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
             throw new Exception(StringResolver.Decode(-75901179));
 
         PointF point;
-        // The initial previousType is overwritten before it is ever read.
-        PathPointType previousType = PathPointType.Line;
         PathPointType type = PathPointType.Start;
         ArrayList curvePoints = new ArrayList();
 
@@ -917,7 +915,6 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
             point = points[i];
             point = RoundPoint(point);
             point = TransformPoint(point);
-            previousType = type;
             // types must be at least as long as points, or indexing throws.
             type = types[i];
 

@@ -1277,12 +1277,11 @@ internal sealed class DrawingHelpers
 		// Invalid base64 makes Convert.FromBase64String throw before any image is built.
 		byte[] data = Convert.FromBase64String(base64);
 		Image result = null;
+		// The stream stays open, as Image.FromStream needs it for the image's lifetime.
 		MemoryStream memoryStream = new MemoryStream();
-		{
-			memoryStream.Write(data, 0, data.Length);
-			memoryStream.Position = 0L;
-			result = Image.FromStream(memoryStream);
-		}
+		memoryStream.Write(data, 0, data.Length);
+		memoryStream.Position = 0L;
+		result = Image.FromStream(memoryStream);
 		return result;
 	}
 
