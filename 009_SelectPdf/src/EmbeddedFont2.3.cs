@@ -104,7 +104,7 @@ internal sealed partial class EmbeddedFont2
 						if (isSubArray)
 						{
 							ObjectArray2 subWidths = widths[i] as ObjectArray2;
-							for (int j = i; j < subWidths.GetCount(); j++)
+							for (int j = 0; j < subWidths.GetCount(); j++)
 							{
 								code = firstChar + j;
 								bool hasSubNames = this.GetCodeToNameMap().Count > 0 || this.GetStringMap().Count > 0;
@@ -145,7 +145,10 @@ internal sealed partial class EmbeddedFont2
 								}
 								else
 								{
-									this.cidMap.Add(code, (subWidths[j] as NumericValue).IntValue());
+									if (!this.cidMap.ContainsKey(code))
+									{
+										this.cidMap.Add(code, (subWidths[j] as NumericValue).IntValue());
+									}
 								}
 							}
 						}
@@ -274,7 +277,7 @@ internal sealed partial class EmbeddedFont2
 								bool overwrite = !this.allowSubstitution;
 								if (overwrite)
 								{
-									this.cidMap.Add(code, (run[j] as NumericValue).IntValue());
+									this.cidMap[code] = (run[j] as NumericValue).IntValue();
 								}
 								else
 								{
@@ -315,7 +318,7 @@ internal sealed partial class EmbeddedFont2
 										bool overwrite = !this.allowSubstitution;
 										if (overwrite)
 										{
-											this.cidMap.Add(code, (run[j] as NumericValue).IntValue());
+											this.cidMap[code] = (run[j] as NumericValue).IntValue();
 										}
 										else
 										{
@@ -662,6 +665,7 @@ internal sealed partial class EmbeddedFont2
 								{
 									int arrayStart = rangeLines[i].IndexOf(StringResolver.Decode(-75684667));
 									int arrayEnd = rangeLines[i].IndexOf(StringResolver.Decode(-75684651));
+									int firstLine = i;
 									bool spansLines = arrayEnd == -1;
 									if (spansLines)
 									{
@@ -689,7 +693,7 @@ internal sealed partial class EmbeddedFont2
 									bool joinLines = arrayEnd == -1;
 									if (joinLines)
 									{
-										for (int m = lastLine + 1; m <= i; m++)
+										for (int m = firstLine; m <= i; m++)
 										{
 											joined += rangeLines[m];
 										}
@@ -736,7 +740,7 @@ internal sealed partial class EmbeddedFont2
 										bool isLong = this.ariv[2].Length > 4;
 										if (isLong)
 										{
-											target = target.Substring(1, 4);
+											target = target.Substring(0, 4);
 										}
 										double baseValue = Convert.ToInt64(target, 16);
 										double offset = 0.0;
@@ -760,7 +764,10 @@ internal sealed partial class EmbeddedFont2
 											for (int count = this.ariv.Count, k = 0; k < count; k += 3)
 											{
 												char c3 = (char)long.Parse(this.ariv[k + 2], global::System.Globalization.NumberStyles.HexNumber);
-												map.Add((double)long.Parse(this.ariv[k], global::System.Globalization.NumberStyles.HexNumber), c3.ToString());
+												if (!map.ContainsKey((double)long.Parse(this.ariv[k], global::System.Globalization.NumberStyles.HexNumber)))
+												{
+													map.Add((double)long.Parse(this.ariv[k], global::System.Globalization.NumberStyles.HexNumber), c3.ToString());
+												}
 											}
 										}
 									}
