@@ -81,7 +81,7 @@ internal sealed partial class EmbeddedFont2
                     continue;
                 }
             }
-            if (!this.GetCodeToNameMap().ContainsKey((double)ch) && !escaped)
+            if (!this.GetCodeToNameMap().ContainsKey((double)ch) && !this.extraUnicodeMap.ContainsKey((double)ch) && ch != '\\' && !escaped)
             {
                 // BigEndianUnicode gives two bytes for a char with the high byte first. For 'Ł'
                 // (U+0141) the bytes are 0x01 and 0x41, so code 1 is looked up; for any ASCII char
@@ -385,7 +385,7 @@ internal sealed partial class EmbeddedFont2
         }
         else
         {
-            this.UnescapeSequences(text);
+            text = this.UnescapeSequences(text);
         }
         foreach (char ch in text)
         {
