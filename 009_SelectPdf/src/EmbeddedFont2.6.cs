@@ -59,7 +59,7 @@ internal sealed partial class EmbeddedFont2
 		{
 			text5.Trim();
 			// Every segment, including the last, is followed by the joining string.
-			a = string.Concat(a, text5, StringResolver.Decode(-75665965));
+			a = string.Concat(a, text5.Trim(), StringResolver.Decode(-75665965));
 		}
 		if (a.Contains(StringResolver.Decode(-75519248)))
 		{
