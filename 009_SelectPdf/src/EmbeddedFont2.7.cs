@@ -132,16 +132,15 @@ internal sealed partial class EmbeddedFont2
     }
     
     /// <summary>
-    /// The first branch is taken when the encoding exists and HasFlagSix is true, or when the base
-    /// font name equals either of two decoded names. This is because &amp;&amp; binds tighter than
-    /// ||.
+    /// The first branch is taken when the encoding exists and either HasFlagSix is true or the base
+    /// font name equals either of two decoded names. Both branches need the encoding to exist.
     /// </summary>
     public System.Drawing.Drawing2D.GraphicsPath GetGlyphPath(char charVar)
     {
         Segment2 pOttf = null;
         Segment2 pTempEncoding = null;
 
-        if (this.GetGlyphEncoding() != null && HasFlagSix() || GetBaseFontName() != null && (GetBaseFontName() == StringResolver.Decode(-75517411) || GetBaseFontName() == StringResolver.Decode(-75517404)))
+        if (this.GetGlyphEncoding() != null && (HasFlagSix() || GetBaseFontName() != null && (GetBaseFontName() == StringResolver.Decode(-75517411) || GetBaseFontName() == StringResolver.Decode(-75517404))))
         {
             #region "Encoding table 3,1"
             // Character-map subtables are tried in the order (3,1), (1,0), (0,1), (0,3). The first
@@ -186,7 +185,7 @@ internal sealed partial class EmbeddedFont2
             }
             #endregion
         }
-        else if (this.GetGlyphEncoding() != null && HasFlagThree() || GetBaseFontName() == null)
+        else if (this.GetGlyphEncoding() != null && (HasFlagThree() || GetBaseFontName() == null))
         {
             pOttf = this.GetGlyphEncoding().GetCmap().FindTable(3, 0);
             if (pOttf != null)
