@@ -89,7 +89,7 @@ internal sealed partial class EmbeddedFont2 {
 					style = System.Drawing.FontStyle.Bold | System.Drawing.FontStyle.Italic;
 				}
 				if (baseFont.GetName().Contains(StringResolver.Decode(-75518066)) || baseFont.GetName().Contains(StringResolver.Decode(-75518053))) {
-					style = System.Drawing.FontStyle.Italic;
+					style |= System.Drawing.FontStyle.Italic;
 				}
 			}
 		}
