@@ -362,9 +362,9 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
         if (GetDeviceContext().kkw() != null)
         {
             left = float.MaxValue;
-            right = 0f;
+            right = float.MinValue;
             top = float.MaxValue;
-            bottom = 0f;
+            bottom = float.MinValue;
             foreach (PointF point in points)
             {
                 if (point.Y < top)
@@ -395,7 +395,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                 if (clipEnabled)
                 {
                     minY = float.MaxValue;
-                    maxY = 0f;
+                    maxY = float.MinValue;
                     foreach (PointF point in points)
                     {
                         if (point.Y < minY)
@@ -469,9 +469,9 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
         if (GetDeviceContext().kkw() != null)
         {
             left = float.MaxValue;
-            right = 0f;
+            right = float.MinValue;
             top = float.MaxValue;
-            bottom = 0f;
+            bottom = float.MinValue;
             foreach (PointF point in points)
             {
                 if (point.Y < top)
@@ -502,7 +502,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                 if (clipEnabled)
                 {
                     minY = float.MaxValue;
-                    maxY = 0f;
+                    maxY = float.MinValue;
                     foreach (PointF point in points)
                     {
                         if (point.Y < minY)
@@ -664,9 +664,9 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
         if (GetDeviceContext().kkw() != null)
         {
             left = float.MaxValue;
-            right = 0f;
+            right = float.MinValue;
             top = float.MaxValue;
-            bottom = 0f;
+            bottom = float.MinValue;
             foreach (PointF point in points)
             {
                 if (point.Y < top)
@@ -697,7 +697,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                 if (clipEnabled)
                 {
                     minY = float.MaxValue;
-                    maxY = 0f;
+                    maxY = float.MinValue;
                     foreach (PointF point in points)
                     {
                         if (point.Y < minY)
@@ -771,9 +771,9 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
         if (GetDeviceContext().kkw() != null)
         {
             left = float.MaxValue;
-            right = 0f;
+            right = float.MinValue;
             top = float.MaxValue;
-            bottom = 0f;
+            bottom = float.MinValue;
             foreach (PointF point in points)
             {
                 if (point.Y < top)
@@ -804,7 +804,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                 if (clipEnabled)
                 {
                     minY = float.MaxValue;
-                    maxY = 0f;
+                    maxY = float.MinValue;
                     foreach (PointF point in points)
                     {
                         if (point.Y < minY)
@@ -877,9 +877,9 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
         if (GetDeviceContext().kkw() != null)
         {
             float left = float.MaxValue;
-            float right = 0f;
+            float right = float.MinValue;
             float top = float.MaxValue;
-            float bottom = 0f;
+            float bottom = float.MinValue;
             foreach (PointF point in points)
             {
                 if (point.Y < top)
@@ -910,7 +910,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                 if (clipEnabled)
                 {
                     float minY = float.MaxValue;
-                    float maxY = 0f;
+                    float maxY = float.MinValue;
                     foreach (PointF point in points)
                     {
                         if (point.Y < minY)
@@ -983,9 +983,9 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
         if (GetDeviceContext().kkw() != null)
         {
             float left = float.MaxValue;
-            float right = 0f;
+            float right = float.MinValue;
             float top = float.MaxValue;
-            float bottom = 0f;
+            float bottom = float.MinValue;
             foreach (PointF point in points)
             {
                 if (point.Y < top)
@@ -1016,7 +1016,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                 if (clipEnabled)
                 {
                     float minY = float.MaxValue;
-                    float maxY = 0f;
+                    float maxY = float.MinValue;
                     foreach (PointF point in points)
                     {
                         if (point.Y < minY)
@@ -1089,9 +1089,9 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
         if (GetDeviceContext().kkw() != null)
         {
             float left = float.MaxValue;
-            float right = 0f;
+            float right = float.MinValue;
             float top = float.MaxValue;
-            float bottom = 0f;
+            float bottom = float.MinValue;
             foreach (PointF point in points)
             {
                 if (point.Y < top)
@@ -1122,7 +1122,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                 if (clipEnabled)
                 {
                     float minY = float.MaxValue;
-                    float maxY = 0f;
+                    float maxY = float.MinValue;
                     foreach (PointF point in points)
                     {
                         if (point.Y < minY)
