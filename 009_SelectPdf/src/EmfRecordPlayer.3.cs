@@ -32,9 +32,9 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
 			if (GetDeviceContext().GetPen() != null)
 			{
 				float mnX = float.MaxValue;
-				float mxX = 0;
+				float mxX = float.MinValue;
 				float mnY = float.MaxValue;
-				float mxY = 0;
+				float mxY = float.MinValue;
 				foreach (PointF p in points)
 				{
 					if (p.Y < mnY)
@@ -67,7 +67,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
 					{
 						// compute absolute boundary of vertices
 						float y = float.MaxValue;
-						float yy = 0;
+						float yy = float.MinValue;
 						foreach (PointF p in points)
 						{
 							if (p.Y < y)
@@ -192,9 +192,9 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
 					}
 					ReleaseBlocks(null);
 				}
-				path.Dispose();
 			}
 		}
+		path.Dispose();
 	}
 
 	private void PlaySetViewportOrg2(nint address)
@@ -282,6 +282,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
 					trimmedPoints[i] = points[i];
 					trimmedTypes[i] = types[i];
 				}
+				path.Dispose();
 				path = new GraphicsPath(trimmedPoints, trimmedTypes);
 			}
 		}
@@ -324,9 +325,9 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
 					}
 					ReleaseBlocks(null);
 				}
-				path.Dispose();
 			}
 		}
+		path.Dispose();
 	}
 
 	private void PlaySetArcDirection(nint address)
@@ -511,8 +512,8 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
 				if (rectCount <= 256)
 				{
 					GetSource().SetClip(region, combineMode);
-					region.Dispose();
 				}
+				region.Dispose();
 			}
 			else
 			{
@@ -664,7 +665,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
 		innerRect.Height = 2 * radius;
 
 		PointF startPoint = GetDeviceContext().GetCurrentPosition();
-		MetafileRenderer.HandleLastError(GdiNative.AngleArc(GetDeviceContext().GetHandle(), record.ptlCenter.x, record.ptlCenter.y, record.nRadius, record.eStartAngle, record.eStartAngle));
+		MetafileRenderer.HandleLastError(GdiNative.AngleArc(GetDeviceContext().GetHandle(), record.ptlCenter.x, record.ptlCenter.y, record.nRadius, record.eStartAngle, record.eSweepAngle));
 		PointF endPoint = GetDeviceContext().GetCurrentPosition();
 
 		float eStartAngle = -record.eStartAngle;
