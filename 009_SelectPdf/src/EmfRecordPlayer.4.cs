@@ -36,6 +36,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
         }
         if (this.GetDeviceContext().kkv() != null)
         {
+            RectangleF fillRectangle = rectangleF;
             // A non-negative __n8b786f6c02bd8b8ab83cb9ed() turns on trimming of the fill. Zero
             // selects the default 0.95, any positive value is used as is, and a negative value
             // skips trimming.
@@ -48,18 +49,18 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                 }
                 // Both sides must exceed the trim, so a tiny rectangle keeps its size instead of
                 // reaching zero or below. A 100 by 50 box with the default becomes 99.05 by 49.05
-                // at the same top-left corner. Because rectangleF itself is replaced, the outline
-                // below also uses the trimmed size.
+                // at the same top-left corner. Only the fill copy is replaced, so the outline
+                // below keeps the untrimmed size.
                 if (rectangleF.Width > num && rectangleF.Height > num)
                 {
-                    rectangleF = new RectangleF(rectangleF.Left, rectangleF.Top, rectangleF.Width - num, rectangleF.Height - num);
+                    fillRectangle = new RectangleF(rectangleF.Left, rectangleF.Top, rectangleF.Width - num, rectangleF.Height - num);
                 }
             }
             // The fill call takes a list of rectangles, so the single box is wrapped in a
             // one-element array.
             RectangleF[] array = new RectangleF[]
             {
-                rectangleF
+                fillRectangle
             };
             // flag is true when there is no render context or its __nd0d88046146360e71ae685ad()
             // allows full-size shapes. flag2 becomes true when the logical box has exactly the
@@ -130,7 +131,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
         // is still drawn unless kal reports it hidden.
         if (this.GetDeviceContext().kkw() != null)
         {
-            // A separate one-element array holding the possibly trimmed rectangle is passed to the
+            // A separate one-element array holding the untrimmed rectangle is passed to the
             // outline call.
             RectangleF[] array2 = new RectangleF[]
             {
