@@ -50,7 +50,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
 		IntPtr infoPtr = new IntPtr(recordPtr.ToInt64() + infoOffset);
 		int bitsOffset = record.offBitsSrc;
 		uint bitsSize = record.cbBitsSrc;
-		Rectangle source = new Rectangle(record.xSrc, record.ySrc, record.cxDest, record.cyDest);
+		Rectangle source = new Rectangle(record.xSrc, record.ySrc, record.cxSrc, record.cySrc);
 		Rectangle destination = new Rectangle(record.xDest, record.yDest, record.cxDest, record.cyDest);
 		this.DrawBitmap(bitsOffset, bitsSize, recordPtr, infoPtr, destination, source, record.dwRop, record.iUsageSrc);
 		if (transformed && savedState != null)
@@ -290,7 +290,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
 				advances = new int[charCount];
 				offset = record.emrtext.offDx - 2 * MetafileRenderer.IntSize;
 				IntPtr advancesPtr = new IntPtr(recordPtr.ToInt64() + offset);
-				if ((textOptions & ExtTextOptions.PDY) != 0 && (textOptions & ExtTextOptions.GLYPH_INDEX) != 0)
+				if ((textOptions & ExtTextOptions.PDY) != 0)
 				{
 					int pairCount = charCount * 2;
 					int[] pairs = new int[pairCount];
@@ -369,7 +369,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
 							}
 						}
 					}
-					if (outOfRange)
+					if (outOfRange && font != null)
 					{
 						font = new Font(StringResolver.Decode(-75948012), font.Size, font.Style, font.Unit);
 					}
@@ -588,13 +588,19 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
 			}
 			catch (Exception)
 			{
+				if (this.clipEnabled)
+				{
+					this.ReleaseSegments(null);
+				}
+				this.ReleaseBlocks(null);
 			}
 			if (((int)this.GetDeviceContext().GetPlaybackFlags() & 1) > 0)
 			{
 				offset = record.emrtext.offDx - 2 * MetafileRenderer.IntSize;
 				IntPtr advancesPtr = new IntPtr(recordPtr.ToInt64() + offset);
 				PackedPoint2 referencePoint = record.emrtext.ptlReference;
-				MetafileRenderer.HandleLastError(GdiNative.ExtTextOut(this.GetDeviceContext().GetHdc(), referencePoint.x, referencePoint.y, record.emrtext.fOptions, ref record.emrtext.rcl, text, charCount, advancesPtr));
+				string cpText = useGlyphs ? new string(Array.ConvertAll(glyphs, g => (char)g)) : text;
+				MetafileRenderer.HandleLastError(GdiNative.ExtTextOut(this.GetDeviceContext().GetHdc(), referencePoint.x, referencePoint.y, record.emrtext.fOptions, ref record.emrtext.rcl, cpText, cpText.Length, advancesPtr));
 			}
 			stringFormat.Dispose();
 		}
