@@ -549,7 +549,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                         Marshal.FreeHGlobal(intPtr);
                     }
 
-                    GdiNative.SelectObject(GetDeviceContext().kkp(), hdc2);
+                    GdiNative.SelectObject(hdc, hdc2);
                     GdiNative.DeleteObject(hfont);
                     graphics.ReleaseHdc(hdc);
                 }
@@ -599,7 +599,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                         Marshal.FreeHGlobal(intPtr3);
                     }
 
-                    GdiNative.SelectObject(GetDeviceContext().kkp(), hdc4);
+                    GdiNative.SelectObject(hdc3, hdc4);
                     GdiNative.DeleteObject(intPtr2);
                     graphics2.ReleaseHdc(hdc3);
                 }
