@@ -56,7 +56,7 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                 {
                     RectangleF charRect = layoutRectangleF;
                     bool rightToLeft = (format.FormatFlags & StringFormatFlags.DirectionRightToLeft) != 0;
-                    if (format.Alignment != StringAlignment.Near && rightToLeft)
+                    if (format.Alignment != StringAlignment.Near || rightToLeft)
                     {
                         float totalWidth = 0;
                         foreach (float charWidth in charWidths)
@@ -237,7 +237,15 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                 further = emrSourceText.emrtext.offDx - 2 * IntSize;
                 IntPtr bytes2 = new IntPtr(lpStruct.ToInt64() + further);
                 DeltaXArray = new int[length];
-                System.Runtime.InteropServices.Marshal.Copy(bytes2, DeltaXArray, 0, length);
+                if ((emrSourceText.emrtext.fOptions & (int)ExtTextOptions.PDY) != 0)
+                {
+                    int[] pairs = new int[length * 2];
+                    System.Runtime.InteropServices.Marshal.Copy(bytes2, pairs, 0, length * 2);
+                    for (i = 0; i < length; i++)
+                        DeltaXArray[i] = pairs[i * 2];
+                }
+                else
+                    System.Runtime.InteropServices.Marshal.Copy(bytes2, DeltaXArray, 0, length);
 
                 iend = DeltaXArray.Length;
                 deltaX = new float[iend];
@@ -473,7 +481,13 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                 }
             }
             catch
-            { }
+            {
+                if (this.clipEnabled)
+                {
+                    ReleaseSegments(null);
+                }
+                ReleaseBlocks(null);
+            }
             finally
             {
                 stringFormat.Dispose();
@@ -486,8 +500,9 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
                 IntPtr bytesnew = new IntPtr(lpStruct.ToInt64() + further);
 
                 PackedPoint2 reference = emrSourceText.emrtext.ptlReference;
+                string cpText = FoGlyphIndices ? new string(Array.ConvertAll(glyphIndexes, g => (char)g)) : str;
                 HandleLastError(GdiNative.ExtTextOut(this.GetDeviceContext().GetHdc(), reference.x, reference.y,
-                    emrSourceText.emrtext.fOptions, ref emrSourceText.emrtext.rcl, str, length, bytesnew));
+                    emrSourceText.emrtext.fOptions, ref emrSourceText.emrtext.rcl, cpText, cpText.Length, bytesnew));
             }
         }
         finally
