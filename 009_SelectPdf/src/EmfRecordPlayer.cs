@@ -491,13 +491,13 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
 		Type typeFromHandle = typeof(MiterLimitInfo);
 		MiterLimitInfo miterLimitInfo = (MiterLimitInfo)this.ReadStructure(data, typeFromHandle);
 		float num;
-		// Only the currently selected pen is updated, after conversion with ToDeviceX. Pens
+		// Only the currently selected pen is updated, with the unitless ratio as it is. Pens
 		// created later pick up the limit because PlayCreatePen reads it back from the native
 		// context.
 		MetafileRenderer.HandleLastError(GdiNative.SetMiterLimit(this.GetDeviceContext().Hdc(), miterLimitInfo.eMiterLimit, out num));
 		if (this.GetDeviceContext().Pen() != null)
 		{
-			this.GetDeviceContext().Pen().MiterLimit = this.ToDeviceX((float)miterLimitInfo.eMiterLimit);
+			this.GetDeviceContext().Pen().MiterLimit = (float)miterLimitInfo.eMiterLimit;
 		}
 	}
 
@@ -578,7 +578,10 @@ internal sealed partial class EmfRecordPlayer : MetafileRenderer
 			{
 				array[i - 2] = (float)penRecord.elpStyleEntry[i] / num2;
 			}
-			pen.DashPattern = array;
+			if (array.Length > 0)
+			{
+				pen.DashPattern = array;
+			}
 			pen.DashOffset = (float)penRecord.elpStyleEntry[1] * width / num2;
 		}
 		// Bits 8 to 11 select the end cap. A value that matches none of the three caps leaves the
