@@ -839,8 +839,15 @@ internal sealed class EmfRecordingGraphics : IDisposable
         {
             throw new ArgumentNullException(StringResolver.Decode(-75603410));
         }
+        this.ApplyPendingClip();
         var pdfPen = this.ConvertPen(pen);
-        this.Recorder().StrokePolyline(pdfPen, points);
+        using (var graphicsPath = new GraphicsPath())
+        {
+            graphicsPath.AddClosedCurve(points, tension);
+            var bezierPath = new BezierPath(graphicsPath.PathPoints, graphicsPath.PathTypes);
+            bezierPath.SetLineStyle(fillMode);
+            this.Recorder().StrokePath(pdfPen, bezierPath);
+        }
     }
 
     /// <summary>
@@ -1135,6 +1142,7 @@ internal sealed class EmfRecordingGraphics : IDisposable
                 bitmap.MakeTransparent(Color.Black);
                 var memoryStream = new MemoryStream();
                 bitmap.Save(memoryStream, ImageFormat.Png);
+                bitmap.Dispose();
                 var source = ImageSource2.LoadFromStream(memoryStream);
                 memoryStream.Dispose();
                 this.Recorder().WriteTextWithStyle(this.ScaleX(), this.ScaleY(), PdfBlendMode.Lighten);
@@ -1659,6 +1667,7 @@ internal sealed class EmfRecordingGraphics : IDisposable
                     var boldSize = this.graphics.MeasureString(text, font, new PointF(0f, 0f), format);
                     var regularFont = new Font(font.Name, font.Size, FontStyle.Regular);
                     textSize = this.graphics.MeasureString(text, regularFont, new PointF(0f, 0f), format);
+                    regularFont.Dispose();
                     measuredWidth = textSize.Width;
                     spacing = (boldSize.Width - measuredWidth) / text.Length;
                 }
@@ -2056,8 +2065,18 @@ internal sealed class EmfRecordingGraphics : IDisposable
         {
             throw new ArgumentNullException(StringResolver.Decode(-75603875));
         }
+        this.ApplyPendingClip();
         var pdfBrush = this.ConvertBrush(brush);
-        this.Recorder().FillPolyline(pdfBrush, points);
+        using (var graphicsPath = new GraphicsPath())
+        {
+            graphicsPath.AddClosedCurve(points, tension);
+            var bezierPath = new BezierPath(graphicsPath.PathPoints, graphicsPath.PathTypes);
+            if (fillMode == FillMode.Alternate)
+            {
+                bezierPath.SetLineStyle(FillMode2.Alternate);
+            }
+            this.Recorder().FillPath(pdfBrush, bezierPath);
+        }
     }
 
     /// <summary>
@@ -2211,6 +2230,10 @@ internal sealed class EmfRecordingGraphics : IDisposable
         this.ApplyPendingClip();
         var transform = this.TargetGraphics().Transform;
         var scans = region.GetRegionScans(transform);
+        if (scans.Length == 0)
+        {
+            return;
+        }
         this.FillRectangles(brush, scans);
     }
 
@@ -2936,7 +2959,7 @@ internal sealed class EmfRecordingGraphics : IDisposable
         {
             text = fontName + FontStyle.Regular.ToString() + embed.ToString();
         }
-        else if (fontStyle == (FontStyle.Bold | FontStyle.Underline))
+        else if (fontStyle == (FontStyle.Bold | FontStyle.Underline) || fontStyle == FontStyle.Bold)
         {
             text = fontName + FontStyle.Bold.ToString() + embed.ToString();
         }
@@ -2944,7 +2967,7 @@ internal sealed class EmfRecordingGraphics : IDisposable
         {
             text = fontName + FontStyle.Italic.ToString() + embed.ToString();
         }
-        else if (fontStyle == (FontStyle.Bold | FontStyle.Italic | FontStyle.Underline))
+        else if (fontStyle == (FontStyle.Bold | FontStyle.Italic | FontStyle.Underline) || fontStyle == (FontStyle.Bold | FontStyle.Italic))
         {
             text = fontName + FontStyle.Bold.ToString() + FontStyle.Italic.ToString() + embed.ToString();
         }
@@ -3790,13 +3813,14 @@ internal sealed class EmfRecordingGraphics : IDisposable
             {
                 croppedBitmap = canvasBitmap.Clone(imageBounds, canvasBitmap.PixelFormat);
             }
+            bitmapGraphics.Dispose();
             canvasBitmap.Dispose();
             if (croppedBitmap != null)
             {
                 var memoryStream = new MemoryStream();
                 var imageCodecInfo = this.FindEncoder("image/jpeg");
                 var encoderParameters = new EncoderParameters(1);
-                encoderParameters.Param[0] = new EncoderParameter(Encoder.Quality, (byte)100);
+                encoderParameters.Param[0] = new EncoderParameter(Encoder.Quality, 100L);
                 // Shapes with a negative top are flipped with RotateFlip before encoding.
                 if (shapeRect.Y < 0f)
                 {
@@ -4618,15 +4642,18 @@ internal sealed class EmfRecordingGraphics : IDisposable
         var valueNames = registryKey.GetValueNames();
         var windowsFolder = Environment.GetEnvironmentVariable("windir");
         var result = string.Empty;
-        var text = string.Format("{0} {1} (TrueType)", font.Name, this.GetStyleSuffix(font.Style));
+        var suffix = this.GetStyleSuffix(font.Style);
+        var text = suffix.Length == 0 ? string.Format("{0} (TrueType)", font.Name) : string.Format("{0} {1} (TrueType)", font.Name, suffix);
         for (var i = 0; i < valueNames.Length; i++)
         {
             if (valueNames[i].Contains(text))
             {
                 result = registryKey.GetValue(valueNames[i]).ToString();
+                registryKey.Close();
                 return string.Format("{0}\\Fonts\\{1}", windowsFolder, result);
             }
         }
+        registryKey.Close();
         return string.Empty;
     }
 
