@@ -73,7 +73,7 @@ internal sealed class EncapsulatedSequence : DerEncodableBase
 	{
 		string prefix = StringResolver.Decode(-75933665);
 		byte[] bytes = GetValueBytes();
-		string text = bytes != null ? bytes.ToString() : null;
+		string text = bytes != null ? BitConverter.ToString(bytes) : null;
 		return prefix + text + StringResolver.Decode(-75670783);
 	}
 }
