@@ -16,7 +16,7 @@ internal sealed partial class EncryptedSettings : NamedObjectTable {
     private bool modified;
     private int defaultMethod, alternateMethod;
     private static byte[] padding;
-    private static readonly byte[] salt = new byte[] { 0x00, 0x00, 0x00, 0x00 };
+    private static readonly byte[] salt = new byte[] { 0x73, 0x41, 0x6C, 0x54 };
     private ContentType keySize = ContentType.Key128Bit;
     private EditFlags protectionLevel = EditFlags.Default;
     private int cryptKeyLength = 16;
@@ -586,7 +586,9 @@ internal sealed partial class EncryptedSettings : NamedObjectTable {
         key[j++] = (byte)n;
         key[j++] = (byte)(n >> 8);
         System.Array.Copy(salt, 0, key, j, salt.Length);
-        byte[] hash = new MD5CryptoServiceProvider().ComputeHash(key);
+        byte[] hash;
+        using (MD5CryptoServiceProvider hasher = new MD5CryptoServiceProvider())
+            hash = hasher.ComputeHash(key);
         int len = System.Math.Min(activeKey.Length + 5, 16);
         byte[] ekey = new byte[len];
         System.Array.Copy(hash, ekey, len);
@@ -668,7 +670,8 @@ internal sealed partial class EncryptedSettings : NamedObjectTable {
     {
         // собираем рандомный 128bit salt - IV
         byte[] iv = new byte[16];
-        new RNGCryptoServiceProvider().GetBytes(iv); //gen rand salt
+        using (RNGCryptoServiceProvider rng = new RNGCryptoServiceProvider())
+            rng.GetBytes(iv); //gen rand salt
         byte[] xf;
 
         using (var alg = CreateAes(a, iv, PaddingMode.PKCS7))
