@@ -552,9 +552,8 @@ internal sealed class PackageReader : IDisposable
                         }
                     }
                 }
-                // The joined text is encoded with Encoding.Default here, whereas DeserializeEntry
-                // uses UTF-8.
-                MemoryStream buffer = new MemoryStream(Encoding.Default.GetBytes(content));
+                // The joined text is encoded with UTF-8 here, as in DeserializeEntry.
+                MemoryStream buffer = new MemoryStream(Encoding.UTF8.GetBytes(content));
                 XmlSerializer serializer = new XmlSerializer(type);
                 result = serializer.Deserialize(buffer);
                 return result;
@@ -671,7 +670,7 @@ internal sealed class PackageReader : IDisposable
     }
 
     /// <summary>
-    /// An exact name lookup over the whole archive comes first. Only if it fails is the normalized
+    /// An exact name lookup comes first and counts only at or after start. Only if it fails is the normalized
     /// path searched for as a case-insensitive substring, from start onward, skipping entries whose
     /// uncompressed size is 0. Null or empty paths return -1.
     /// </summary>
@@ -682,8 +681,9 @@ internal sealed class PackageReader : IDisposable
             return -1;
         }
         int index = archive.IndexOfEntry(path);
-        if (index == -1)
+        if (index < start)
         {
+            index = -1;
             path = NormalizePath(path);
 
             for (int i = start; i < archive.ToEntryArray().Length; i++)
@@ -728,6 +728,10 @@ internal sealed class PackageReader : IDisposable
     {
         MemoryStream output = new MemoryStream();
         int index = FindEntry(path);
+        if (index == -1)
+        {
+            throw new ArgumentException("Resource not found for pattern " + path);
+        }
         string[] parts = path.Split('.');
         if (parts[parts.Length - 1].ToLower() == "odttf")
         {
@@ -763,6 +767,10 @@ internal sealed class PackageReader : IDisposable
         FontStyle style = FontStyle.Regular;
         MemoryStream output = new MemoryStream();
         int index = FindEntry(path);
+        if (index == -1)
+        {
+            throw new ArgumentException("Resource not found for pattern " + path);
+        }
         int start = path.LastIndexOf('/') + 1;
         int length = path.LastIndexOf('.') - start;
         string key = path.Substring(start, length);
@@ -859,6 +867,10 @@ internal sealed class PackageReader : IDisposable
             }
 
             index = FindEntryFrom(path, index + 1);
+            if (index == -1)
+            {
+                break;
+            }
             Stream next = archive.ToEntryArray()[index].GetStream();
             buffer = new byte[next.Length];
             next.Read(buffer, 0, (int)next.Length);
