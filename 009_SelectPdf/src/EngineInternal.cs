@@ -178,6 +178,7 @@ internal class LayoutItem3 : CloneableNode, ISource {
         // The clone goes through the internal constructor, so it shares page, origin and layout,
         // but starts with its own stream and cache.
         LayoutItem3 a = new LayoutItem3(GetBounds(), _page, GetOrigin(), _layout);
+        a._flagged = _flagged;
         if (CopyLayoutOnClone) {
             if (_layout != null && _layout.GetMatrix() != null) {
                 a._stream[StringResolver.Decode(-75501347)] = new ObjectArray2(_layout.GetMatrix().Elements);
@@ -391,6 +392,10 @@ internal sealed class MetafileRenderer4 : System.IDisposable {
         // Passing the instance already held does nothing, so no renderer is rebuilt.
         if ((object)_metafile != (object)metafile) {
             System.Drawing.Imaging.MetafileHeader c = metafile.GetMetafileHeader();
+            if (_ownsMetafile && _metafile != null) {
+                _metafile.Dispose();
+            }
+            _ownsMetafile = false;
             if (!c.IsEmfOrEmfPlus()) {
                 _ownsMetafile = true;
             }
@@ -406,6 +411,7 @@ internal sealed class MetafileRenderer4 : System.IDisposable {
         if (header == null) {
             throw new System.ArgumentNullException(StringResolver.Decode(-75602635));
         }
+        EmfRecordingGraphics target = (GetRenderer() != null && GetRenderer().GetSource() != null) ? GetRenderer().GetSource() : _target;
         // EMF+ only and dual files get an EmfPlusRenderer, while plain EMF and WMF get an
         // EmfPlaybackRenderer; each is told its type and the resolution.
         switch (header.Type) {
@@ -426,8 +432,8 @@ internal sealed class MetafileRenderer4 : System.IDisposable {
         }
         // Any known target is attached before the metafile is handed over, so the renderer has
         // both a source and a metafile before playback.
-        if (GetTarget() != null) {
-            GetRenderer().SetSource(GetTarget());
+        if (target != null) {
+            GetRenderer().SetSource(target);
         }
         GetRenderer().SetMetafile(GetMetafile());
     }
