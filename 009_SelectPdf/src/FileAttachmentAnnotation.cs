@@ -67,6 +67,10 @@ internal sealed class FileAttachmentAnnotation : Annotation3
 		// The file specification entry is resolved through the writer before its keys are checked.
 		PropertyBag3 fileSpec = this.writer.WriteObject(this.GetProperties().GetValue(StringResolver.Decode(-75576724))) as PropertyBag3;
 		string result = StringResolver.Decode(-75665965);
+		if (fileSpec == null)
+		{
+			return result;
+		}
 		// Three keys are tried in a fixed order and the first one present wins; if none is
 		// present, the default string assigned just above is returned.
 		if (fileSpec.ContainsKey2(StringResolver.Decode(-75684969)))
