@@ -60,8 +60,8 @@ internal sealed class FileAttachmentAnnotation2 : OwnerBoundControl, IAttachment
 
         private void SetIconEntry()
         {
-                // The icon's enum name, converted by EnumToName, is stored under the Flags key.
+                // The icon's enum name, converted by EnumToName, is stored under the Name key.
                 ObjectUri name = new ObjectUri(DrawingHelpers.EnumToName(Icon));
-                SetNamed("Flags", name);
+                SetNamed("Name", name);
         }
 }
