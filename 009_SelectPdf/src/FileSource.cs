@@ -60,7 +60,7 @@ internal sealed class FileSource : ISource
         }
         if (value.Length == 0)
         {
-            throw new System.ArithmeticException("Value cannot be empty.");
+            throw new ArgumentException("Value cannot be empty.", "value");
         }
 
         // A relative path resolves against the current working directory at the time of this call.
