@@ -62,7 +62,7 @@ internal sealed class FileTypeRegistry
         }
       }
     }
-    FileTypeRegistry.allNames = new List<string>((IEnumerable<string>) new HashSet<string>());
+    FileTypeRegistry.allNames = new List<string>((IEnumerable<string>) new HashSet<string>(FileTypeRegistry.knownNames.Concat(dictionary.Values)));
     FileTypeRegistry.allNames.Sort();
   }
 
