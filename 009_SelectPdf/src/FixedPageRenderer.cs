@@ -191,11 +191,12 @@ internal sealed class FixedPageRenderer : IDisposable
 		}
 
 		// Render GlyphsTransform
+		RenderContext glyphState = null;
 		if (canvas.GlyphsRenderTransform != null)
 		{
-			// A second state is pushed for the glyph-specific transform; the variable now refers
-			// to this inner state, which is the one restored at the end.
-			state = this._graphics.PushState();
+			// A second state is pushed for the glyph-specific transform; it is restored before
+			// the outer state.
+			glyphState = this._graphics.PushState();
 			this.SetRenderTransform(canvas.GlyphsRenderTransform.MatrixTransform.Matrix);
 		}
 
@@ -244,7 +245,7 @@ internal sealed class FixedPageRenderer : IDisposable
 				// Brush from the Fill string, either a colour or a resource key; null when the
 				// glyphs have no Fill attribute.
 				CloneableNode imageBrush = SetBrush(canvas.Fill);
-				if (canvas.Fill != null)
+				if (canvas.Fill != null && !canvas.Fill.Contains(StringResolver.Decode(-76001193)))
 				{
 					DeviceColor color = new DeviceColor(ColorTranslator.FromHtml(canvas.Fill));
 					// An alpha below 255 becomes a 0..1 opacity; for example alpha 128 gives
@@ -386,7 +387,7 @@ internal sealed class FixedPageRenderer : IDisposable
 									// width = advance × em size / 100, then converted; for example
 									// advance 50 at em size 20 gives 10 before conversion.
 									indices[i] = indices[i].Split(',')[1];
-									width = (float)(int.Parse(indices[i]) * canvas.FontRenderingEmSize / 100d);
+									width = (float)(ParseFloat(indices[i]) * canvas.FontRenderingEmSize / 100d);
 									width = this.ConvertAsSizeF((double)width);
 								}
 								// When the advance is wider than the glyph, the character is laid
@@ -438,6 +439,10 @@ internal sealed class FixedPageRenderer : IDisposable
 								this._graphics.RestoreState(state1);
 								state1 = null;
 							}
+							if (glyphState != null)
+							{
+								this._graphics.RestoreState(glyphState);
+							}
 							if (state != null)
 							{
 								this._graphics.RestoreState(state);
@@ -478,10 +483,10 @@ internal sealed class FixedPageRenderer : IDisposable
 				}
 				else if (isStroke == false)
 				{
-					// A run starting with U+2062 is drawn without its first two characters.
+					// A run starting with U+2062 is drawn without that first character.
 					if (canvas.UnicodeString.StartsWith("\u2062"))
 					{
-						string unicodeString = canvas.UnicodeString.Substring(2);
+						string unicodeString = canvas.UnicodeString.Substring(1);
 						this._graphics.DrawString(unicodeString, font, imageBrush, p, format);
 					}
 					else
@@ -494,7 +499,7 @@ internal sealed class FixedPageRenderer : IDisposable
 				{
 					if (canvas.UnicodeString.StartsWith("\u2062"))
 					{
-						string unicodeString = canvas.UnicodeString.Substring(2);
+						string unicodeString = canvas.UnicodeString.Substring(1);
 						this._graphics.DrawString(unicodeString, font, pen, imageBrush, p, format);
 					}
 					else
@@ -509,6 +514,10 @@ internal sealed class FixedPageRenderer : IDisposable
 					state1 = null;
 				}
 			}
+		}
+		if (glyphState != null)
+		{
+			this._graphics.RestoreState(glyphState);
 		}
 		if (state != null)
 		{
@@ -592,8 +601,13 @@ internal sealed class FixedPageRenderer : IDisposable
 						PointF p;
 						while (parser.TryReadPoint(out p))
 						{
-							myPath.AddLine(Start, this.TransformPoint(p)); 
-							Start = lastControl = this.TransformPoint(p);
+							PointF end = this.TransformPoint(p);
+							if (seg == 'l')
+							{
+								end = new PointF(Start.X + end.X, Start.Y + end.Y);
+							}
+							myPath.AddLine(Start, end); 
+							Start = lastControl = end;
 						}
 						break;
 					}
@@ -640,10 +654,11 @@ internal sealed class FixedPageRenderer : IDisposable
 						if (parser.TryReadNumber(out float am))
 						{
 							// H moves to an absolute x and keeps y; h below adds to x instead.
-							// Both start from lastPosition, not lastControl.
+							// Both start from the current point.
 							float ax = this.ConvertAsSizeF(am);
-							myPath.AddLine(lastPosition, new PointF(ax, lastPosition.Y));
-							lastPosition = new PointF(ax, lastPosition.Y);
+							PointF current = (lastControl != PointF.Empty) ? lastControl : lastPosition;
+							myPath.AddLine(current, new PointF(ax, current.Y));
+							lastControl = lastPosition = new PointF(ax, current.Y);
 						}
 						break;
 					}
@@ -653,8 +668,9 @@ internal sealed class FixedPageRenderer : IDisposable
 						if (parser.TryReadNumber(out float ay))
 						{
 							float aw = this.ConvertAsSizeF(ay);
-							myPath.AddLine(lastPosition, new PointF(lastPosition.X, aw));
-							lastPosition = new PointF(lastPosition.X, aw);
+							PointF current = (lastControl != PointF.Empty) ? lastControl : lastPosition;
+							myPath.AddLine(current, new PointF(current.X, aw));
+							lastControl = lastPosition = new PointF(current.X, aw);
 						}
 						break;
 					}
@@ -664,8 +680,9 @@ internal sealed class FixedPageRenderer : IDisposable
 						if (parser.TryReadNumber(out float an))
 						{
 							float av = this.ConvertAsSizeF(an);
-							myPath.AddLine(lastPosition, new PointF(lastPosition.X + av, lastPosition.Y));
-							lastPosition = new PointF(lastPosition.X + av, lastPosition.Y);
+							PointF current = (lastControl != PointF.Empty) ? lastControl : lastPosition;
+							myPath.AddLine(current, new PointF(current.X + av, current.Y));
+							lastControl = lastPosition = new PointF(current.X + av, current.Y);
 						}
 						break;
 					}
@@ -675,8 +692,9 @@ internal sealed class FixedPageRenderer : IDisposable
 						if (parser.TryReadNumber(out float au))
 						{
 							float at = this.ConvertAsSizeF(au);
-							myPath.AddLine(lastPosition, new PointF(lastPosition.X, lastPosition.Y + at));
-							lastPosition = new PointF(lastPosition.X, lastPosition.Y + at);
+							PointF current = (lastControl != PointF.Empty) ? lastControl : lastPosition;
+							myPath.AddLine(current, new PointF(current.X, current.Y + at));
+							lastControl = lastPosition = new PointF(current.X, current.Y + at);
 						}
 						break;
 					}
@@ -1011,6 +1029,7 @@ internal sealed class FixedPageRenderer : IDisposable
 								newPath.PathData.PathGeometry.PathFigure[0] = item;
 								RenderPath(newPath);
 							}
+							this.GetGraphics().RestoreState(state);
 							return;
 						}
 						// A single figure marked as not filled clears Fill, so no fill colour is
@@ -1079,7 +1098,7 @@ internal sealed class FixedPageRenderer : IDisposable
 			if (path.PathStroke.Item is LinearGradientBrushElement)
 			{
 				LinearGradientBrushElement lineBrush1 = path.PathStroke.Item as LinearGradientBrushElement;
-				pen = new Pen2(this.SetBrush(lineBrush1), (float)path.StrokeThickness);
+				pen = new Pen2(this.SetBrush(lineBrush1), this.ConvertAsSizeF(path.StrokeThickness));
 			}
 			else if (path.PathStroke.Item is ImageBrushElement)
 			{
@@ -1161,12 +1180,12 @@ internal sealed class FixedPageRenderer : IDisposable
 			else if (path.PathStroke.Item is SolidColorBrushElement)
 			{
 				ColorStyle solidBrush1 = new ColorStyle(new DeviceColor(ColorTranslator.FromHtml((path.PathStroke.Item as SolidColorBrushElement).Color)));
-				pen = new Pen2(solidBrush1, (float)path.StrokeThickness);
+				pen = new Pen2(solidBrush1, this.ConvertAsSizeF(path.StrokeThickness));
 			}
 			else if (path.PathStroke.Item is RadialGradientBrushElement)
 			{
 				RadialGradientBrushElement strokeRadiant = path.PathStroke.Item as RadialGradientBrushElement;
-				pen = new Pen2(this.SetBrush(strokeRadiant), (float)path.StrokeThickness);
+				pen = new Pen2(this.SetBrush(strokeRadiant), this.ConvertAsSizeF(path.StrokeThickness));
 			}
 			else if (path.PathStroke.Item is VisualBrushElement)
 			{
@@ -2041,7 +2060,7 @@ internal sealed class FixedPageRenderer : IDisposable
 		// canvas resources, then each parent canvas, then the page resources.
 		resourceKey = resourceKey.Trim(new char[] { '{', '}' }).Replace(StringResolver.Decode(-76001251), string.Empty);
 		object value = null;
-		int currentpageindex = this._page.GetDocument().GetPages().IndexOf(this._page.GetDocument());
+		int currentpageindex = this._page.GetDocument().GetPages().IndexOf(this._page);
 		object[] pageresource = null;
 
 		if (this._canvas != null)
@@ -2065,9 +2084,8 @@ internal sealed class FixedPageRenderer : IDisposable
 			}
 		}
 
-		// Page resources are searched only when there is no current canvas or the last canvas
-		// dictionary consulted was null.
-		if (pageresource == null && this._package.GetPageParts()[currentpageindex].FixedPageResources != null)
+		// Page resources are searched when no canvas dictionary held the key.
+		if (value == null && this._package.GetPageParts()[currentpageindex].FixedPageResources != null)
 		{
 			pageresource = this.SetResourceDictionary(this._package.GetPageParts()[currentpageindex].FixedPageResources);
 			value = this.SetResourceKey(pageresource, resourceKey);
@@ -2158,7 +2176,7 @@ internal sealed class FixedPageRenderer : IDisposable
 				}
 			}
 		}
-		return value;
+		return null;
 	}
 
 	/// <summary>
