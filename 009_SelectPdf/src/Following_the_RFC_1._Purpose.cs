@@ -315,6 +315,7 @@ internal sealed class OpenTypeFontReader
             {
                 currentTable = j;
                 readPosition = y[j];
+                GetReader().SetPosition(y[j]);
 
                 k = GetReader().ReadInt32BigEndian();
                 ReadTableDirectory();
@@ -812,7 +813,7 @@ internal sealed class OpenTypeFontReader
             long test = GetLocaTable().GetOffset(a);
 
             recordsByIndex.TryGetValue(GetGlyphData().Width(), out TableRecord b);
-            if (test == -1 || b == null || test >= (b.abkr + b.abks)) {
+            if (test == -1 || b == null || test >= b.abks) {
                 return new PathNode(this, a);
             }
 
@@ -868,7 +869,7 @@ internal sealed class OpenTypeFontReader
                     points[1] = ScalePoint(a[i].GetPoint(), 100);
                     points[2] = ScalePoint(a[(i + 1) % a.Length].GetPoint(), 100);
                     i++;
-                    Outline.AddBezier(points[0], points[1], points[2], points[2]);
+                    Outline.AddBezier(points[0], TwoThirdsToward(points[0], points[1]), TwoThirdsToward(points[2], points[1]), points[2]);
                     yy = new PointF(points[2].X, points[2].Y);
                 }
                 else
@@ -879,7 +880,7 @@ internal sealed class OpenTypeFontReader
                     points[1] = ScalePoint(a[i].GetPoint(), 100);
                     points[2] = ScalePoint(MidPoint(a[i].GetPoint(), a[(i + 1) % a.Length].GetPoint()), 100);
 
-                    Outline.AddBezier(points[0], points[1], points[2], points[2]);
+                    Outline.AddBezier(points[0], TwoThirdsToward(points[0], points[1]), TwoThirdsToward(points[2], points[1]), points[2]);
                     yy = new PointF(points[2].X, points[2].Y);
                 }
             }
@@ -893,6 +894,8 @@ internal sealed class OpenTypeFontReader
     }
 
     private PointF MidPoint(PointF a, PointF c) => new PointF((float)((a.X + c.X) / 2d), (float)((a.Y + c.Y) / 2d));
+
+    private PointF TwoThirdsToward(PointF a, PointF c) => new PointF((float)(a.X + 2d * (c.X - a.X) / 3d), (float)(a.Y + 2d * (c.Y - a.Y) / 3d));
 
     /// <summary>
     /// Convert the em unit values to pdf point size unit values.
