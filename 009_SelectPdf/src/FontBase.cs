@@ -310,9 +310,10 @@ internal abstract class FontBase : NamedObjectTable, Font2
     public virtual Font GetMenuFont()
     {
         // Copies the name, point size and style into a new Font that the caller owns.
-        Font menuFont = SystemFonts.MenuFont;
-        //---------------------------------------------------------
-        return new Font(menuFont.Name, menuFont.SizeInPoints, menuFont.Style);
+        using (Font menuFont = SystemFonts.MenuFont) {
+            //---------------------------------------------------------
+            return new Font(menuFont.Name, menuFont.SizeInPoints, menuFont.Style);
+        }
     }
 
     /// <summary>
