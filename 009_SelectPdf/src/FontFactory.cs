@@ -127,7 +127,7 @@ internal sealed class FontFactory
         // Wraps the font returned by GetSource in a new proxy instead of building a new FontBase,
         // then copies settings over from the original proxy.
         TextMetricsProxy result = new TextMetricsProxy(fontResource.GetSource());
-        result.Italic(a.Width());
+        result.Width(a.Width());
         result.AutoSize(a.AutoSize());
         result.WordWrap(a.WordWrap());
         result.Italic(a.Italic());
@@ -189,6 +189,10 @@ internal sealed class FontFactory
                         if (seperatorPos >= 0)
                         {
                             value = value.Remove(seperatorPos, 1);
+                        }
+                        if (value == "HelveticaBoldOblique")
+                        {
+                            value = StandardFontFace.HelvetivaBoldOblique.ToString();
                         }
                         font = CreateStandardFont((StandardFontFace)Enum.Parse(typeof(StandardFontFace), value));
                         if (e != null)
