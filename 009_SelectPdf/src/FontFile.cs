@@ -339,8 +339,8 @@ internal sealed partial class FontFile : FontBase2
             UintQuad glyphRecord;
             tableRecords.TryGetValue(KeyTable.HashKey004, out glyphRecord);
             // Returns an uncached, empty LayoutItem in three cases: the locator reports -1, there
-            // is no HashKey004 record, or the offset reaches the record's third plus fourth value.
-            if (offset == -1L || glyphRecord == null || offset >= glyphRecord.GetThirdValue() + glyphRecord.GetFourthValue())
+            // is no HashKey004 record, or the offset reaches the record's fourth value.
+            if (offset == -1L || glyphRecord == null || offset >= glyphRecord.GetFourthValue())
             {
                 return new LayoutItem(this, glyphIndex);
             }
