@@ -76,7 +76,7 @@ internal sealed class FontFileParser
                     values.Split(new string[] { StringResolver.Decode(-75665965) }, StringSplitOptions.RemoveEmptyEntries);
                 for (int k = 0; k < 6; k++)
                 {
-                    fontBBox[k] = System.Convert.ToDouble(parts[k]);
+                    fontBBox[k] = System.Convert.ToDouble(parts[k], System.Globalization.CultureInfo.InvariantCulture);
                 }
             }
         }
@@ -151,6 +151,11 @@ internal sealed class FontFileParser
     private void ReadEncoding(byte[] data, int count, int[] charset)
     {
         bool hasData = data != null;
+        if (encodingOffset == 0 || encodingOffset == 1)
+        {
+            return;
+        }
+
         position = encodingOffset;
         int code = 0;
         string name;
@@ -195,14 +200,16 @@ internal sealed class FontFileParser
             }
 
             int glyph = 1;
+            int left = 0;
             for (int range = 0; range < rangeCount; range++)
             {
                 if (hasData)
                 {
                     code = data[position++] & 255;
+                    left = data[position++] & 255;
                 }
 
-                for (int step = 0; step <= code && glyph < count; glyph++, code++, step++)
+                for (int step = 0; step <= left && glyph < count; glyph++, code++, step++)
                 {
                     if (hasData)
                     {
@@ -642,14 +649,14 @@ internal sealed class FontFileParser
                 double fraction = ((data[offset + 3] & 255) << 8) + (data[offset + 4] & 255);
                 value = integerPart + fraction / 65536.0;
 
-                if (data[offset + 1] < 0)
+                if ((data[offset + 1] & 128) != 0)
                 {
                     if (trace)
                     {
                         Console.WriteLine(StringResolver.Decode(-75517534) + value.ToString());
                     }
 
-                    value = -value;
+                    value = fraction / 65536.0 - integerPart;
                 }
 
                 if (trace)
@@ -722,7 +729,7 @@ internal sealed class FontFileParser
                     }
                 }
 
-                value = (double)System.Convert.ToDouble(new string(chars, 0, digits));
+                value = (double)System.Convert.ToDouble(new string(chars, 0, digits), System.Globalization.CultureInfo.InvariantCulture);
             }
             else if (first < 247)
             {
