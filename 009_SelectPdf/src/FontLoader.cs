@@ -72,7 +72,8 @@ internal sealed class FontLoader
 	{
 		List<string> list = null;
 		name = name.ToLower();
-		string[] valueNames = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows NT\\CurrentVersion\\Fonts").GetValueNames();
+		using RegistryKey fontsKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows NT\\CurrentVersion\\Fonts");
+		string[] valueNames = fontsKey.GetValueNames();
 		var source = new List<string>(valueNames);
 		var list2 = new List<string>();
 		foreach (var item in source)
@@ -86,11 +87,11 @@ internal sealed class FontLoader
 
 			entry = entry.ToLower();
 			// The first pass returns as soon as a lower-cased value name equals the search string
-			// once the "(truetype)" and "(opentype)" markers are removed.
+			// once the "(truetype)" and "(opentype)" markers are removed and surrounding spaces trimmed.
 			if (entry.Replace("(truetype)", string.Empty).ToLower().Replace("(opentype)", string.Empty)
-				    .Equals(name))
+				    .Trim().Equals(name))
 			{
-				return (string)Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows NT\\CurrentVersion\\Fonts").GetValue(item);
+				return (string)fontsKey.GetValue(item);
 			}
 		}
 
@@ -130,7 +131,7 @@ internal sealed class FontLoader
             if (score > bestScore)
             {
                 bestScore = score;
-                bestFile = (string)Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\Windows NT\\CurrentVersion\\Fonts").GetValue(valueName);
+                bestFile = (string)fontsKey.GetValue(valueName);
             }
         }
 
