@@ -277,11 +277,11 @@ internal sealed class FontMetricsReader
         if (this.transformMatrix[1] != 0 || this.transformMatrix[3] != 0)
             this.width = (float)Math.Sqrt(Math.Pow(this.transformMatrix[0], 2) + Math.Pow(this.transformMatrix[1], 2));
 
-        this.height = this.transformMatrix[4];
+        this.height = this.transformMatrix[3];
 
-        // The same non-zero test switches height to the length of (element 3, element 4).
+        // The same non-zero test switches height to the length of (element 2, element 3).
         if (this.transformMatrix[1] != 0 || this.transformMatrix[3] != 0)
-            this.height = (float)Math.Sqrt(Math.Pow(this.transformMatrix[3], 2) + Math.Pow(this.transformMatrix[4], 2));
+            this.height = (float)Math.Sqrt(Math.Pow(this.transformMatrix[2], 2) + Math.Pow(this.transformMatrix[3], 2));
 
         // The offsets from nativeLine are added last, so they move the position but never change
         // the size.
@@ -303,10 +303,10 @@ internal sealed class FontMetricsReader
             if (this.transformMatrix[1] != 0 || this.transformMatrix[3] != 0)
                 this.width = (float)Math.Sqrt(Math.Pow(float.Parse(this.transformMatrix[0].ToString()), 2) + Math.Pow(float.Parse(this.transformMatrix[1].ToString()), 2));
 
-            this.height = this.transformMatrix[4];
+            this.height = this.transformMatrix[3];
 
             if (this.transformMatrix[1] != 0 || this.transformMatrix[3] != 0)
-                this.height = (float)Math.Sqrt(Math.Pow(this.transformMatrix[3], 2) + Math.Pow(this.transformMatrix[4], 2));
+                this.height = (float)Math.Sqrt(Math.Pow(this.transformMatrix[2], 2) + Math.Pow(this.transformMatrix[3], 2));
         }
         else
         {
@@ -416,7 +416,7 @@ internal sealed class FontMetricsReader
                                 // Otherwise the matrices combine element by element, not as a
                                 // matrix product. Example: [2,0,0,2,10,20] times [3,0,0,3,1,1]
                                 // gives [6,0,0,6,10,20].
-                                for (int c = 0; c < currValues.Length; c++)
+                                for (int c = 0; c < Math.Min(currValues.Length, this.transformMatrix.Length); c++)
                                     this.transformMatrix[c] = this.transformMatrix[c] * float.Parse(currValues[c], NumberStyles.Float, CultureInfo.InvariantCulture);
                             }
                         }
@@ -426,7 +426,7 @@ internal sealed class FontMetricsReader
                         {
                             // When the stored first element is exactly 1, the new line replaces
                             // the stored values outright.
-                            for (int c = 0; c < currValues.Length; c++)
+                            for (int c = 0; c < Math.Min(currValues.Length, this.transformMatrix.Length); c++)
                                 this.transformMatrix[c] = float.Parse(currValues[c], NumberStyles.Float, CultureInfo.InvariantCulture);
                         }
                     }
