@@ -155,6 +155,7 @@ internal sealed partial class FontSubsetter3
 
         this.CleanCatalog(document);
         this.ProcessAcroForm(document);
+        this.contentLists.Clear();
         this.ParsePageContents(document);
         this.RewritePages(document);
         this.ProcessPageObjects(document);
@@ -331,7 +332,7 @@ internal sealed partial class FontSubsetter3
                         // The operand names an entry in the pattern sub-dictionary of resources;
                         // when present, that pattern's nested XObjects lose one entry through
                         // StripPatternXObjectEntries. The operand itself is copied unchanged.
-                        PropertyBag3 patterns = this.ResolveDictionary(resources.GetValue(StringResolver.Decode(-75622437)));
+                        PropertyBag3 patterns = resources != null ? this.ResolveDictionary(resources.GetValue(StringResolver.Decode(-75622437))) : null;
                         string key = item.GetValues()[0].ToString().Replace(StringResolver.Decode(-75671065), string.Empty);
                         if (patterns != null && patterns.ContainsKey2(key))
                             this.StripPatternXObjectEntries(this.ResolveDictionary(patterns.GetValue(key)));
@@ -1157,7 +1158,7 @@ internal sealed partial class FontSubsetter3
                     float level = (float)Convert.ToDouble(item.GetValues()[0]);
                     if (op == StringResolver.Decode(-75684942) && this.hasFillAlpha)
                         level = level * this.fillAlpha + (1f - this.fillAlpha);
-                    else if (op == StringResolver.Decode(-75684942) && this.hasStrokeAlpha)
+                    else if (op != StringResolver.Decode(-75684942) && this.hasStrokeAlpha)
                         level = level * this.strokeAlpha + (1f - this.strokeAlpha);
                     level = (float)Math.Round((double)level, 2);
                     builder.Append(level.ToString());
@@ -1387,7 +1388,7 @@ internal sealed partial class FontSubsetter3
                                 lzwImage = false;
                             }
                         }
-                        else
+                        else if (i == 0)
                         {
                             lzwImage = false;
                         }
@@ -1787,7 +1788,7 @@ internal sealed partial class FontSubsetter3
         EmbeddedFileCollection files = document.GetBookmarks();
         if (files != null && files.GetCount() != 0)
         {
-            for (int index = 0; index < files.GetCount(); index++)
+            for (int index = files.GetCount() - 1; index >= 0; index--)
             {
                 DataCompressor file = files[index];
                 if (file.GetRecord() != null)
@@ -2295,16 +2296,17 @@ internal sealed partial class FontSubsetter3
     }
 
     /// <summary>
-    /// Creates a MemoryStream over source's underlying buffer and then copies whatever is left to
-    /// read from source into it, in 32 KB blocks, starting at position 0.
+    /// Creates a new MemoryStream and then copies whatever is left to read from source into it,
+    /// in 32 KB blocks, returning it at position 0.
     /// </summary>
     public Stream CloneStream(MemoryStream source)
     {
         byte[] buffer = new byte[32768];
-        Stream copy = new MemoryStream(source.GetBuffer());
+        Stream copy = new MemoryStream();
         int read;
         while ((read = source.Read(buffer, 0, buffer.Length)) > 0)
             copy.Write(buffer, 0, read);
+        copy.Position = 0L;
         return copy;
     }
 
@@ -2481,7 +2483,7 @@ internal sealed partial class FontSubsetter3
     /// Converts only a dictionary whose name value under the colour key equals one family, whose
     /// type passes IsSupportedShadingType, and which has a function entry that passes
     /// HasSupportedFunction. The name object is renamed in place and a four-value array under
-    /// another key becomes three 0–255 values. An integer of 0 under the type key selects
+    /// another key becomes three 0–1 values. An integer of 0 under the type key selects
     /// ConvertSampledFunction, 3 selects ConvertFunctionArray, and 2 selects
     /// ConvertExponentialFunction.
     /// </summary>
@@ -2501,6 +2503,8 @@ internal sealed partial class FontSubsetter3
         {
             ObjectArray2 background = this.ResolveArray(shading.GetValue(StringResolver.Decode(-75622405)));
             float[] rgb = this.CmykArrayToRgb(background);
+            for (int i = 0; i < rgb.Length; i++)
+                rgb[i] = rgb[i] / 255f;
             shading[StringResolver.Decode(-75622405)] = new ObjectArray2(rgb);
         }
 
@@ -2971,6 +2975,7 @@ internal sealed partial class FontSubsetter3
             {
                 this.GetOriginalFonts().Add(key.GetName(), font);
                 replacement = new PdfFont2(new Font(familyName, fontSize, style, GraphicsUnit.Point), true, false, true);
+                this.GetReplacementFonts().Add(key.GetName(), replacement);
             }
             else
             {
