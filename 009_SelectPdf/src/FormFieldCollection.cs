@@ -628,19 +628,19 @@ public sealed class FormFieldCollection : ItemCollection15
 	}
 
 	/// <summary>
-	/// Name cleanup runs only for items that are not DocumentNode2; DocumentNode2 items are simply
-	/// removed from the base list.
+	/// Name cleanup and detaching run for every field item before it is removed from the base
+	/// list.
 	/// </summary>
 	protected override void RemoveItemAt(int index)
 	{
-		if (index < 0 || index > GetItems().Count)
+		if (index < 0 || index >= GetItems().Count)
 		{
 			throw new IndexOutOfRangeException();
 		}
 
 		PropertyNode item = GetItems()[index] as PropertyNode;
 		PropertyNode field;
-		if (!(item is DocumentNode2))
+		if (item != null)
 		{
 			field = item;
 			acroForm.AttachField(field);
@@ -768,25 +768,33 @@ public sealed class FormFieldCollection : ItemCollection15
 
 	}
 	/// <summary>
-	/// Builds the name caches on first use and reuses them afterwards. Lookup order is exact name,
+	/// Rebuilds the name caches on every lookup. Lookup order is exact name,
 	/// name cut at the first '[', exact label, then label cut at '['. Example: an item named a[0]
 	/// is found by either a or a[0]. The first match wins.
 	/// </summary>
 	private int IndexOfName(string name)
 	{
 		int index = -1;
+		fieldNames = null;
+		labels = null;
 		if (fieldNames == null)
 		{
 			fieldNames = new List<string>();
 			baseFieldNames = new List<string>();
-			foreach (PropertyNode field in GetItems())
+			foreach (object item in GetItems())
 			{
-				if (field.GetName() != null)
+				PropertyNode field = item as PropertyNode;
+				if (field != null && field.GetName() != null)
 				{
 					fieldNames.Add(field.GetName());
 					// Split('[')[0] keeps the text before the first '['; a name without '[' is
 					// kept whole.
 					baseFieldNames.Add(field.GetName().Split('[')[0]);
+				}
+				else
+				{
+					fieldNames.Add(null);
+					baseFieldNames.Add(null);
 				}
 			}
 		}
@@ -806,10 +814,19 @@ public sealed class FormFieldCollection : ItemCollection15
 			{
 				labels = new List<string>();
 				baseLabels = new List<string>();
-				foreach (DocumentNode2 node in GetItems())
+				foreach (object item in GetItems())
 				{
-					labels.Add(node.Label());
-					baseLabels.Add(node.Label().Split('[')[0]);
+					DocumentNode2 node = item as DocumentNode2;
+					if (node != null)
+					{
+						labels.Add(node.Label());
+						baseLabels.Add(node.Label().Split('[')[0]);
+					}
+					else
+					{
+						labels.Add(null);
+						baseLabels.Add(null);
+					}
 				}
 			}
 
@@ -849,21 +866,24 @@ public sealed class FormFieldCollection : ItemCollection15
 		int index = IndexOfName(name);
 		if (index > -1)
 		{
-			value = (GetItems()[index] as TextFieldWidget).Text();
-			return true;
+			TextFieldWidget textField = GetItems()[index] as TextFieldWidget;
+			if (textField != null)
+			{
+				value = textField.Text();
+				return true;
+			}
 		}
 
 		return false;
 	}
 	private FormDataManager acroForm;
 	/// <summary>
-	/// Built by IndexOfName on first lookup; removals delete entries, but AddItem does not add to
-	/// it.
+	/// Rebuilt by IndexOfName on every lookup; removals also delete entries.
 	/// </summary>
 	private List<string> fieldNames;
 	private List<string> baseFieldNames;
 	/// <summary>
-	/// Label caches built once by IndexOfName and not changed afterwards.
+	/// Label caches rebuilt by IndexOfName on every lookup.
 	/// </summary>
 	private List<string> labels;
 	private List<string> baseLabels;
