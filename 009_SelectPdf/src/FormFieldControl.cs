@@ -178,12 +178,16 @@ internal sealed class FormFieldControl : IFormField2, IFormControl, IDisposable,
             }
             return tag.GetText();
         }
-        // A null value first removes the entry. Afterwards the cached or newly created TextString
-        // is updated in place, so the dictionary and the cache share one object.
+        // A null value removes the entry and clears the cache. Otherwise the cached or newly created
+        // TextString is updated in place, so the dictionary and the cache share one object.
         set
         {
             if (value == null && fieldDictionary.GetItem(StringResolver.Decode(-75576898)) != null)
+            {
                 fieldDictionary.RemoveNamed(StringResolver.Decode(-75576898));
+                tag = null;
+                return;
+            }
 
             if (tag == null)
             {
@@ -318,7 +322,7 @@ internal sealed class FormFieldControl : IFormField2, IFormControl, IDisposable,
             if (defaultFont == null)
             {
                 defaultFont = Page.GetDocument().GetDefaultFont();
-                if (GetDefaultAppearance().GetText() != string.Empty)
+                if (GetDefaultAppearance() != null && GetDefaultAppearance().GetText() != string.Empty)
                 {
                     DefaultAppearance appearance = ParseDefaultAppearance(GetDefaultAppearance().GetText());
                     defaultFont = GetFont(appearance.FontName);
@@ -414,8 +418,8 @@ internal sealed class FormFieldControl : IFormField2, IFormControl, IDisposable,
         {
             // Switches the name string to Unicode encoding when XML data is attached, so the name
             // is written in the same form the data document matching relies on.
-            if (formNode.GetRoot() != null)
-                (fieldDictionary.GetItem(StringResolver.Decode(-75685771)) as TextString).SetEncoding(TextString.TextEncoding.Unicode);
+            if (formNode.GetRoot() != null && writer.WriteObject(fieldDictionary.GetItem(StringResolver.Decode(-75685771))) is TextString)
+                (writer.WriteObject(fieldDictionary.GetItem(StringResolver.Decode(-75685771))) as TextString).SetEncoding(TextString.TextEncoding.Unicode);
 
             if (Kind == FieldKind.RadioGroup)
             {
@@ -518,6 +522,8 @@ internal sealed class FormFieldControl : IFormField2, IFormControl, IDisposable,
                     Match match = pattern.Match(Name);
                     string nodeName = match.Groups[StringResolver.Decode(-75892619)].Value;
                     string indexText = match.Groups[StringResolver.Decode(-75892730)].Value;
+                    if (nodeName == string.Empty)
+                        nodeName = Name;
                     XmlNodeList nodes = formNode.GetRoot().GetDataDocument().FindNodes(nodeName);
                     int index = indexText == string.Empty ? 0 : int.Parse(indexText, CultureInfo.InvariantCulture);
                     XmlNode node = nodes[index];
@@ -1416,7 +1422,7 @@ internal sealed class FormFieldControl : IFormField2, IFormControl, IDisposable,
         RenderContext2 context = renderer.GetTransform();
         context.Alignment = GetHorizontalAlign();
         context.Mode = (fieldFlags & 4096) > 0 ? EditMode.MultiLine : EditMode.SingleLine;
-        context.TextColor = ParseColor(appearance.GetText());
+        context.TextColor = ParseColor(appearance == null ? null : appearance.GetText());
 
         // Flips the rectangle's Y so the area uses the same top-down coordinates as GetBounds.
         float top = Page.GetSize().Height - area.Y;
@@ -1611,7 +1617,7 @@ internal sealed class FormFieldControl : IFormField2, IFormControl, IDisposable,
         int firstIndex = 0;
         string selected;
         object raw = GetRawValue();
-        if (raw is string)
+        if (raw == null || raw is string)
             selected = raw as string;
         else if (raw is PdfArray)
             selected = ((raw as PdfArray)[0] as TextString).GetText();
@@ -1619,21 +1625,22 @@ internal sealed class FormFieldControl : IFormField2, IFormControl, IDisposable,
             selected = (raw as TextString).GetText();
         else
             throw new Exception(StringResolver.Decode(-75892597));
-        selected = UnquoteValue(selected);
+        if (selected != null)
+            selected = UnquoteValue(selected);
 
         // Exact string comparison. With duplicate options, the last match wins.
         for (int index = 0, count = options.Length; index < count; index++)
         {
-            if (options[index] == selected)
+            if (GetExportValue(index) == selected)
                 selectedIndex = index;
         }
 
         if (selectedIndex > -1)
         {
             // Scrolls when the selection lies beyond the visible height. For example, height 50,
-            // font size 10 and selectedIndex 7 give 70 > 50, so firstIndex = 7 - 5 = 2.
-            if (fontSize * selectedIndex > area.Height)
-                firstIndex = selectedIndex - (int)(area.Height / fontSize);
+            // font size 10 and selectedIndex 7 give 80 > 50, so firstIndex = 7 + 1 - 5 = 3.
+            if (fontSize * (selectedIndex + 1) > area.Height)
+                firstIndex = selectedIndex + 1 - (int)(area.Height / fontSize);
 
             // Places the highlight one line height below the selected row's top plus a 20%
             // descent. For example, height 50, font size 10, selection 2 and no scroll give y = 50
@@ -1760,7 +1767,7 @@ internal sealed class FormFieldControl : IFormField2, IFormControl, IDisposable,
         builder.Append(StringResolver.Decode(-75751888));
         builder.Append('(');
         builder.Append(' ');
-        builder.Append(text);
+        builder.Append(text.Replace("\\", "\\\\").Replace("(", "\\(").Replace(")", "\\)"));
         builder.Append(')');
         builder.Append(' ');
         builder.Append(StringResolver.Decode(-75525342));
@@ -1779,9 +1786,9 @@ internal sealed class FormFieldControl : IFormField2, IFormControl, IDisposable,
         string token = reader.ReadToken();
         while (token != null && token != string.Empty)
         {
-            token = reader.ReadToken();
             if (token == StringResolver.Decode(-75526122) || (token == StringResolver.Decode(-75685114) || token == StringResolver.Decode(-75684934)))
                 return false;
+            token = reader.ReadToken();
         }
         return true;
     }
@@ -1812,6 +1819,19 @@ internal sealed class FormFieldControl : IFormField2, IFormControl, IDisposable,
                 return null;
         }
         return result;
+    }
+
+    /// <summary>
+    /// Returns the export value of the option at index: the first element of a pair, or the
+    /// string itself.
+    /// </summary>
+    private string GetExportValue(int index)
+    {
+        PdfArray options = writer.WriteObject(fieldDictionary.GetItem(StringResolver.Decode(-75578241))) as PdfArray;
+        PdfObject item = writer.WriteObject(options[index]);
+        if (item is PdfArray)
+            item = writer.WriteObject((item as PdfArray)[0]);
+        return (item as TextString).GetText();
     }
 
     /// <summary>
