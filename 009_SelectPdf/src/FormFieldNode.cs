@@ -117,8 +117,8 @@ internal sealed class FormFieldNode : DrawingCanvas
             PdfObject entry = stream.GetItem(StringResolver.Decode(-75671123));
             PdfArray items;
             // A referenced entry may point to an array, which is extended. It may instead point to
-            // one payload; a new empty array then replaces it on the stream, so the entry ends up
-            // holding only the new payload's reference. Any other target raises an exception.
+            // one payload; a new array holding that reference then replaces it on the stream, and
+            // the new payload's reference is appended. Any other target raises an exception.
             if (entry is WrappedSource)
             {
                 PdfObject resolved = this._writer.WriteObject(entry);
@@ -129,12 +129,18 @@ internal sealed class FormFieldNode : DrawingCanvas
                 else if (resolved is BufferedPayload)
                 {
                     items = new PdfArray();
+                    items.AddItem(entry);
                     stream.SetNamed(StringResolver.Decode(-75671123), items);
                 }
                 else
                 {
                     throw new Exception(StringResolver.Decode(-75892597));
                 }
+            }
+            else if (entry == null)
+            {
+                items = new PdfArray();
+                stream.SetNamed(StringResolver.Decode(-75671123), items);
             }
             else
             {
