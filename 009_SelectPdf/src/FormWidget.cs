@@ -313,6 +313,12 @@ internal abstract class FormWidget : PropertyNode
         {
             ts = mgr.GetDocument().WriteObject(
                 m.GetValue(StringResolver.Decode(-75575491))) as ObjectArray2;
+
+            // A stored value that does not resolve to an array is replaced by a new one.
+            if (ts == null)
+            {
+                ts = new ObjectArray2();
+            }
         }
         else
         {
