@@ -50,13 +50,14 @@ internal sealed class FormWidgetAnnotation : Annotation3
       else
       {
         // The field parent is used only when it has a fill; otherwise the key is cleared. This
-        // branch also clears the entry that SetValue writes, while fieldValue keeps its text.
+        // branch also clears the entry that SetValue writes, and resets fieldValue to match.
         if (this.fieldParent != null && this.fieldParent.GetFillInternal() != null)
           this.GetProperties().SetWrapped(StringResolver.Decode(-75574937), (ISource) this.fieldParent);
         else
           this.GetProperties().SetEntry(StringResolver.Decode(-75574937), (PdfObject2) null);
         this.GetProperties().SetWrapped(StringResolver.Decode(-75577383), (ISource) this.shapeStyle);
         this.GetProperties().SetEntry(StringResolver.Decode(-75564402), (PdfObject2) null);
+        this.fieldValue = null;
       }
     }
 
