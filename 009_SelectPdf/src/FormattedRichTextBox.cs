@@ -285,8 +285,8 @@ internal sealed class FormattedRichTextBox : RichTextBox
 		int num = charFormat.crTextColor;
 		int num2 = this.defaultFontHeight;
 		text = this.baseFont.Name;
-		// The normalised colour components are truncated to int before packing.
-		num = this.ToRgb((int)this.currentColor.GetRedNormalized(), (int)this.currentColor.GetGreenNormalized(), (int)this.currentColor.GetBlueNormalized());
+		// The current colour is converted and packed like the other colours.
+		num = this.ToRgb((Color)this.currentColor);
 		num2 = this.defaultFontHeight;
 		charFormat.szFaceName = new char[32];
 		// At most 31 characters go into the 32-char buffer, so the last slot stays '\0' and longer
@@ -299,32 +299,40 @@ internal sealed class FormattedRichTextBox : RichTextBox
 		this.HideSelection = true;
 		// Paired with the EndUpdate at the end; each RenderNode call nests its own pair inside
 		// this one.
+		int depth = this.updateDepth;
 		this.BeginUpdate();
-		markup = markup.Replace("<ins>", "<u>");
-		markup = markup.Replace("<del>", "<u>");
-		markup = markup.Replace("</ins>", "</span>");
-		markup = markup.Replace("</del>", "</span>");
-		// Wrapping everything in one span gives the parser a single root, so bare text or several
-		// top-level nodes still load; malformed markup makes LoadXml throw.
-		string text2 = "<span>" + markup + "</span>";
-		XmlDocument xmlDocument = new XmlDocument();
-		// With no resolver, external references are not fetched. Whitespace is preserved so that
-		// spaces between tags become text nodes and are rendered.
-		xmlDocument.XmlResolver = null;
-		xmlDocument.PreserveWhitespace = true;
-		xmlDocument.LoadXml(text2);
-		foreach (XmlNode node in xmlDocument.ChildNodes[0].ChildNodes)
+		try
 		{
-			this.RenderNode(node, ref charFormat, ref paraFormat);
-			this.insideChild = false;
-			num = this.ToRgb((Color)this.defaultColor);
-			charFormat.crTextColor = num;
+			markup = markup.Replace("<ins>", "<u>");
+			markup = markup.Replace("<del>", "<u>");
+			markup = markup.Replace("</ins>", "</u>");
+			markup = markup.Replace("</del>", "</u>");
+			// Wrapping everything in one span gives the parser a single root, so bare text or several
+			// top-level nodes still load; malformed markup makes LoadXml throw.
+			string text2 = "<span>" + markup + "</span>";
+			XmlDocument xmlDocument = new XmlDocument();
+			// With no resolver, external references are not fetched. Whitespace is preserved so that
+			// spaces between tags become text nodes and are rendered.
+			xmlDocument.XmlResolver = null;
+			xmlDocument.PreserveWhitespace = true;
+			xmlDocument.LoadXml(text2);
+			foreach (XmlNode node in xmlDocument.ChildNodes[0].ChildNodes)
+			{
+				this.RenderNode(node, ref charFormat, ref paraFormat);
+				this.insideChild = false;
+				num = this.ToRgb((Color)this.defaultColor);
+				charFormat.crTextColor = num;
+			}
+			// Leaves the caret after all the text with nothing selected.
+			this.SelectionStart = this.TextLength + 1;
+			this.SelectionLength = 0;
 		}
-		// Leaves the caret after all the text with nothing selected.
-		this.SelectionStart = this.TextLength + 1;
-		this.SelectionLength = 0;
-		this.EndUpdate();
-		this.HideSelection = false;
+		finally
+		{
+			this.updateDepth = depth + 1;
+			this.EndUpdate();
+			this.HideSelection = false;
+		}
 	}
 
 	/// <summary>
