@@ -1335,7 +1335,7 @@ internal sealed partial class FrameImageEncoder : BufferedPayload, ImageSource
             // Encodes the packed rows using the image width and height; ExtractPixelData returns
             // this output without Flate compression.
             byte[] encoded = writer.Encode(packed, bmp.Width, bmp.Height);
-            output.Write(encoded, 0, encoded.Length - 1);
+            output.Write(encoded, 0, encoded.Length);
             bmp.UnlockBits(data);
         }
 
