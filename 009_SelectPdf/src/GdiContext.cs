@@ -133,14 +133,29 @@ sealed class GdiContext : IDisposable
     {
         if (path != value)
         {
-            // The old path is disposed only when the cache does not own it, so a shared path
-            // survives being replaced. Passing the current path again does nothing.
-            if ((path != null) && (! GetNativeApi().ContainsResource(path)))
+            // The old path is disposed only when neither the cache nor a saved state holds it, so
+            // a shared path survives being replaced. Passing the current path again does nothing.
+            if ((path != null) && (! GetNativeApi().ContainsResource(path)) && (! IsPathSaved(path)))
             {
                 path.Dispose();
             }
             this.path = value;
         }
+    }
+
+    private bool IsPathSaved(System.Drawing.Drawing2D.GraphicsPath value)
+    {
+        if (stateStack != null)
+        {
+            foreach (GdiContext state in stateStack)
+            {
+                if (state.path == value)
+                {
+                    return true;
+                }
+            }
+        }
+        return false;
     }
 
     /// <summary>
@@ -217,7 +232,7 @@ sealed class GdiContext : IDisposable
 
     public BackgroundMode GetBackgroundMode()
     {
-        int mode = GdiNativeMethods.GetArcDirection(GetDeviceHandle());
+        int mode = GetBkMode(GetDeviceHandle());
         if (mode == 0)
         {
             MetafileRenderer3.Require(false);
@@ -227,12 +242,18 @@ sealed class GdiContext : IDisposable
 
     public void SetBackgroundMode(BackgroundMode value)
     {
-        int result = GdiNativeMethods.SetArcDirection(GetDeviceHandle(), (int)value);
+        int result = SetBkMode(GetDeviceHandle(), (int)value);
         if (result == 0)
         {
             MetafileRenderer3.Require(false);
         }
     }
+
+    [System.Runtime.InteropServices.DllImport("gdi32.dll")]
+    private static extern int GetBkMode(System.IntPtr hdc);
+
+    [System.Runtime.InteropServices.DllImport("gdi32.dll")]
+    private static extern int SetBkMode(System.IntPtr hdc, int mode);
 
     public TextAlignment3 GetTextAlignment()
     {
@@ -362,6 +383,12 @@ sealed class GdiContext : IDisposable
             canvas.Dispose();
         }
 
+        if (graphics != null)
+        {
+            graphics.Dispose();
+            graphics = null;
+        }
+
         // This step also covers a canvas whose handle was never taken. Setting it to null makes a
         // second Dispose skip this step.
         if (canvas != null)
@@ -481,6 +508,8 @@ sealed class GdiContext : IDisposable
         // The snapshot copies references, not objects. It shares the font, pen, brush, path,
         // Graphics, handle, cache and the stack itself with this instance.
         this.CopyTo(state);
+        state.canvas.Dispose();
+        state.canvas = null;
         /// Backup this graphics.
         GetStateStack().Push(state);
     }
