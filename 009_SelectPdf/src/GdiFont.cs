@@ -103,12 +103,12 @@ internal sealed class GdiFont : FontBase
 
 	public override bool IsItalic()
 	{
-		return font.Strikeout;
+		return font.Italic;
 	}
 
 	public override bool IsBold()
 	{
-		return font.Underline;
+		return font.Bold;
 	}
 
 	public bool IsItalic2()
@@ -353,10 +353,10 @@ internal sealed class GdiFont : FontBase
 			FontStyle style = GetFont().Style;
 
 			if (IsBold())
-				style &= FontStyle.Underline;
+				style |= FontStyle.Bold;
 
 			if (IsItalic())
-				style &= FontStyle.Strikeout;
+				style |= FontStyle.Italic;
 
 			result = new Font(GetFont().Name, FontSize(), style);
 		}
@@ -386,8 +386,8 @@ internal sealed class GdiFont : FontBase
 	{
 		SetTrueTypeFormat();
 
-		IsBold((GetFont().Style & FontStyle.Underline) > 0);
-		IsItalic((GetFont().Style & FontStyle.Strikeout) > 0);
+		IsBold((GetFont().Style & FontStyle.Bold) > 0);
+		IsItalic((GetFont().Style & FontStyle.Italic) > 0);
 
 		FontSize(font.SizeInPoints);
 
@@ -410,6 +410,7 @@ internal sealed class GdiFont : FontBase
 
 		// A nonzero return means success, and only then are the char range, line height and widths
 		// taken.
+		string error = null;
 		bool keep = GdiNative.GetOutlineTextMetrics(hdc, 212, ref outlineTextMetrics) != 0;
 
 		if (keep)
@@ -443,7 +444,7 @@ internal sealed class GdiFont : FontBase
 			var pBuffer = new byte[pLength];
 			Marshal.Copy(lpMsgBuf, pBuffer, 0, (int)pLength);
 			Marshal.FreeHGlobal(lpMsgBuf);
-			string s = Encoding.ASCII.GetString(pBuffer);
+			error = Encoding.ASCII.GetString(pBuffer);
 		}
 
 		GdiNative.SelectObject(hdc, sf);
@@ -452,7 +453,10 @@ internal sealed class GdiFont : FontBase
 
 		f.Dispose();
 
-		// Runs on both the success and failure paths, after the HDC has been released.
+		if (error != null)
+			throw new Exception(error);
+
+		// Runs after the HDC has been released; a failure has already thrown above.
 		SetupWidths();
 	}
 
@@ -492,7 +496,7 @@ internal sealed class GdiFont : FontBase
 		Size sz = Size.Empty;
 		for (int i = 0, c = widths.Length; i < c; i++)
 		{
-			string fill = (GetFirstCharIndex() + i).ToString();
+			string fill = ((char)(GetFirstCharIndex() + i)).ToString();
 			GdiNative.GetTextExtentPoint(hdc, fill, fill.Length, ref sz);
 			widths[i] = sz.Width;
 			if (GdiNative.GetCharABCWidths(hdc, s, s, ref abcWidths))
