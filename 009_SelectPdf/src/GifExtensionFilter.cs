@@ -124,7 +124,8 @@ internal sealed class GifExtensionFilter : IStreamProvider2
                                 // Graphics Control
                                 if (iSize < 4)
                                     iSize = 4;
-                                frReader.ReadBytes(4);
+                                frReader.ReadBytes(iSize);
+                                SkipSubBlocks();
                                 break;
                             case 0x01:
                                 // Plain text extension
@@ -222,7 +223,9 @@ internal sealed class GifExtensionFilter : IStreamProvider2
                     incMemoryStream.Write(b, 0, iByte + 1);
                 }
 
-                if (iResult != null)
+                // The last 257 bytes are the extension's fixed trailer, not data; shorter data has
+                // no trailer to strip and is not written.
+                if (iResult != null && iResult.Length >= 257)
                 {
                     GetOutputStream().Write(iResult, 0, iResult.Length - 257);
                 }
