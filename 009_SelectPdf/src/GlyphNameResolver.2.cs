@@ -82,8 +82,8 @@ internal static partial class GlyphNameResolver
             {
                 return GlyphNameResolver.ParseHexChar(name.Substring(1, name.Length - 1));
             }
-            // Any other name missing from the table throws.
-            throw new ArgumentException("Not implemented.");
+            // Any other name missing from the table maps to '\0'.
+            return '\0';
         }
     }
 }
