@@ -79,6 +79,10 @@ internal class GlyphRun
 
 	internal List<string> GetTexts()
 	{
+		if (texts == null)
+		{
+			texts = new List<string>();
+		}
 		return texts;
 	}
 
