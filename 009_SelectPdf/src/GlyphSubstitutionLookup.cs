@@ -47,11 +47,15 @@ internal sealed class GlyphSubstitutionLookup : DocumentElement
                 list.Add(oth);
             }
         }
-        // A firstChar of 65535 adds nothing; any other value adds its VertexList after those of
-        // sortedGlyphs.
+        // A firstChar of 65535 adds nothing; any other value adds its VertexList, if the owner
+        // returns one, after those of sortedGlyphs.
         if (this.firstChar != 65535)
         {
-            list.Add(this.GetOwner().iav(this.firstChar));
+            VertexList first = this.GetOwner().iav(this.firstChar);
+            if (first != null)
+            {
+                list.Add(first);
+            }
         }
         return list;
     }
