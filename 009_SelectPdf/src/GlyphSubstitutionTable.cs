@@ -100,7 +100,7 @@ internal sealed class GlyphSubstitutionTable : RecordFactory2
     internal override void WriteTo(BinarySerializer writer)
     {
         GetCoverage().WriteTo(writer);
-        writer.WriteUInt16((ushort)componentOffsets.Length);
+        writer.WriteUInt16((ushort)GetComponents().Length);
         LazyChildList[] array = GetComponents();
         foreach (LazyChildList component in array)
         {
