@@ -254,6 +254,7 @@ internal abstract class GlyphTextRenderer : DrawableElement
         SetText(GetText().Replace(StringResolver.Decode(-75512792), string.Empty));
         if (!IsValid(GetText().Replace(StringResolver.Decode(-75512792), string.Empty)))
         {
+            SetText(originalText);
             throw new EncodingException(StringResolver.Decode(-75510441));
         }
         // Cached in preparedText so that ComputeWidth, called below when Size is set, measures
@@ -353,6 +354,7 @@ internal abstract class GlyphTextRenderer : DrawableElement
             ComputeSize();
             // Sums every glyph's element units. SumGlyphUnits also counts odd-length glyphs into
             // oddGlyphCount, which joins the divisor so each glyph gap can be one line width.
+            oddGlyphCount = 0;
             float unitSum = 0f;
             string chars = encoded;
             for (int k = 0; k < chars.Length; k++)
@@ -1449,11 +1451,11 @@ internal abstract class GlyphTextRenderer : DrawableElement
             x = GetBorder().GetZ() + bounds.Left;
         }
         y = bounds.Top;
-        // Both placements start the bars GetBorder().GetY() from the top. A Top caption is clamped
-        // to y ≥ 0 above them.
+        // Bars start GetBorder().GetY() from the top. A Top caption takes that place and the bars
+        // move down by its height and the caption gap.
         if (GetCaptionPlacement() == CaptionPlacement.Top)
         {
-            y = origin.Y + GetBorder().GetY();
+            y = origin.Y + GetBorder().GetY() + textSize.Height + captionGap;
         }
         else
         {
@@ -1550,7 +1552,7 @@ internal abstract class GlyphTextRenderer : DrawableElement
             }
             if (captionPlacement == CaptionPlacement.Top)
             {
-                RectangleF layoutRectangle = new RectangleF(new PointF(x, origin.Y + GetBorder().GetY() - captionGap - textSize.Height), new SizeF(captionWidth, textSize.Height));
+                RectangleF layoutRectangle = new RectangleF(new PointF(x, origin.Y + GetBorder().GetY()), new SizeF(captionWidth, textSize.Height));
                 layoutRectangle.Y = ((layoutRectangle.Y < 0f) ? 0f : layoutRectangle.Y);
                 graphics.DrawString(GetText(), drawFont, textBrush, layoutRectangle, stringFormat);
             }
@@ -1559,7 +1561,12 @@ internal abstract class GlyphTextRenderer : DrawableElement
                 RectangleF layoutRectangle = new RectangleF(new PointF(x, origin.Y + GetBorder().GetW() + GetCaptionGap() + GetScale() - 2f), new SizeF(captionWidth, textSize.Height));
                 graphics.DrawString(GetText(), drawFont, textBrush, layoutRectangle, stringFormat);
             }
+            textBrush.Dispose();
+            stringFormat.Dispose();
         }
+        graphics.Dispose();
+        drawFont.Dispose();
+        backgroundBrush.Dispose();
         SetBorder(originalBorder);
         SetText(originalText);
         return bitmap;
@@ -1675,7 +1682,7 @@ internal abstract class GlyphTextRenderer : DrawableElement
         y = bounds.Top;
         if (GetCaptionPlacement() == CaptionPlacement.Top)
         {
-            y = origin.Y + GetBorder().GetY();
+            y = origin.Y + GetBorder().GetY() + textSize.Height + captionGap;
         }
         else
         {
@@ -1758,7 +1765,7 @@ internal abstract class GlyphTextRenderer : DrawableElement
             }
             if (captionPlacement == CaptionPlacement.Top)
             {
-                RectangleF layoutRectangle = new RectangleF(new PointF(x, origin.Y + GetBorder().GetY() - captionGap - textSize.Height), new SizeF(captionWidth, textSize.Height));
+                RectangleF layoutRectangle = new RectangleF(new PointF(x, origin.Y + GetBorder().GetY()), new SizeF(captionWidth, textSize.Height));
                 layoutRectangle.Y = ((layoutRectangle.Y < 0f) ? 0f : layoutRectangle.Y);
                 graphics.DrawString(GetText(), drawFont, textBrush, layoutRectangle, stringFormat);
             }
@@ -1783,7 +1790,12 @@ internal abstract class GlyphTextRenderer : DrawableElement
                 RectangleF layoutRectangle = new RectangleF(new PointF(x, origin.Y + GetBorder().GetW() + GetCaptionGap() + GetScale() - 2f), new SizeF(captionWidth, textSize.Height + GetCaptionGap()));
                 graphics.DrawString(GetText(), drawFont, textBrush, layoutRectangle, stringFormat);
             }
+            textBrush.Dispose();
+            stringFormat.Dispose();
         }
+        graphics.Dispose();
+        drawFont.Dispose();
+        backgroundBrush.Dispose();
         SetBorder(originalBorder);
         SetText(originalText);
         return bitmap;
@@ -2136,8 +2148,10 @@ internal abstract class GlyphTextRenderer : DrawableElement
     /// </summary>
     internal float DrawGlyphRun(ref Graphics graphics, RectangleF rect)
     {
-        SolidBrush solidBrush = new SolidBrush(Color.FromArgb((int)GetForegroundBrush().ToArgb3()));
-        graphics.FillRectangle(solidBrush, rect);
+        using (SolidBrush solidBrush = new SolidBrush(Color.FromArgb((int)GetForegroundBrush().ToArgb3())))
+        {
+            graphics.FillRectangle(solidBrush, rect);
+        }
         return rect.Width;
     }
 }
