@@ -115,7 +115,7 @@ sealed class GradientBrush2 : ColorSpaceResource
             startPoint = Add(center, Scale(axis, -x));
         }
 
-        SetCoordinates(endPoint, startPoint);
+        SetCoordinates(startPoint, endPoint);
 
     }
 
