@@ -69,6 +69,7 @@ internal sealed class GradientFillPainter : ColorizedNode
         double y1 = 0d;
         double x2 = 0d;
         double y2 = 0d;
+        LinearGradientBrush br = null;
 
         try
         {
@@ -165,10 +166,8 @@ internal sealed class GradientFillPainter : ColorizedNode
 
             #endregion
 
-            LinearGradientBrush br;
-
             // For a PenColorSource whose paint is a GradientFill, directly or through a
-            // ColorReference, with a nonzero M11 or M22, the points chosen above are replaced.
+            // ColorReference, with nonzero M11 and M22, the points chosen above are replaced.
             // Coordinates are scaled to measure bounds with a temporary brush, then divided back,
             // so x1 to y2 end up as the unscaled coordinates.
             if (GetBrush() is PenColorSource)
@@ -177,7 +176,7 @@ internal sealed class GradientFillPainter : ColorizedNode
                 ColorReference reference = source.GetPaint() as ColorReference;
                 if (reference != null)
                 {
-                    if ((transform.M11() != 0d || transform.M22() != 0d) &&
+                    if ((transform.M11() != 0d && transform.M22() != 0d) &&
                         reference.Source().Resolve() is GradientFill)
                     {
                         x1 = (GetCoords()[0] as NumericValue).FloatValue() * transform.M11();
@@ -191,6 +190,7 @@ internal sealed class GradientFillPainter : ColorizedNode
                                 new PointF((float)x2, (float)y2),
                                 startGdi, stopGdi);
                             bounds = br.Rectangle;
+                            br.Dispose();
                         }
                         x1 /= transform.M11();
                         y1 /= transform.M22();
@@ -198,7 +198,7 @@ internal sealed class GradientFillPainter : ColorizedNode
                         y2 /= transform.M22();
                     }
                 }
-                else if (transform.M11() != 0d || transform.M22() != 0d)
+                else if (transform.M11() != 0d && transform.M22() != 0d)
                 {
                     if (source.GetPaint() is GradientFill)
                     {
@@ -213,6 +213,7 @@ internal sealed class GradientFillPainter : ColorizedNode
                                 new PointF((float)x2, (float)y2),
                                 startGdi, stopGdi);
                             bounds = br.Rectangle;
+                            br.Dispose();
                         }
                         x1 /= transform.M11();
                         y1 /= transform.M22();
@@ -319,6 +320,8 @@ internal sealed class GradientFillPainter : ColorizedNode
         {
             // Reached on any exception, including a null from an 'as NumericValue' cast when a
             // coordinate or domain entry has another type.
+            if (br != null)
+                br.Dispose();
             return Brushes.Transparent;
         }
     }
