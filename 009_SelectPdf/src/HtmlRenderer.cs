@@ -417,7 +417,7 @@ internal sealed partial class HtmlRenderer
     /// </summary>
     private int CountPages()
     {
-        double available = PointsToPixels(ComputeRatioHeight() - MarginTop() - MarginRight());
+        double available = PointsToPixels(ComputeRatioHeight() - MarginTop() - MarginBottom());
         if (available <= 0)
         {
             return 1;
