@@ -123,8 +123,14 @@ internal sealed class HttpPostClient
         try
         {
             Stream requestStream = request.GetRequestStream();
-            requestStream.Write(data, 0, data.Length);
-            requestStream.Close();
+            try
+            {
+                requestStream.Write(data, 0, data.Length);
+            }
+            finally
+            {
+                requestStream.Close();
+            }
         }
         catch (Exception ex)
         {
@@ -156,20 +162,34 @@ internal sealed class HttpPostClient
         // Any other success code, such as 201 or 204, is also rejected.
         if (response.StatusCode != HttpStatusCode.OK)
         {
+            response.Close();
             throw new Exception(StringResolver.Decode(-75927211) + (response.StatusCode).ToString());
         }
-        Stream responseStream = response.GetResponseStream();
         MemoryStream content = new MemoryStream();
         byte[] chunk = new byte[1024];
         int read;
-        while ((read = responseStream.Read(chunk, 0, chunk.Length)) > 0)
+        string contentEncoding;
+        try
         {
-            content.Write(chunk, 0, read);
+            Stream responseStream = response.GetResponseStream();
+            try
+            {
+                while ((read = responseStream.Read(chunk, 0, chunk.Length)) > 0)
+                {
+                    content.Write(chunk, 0, read);
+                }
+                // The encoding header is read before the response is closed.
+                contentEncoding = response.ContentEncoding;
+            }
+            finally
+            {
+                responseStream.Close();
+            }
         }
-        // The encoding header is read before the response is closed.
-        string contentEncoding = response.ContentEncoding;
-        responseStream.Close();
-        response.Close();
+        finally
+        {
+            response.Close();
+        }
         byte[] result = content.ToArray();
         if ((!string.IsNullOrEmpty(contentEncoding)) && (contentEncoding.Equals(StringResolver.Decode(-75927269), StringComparison.InvariantCultureIgnoreCase)))
         {
