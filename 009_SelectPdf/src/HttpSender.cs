@@ -97,14 +97,26 @@ internal sealed class HttpSender {
         request.Accept = StringResolver.Decode(-75934315);
         request.Method = StringResolver.Decode(-75934283);
         Stream requestStream = request.GetRequestStream();
-        requestStream.Write(requestBytes, 0, requestBytes.Length);
-        requestStream.Close();
+        try {
+            requestStream.Write(requestBytes, 0, requestBytes.Length);
+        }
+        finally {
+            requestStream.Close();
+        }
         HttpWebResponse response = (HttpWebResponse)request.GetResponse();
-        Stream responseStream = response.GetResponseStream();
-        // The reply is handed to ValueReader before the response stream and response are closed.
-        result = new ValueReader(responseStream);
-        responseStream.Close();
-        response.Close();
+        try {
+            Stream responseStream = response.GetResponseStream();
+            try {
+                // The reply is handed to ValueReader before the response stream and response are closed.
+                result = new ValueReader(responseStream);
+            }
+            finally {
+                responseStream.Close();
+            }
+        }
+        finally {
+            response.Close();
+        }
         return result;
     }
 }
