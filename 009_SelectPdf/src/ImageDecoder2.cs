@@ -90,6 +90,8 @@ internal sealed class ImageDecoder2
                 throw new ApplicationException(StringResolver.Decode(-75565530) + d + StringResolver.Decode(-75565113));
         }
         Bitmap bitmap = new Bitmap(decoder.Right(), decoder.Bottom(), format);
+        try
+        {
         decoder.Right();
         // Decoding of tiles
         IntPoint tiles = decoder.SetPoint(null);
@@ -114,9 +116,9 @@ internal sealed class ImageDecoder2
                 for (int c = 0; c < d; c++)
                 {
                     row[c] = new IntMatrix();
-                    coff[c] = 1 << decoder.ComputeLimit(0) - 1;
-                    mask[c] = (1 << decoder.ComputeLimit(0)) - 1;
-                    shift[c] = decoder.Rotate(0);
+                    coff[c] = 1 << decoder.ComputeLimit(c) - 1;
+                    mask[c] = (1 << decoder.ComputeLimit(c)) - 1;
+                    shift[c] = decoder.Rotate(c);
                 }
                 for (int y = 0; y < h; y++)
                 {
@@ -205,12 +207,24 @@ internal sealed class ImageDecoder2
                     }
 
                     var data = bitmap.LockBits(new Rectangle(xul,yul + y,w,1), ImageLockMode.ReadWrite, format);
-                    var scan0 = data.Scan0;
-                    Marshal.Copy(buffer, 0, scan0, buffer.Length);
-                    bitmap.UnlockBits(data);
+                    try
+                    {
+                        var scan0 = data.Scan0;
+                        Marshal.Copy(buffer, 0, scan0, buffer.Length);
+                    }
+                    finally
+                    {
+                        bitmap.UnlockBits(data);
+                    }
                 }
                 tileIndex++;
             }
+        }
+        }
+        catch
+        {
+            bitmap.Dispose();
+            throw;
         }
         return bitmap;
     }
