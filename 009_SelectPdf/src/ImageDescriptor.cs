@@ -370,7 +370,7 @@ internal sealed partial class FrameImage : ImageSource2, IDisposable {
         if (cmykStream != null) {
             byte[] buffer = new byte[cmykStream.Length];
             cmykStream.Position = 0L;
-            cmykStream.Read(buffer, 0, (int)cmykStream.Length - 1);
+            cmykStream.Read(buffer, 0, (int)cmykStream.Length);
             GetOrCreatePropertyBag().SetStream(new MemoryStream(buffer));
             cmykStream.Dispose();
         } else {
@@ -824,10 +824,10 @@ internal sealed partial class FrameImage : ImageSource2, IDisposable {
             SetOutputState(2);
             stream[StringResolver.Decode(-75501114)] = new PdfName(StringResolver.Decode(-75621404));
             parameters = new PropertyBag3();
-            // Without JBIG2 global segments and with the default compression, the parameters are
+            // Without JBIG2 global segments or with the default compression, the parameters are
             // -1, the pixel width and height, and a flag. The flag is cleared only when the two
             // palette names appear in the reverse order.
-            if (globalSegments == null && compression == default(CompressionKind)) {
+            if (globalSegments == null || compression == default(CompressionKind)) {
                 parameters[StringResolver.Decode(-75685090)] = new NumericValue(-1);
                 parameters[StringResolver.Decode(-75601060)] = new NumericValue(GetPixelWidth());
                 parameters[StringResolver.Decode(-75621447)] = new NumericValue(GetPixelHeight());
