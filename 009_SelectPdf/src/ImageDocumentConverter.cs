@@ -45,6 +45,7 @@ internal sealed class ImageDocumentConverter
         PdfDocument2 pdf = new PdfDocument2();
         // Applied once to the new document, before any page object is obtained for it.
         pdf.GetPageSize().rvk().acfg(0f);
+        this.isFixedDocument = true;
         // When the path's extension equals this resolved string, the PackageReader3 attempt is
         // skipped and the file goes straight to the PackageReader branch. Path.GetExtension
         // includes the dot, and == compares ordinally and case-sensitively.
@@ -53,8 +54,8 @@ internal sealed class ImageDocumentConverter
             this.isFixedDocument = false;
         }
 
-        // isFixedDocument is an instance field that starts true, so this check also sees any value
-        // left by an earlier call on the same instance.
+        // isFixedDocument is reset to true at the start of each call, so a value left by an
+        // earlier call on the same instance has no effect here.
         if (this.isFixedDocument)
         {
             using (PackageReader3 package = new PackageReader3(path))
@@ -169,6 +170,7 @@ internal sealed class ImageDocumentConverter
                     using (XamlCanvasRenderer renderer = new XamlCanvasRenderer(page.GetController().hek(), package))
                     {
                         renderer.SetFontCache(pdf);
+                        renderer.SetStyleStack(this.settings);
                         using (ItemRenderer itemRenderer = new ItemRenderer(document, renderer))
                         {
                             itemRenderer.Render();
@@ -211,8 +213,7 @@ internal sealed class ImageDocumentConverter
     }
 
     /// <summary>
-    /// Wraps the bytes in a MemoryStream and then follows the ConvertStream flow. No renderer in
-    /// this method is given settings.
+    /// Wraps the bytes in a MemoryStream and then follows the ConvertStream flow.
     /// </summary>
     public PdfDocument2 ConvertBytes(byte[] data)
     {
@@ -240,6 +241,7 @@ internal sealed class ImageDocumentConverter
                     using (XamlCanvasRenderer renderer = new XamlCanvasRenderer(page.GetController().hek(), package))
                     {
                         renderer.SetFontCache(pdf);
+                        renderer.SetStyleStack(this.settings);
                         using (ItemRenderer itemRenderer = new ItemRenderer(document, renderer))
                         {
                             itemRenderer.Render();
@@ -267,6 +269,7 @@ internal sealed class ImageDocumentConverter
 
                     using (FixedPageRenderer pageRenderer = new FixedPageRenderer(page2.GetController().hek(), reader))
                     {
+                        pageRenderer.SetFontContext(this.settings);
                         using (ElementRenderer elementRenderer = new ElementRenderer(part, pageRenderer))
                         {
                             elementRenderer.Render();
@@ -290,7 +293,7 @@ internal sealed class ImageDocumentConverter
 
     /// <summary>
     /// Starts true. ConvertStream and ConvertBytes overwrite it on every call, while ConvertFile
-    /// reads it before it is set.
+    /// resets it to true before reading it.
     /// </summary>
     private bool isFixedDocument = true;
 
