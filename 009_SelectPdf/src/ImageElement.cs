@@ -204,7 +204,7 @@ internal sealed class ImageElement : TextElement3
     {
         // ToArray copies the whole memory stream whatever its position, so the full content is
         // embedded even after part of the stream has been read.
-        this.base64Data = Convert.ToBase64String((stream as System.IO.MemoryStream).ToArray());
+        this.base64Data = Convert.ToBase64String(ReadStreamBytes(stream));
         this.isEmbedded = true;
         this.SetText(altDescription);
         this._imgConversion = new FrameImage(stream);
@@ -219,23 +219,25 @@ internal sealed class ImageElement : TextElement3
 
     public ImageElement(string altDescription, System.IO.Stream stream, System.Drawing.SizeF size)
     {
-        this.base64Data = Convert.ToBase64String((stream as System.IO.MemoryStream).ToArray());
+        this.base64Data = Convert.ToBase64String(ReadStreamBytes(stream));
         this.isEmbedded = true;
         this.SetText(altDescription);
         // Decoded only to learn the format; the size comes from the argument.
         System.Drawing.Image image = System.Drawing.Image.FromStream(stream);
         this.mimeType = GetMimeFormat(image.RawFormat);
+        image.Dispose();
 
         SetBounds(new RectangleF(new PointF(), size));
     }
 
     public ImageElement(string altDescription, System.IO.Stream stream, float width, float height)
     {
-        this.base64Data = Convert.ToBase64String((stream as System.IO.MemoryStream).ToArray());
+        this.base64Data = Convert.ToBase64String(ReadStreamBytes(stream));
         this.isEmbedded = true;
         this.SetText(altDescription);
         System.Drawing.Image image = System.Drawing.Image.FromStream(stream);
         this.mimeType = GetMimeFormat(image.RawFormat);
+        image.Dispose();
 
         SetBounds(new RectangleF(new PointF(), new SizeF(width, height)));
     }
@@ -320,6 +322,23 @@ internal sealed class ImageElement : TextElement3
         this._rotation = value;
     }
 
+    private static byte[] ReadStreamBytes(System.IO.Stream stream)
+    {
+        System.IO.MemoryStream memStream = stream as System.IO.MemoryStream;
+        if (memStream != null)
+        {
+            return memStream.ToArray();
+        }
+        long start = stream.CanSeek ? stream.Position : 0;
+        memStream = new System.IO.MemoryStream();
+        stream.CopyTo(memStream);
+        if (stream.CanSeek)
+        {
+            stream.Position = start;
+        }
+        return memStream.ToArray();
+    }
+
     /// <summary>
     /// Maps a System.Drawing format to a short subtype name. ImageFormat.Equals compares format
     /// identifiers, and any format not listed, such as an icon, gives an empty string.
@@ -394,7 +413,7 @@ internal sealed class ImageElement : TextElement3
             string imgFormat = "image/";
             if (this.mimeType != string.Empty)
             {
-                imgFormat = imgFormat + "/" + this.mimeType;
+                imgFormat = imgFormat + this.mimeType;
             }
             writer.CurrentWriter().WriteAttributeString("MIMEType", imgFormat);
             writer.CurrentWriter().WriteAttributeString("Offset", "0");
