@@ -88,7 +88,8 @@ internal abstract class IndexSorter<T0>
     int[] indices = new int[count];
     for (int index = 0; index < count; ++index)
       indices[index] = index;
-    this.QuickSort(indices, 0, count - 1);
+    if (count > 1)
+      this.QuickSort(indices, 0, count - 1);
     return indices;
   }
 }
