@@ -106,7 +106,7 @@ internal sealed class IntegerMath
             vb = a; 
         }
         if (vb == 0)
-            return 0;
+            return va;
         // Euclid's algorithm on the ordered pair. For 12 and 18, va = 18 and vb = 12; the pairs
         // then go 12 and 6, then 6 and 0, giving 6.
         for(int tmp ; vb != 0 ; vb = tmp)
