@@ -48,6 +48,6 @@ internal sealed class IntegerValue : EncodedValue
 
     internal override void WriteTo(TlvWriter writer)
     {
-        writer.WriteBytes(2, rawBytes);
+        writer.WriteBytes(2, rawBytes ?? GetValueBytes());
     }
 }
