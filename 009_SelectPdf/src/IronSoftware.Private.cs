@@ -766,7 +766,7 @@ internal static class BitHelpers {
 
 		if ((value is char))
 		{
-			bytes = System.BitConverter.GetBytes((char)(value));
+			bytes = System.BitConverter.GetBytes((uint)(char)(value));
 		}
 
 		if ((value is float))
