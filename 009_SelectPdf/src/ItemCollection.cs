@@ -951,7 +951,7 @@ public sealed class ItemCollection : IEnumerable
             if (source != null)
             {
                 AnnotationObject catalog = document.apoe();
-                catalog.GetEntries().Add((PdfName)StringResolver.Decode(-75619215), new ValueReference(source));
+                catalog.GetEntries()[(PdfName)StringResolver.Decode(-75619215)] = new ValueReference(source);
                 catalog.MarkDirty();
             }
         }
@@ -1208,7 +1208,7 @@ public sealed class ItemCollection : IEnumerable
     /// </summary>
     private PropertyBag3 FindParent(int index, out int position, bool existing)
     {
-        if (index < 0 && index > GetRootDepth())
+        if (index < 0)
         {
             throw new ArgumentOutOfRangeException(StringResolver.Decode(-75571153), StringResolver.Decode(-75571142));
         }
@@ -1251,6 +1251,7 @@ public sealed class ItemCollection : IEnumerable
                         if (entryKids != null && entryKids.GetChildren().Count == 0)
                         {
                             kids.RemoveAt(k);
+                            k--;
                         }
                     }
                 }
@@ -1300,12 +1301,12 @@ public sealed class ItemCollection : IEnumerable
 
     /// <summary>
     /// Runs the same search as FindParent, but keeps the root node, its count and its filtered kids
-    /// between calls, reusing them while the writer object is the same one; a different writer
-    /// forces a fresh read. With useCache false it simply calls FindParent.
+    /// between calls, reusing them while the writer object and the root's kids array are the same
+    /// ones; a different writer forces a fresh read. With useCache false it simply calls FindParent.
     /// </summary>
     private PropertyBag3 FindParentCached(int index, out int position, bool existing, bool useCache)
     {
-        if (index < 0 && index > GetRootDepth())
+        if (index < 0)
         {
             throw new ArgumentOutOfRangeException(StringResolver.Decode(-75570718), StringResolver.Decode(-75571142));
         }
@@ -1362,7 +1363,7 @@ public sealed class ItemCollection : IEnumerable
         else if (index < GetRootDepth())
         {
             ObjectArray2 kids = null;
-            if (cachedKids == null || refreshed)
+            if (cachedKids == null || refreshed || (object)cachedKids != (object)GetKids(node))
             {
                 cachedKids = GetKids(node);
                 kids = cachedKids;
@@ -1388,6 +1389,7 @@ public sealed class ItemCollection : IEnumerable
                                 if (entryKids != null && entryKids.GetChildren().Count == 0)
                                 {
                                     kids.RemoveAt(k);
+                                    k--;
                                 }
                             }
                         }
