@@ -111,7 +111,12 @@ internal sealed class ItemCollection11 : ObjectCollection2
 	/// </summary>
 	private void RemoveCore(NodeBase item)
 	{
-		this.references.RemoveAt(this.GetItems().IndexOf(item));
+		int index = this.GetItems().IndexOf(item);
+		if (index < 0)
+		{
+			return;
+		}
+		this.references.RemoveAt(index);
 		this.GetItems().Remove(item);
 	}
 
