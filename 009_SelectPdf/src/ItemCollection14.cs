@@ -252,13 +252,19 @@ public sealed partial class ItemCollection14 : IEnumerable
             if (entry != null)
             {
                 AnnotationObject documentObject = this.document.apoe();
-                documentObject.GetEntries().Add((PdfName)StringResolver.Decode(-75619215), new ValueReference(entry));
+                documentObject.GetEntries()[(PdfName)StringResolver.Decode(-75619215)] = new ValueReference(entry);
                 documentObject.MarkDirty();
             }
         }
         if (node.ContainsKey2(StringResolver.Decode(-75567425)))
         {
             page.ResolveRootNode();
+        }
+        if (index == this.Count())
+        {
+            ShapeContainer last = this.GetLastContainer();
+            last.InsertItem(last.CountItems(), page);
+            return;
         }
         int num = 0;
         for (int i = 0; i < this.document.GetResourceRegistry().GetCount(); i++)
