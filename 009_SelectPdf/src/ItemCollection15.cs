@@ -184,6 +184,7 @@ public class ItemCollection15 : ObjectCollection2, ISource
     // The item list receives the children array itself, which keeps one item-list entry per
     // _itemArray entry.
     GetItems().Add((object)container.drawOperations.GetChildren());
+    _nameIndex = null;
   }
 
   /// <summary>Adds a field to the end of collection.</summary>
@@ -259,6 +260,7 @@ public class ItemCollection15 : ObjectCollection2, ISource
       }
     }
     // The sequence number equals the new position; the fifth field added gets 4.
+    _nameIndex = null;
     item.SetSequence(GetItems().Count - 1);
     return GetItems().Count - 1;
   }
@@ -271,6 +273,7 @@ public class ItemCollection15 : ObjectCollection2, ISource
     // number is assigned.
     _itemArray.Insert(index, (PdfObject2)new ValueReference((ISource)item));
     GetItems().Insert(index, (object)item);
+    _nameIndex = null;
   }
   /// <summary>Removes a field from collection.</summary>
   /// <param name="item">The field to remove.</param>
@@ -280,6 +283,7 @@ public class ItemCollection15 : ObjectCollection2, ISource
     int index = GetItems().IndexOf((object)item);
     _itemArray.RemoveAt(index);
     GetItems().Remove((object)item);
+    _nameIndex = null;
   }
   /// <summary>Removes the field at specified index from collection.</summary>
   /// <param name="index">The zero-based index of the field to remove.</param>
@@ -287,12 +291,14 @@ public class ItemCollection15 : ObjectCollection2, ISource
   {
     _itemArray.RemoveAt(index);
     GetItems().RemoveAt(index);
+    _nameIndex = null;
   }
   /// <summary>Removes all fields from collection.</summary>
   protected virtual void ClearItems2()
   {
     _itemArray.Clear();
     GetItems().Clear();
+    _nameIndex = null;
   }
 
   /// <summary>
@@ -558,7 +564,7 @@ public class ItemCollection15 : ObjectCollection2, ISource
           for (int j = 0; j < pages.GetRootDepth(); j++)
           {
             DocumentCanvas sourcePage = pages[j];
-            DocumentCanvas page = cache[((ISource)sourcePage).Provide()] as DocumentCanvas;
+            DocumentCanvas page = cache.ContainsKey(((ISource)sourcePage).Provide()) ? cache[((ISource)sourcePage).Provide()] as DocumentCanvas : null;
             if (page != null)
             {
               targetAnnots = node.Resolver().WriteObject(page.GetDocumentNode().GetValue(StringResolver.Decode(-75575491))) as ObjectArray2;
@@ -569,7 +575,7 @@ public class ItemCollection15 : ObjectCollection2, ISource
                 if (pageNode != null)
                 {
                   sourceAnnots = node.Resolver().WriteObject(pageNode.GetValue(StringResolver.Decode(-75575491))) as ObjectArray2;
-                  DocumentCanvas kidPage = node.Resolver().GetObjectCache()[(PdfObject2)pageNode] as DocumentCanvas;
+                  DocumentCanvas kidPage = cache.ContainsKey((PdfObject2)pageNode) ? cache[(PdfObject2)pageNode] as DocumentCanvas : null;
                   if (kidPage != null && (object)kidPage == (object)page && sourceAnnots != null && targetAnnots != null && sourceAnnots.GetCount() == targetAnnots.GetCount())
                   {
                     index = sourceAnnots.IndexOf((PdfObject2)kid);
@@ -601,7 +607,7 @@ public class ItemCollection15 : ObjectCollection2, ISource
   }
 
   /// <summary>
-  /// Builds the name map once from the current items, keyed by the part of each name before the
+  /// Builds the name map from the current items when it is missing, keyed by the part of each name before the
   /// first '[' (so "box[0]" is stored as "box"), with the item's position as the value.
   /// </summary>
   private int IndexOfName(string name)
@@ -614,11 +620,17 @@ public class ItemCollection15 : ObjectCollection2, ISource
       {
         counter++;
         string[] nameAndIndex = item.GetName().Split(new char[] { '[' });
-        _nameIndex.Add(nameAndIndex[0], counter);
+        if (!_nameIndex.ContainsKey(nameAndIndex[0]))
+        {
+          _nameIndex.Add(nameAndIndex[0], counter);
+        }
       }
     }
     int index = -1;
-    _nameIndex.TryGetValue(name, out index);
+    if (!_nameIndex.TryGetValue(name, out index))
+    {
+      index = -1;
+    }
     return index;
   }
   /// <summary>
