@@ -220,11 +220,12 @@ using System.Collections;
         }
 
         ///<summary>
-        /// Releases the underlying container.
+        /// Removes all pages from the underlying container.
         ///</summary>
         public void Clear()
         {
-            m_Tcontainer = null;
+            for (int i = Count() - 1; i >= 0; i--)
+                m_Tcontainer.RemoveChildAt(i);
         }
 
         /// <summary>
