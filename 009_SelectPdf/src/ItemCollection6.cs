@@ -53,7 +53,7 @@ internal sealed class ItemCollection6 : ObjectCollection2, ISource
 		{
 			throw new global::System.ArgumentOutOfRangeException(StringResolver.Decode(-75564256));
 		}
-		_ = (CheckableItem)GetItems()[a];
+		((CheckableItem)GetItems()[a]).Attach(null);
 		entries.RemoveAt(a);
 		GetItems().RemoveAt(a);
 	}
