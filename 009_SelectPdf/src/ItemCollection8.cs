@@ -219,7 +219,7 @@ public sealed class ItemCollection8 : IEnumerable
 				{
 					rootContainer.anzo.Add(text4);
 				}
-				items.Add(GetUniqueKey(item.GetText()), item);
+				items.Add(text4, item);
 				return;
 			}
 			if (item is LineAnnotation2)
@@ -229,7 +229,7 @@ public sealed class ItemCollection8 : IEnumerable
 				{
 					rootContainer.anzo.Add(text5);
 				}
-				items.Add(GetUniqueKey(item.GetText()), item);
+				items.Add(text5, item);
 				return;
 			}
 			throw new FontException(StringResolver.Decode(-75951146));
