@@ -184,6 +184,7 @@ public sealed class ItemCollection9 : IEnumerable, ISource
 	{
 		// Each entry adds two slots in order: its name as text, then a reference to the entry
 		// itself.
+		this.nameArray.Clear();
 		foreach (NamedElement3 item in this.items)
 		{
 			this.nameArray.Add((PdfObject2)new TextValue(item.Name()));
@@ -302,7 +303,7 @@ public sealed class ItemCollection9 : IEnumerable, ISource
 			}
 			else
 			{
-				target = (object)reference.GetValue() as PropertyBag3;
+				target = (reference != null ? (object)reference.GetValue() : (object)entries[i]) as PropertyBag3;
 			}
 			if (target != null)
 			{
