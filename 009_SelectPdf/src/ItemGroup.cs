@@ -170,7 +170,7 @@ internal sealed class ItemGroup : DataBoundElement, BackingItemList, ITextEnumer
 
         public EnumeratorBase GetEnumerator()
         {
-                return new ItemEnumerator2(children);
+                return new ItemEnumerator2(GetChildren());
         }
 
         IEnumerator IEnumerable.GetEnumerator()
