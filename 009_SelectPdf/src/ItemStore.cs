@@ -87,7 +87,7 @@ internal sealed class ItemStore
         // Indexes outside 0..Count-1 are rejected before either list changes.
         if (a < 0 || a >= GetItems().Count)
         {
-            throw new ArgumentNullException(StringResolver.Decode(-75577897));
+            throw new ArgumentOutOfRangeException(StringResolver.Decode(-75577897));
         }
 
         RemoveAtCore(a);
