@@ -743,6 +743,9 @@ internal sealed class JpegDecoder
         if (!context.ajon.__na7a09d7d34f6636ad68c1e40(out var readadfg))
             return false;
 
+        if (read != 0xFF || readadfg != (int)JpegMarker2.SOI)
+            throw new InvalidDataException("Not a JPEG file.");
+
         context.ajrb = readadfg;
         return true;
     }
