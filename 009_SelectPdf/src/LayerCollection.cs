@@ -1229,9 +1229,10 @@ public sealed class LayerCollection : ObjectCollection2
 								isFound = false;
 							}
 						}
-						// A stream is replaced only when the rebuilt output is non-empty, so if
-						// every operator was dropped the stream keeps its original bytes.
-						if (output.GetBytes().Length != 0)
+						// A stream is replaced when the rebuilt output is non-empty or any
+						// operator was parsed, so a stream whose operators were all dropped ends up
+						// empty.
+						if (output.GetBytes().Length != 0 || operations.GetChildren().Count != 0)
 						{
 							(DocumentWriter2.UnwrapIndirect(layer.RenderedNodes[i].GetOrCreateContainer()[j]) as PdfStream2).ClearContent();
 							(DocumentWriter2.UnwrapIndirect(layer.RenderedNodes[i].GetOrCreateContainer()[j]) as PdfStream2).AppendBytes(output.GetBytes());
