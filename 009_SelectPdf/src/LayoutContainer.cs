@@ -12,6 +12,7 @@
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.Globalization;
 using System.Text;
 using System.Xml;
 
@@ -698,10 +699,10 @@ public sealed class LayoutContainer : TextElement3, ICloneable
                 {
                     // For integer fields the cast truncates toward zero and the field keeps the
                     // truncated value, so 3.7 becomes 3. ToString then formats the number with the
-                    // current culture.
+                    // invariant culture.
                     if (numberField.DataType() == DataType2.Integer)
                         numberField.Value((int)numberField.Value());
-                    writer.WriteString(numberField.Value().ToString());
+                    writer.WriteString(numberField.Value().ToString(CultureInfo.InvariantCulture));
                 }
                 writer.WriteEndElement();
                 numberField.WriteXml(xml);
@@ -827,17 +828,17 @@ public sealed class LayoutContainer : TextElement3, ICloneable
                     SizeF size = listField.RotatedSize();
                     RectangleF bounds = ReserveSlot(container, size);
                     container.drawOperations.Add3(listField.CreateControl(canvas, bounds, container.ReserveName(FieldName(container, listField.GetText()))));
-                    // Placement here differs from Advance. In a horizontal container the height is
-                    // also added to filledHeight, and in a vertical container filledHeight does
+                    // Placement here matches Advance. In a vertical container the height is
+                    // added to filledHeight, and in a horizontal container filledHeight does
                     // not grow.
                     if (container.GetDirection() == LayoutDirection.Horizontal)
                     {
                         container.cursor.X += size.Width;
-                        container.filledHeight += size.Height;
                     }
                     else
                     {
                         container.cursor.Y += size.Height;
+                        container.filledHeight += size.Height;
                     }
                     GrowLine(container, size);
                 }
@@ -1125,7 +1126,7 @@ public sealed class LayoutContainer : TextElement3, ICloneable
             {
                 if (container.cursor.Y + size.Height > canvas.GetDisplaySize().Height - (container.GetFormat().Top() + container.GetFormat().Bottom()))
                     BreakSeriesPage(container);
-                group.GetItems().Add(point.CreateGraphic(container.canvas, new RectangleF(container.cursor, new SizeF(size.Width, size.Height))));
+                group.GetItems().Add(point.CreateGraphic(canvas, new RectangleF(container.cursor, new SizeF(size.Width, size.Height))));
             }
             // The series' own direction, not the container's, decides whether points stack
             // downward or run across.
@@ -1406,7 +1407,7 @@ public sealed class LayoutContainer : TextElement3, ICloneable
                 // margin, is recorded as a break offset.
                 if (child.content != null && renderMode == Encoding2.Static)
                 {
-                    activeContent = content;
+                    activeContent = child.content;
                     child.origin = new PointF(container.origin.X + child.GetFormat().Left(), container.origin.Y + child.GetFormat().Top());
                     child.cursor = child.origin;
                     container.breakOffsets.Add(container.cursor.Y + container.lineSize.Height + container.GetFormat().Bottom());
@@ -1655,6 +1656,7 @@ public sealed class LayoutContainer : TextElement3, ICloneable
                             if (series.size.Width < rowWidth)
                                 series.size.Width = rowWidth;
                             rowWidth = pointSize.Width;
+                            rowHeight = pointSize.Height;
                         }
                         else
                         {
