@@ -26,6 +26,7 @@ internal sealed class LazyTable : DocumentElement
 
         if (!TableSection.IsReservedCode(code))
         {
+            reader.PopPosition();
             return null;
         }
 
