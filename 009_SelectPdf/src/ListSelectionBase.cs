@@ -113,9 +113,9 @@ internal class ListSelectionBase : PdfAnnotation {
                 values.Add(GetItems()[index].GetDisplayName());
             }
             // ApplySelectedValues derives the index entry again from these names and overwrites
-            // the entry stored just above. If two options share a display name, both of their
-            // indices get selected.
+            // the entry stored just above, so the requested indices are stored again afterwards.
             ApplySelectedValues(values.ToArray());
+            GetProperties().SetEntry(StringResolver.Decode(-75685020), (PdfObject2)new ObjectArray2(this is ContainerItem && (this as ContainerItem).MultiSelect() ? indices : new int[1] { indices[0] }));
             SetDirty2(true);
         }
     }
@@ -170,11 +170,15 @@ internal class ListSelectionBase : PdfAnnotation {
             // Without multi-select, only the first matched index is kept and values is replaced by
             // that option's display name. Example: values {"B", "A"} with "B" at index 1 and "A"
             // at index 0 leave indices {1} and values {"B"}.
-            if (values.Length > 1 && !(this as ContainerItem).MultiSelect()) {
-                indices.RemoveRange(1, indices.Count - 1);
-                values = new string[1] {
-                    items[indices[0]].GetDisplayName()
-                };
+            if (values.Length > 1 && !(this is ContainerItem && (this as ContainerItem).MultiSelect())) {
+                if (indices.Count > 0) {
+                    indices.RemoveRange(1, indices.Count - 1);
+                    values = new string[1] {
+                        items[indices[0]].GetDisplayName()
+                    };
+                } else {
+                    values = new string[1] { values[0] };
+                }
             }
             // When nothing matched, the index entry is removed instead of being stored as an empty
             // array.
