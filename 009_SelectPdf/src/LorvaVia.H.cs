@@ -265,13 +265,12 @@ public sealed partial class BorderFormat
         {
             if (a.Attributes[StringResolver.Decode (-75953931)] != null)
             {
-                // The width is written with float's default ToString, which follows the current
-                // culture, followed by a fixed suffix.
-                a.Attributes[StringResolver.Decode (-75953931)].Value = LineWidth () + StringResolver.Decode (-75575426);
+                // The width is written with the invariant culture, followed by a fixed suffix.
+                a.Attributes[StringResolver.Decode (-75953931)].Value = LineWidth ().ToString (System.Globalization.CultureInfo.InvariantCulture) + StringResolver.Decode (-75575426);
             }
             else
             {
-                AppendAttribute (a, StringResolver.Decode (-75953931), LineWidth () + StringResolver.Decode (-75575426));
+                AppendAttribute (a, StringResolver.Decode (-75953931), LineWidth ().ToString (System.Globalization.CultureInfo.InvariantCulture) + StringResolver.Decode (-75575426));
             }
         }
         
