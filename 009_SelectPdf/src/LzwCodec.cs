@@ -178,7 +178,7 @@ internal sealed class LzwCodec : CodecBase
         Decompress(data, (System.IO.Stream)stream);
         result = new byte[stream.Length];
         stream.Position = 0;
-        stream.Read(result, 0, (int)stream.Length - 1);
+        stream.Read(result, 0, (int)stream.Length);
         return result;
     }
     public byte[] CompressBytes(byte[] data)
@@ -187,7 +187,7 @@ internal sealed class LzwCodec : CodecBase
         Decompress(data, (System.IO.Stream)stream);
         byte[] result = new byte[stream.Length];
         stream.Position = 0;
-        stream.Read(result, 0, (int)stream.Length - 1);
+        stream.Read(result, 0, (int)stream.Length);
         return result;
     }
     public System.IO.Stream CompressStream(System.IO.Stream source)
@@ -195,7 +195,7 @@ internal sealed class LzwCodec : CodecBase
         System.IO.MemoryStream stream = new System.IO.MemoryStream();
         byte[] data = new byte[source.Length];
         source.Position = 0;
-        source.Read(data, 0, (int)source.Length - 1);
+        source.Read(data, 0, (int)source.Length);
         Decompress(data, (System.IO.Stream)stream);
         return stream;
     }
