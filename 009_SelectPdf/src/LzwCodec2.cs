@@ -216,7 +216,7 @@ internal sealed class LzwCodec2 : IBlobStore
 		// code: storing at 510 makes _nextCode 511 and switches to 10 bits. Without early change
 		// the checks see the slot about to be filled, so the width switches as entry 511 is
 		// stored.
-		if (this._earlyChange)
+		if (this._earlyChange && this._nextCode < this._table.Length)
 		{
 			this._table[this._nextCode++] = entry;
 		}
@@ -232,7 +232,7 @@ internal sealed class LzwCodec2 : IBlobStore
 		{
 			this._codeWidth = 12;
 		}
-		if (!this._earlyChange && this._nextCode <= this._table.Length)
+		if (!this._earlyChange && this._nextCode < this._table.Length)
 		{
 			this._table[this._nextCode++] = entry;
 		}
@@ -262,6 +262,10 @@ internal sealed class LzwCodec2 : IBlobStore
 				{
 					this._bitBuffer = (this._bitBuffer << 8) | this._input[this._inputPosition++];
 					this._bitCount += 8;
+				}
+				else
+				{
+					return -1;
 				}
 			}
 			int code = (this._bitBuffer >> (this._bitCount - this._codeWidth)) & this._masks[this._codeWidth - 9];
