@@ -171,6 +171,7 @@ internal sealed class Margins2 : ICloneable
     public static bool operator ==(Margins2 a, object b)
     {
         if ((object)a == b) return true;
+        if ((object)a == null) return false;
         bool result = false;
         Margins2 margin = default(Margins2);
         if ((object)(margin = b as Margins2) != null)
@@ -196,7 +197,7 @@ internal sealed class Margins2 : ICloneable
 
     public override int GetHashCode()
     {
-        return base.GetHashCode();
+        return this.top.GetHashCode() ^ (this.left.GetHashCode() << 1) ^ (this.right.GetHashCode() << 2) ^ (this.bottom.GetHashCode() << 3);
     }
 
     private void OnChanged(EventArgs e)
