@@ -11,6 +11,7 @@
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.Globalization;
 
 /// <summary>
 /// Check box form field element.
@@ -259,9 +260,9 @@ internal sealed class MarkerElement : TextElement6
         attributes.Add(StringResolver.Decode(-75618064), Appearance().ToString().ToLower());
         // Enum names are lower-cased, so MarkerShape.Check is written as check.
         attributes.Add(StringResolver.Decode(-75598924), MarkerShape().ToString().ToLower());
-        // float.ToString() follows the current culture, so a fractional size such as 7.5 is
-        // formatted with that culture's decimal separator before the suffix is appended.
-        attributes.Add(StringResolver.Decode(-75626709), MarkerSize().ToString() + StringResolver.Decode(-75575426));
+        // The size is formatted with the invariant culture, so a fractional size such as 7.5 is
+        // formatted with a period as decimal separator before the suffix is appended.
+        attributes.Add(StringResolver.Decode(-75626709), MarkerSize().ToString(CultureInfo.InvariantCulture) + StringResolver.Decode(-75575426));
 
         writer.WriteElement(StringResolver.Decode(-75950892), attributes, Margins());
 
