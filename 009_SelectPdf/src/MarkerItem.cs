@@ -147,9 +147,9 @@ internal sealed class MarkerItem : TextElement6
         // Enum names are lower-cased, so Round is written as round and Circle as circle.
         dictionary.Add(StringResolver.Decode(-75618064), currentStyle.ToString().ToLower());
         dictionary.Add(StringResolver.Decode(-75598924), currentShape.ToString().ToLower());
-        // float.ToString uses the current culture for the number, and a fixed suffix is appended
+        // float.ToString uses the invariant culture for the number, and a fixed suffix is appended
         // after it.
-        dictionary.Add(StringResolver.Decode(-75626709), this.Size().ToString() + StringResolver.Decode(-75575426));
+        dictionary.Add(StringResolver.Decode(-75626709), this.Size().ToString(System.Globalization.CultureInfo.InvariantCulture) + StringResolver.Decode(-75575426));
         writer.WriteElement(StringResolver.Decode(-75950892), dictionary, this.Margins());
         writer.WriteTextElement(index.ToString());
         bool flag2 = this.Enabled();
@@ -287,7 +287,7 @@ internal sealed class MarkerItem : TextElement6
         bool flag11 = this.Fill().BorderSide() == Alignment3.Top || this.Fill().BorderSide() == Alignment3.Bottom;
         if (flag11)
         {
-            num = this.Width() - this.Size() - (this.Size() + this.GetFormat().acfc() + this.GetFormat().acfe());
+            num = this.Width() - (this.Size() + this.GetFormat().acfc() + this.GetFormat().acfe());
             num2 = this.Height() - this.Fill().Thickness() - (this.Size() + this.GetFormat().acff() + this.GetFormat().acfd());
         }
         else
