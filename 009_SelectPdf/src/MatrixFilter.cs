@@ -225,7 +225,7 @@ internal sealed class BufferedStreamReader
 		// Otherwise, try to resize
 		try
 		{
-			tmp = new byte[buffer.Length + granularity];
+			tmp = new byte[buffer.Length + Math.Min(granularity, newLen)];
 		}
 		catch (OutOfMemoryException)
 		{
@@ -340,6 +340,11 @@ internal sealed class BufferedStreamReader
 		while (!atEOF && position >= bufAmountUsed)
 		{
 			Fill();
+		}
+
+		if (position >= bufAmountUsed)
+		{
+			throw new EndOfStreamException();
 		}
 
 		return buffer[position++];
