@@ -92,8 +92,10 @@ internal sealed class MatrixTransform3 : ICloneable
 		// Skew(45, 0) sets m12 to about 1.
 		var x = (float)Math.Tan(ToRadians(xAngle));
 		var y = (float)Math.Tan(ToRadians(yAngle));
-		var matrix = new Matrix(1f, x, y, 1f + 0f, 0f, 0f);
-		transform.Multiply(matrix);
+		using (var matrix = new Matrix(1f, x, y, 1f + 0f, 0f, 0f))
+		{
+			transform.Multiply(matrix);
+		}
 	}
 
 	public void Shear(float shearX, float shearY)
