@@ -47,7 +47,7 @@ internal sealed class MemoryFileHandle : IDisposable
 		{
 			path = this.fileName;
 		}
-		using (FileStream fileStream = File.OpenWrite(path + StringResolver.Decode(-75734157)))
+		using (FileStream fileStream = File.Create(path + StringResolver.Decode(-75734157)))
 		{
 			a.Position = 0L;
 			byte[] array = new byte[a.Length];
@@ -76,9 +76,10 @@ internal sealed class MemoryFileHandle : IDisposable
 	/// </summary>
 	public byte[] ToByteArray()
 	{
-		// ReadAll reads from the current position to the end, so earlier bytes are left out if the
-		// position is not 0. The position is reset afterwards so that the next reader starts at
-		// the beginning. This must be called before the stream is disposed.
+		// ReadAll reads from the current position to the end, so the position is set to 0 first to
+		// take the whole content. It is reset afterwards so that the next reader starts at the
+		// beginning. This must be called before the stream is disposed.
+		this.GetBuffer().Position = 0L;
 		byte[] result = this.ReadAll(this.GetBuffer());
 		this.GetBuffer().Position = 0L;
 		return result;
@@ -117,7 +118,7 @@ internal sealed class MemoryFileHandle : IDisposable
 			text = fileName;
 		}
 		string text2 = StringResolver.Decode(-75734258) + text + StringResolver.Decode(-75734157);
-		FileStream fileStream = File.OpenWrite(Path.Combine(directory, text2));
+		FileStream fileStream = File.Create(Path.Combine(directory, text2));
 		try
 		{
 			// The position is rewound so that the whole buffer is written whatever was read
@@ -141,7 +142,7 @@ internal sealed class MemoryFileHandle : IDisposable
 
 	public void SaveToPath(string a)
 	{
-		using (FileStream fileStream = File.OpenWrite(a))
+		using (FileStream fileStream = File.Create(a))
 		{
 			stream.Position = 0L;
 			byte[] array = new byte[stream.Length];
