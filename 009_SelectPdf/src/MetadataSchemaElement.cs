@@ -124,7 +124,7 @@ internal sealed class DocumentSettings : CachedXmlElement
 	}
 	public void Label(string producer)
 	{
-		if (this.Label() == null)
+		if (producer == null)
 		{
 			throw new ArgumentNullException(StringResolver.Decode(-75950637));
 		}
@@ -139,7 +139,7 @@ internal sealed class DocumentSettings : CachedXmlElement
 	}
 	public void Blob(byte[] hash)
 	{
-		if (this.Blob() == null)
+		if (hash == null)
 		{
 			throw new ArgumentNullException(StringResolver.Decode(-75517583));
 		}
