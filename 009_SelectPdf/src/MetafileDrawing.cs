@@ -626,7 +626,7 @@ internal sealed class MetafileDrawing : ImageSource2, ISource, IDisposable
 
         // Prepare runs only when drawing is not deferred and has not been turned off through
         // SetPrepareSkipped.
-        if (!item.Target().GetDocument().GetOptions().IsDeferred() && !IsPrepareSkipped())
+        if ((item.Target().GetDocument() == null || !item.Target().GetDocument().GetOptions().IsDeferred()) && !IsPrepareSkipped())
             Prepare();
 
         PageLayout8 measurer = new PageLayout8(this);
