@@ -32,6 +32,9 @@ internal sealed class MetafilePlayer : MetafileRenderer
     [DebuggerBrowsable(DebuggerBrowsableState.Never)]
     private GraphicsCache _cache = new GraphicsCache();
 
+    [DebuggerBrowsable(DebuggerBrowsableState.Never)]
+    private SolidBrush _solidBrush;
+
     public MetafilePlayer() : base() { }
     /// <summary>
     /// Hands the surface to the base renderer; every handler below draws through GetSource.
@@ -62,6 +65,12 @@ internal sealed class MetafilePlayer : MetafileRenderer
     public override void Dispose()
     {
         this._GetCache().Reset();
+
+        if (this._solidBrush != null)
+        {
+            this._solidBrush.Dispose();
+            this._solidBrush = null;
+        }
     }
 
 
@@ -1552,12 +1561,22 @@ internal sealed class MetafilePlayer : MetafileRenderer
                 byte[] imageData = new byte[valueToRead];
                 Array.Copy(data, index, imageData, 0, valueToRead);
 
-                // The pixels are copied into memory obtained from AllocHGlobal, and the Bitmap is
-                // created over that pointer with the given stride and format.
-                IntPtr nativeData = Marshal.AllocHGlobal(valueToRead);
-                Marshal.Copy(imageData, 0, nativeData, valueToRead);
-
-                image = new Bitmap(width, height, strike, format, nativeData);
+                // The pixels are copied row by row into a Bitmap of the given size and format that
+                // owns its own pixel memory, so nothing is left to free.
+                Bitmap bitmap = new Bitmap(width, height, format);
+                BitmapData bits = bitmap.LockBits(new Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, format);
+                try
+                {
+                    for (int row = 0; row < height; row++)
+                    {
+                        Marshal.Copy(imageData, row * strike, bits.Scan0 + row * bits.Stride, (int)rowBytes);
+                    }
+                }
+                finally
+                {
+                    bitmap.UnlockBits(bits);
+                }
+                image = bitmap;
             }
             else
             {
@@ -1935,8 +1954,10 @@ internal sealed class MetafilePlayer : MetafileRenderer
             // assigned back.
             index = this._ReadBlends(data, index, FloatSize, out positions, out factors);
 
-            lgb.Blend.Positions = positions;
-            lgb.Blend.Factors = factors;
+            Drawing2D.Blend blend = new Drawing2D.Blend(positions.Length);
+            blend.Positions = positions;
+            blend.Factors = factors;
+            lgb.Blend = blend;
         }
         // The colour blend is read only while bytes remain in the payload.
         if (((int)flags & 4) > 0 && index < data.Length)
@@ -2007,8 +2028,10 @@ internal sealed class MetafilePlayer : MetafileRenderer
             float[] factors;
 
             index = this._ReadBlends(data, index, FloatSize, out positions, out factors);
-            pgb.Blend.Positions = positions;
-            pgb.Blend.Factors = factors;
+            Drawing2D.Blend blend = new Drawing2D.Blend(positions.Length);
+            blend.Positions = positions;
+            blend.Factors = factors;
+            pgb.Blend = blend;
         }
         if ((flags & BrushFlags.ColorBlend) != 0)
         {
@@ -2080,7 +2103,7 @@ internal sealed class MetafilePlayer : MetafileRenderer
 
     /// <summary>
     /// Reads the brush field inside a drawing record. When bit 32768 of the record flags is set,
-    /// the payload holds a colour and a new SolidBrush is made from it; otherwise it holds a brush
+    /// the payload holds a colour and a shared SolidBrush is set to it; otherwise it holds a brush
     /// id that GetBrush resolves from the cache.
     /// </summary>
     private Brush _ReadBrush(byte[] data, ref int index, int flags)
@@ -2089,7 +2112,18 @@ internal sealed class MetafilePlayer : MetafileRenderer
 
         if (this._IsSolidColor(flags))
         {
-            brush = new SolidBrush(this._ReadColor(data, ref index));
+            Color color = this._ReadColor(data, ref index);
+
+            if (this._solidBrush == null)
+            {
+                this._solidBrush = new SolidBrush(color);
+            }
+            else
+            {
+                this._solidBrush.Color = color;
+            }
+
+            brush = this._solidBrush;
         }
         else
         {
