@@ -1,8 +1,8 @@
 /// <summary>
 /// Plays a GDI+ metafile back onto a GraphicsBase by enumerating its records into a record player
 /// chosen from the metafile's header. Loading uses EMF and EMF+ files as given. Older WMF files are
-/// converted through Win32 GDI into a new enhanced metafile. The target stays in _target only until
-/// a player exists; after that it lives on the player, and Target reads it back from there. Dispose
+/// converted through Win32 GDI into a new enhanced metafile. The target is kept in _target and is
+/// also handed to each player, and Target reads it back from the player first. Dispose
 /// releases the player and, when ConvertToEmf built the metafile, the metafile too.
 /// </summary>
 internal sealed class MetafileRenderer2 : System.IDisposable {
@@ -39,8 +39,9 @@ internal sealed class MetafileRenderer2 : System.IDisposable {
         if (target == null) {
             throw new System.Exception(StringResolver.Decode(-75891963));
         }
-        // The target goes to the current player rather than the field, so replacing it after
+        // The target goes to the field and to the current player, so replacing it after
         // loading takes effect on playback.
+        _target = target;
         if (Renderer() != null) {
             Renderer().SetSource(target);
             return;
@@ -99,6 +100,10 @@ internal sealed class MetafileRenderer2 : System.IDisposable {
         // Loading the same instance again does nothing, so the existing player is kept.
         if (_metafile != metafile) {
             System.Drawing.Imaging.MetafileHeader header = metafile.GetMetafileHeader();
+            if (_ownsMetafile && _metafile != null) {
+                _metafile.Dispose();
+            }
+            _ownsMetafile = false;
             // A non-enhanced file is converted, and the player is then chosen from the converted
             // file's header, not the original's.
             if (!header.IsEmfOrEmfPlus()) {
@@ -119,6 +124,7 @@ internal sealed class MetafileRenderer2 : System.IDisposable {
         }
         // EMF+ variants go to MetafilePlayer, and plain EMF and WMF go to EmfRecordPlayer with the
         // shared render context; WmfPlaceable creates no new player.
+        MetafileRenderer previous = _renderer;
         switch (header.Type) {
             case System.Drawing.Imaging.MetafileType.EmfPlusOnly:
             case System.Drawing.Imaging.MetafileType.EmfPlusDual:
@@ -132,6 +138,9 @@ internal sealed class MetafileRenderer2 : System.IDisposable {
                 break;
             case System.Drawing.Imaging.MetafileType.WmfPlaceable:
                 break;
+        }
+        if (previous != null && previous != _renderer) {
+            previous.Dispose();
         }
         // Target() is read through the new player, falling back to _target, and the result is
         // handed to that player.
