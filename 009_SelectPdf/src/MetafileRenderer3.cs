@@ -190,8 +190,8 @@ internal abstract class MetafileRenderer3
 
             if (result != result)
             {
-                Array.Reverse(buffer, startIndex * 4, 4);
-                result = BitConverter.ToSingle(buffer, startIndex * 4);
+                Array.Reverse(buffer, startIndex, 4);
+                result = BitConverter.ToSingle(buffer, startIndex);
             }
         }
 
