@@ -199,6 +199,7 @@ internal sealed class ModelTable : RangeMapper
         DeflateStream deflateStream = new DeflateStream(mstream, CompressionMode.Decompress, true);
         byte[] array = new byte[4096];
         MemoryStream memoryStream = new MemoryStream();
+        using (deflateStream)
         while (true)
         {
             int num = deflateStream.Read(array, 0, 4096);
