@@ -111,6 +111,10 @@ public sealed class NameTree : ISource
                 ret = Find(c, tag);
                 ok = true;
             }
+            else
+            {
+                break;
+            }
         }
 
         return ret;
