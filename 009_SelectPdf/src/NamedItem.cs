@@ -104,6 +104,8 @@ internal sealed class NamedItem
 
                 this.owner.SetDirty2(true);
             }
+
+            this.name = textvalue;
         }
     }
 
@@ -141,6 +143,8 @@ internal sealed class NamedItem
 
                 this.owner.SetDirty2(true);
             }
+
+            this.displayName = text;
         }
     }
 }
