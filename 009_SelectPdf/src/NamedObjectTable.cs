@@ -146,7 +146,7 @@ internal class NamedObjectTable : PdfObject, ICloneable, IEnumerable, IDisposabl
             if (table != null) {
                 // Each collection's items go through DisposeAll before the reference is dropped;
                 // the disposed flag makes any further call do nothing.
-                DisposeAll(table);
+                DisposeAll(table.Values);
                 table = null;
             }
             if (keys != null) {
@@ -318,7 +318,7 @@ internal class NamedObjectTable : PdfObject, ICloneable, IEnumerable, IDisposabl
     public virtual void Release()
     {
         if (table != null) {
-            DisposeAll(table);
+            DisposeAll(table.Values);
         }
         if (keys != null) {
             DisposeAll(keys);
