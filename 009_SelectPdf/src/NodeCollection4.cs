@@ -167,6 +167,7 @@ internal sealed class NodeCollection4 : ElementCollection3
 
             this.pageCount--;
             this.pageCache.Clear();
+            this.InnerList.Remove(cell);
             return;
         }
         base.Remove(cell);
