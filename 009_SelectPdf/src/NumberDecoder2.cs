@@ -29,7 +29,7 @@ internal sealed class NumberDecoder2 : ValidatorBase
 		symbols[new PackedNibble(11)] = "+";
 		symbols[new PackedNibble(12)] = ".";
 		symbols[new PackedNibble(13)] = string.Empty;
-		symbols[new PackedNibble(14)] = "white-space";
+		symbols[new PackedNibble(14)] = " ";
 		terminator = new PackedNibble(15);
 	}
 
