@@ -56,7 +56,7 @@ internal sealed class ColorMapper : ColorParser
             // A string that fails to parse leaves its slot at 0, because TryParse writes the
             // default on failure; values also pass through float, so they keep only float
             // precision.
-            float.TryParse(values[a], out b[a]);
+            float.TryParse(values[a], System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, out b[a]);
             d[a] = b[a];
             a = a + 1;
         }

@@ -7,6 +7,7 @@
  */
 using System;
 using System.Drawing;
+using System.Globalization;
 
 /// <summary>
 /// Subclasses report their component count and parse colours from strings or from bytes at an
@@ -178,18 +179,18 @@ internal abstract class ColorParser
         return parser;
     }
     /// <summary>
-    /// Needs at least three strings. A string that fails TryParse (which uses the current culture)
+    /// Needs at least three strings. A string that fails TryParse (which uses the invariant culture)
     /// leaves its component at 0. Components are expected between 0 and 1 and are scaled by 255,
     /// then truncated: 0.5 gives 127.5, which becomes 127.
     /// </summary>
     protected static Color ParseRgb(string[] values)
     {
         float red;
-        float.TryParse(values[0], out red);
+        float.TryParse(values[0], NumberStyles.Float, CultureInfo.InvariantCulture, out red);
         float green;
-        float.TryParse(values[1], out green);
+        float.TryParse(values[1], NumberStyles.Float, CultureInfo.InvariantCulture, out green);
         float blue;
-        float.TryParse(values[2], out blue);
+        float.TryParse(values[2], NumberStyles.Float, CultureInfo.InvariantCulture, out blue);
         Color color = Color.FromArgb(255, (int)((byte)(red * 255f)), (int)((byte)(green * 255f)), (int)((byte)(blue * 255f)));
         return color;
     }
@@ -222,13 +223,13 @@ internal abstract class ColorParser
     protected static Color ParseRgba(string[] values)
     {
         float cyan;
-        float.TryParse(values[0], out cyan);
+        float.TryParse(values[0], NumberStyles.Float, CultureInfo.InvariantCulture, out cyan);
         float magenta;
-        float.TryParse(values[1], out magenta);
+        float.TryParse(values[1], NumberStyles.Float, CultureInfo.InvariantCulture, out magenta);
         float yellow;
-        float.TryParse(values[2], out yellow);
+        float.TryParse(values[2], NumberStyles.Float, CultureInfo.InvariantCulture, out yellow);
         float black;
-        float.TryParse(values[3], out black);
+        float.TryParse(values[3], NumberStyles.Float, CultureInfo.InvariantCulture, out black);
         Color color = CmykToColor(cyan, magenta, yellow, black);
         return color;
     }
@@ -239,7 +240,7 @@ internal abstract class ColorParser
     protected static Color ParseGray(string[] values)
     {
         float gray;
-        float.TryParse(values[0], out gray);
+        float.TryParse(values[0], NumberStyles.Float, CultureInfo.InvariantCulture, out gray);
         Color color = Color.FromArgb(255, (int)((byte)(gray * 255f)), (int)((byte)(gray * 255f)), (int)((byte)(gray * 255f)));
         return color;
     }
@@ -314,15 +315,15 @@ internal abstract class ColorParser
         return Color.Empty;
     }
     /// <summary>
-    /// Formats with the current culture, the same culture the TryParse calls above read with, so
-    /// the output parses back on the same machine.
+    /// Formats with the invariant culture, the same culture the TryParse calls above read with, so
+    /// the output parses back whatever the machine's culture.
     /// </summary>
     internal string[] ToStrings(double[] values)
     {
         string[] result = new string[values.Length];
         int i;
         for (i = 0; i < values.Length; i++) {
-            result[i] = values[i].ToString();
+            result[i] = values[i].ToString(CultureInfo.InvariantCulture);
         }
         return result;
     }

@@ -84,7 +84,7 @@ internal sealed class ColorScheme2 : ContextHolder
 		var num = (SecondaryContext()![1] as NumericValue)!.FloatValue();
 		// An unparsable first component leaves x at 0, which gives Range[1] before the lightness
 		// step; with Range[1]=0 the result is clamped to 0.
-		float.TryParse(decode[0], out var x);
+		float.TryParse(decode[0], System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, out var x);
 		var num2 = (float) Math.Pow(x, gamma!.FloatValue());
 		var num3 = Math.Max(116.0 * Math.Pow(num + ((PrimaryContext()![1] as NumericValue)!.FloatValue() - num) * num2, 0.3333333333333333) - 16.0, 0.0) / 100.0;
 		double[] result =

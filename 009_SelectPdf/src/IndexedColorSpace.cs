@@ -94,7 +94,7 @@ internal sealed class IndexedColorSpace:ColorParser
         float value;
         // TryParse leaves 0 on failure, and the cast truncates. So "abc" maps to the first colour
         // and "2.9" maps to index 2.
-        float.TryParse(components[0],out value);
+        float.TryParse(components[0],System.Globalization.NumberStyles.Float,System.Globalization.CultureInfo.InvariantCulture,out value);
         System.Drawing.Color color = GetColor((int)value);
         return color;
     }

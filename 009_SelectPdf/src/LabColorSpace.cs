@@ -5,7 +5,9 @@
  * Lab-to-XYZ inverse scaled by the white point. It then picks one of two fixed linear maps to RGB
  * by the white point's Z value. Parse sets alpha from the resulting colour's brightness.
  */
+using System;
 using System.Drawing;
+using System.Globalization;
 
 /// <summary>
 /// CIE Lab color space.
@@ -58,9 +60,9 @@ internal sealed class LabColorSpace : ContextHolder
     internal override Color Parse(string[] values)
     {
         double[] rgb = ToRgb(values);
-        // Channels are scaled to 0..255 and truncated by the byte cast, so a channel of 0.5
-        // becomes 127.
-        Color color = Color.FromArgb(255, (byte)(rgb[0] * 255d), (byte)(rgb[1] * 255d), (byte)(rgb[2] * 255d));
+        // Channels are clamped to 0..1, scaled to 0..255 and truncated by the byte cast, so a
+        // channel of 0.5 becomes 127.
+        Color color = Color.FromArgb(255, (byte)(Math.Max(0d, Math.Min(1d, rgb[0])) * 255d), (byte)(Math.Max(0d, Math.Min(1d, rgb[1])) * 255d), (byte)(Math.Max(0d, Math.Min(1d, rgb[2])) * 255d));
         // Alpha follows brightness: RGB 255, 0, 0 has brightness 0.5 and gets alpha 127. A colour
         // with brightness 0, which is black, stays fully opaque.
         if (color.GetBrightness() == 0f)
@@ -87,12 +89,12 @@ internal sealed class LabColorSpace : ContextHolder
     {
         float lightness;
         // A value that fails to parse is read as 0, since TryParse leaves its result at 0 and the
-        // return value is ignored. Parsing uses the current culture.
-        float.TryParse(values[0], out lightness);
+        // return value is ignored. Parsing uses the invariant culture.
+        float.TryParse(values[0], NumberStyles.Float, CultureInfo.InvariantCulture, out lightness);
         float a;
-        float.TryParse(values[1], out a);
+        float.TryParse(values[1], NumberStyles.Float, CultureInfo.InvariantCulture, out a);
         float b;
-        float.TryParse(values[2], out b);
+        float.TryParse(values[2], NumberStyles.Float, CultureInfo.InvariantCulture, out b);
         // _range holds a minimum and maximum for a, then for b, and has to be loaded before any
         // conversion.
         double scaledA = Normalize(new double[] { (_range[0] as NumericValue).FloatValue(), (_range[1] as NumericValue).FloatValue() }, (double)a);
@@ -111,10 +113,10 @@ internal sealed class LabColorSpace : ContextHolder
 
     private static double Inverse(double value)
     {
-        if (value < 0d)
+        if (value < 6d / 29d)
         {
-            // Negative values are scaled linearly instead of cubed.
-            return value * 0.12841854934601665;
+            // Values below 6/29 are mapped linearly instead of cubed.
+            return (value - 4d / 29d) * 0.12841854934601665;
         }
         return value * value * value;
     }

@@ -113,7 +113,7 @@ internal sealed class PenColorSource : ColorParser
         {
             // An entry that does not parse as a float stays 0, so "abc" becomes 0.0, and every
             // value passes through float precision before it is widened to double.
-            Single.TryParse(str[i], out f[i]);
+            Single.TryParse(str[i], System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, out f[i]);
             num[i] = f[i];
         }
         return num;
