@@ -46,10 +46,10 @@ public sealed class StandardSecurityHandler
     CipherMethod cipherMethod = CipherMethod.RC4;
     
     private static readonly byte[] AesSalt = new byte[] {
-            0,
-            0,
-            0,
-            0};
+            0x73,
+            0x41,
+            0x6C,
+            0x54};
     
     byte[] userEncryptedKey;
     
