@@ -141,11 +141,11 @@ internal sealed class XamlCanvasRenderer : IDisposable
                 glyphs.FontRenderingEmSize = glyphs.FontRenderingEmSize * elements[0];
             }
         }
-        // A nested RenderTransform element gets its own pushed state. savedState is reassigned to
-        // this push, and that push is the one popped at the end of the method.
+        // A nested RenderTransform element gets its own pushed state, popped before savedState.
+        RenderContext glyphState = null;
         if (glyphs.GlyphsRenderTransform != null)
         {
-            savedState = draw2D.PushState();
+            glyphState = draw2D.PushState();
             this.ApplyTransform(glyphs.GlyphsRenderTransform.MatrixTransform.Matrix);
         }
         // Auto sizing is switched off on the target canvas before any text is drawn. DrawGlyphRun
@@ -539,6 +539,10 @@ internal sealed class XamlCanvasRenderer : IDisposable
                     componentLengths.Clear();
                     draw2D.SetFontSubset(false);
                     draw2D.GetFontNameMap().Clear();
+                    if (glyphState != null)
+                    {
+                        draw2D.RestoreState(glyphState);
+                    }
                     if (savedState != null)
                     {
                         draw2D.RestoreState(savedState);
@@ -573,6 +577,10 @@ internal sealed class XamlCanvasRenderer : IDisposable
                         {
                             draw2D.RestoreState(italicState);
                             italicState = null;
+                        }
+                        if (glyphState != null)
+                        {
+                            draw2D.RestoreState(glyphState);
                         }
                         if (savedState != null)
                         {
@@ -669,7 +677,11 @@ internal sealed class XamlCanvasRenderer : IDisposable
                 italicState = null;
             }
         }
-        // Pops the state pushed on entry, or the nested one that replaced it in savedState.
+        // Pops the nested state, then the state pushed on entry.
+        if (glyphState != null)
+        {
+            draw2D.RestoreState(glyphState);
+        }
         if (savedState != null)
         {
             draw2D.RestoreState(savedState);
@@ -766,8 +778,9 @@ internal sealed class XamlCanvasRenderer : IDisposable
                         lastPoint = PointF.Empty;
                     }
                     break;
-                // L and l are handled alike. Every point read after the command is joined to the
-                // previous one, so a run of points forms a polyline.
+                // L takes absolute points and l offsets from the previous point. Every point read
+                // after the command is joined to the previous one, so a run of points forms a
+                // polyline.
                 case 'L':
                 case 'l':
                     {
@@ -785,8 +798,13 @@ internal sealed class XamlCanvasRenderer : IDisposable
                         }
                         while (tokenizer.TryReadPoint(out point))
                         {
-                            path.AddLine(lineStart, this.ToPoints(point));
-                            lineStart = lastPoint = this.ToPoints(point);
+                            PointF lineEnd = this.ToPoints(point);
+                            if (command == 'l')
+                            {
+                                lineEnd = new PointF(lineStart.X + lineEnd.X, lineStart.Y + lineEnd.Y);
+                            }
+                            path.AddLine(lineStart, lineEnd);
+                            lineStart = lastPoint = lineEnd;
                         }
                         break;
                     }
@@ -826,38 +844,43 @@ internal sealed class XamlCanvasRenderer : IDisposable
                         bezierPoints.Clear();
                         break;
                     }
-                // H, V, h and v draw from current and update only current. h and v add their
-                // converted value to it, while H and V replace one coordinate.
+                // H, V, h and v draw from the current point (lastPoint when set, else current) and
+                // update both. h and v add their converted value to it, while H and V replace one
+                // coordinate.
                 case 'H':
                     if (tokenizer.TryReadNumber(out number))
                     {
                         float x = this.ToPoints((double)number);
-                        path.AddLine(current, new PointF(x, current.Y));
-                        current = new PointF(x, current.Y);
+                        PointF start = (lastPoint != PointF.Empty) ? lastPoint : current;
+                        path.AddLine(start, new PointF(x, start.Y));
+                        lastPoint = current = new PointF(x, start.Y);
                     }
                     break;
                 case 'V':
                     if (tokenizer.TryReadNumber(out number))
                     {
                         float y = this.ToPoints((double)number);
-                        path.AddLine(current, new PointF(current.X, y));
-                        current = new PointF(current.X, y);
+                        PointF start = (lastPoint != PointF.Empty) ? lastPoint : current;
+                        path.AddLine(start, new PointF(start.X, y));
+                        lastPoint = current = new PointF(start.X, y);
                     }
                     break;
                 case 'h':
                     if (tokenizer.TryReadNumber(out number))
                     {
                         float dx = this.ToPoints((double)number);
-                        path.AddLine(current, new PointF(current.X + dx, current.Y));
-                        current = new PointF(current.X + dx, current.Y);
+                        PointF start = (lastPoint != PointF.Empty) ? lastPoint : current;
+                        path.AddLine(start, new PointF(start.X + dx, start.Y));
+                        lastPoint = current = new PointF(start.X + dx, start.Y);
                     }
                     break;
                 case 'v':
                     if (tokenizer.TryReadNumber(out number))
                     {
                         float dy = this.ToPoints((double)number);
-                        path.AddLine(current, new PointF(current.X, current.Y + dy));
-                        current = new PointF(current.X, current.Y + dy);
+                        PointF start = (lastPoint != PointF.Empty) ? lastPoint : current;
+                        path.AddLine(start, new PointF(start.X, start.Y + dy));
+                        lastPoint = current = new PointF(start.X, start.Y + dy);
                     }
                     break;
                 // A reads the radii as a point, then the rotation in degrees, the large-arc flag,
@@ -1184,6 +1207,7 @@ internal sealed class XamlCanvasRenderer : IDisposable
                         figurePath.PathData.PathGeometry.PathFigure[0] = figure;
                         this.RenderPath(figurePath, draw2D);
                     }
+                    draw2D.RestoreState(savedState);
                     return;
                 }
                 // A single figure whose IsFilled is false drops the Fill attribute, so only its
@@ -1247,7 +1271,7 @@ internal sealed class XamlCanvasRenderer : IDisposable
             if (data.PathStroke.Item is LinearGradientBrush2)
             {
                 LinearGradientBrush2 strokeGradient = data.PathStroke.Item as LinearGradientBrush2;
-                pen = new Pen2(this.CreateLinearGradient(strokeGradient), (float)data.StrokeThickness);
+                pen = new Pen2(this.CreateLinearGradient(strokeGradient), this.ToPoints(data.StrokeThickness));
             }
             else if (data.PathStroke.Item is ImageBrush)
             {
@@ -1312,12 +1336,12 @@ internal sealed class XamlCanvasRenderer : IDisposable
             else if (data.PathStroke.Item is ColorBrushElement)
             {
                 ColorBrushElement strokeColor = data.PathStroke.Item as ColorBrushElement;
-                pen = new Pen2(this.CreateBrush(strokeColor.Color), (float)data.StrokeThickness);
+                pen = new Pen2(this.CreateBrush(strokeColor.Color), this.ToPoints(data.StrokeThickness));
             }
             else if (data.PathStroke.Item is RadialGradientBrush)
             {
                 RadialGradientBrush strokeGradient = data.PathStroke.Item as RadialGradientBrush;
-                pen = new Pen2(this.CreateRadialGradient(strokeGradient), (float)data.StrokeThickness);
+                pen = new Pen2(this.CreateRadialGradient(strokeGradient), this.ToPoints(data.StrokeThickness));
             }
             else if (data.PathStroke.Item is VisualBrush)
             {
@@ -2328,8 +2352,8 @@ internal sealed class XamlCanvasRenderer : IDisposable
     /// <summary>
     /// Resolves a staticResource reference. The key is the text left after stripping the braces and
     /// the word staticResource. The search covers the current canvas's resources, then each
-    /// ancestor through m_parent until one matches, then the page's FixedPageResources, but only
-    /// when no canvas dictionary was read. Brushes come back wrapped in a BrushHolder; PathGeometry
+    /// ancestor through m_parent until one matches, then the page's FixedPageResources when no
+    /// canvas dictionary held the key. Brushes come back wrapped in a BrushHolder; PathGeometry
     /// and MatrixTransform come back as they are. Callers dereference the result without a null
     /// check, so every referenced key must resolve.
     /// </summary>
@@ -2337,7 +2361,7 @@ internal sealed class XamlCanvasRenderer : IDisposable
     {
         key = key.Trim(new char[] { '{', '}' }).Replace("staticResource", string.Empty);
         object resource = null;
-        int pageIndex = this.page.GetDocument().GetPages().IndexOf(this.page.GetDocument());
+        int pageIndex = this.page.GetDocument().GetPages().IndexOf(this.page);
         object[] resources = null;
         if (this.currentCanvas != null)
         {
@@ -2361,7 +2385,7 @@ internal sealed class XamlCanvasRenderer : IDisposable
             }
         }
         // The page-level dictionary is taken from the package contents at pageIndex.
-        if (resources == null && this.package.GetContents()[pageIndex].FixedPageResources != null)
+        if (resource == null && this.package.GetContents()[pageIndex].FixedPageResources != null)
         {
             resources = this.GetResourceItems(this.package.GetContents()[pageIndex].FixedPageResources);
             resource = this.FindResourceByKey(resources, key);
