@@ -185,14 +185,14 @@ internal sealed class PathCache
                     }
                     else if (element is LinkPair quad)
                     {
-                        // A quadratic segment is added as a cubic whose first control point is the
-                        // quad's control point and whose second control point equals its end
-                        // point.
+                        // A quadratic segment is added as a cubic whose control points lie two
+                        // thirds of the way from its start and from its end point to the quad's
+                        // control point.
                         PointF[] points = { current, new(((float)quad.GetControlPoint().GetX()), ((float)quad.GetControlPoint().GetY())), new(((float)quad.GetEndPoint().GetX()), ((float)quad.GetEndPoint().GetY())) };
 
                         target.TransformPoints(points);
 
-                        graphicsPath.AddBezier(points[0], points[1], points[2], points[2]);
+                        graphicsPath.AddBezier(points[0], new PointF(points[0].X + 2f * (points[1].X - points[0].X) / 3f, points[0].Y + 2f * (points[1].Y - points[0].Y) / 3f), new PointF(points[2].X + 2f * (points[1].X - points[2].X) / 3f, points[2].Y + 2f * (points[1].Y - points[2].Y) / 3f), points[2]);
 
                         current = new(((float)quad.GetEndPoint().GetX()), ((float)quad.GetEndPoint().GetY()));
                     }

@@ -128,7 +128,7 @@ internal sealed class WaveSource : ISource
         }
         if ( path.Length == 0 )
         {
-            throw new System.ArithmeticException( StringResolver.Decode( -75573947 ) );
+            throw new System.ArgumentException( StringResolver.Decode( -75573947 ) );
         }
         // A relative path is resolved against the current directory at the time of this call, so
         // later directory changes do not alter what Load opens.
