@@ -355,12 +355,12 @@ internal sealed class CheckMarker : AnnotationBase2
 			{
 				if (xmlAttributeCollection[StringResolver.Decode(-75626709)] != null)
 				{
-					xmlAttributeCollection[StringResolver.Decode(-75626709)].Value = GetMarkerSize().ToString() + StringResolver.Decode(-75575426);
+					xmlAttributeCollection[StringResolver.Decode(-75626709)].Value = GetMarkerSize().ToString(System.Globalization.CultureInfo.InvariantCulture) + StringResolver.Decode(-75575426);
 				}
 				else
 				{
 					XmlAttribute xmlAttribute = Node.OwnerDocument.CreateAttribute(StringResolver.Decode(-75626709));
-					xmlAttribute.Value = GetMarkerSize().ToString() + StringResolver.Decode(-75575426);
+					xmlAttribute.Value = GetMarkerSize().ToString(System.Globalization.CultureInfo.InvariantCulture) + StringResolver.Decode(-75575426);
 					xmlAttributeCollection.Append(xmlAttribute);
 				}
 			}

@@ -609,7 +609,7 @@ internal sealed class XmlDocumentWriter
         this.CurrentWriter().WriteStartElement(StringResolver.Decode(-75951938));
         // The width is always written, even 0, unlike WriteCellProperties, which omits negative
         // widths.
-        this.CurrentWriter().WriteAttributeString(StringResolver.Decode(-75953931), (string.Concat((borderWidth.ToString()), StringResolver.Decode(-75575426))));
+        this.CurrentWriter().WriteAttributeString(StringResolver.Decode(-75953931), (string.Concat((borderWidth.ToString(System.Globalization.CultureInfo.InvariantCulture)), StringResolver.Decode(-75575426))));
         this.CurrentWriter().WriteStartElement(StringResolver.Decode(-75626721));
         this.CurrentWriter().WriteAttributeString(StringResolver.Decode(-75634055), borderColor);
         this.CurrentWriter().WriteEndElement();
@@ -952,7 +952,7 @@ internal sealed class XmlDocumentWriter
                     // serve to leave it out.
                     if (style.LineWidth >= 0)
                     {
-                        this.CurrentWriter().WriteAttributeString((StringResolver.Decode(-75953931)), (string.Concat((style.LineWidth.ToString()), StringResolver.Decode(-75575426))));
+                        this.CurrentWriter().WriteAttributeString((StringResolver.Decode(-75953931)), (string.Concat((style.LineWidth.ToString(System.Globalization.CultureInfo.InvariantCulture)), StringResolver.Decode(-75575426))));
                     }
 
                     if (style.Visibility != 0)

@@ -223,7 +223,7 @@ internal sealed class XmlTextElement : TextElement6
                 this.Value = (int)this.Value;
             }
 
-            writer.WriteNamedValue(this.Value.ToString(), typeName, 0);
+            writer.WriteNamedValue(this.Value.ToString(System.Globalization.CultureInfo.InvariantCulture), typeName, 0);
         }
 
         writer.CurrentWriter().WriteStartElement(StringResolver.Decode(-75950637));
