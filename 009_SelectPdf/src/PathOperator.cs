@@ -1,7 +1,8 @@
 /// <summary>
 /// Reads seven integers in order from the interpreter's pending source and calls rjk on it. It then
 /// issues two AddCurve calls, the first with the first four values and the second with the last
-/// three, with zeros in the remaining argument slots.
+/// three and the negated third value, so the end returns to the starting height, with zeros in the
+/// remaining argument slots.
 /// </summary>
 internal sealed class PathOperator : PathBuilder2
 {
@@ -21,6 +22,6 @@ internal sealed class PathOperator : PathBuilder2
 
         AddCurve(annotation, action, 0, fObjects, bObjects, fLinks, 0);
 
-        AddCurve(annotation, fHTML, 0, bHTML, 0, fFonts, 0);
+        AddCurve(annotation, fHTML, 0, bHTML, -bObjects, fFonts, 0);
     }
 }

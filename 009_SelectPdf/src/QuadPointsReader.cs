@@ -23,10 +23,10 @@ internal sealed class QuadPointsReader : PathBuilder2
         // Sums of the alternating values give the total offset in each coordinate.
         int num12 = num + num3 + num5 + num7 + num9;
         int num13 = num2 + num4 + num6 + num8 + num10;
-        int value = 0;
-        int value2 = 0;
-        // The coordinate with the larger total takes the eleventh value and the other stays 0;
-        // ties go to the second. Sums of 30 and -10 put it in the first.
+        int value = -num12;
+        int value2 = -num13;
+        // The coordinate with the larger total takes the eleventh value and the other returns to
+        // the starting point; ties go to the second. Sums of 30 and -10 put it in the first.
         if (Math.Abs(num12) > Math.Abs(num13))
         {
             value = num11;

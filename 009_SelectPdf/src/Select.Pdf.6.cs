@@ -579,7 +579,7 @@ internal sealed class Ascii85Codec : IBlobStore
     System.IO.MemoryStream output = new System.IO.MemoryStream();
     byte[] data = new byte[input.Length];
     input.Position = 0L;
-    input.Read(data, 0, (int)input.Length - 1);
+    input.Read(data, 0, (int)input.Length);
     DecodeTo(data, output);
     return output;
   }
