@@ -35,11 +35,12 @@ internal sealed class ResourceTable3 : DocumentElement
     }
 
     /// <summary>
-    /// Depends on ReadFrom having filled both arrays; an index outside the count throws.
+    /// Loads through the keys that ReadFrom filled; after ReadElements a sentinel slot stays null.
+    /// An index outside the count throws.
     /// </summary>
     public VertexList GetItem(int index)
     {
-        if (this.pagedict[index] == null)
+        if (this.pagedict[index] == null && this.pageobjloc != null)
         {
             this.pagedict[index] = this.LoadItem(this.GetSource(), this.pageobjloc[index]);
         }
@@ -62,9 +63,9 @@ internal sealed class ResourceTable3 : DocumentElement
 
     internal override void WriteTo(BinarySerializer k)
     {
-        k.WriteUInt16((ushort)this.pageobjloc.Length);
+        k.WriteUInt16((ushort)this.pagedict.Length);
         // Writing forces every entry to load through GetItem.
-        for (int i = 0; i < this.pageobjloc.Length; i++)
+        for (int i = 0; i < this.pagedict.Length; i++)
         {
             VertexList p = this.GetItem(i);
             if (p == null)

@@ -1028,8 +1028,14 @@ internal sealed class SignatureHandler
             // message; failures from GetResponse propagate unchanged.
             Stream os = httpClient.GetRequestStream();
 
-            os.Write(ocspPost, 0, ocspPost.Length);
-            os.Close();
+            try
+            {
+                os.Write(ocspPost, 0, ocspPost.Length);
+            }
+            finally
+            {
+                os.Close();
+            }
         }
         catch (Exception e)
         {
@@ -1038,12 +1044,23 @@ internal sealed class SignatureHandler
 
         var response = (HttpWebResponse)httpClient.GetResponse();
 
-        Stream inp = response.GetResponseStream();
-        // The response stream is handed to ValueReader, then closed together with the response.
-        ocspResponse = new ValueReader(inp);
-
-        inp.Close();
-        response.Close();
+        try
+        {
+            Stream inp = response.GetResponseStream();
+            try
+            {
+                // The response stream is handed to ValueReader, then closed together with the response.
+                ocspResponse = new ValueReader(inp);
+            }
+            finally
+            {
+                inp.Close();
+            }
+        }
+        finally
+        {
+            response.Close();
+        }
 
         return ocspResponse;
     }

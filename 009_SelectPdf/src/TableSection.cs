@@ -111,7 +111,7 @@ internal sealed class TableSection : DocumentElement
         // count, then the records inline.
         a.WriteUInt16(Identifier());
         a.WriteUInt16(Revision());
-        a.WriteUInt16((ushort)offsets.Length);
+        a.WriteUInt16((ushort)((RecordFactory2[])Elements()).Length);
         foreach (RecordFactory2 item in Elements())
         {
             item.WriteTo(a);
