@@ -1207,7 +1207,7 @@ internal class Annotation3 : SerializableNode
 			// Uses the page's existing array when there is one; otherwise a new array is started.
 			annotations = pageElement.GetDocument().WriteObject(pageNode.GetValue(StringResolver.Decode(-75575491))) as ObjectArray2;
 		}
-		else
+		if (annotations == null)
 		{
 			annotations = new ObjectArray2();
 		}

@@ -444,6 +444,11 @@ internal sealed class DeviceContext : IDisposable {
 			_parentBitmap.Dispose();
 		}
 
+		if (_graphics != null) {
+			_graphics.Dispose();
+			_graphics = null;
+		}
+
 		if (_parentBitmap != null) {
 			_parentBitmap.Dispose();
 			_parentBitmap = null;

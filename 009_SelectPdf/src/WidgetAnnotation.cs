@@ -392,11 +392,11 @@ internal abstract class WidgetAnnotation : PropertyNode
             PropertyBag3 dchtAnnotationDictionary = dchtField.GetDocumentNode();
             ObjectArray2 dchtAppearanceArray = null;
             // The stored value is resolved through the document, so an indirect reference yields
-            // the array itself. With no entry, a new array is used, and it is stored by the
-            // SetEntry call below.
+            // the array itself. With no entry, or one that is not an array, a new array is used,
+            // and it is stored by the SetEntry call below.
             if (dchtAnnotationDictionary.ContainsKey2(StringResolver.Decode(-75575491)))
                 dchtAppearanceArray = dchtField.GetDocument().ResolveObject(dchtAnnotationDictionary.GetValue(StringResolver.Decode(-75575491))) as ObjectArray2;
-            else
+            if (dchtAppearanceArray == null)
                 dchtAppearanceArray = new ObjectArray2();
 
             // Link the appearance to the field.
