@@ -21,6 +21,7 @@ internal sealed class EmfPlusRenderer : EmfPlaybackRenderer
     private bool rotatedTextDrawn;
     private GraphicsResourceCache resources = new GraphicsResourceCache();
     private int closedFlag = 8192;
+    private SolidBrush colorBrush;
 
     public EmfPlusRenderer(MetafileType metafileType, System.Drawing.SizeF size)
         : base(size)
@@ -414,6 +415,11 @@ internal sealed class EmfPlusRenderer : EmfPlaybackRenderer
     private void FinishRecording()
     {
         GetSource().ReleaseResources();
+        if (colorBrush != null)
+        {
+            colorBrush.Dispose();
+            colorBrush = null;
+        }
     }
 
     private bool MatchesScriptPattern(string text)
@@ -1821,9 +1827,18 @@ internal sealed class EmfPlusRenderer : EmfPlaybackRenderer
                 length = (int)required;
                 byte[] pixels = new byte[length];
                 Array.Copy(data, offset, pixels, 0, length);
-                IntPtr buffer = Marshal.AllocHGlobal(length);
-                Marshal.Copy(pixels, 0, buffer, length);
-                image = new Bitmap(width, height, stride, pixelFormat, buffer);
+                Bitmap bitmap = new Bitmap(width, height, pixelFormat);
+                BitmapData bits = bitmap.LockBits(new Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, pixelFormat);
+                try
+                {
+                    for (int row = 0; row < height; row++)
+                        Marshal.Copy(pixels, row * stride, bits.Scan0 + row * bits.Stride, (int)rowBytes);
+                }
+                finally
+                {
+                    bitmap.UnlockBits(bits);
+                }
+                image = bitmap;
             }
             else
                 length = data.Length - offset;
@@ -2519,7 +2534,12 @@ internal sealed class EmfPlusRenderer : EmfPlaybackRenderer
         Brush brush;
         if (IsColorBrush(flags))
         {
-            brush = new SolidBrush(ReadColor(data, ref offset));
+            Color color = ReadColor(data, ref offset);
+            if (colorBrush == null)
+                colorBrush = new SolidBrush(color);
+            else
+                colorBrush.Color = color;
+            brush = colorBrush;
         }
         else
         {

@@ -171,8 +171,10 @@ internal sealed class Transform2D
 		// off-diagonal element, and 0 leaves that element unchanged.
 		float num = (float)Math.Tan(ToRadians(widthSkew));
 		float num2 = (float)Math.Tan(ToRadians(heightSkew));
-		Matrix matrix = new Matrix(1f, num, num2, 1f, 0f, 0f);
-		this.matrix.Multiply(matrix);
+		using (Matrix matrix = new Matrix(1f, num, num2, 1f, 0f, 0f))
+		{
+			this.matrix.Multiply(matrix);
+		}
 		this.shearX += widthSkew;
 		this.shearY += heightSkew;
 	}
