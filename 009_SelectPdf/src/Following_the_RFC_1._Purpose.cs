@@ -895,7 +895,7 @@ internal sealed class OpenTypeFontReader
 
     private PointF MidPoint(PointF a, PointF c) => new PointF((float)((a.X + c.X) / 2d), (float)((a.Y + c.Y) / 2d));
 
-    private PointF TwoThirdsToward(PointF a, PointF c) => new PointF((float)(a.X + 2d * (c.X - a.X) / 3d), (float)(a.Y + 2d * (c.Y - a.Y) / 3d));
+    internal static PointF TwoThirdsToward(PointF a, PointF c) => new PointF((float)(a.X + 2d * (c.X - a.X) / 3d), (float)(a.Y + 2d * (c.Y - a.Y) / 3d));
 
     /// <summary>
     /// Convert the em unit values to pdf point size unit values.

@@ -202,9 +202,9 @@ internal sealed class ImageElement : TextElement3
     /// <param name="stream">A stream which conatins the image</param>
     public ImageElement(string altDescription, System.IO.Stream stream)
     {
-        // ToArray copies the whole memory stream whatever its position, so the full content is
-        // embedded even after part of the stream has been read.
-        this.base64Data = Convert.ToBase64String(ReadStreamBytes(stream));
+        // The whole stream is read from its start whatever its position, and the position is
+        // restored, so the full content is embedded even after part of the stream has been read.
+        this.base64Data = Convert.ToBase64String(DrawingHelpers.ReadStreamBytesOrLength(stream, true));
         this.isEmbedded = true;
         this.SetText(altDescription);
         this._imgConversion = new FrameImage(stream);
@@ -219,7 +219,7 @@ internal sealed class ImageElement : TextElement3
 
     public ImageElement(string altDescription, System.IO.Stream stream, System.Drawing.SizeF size)
     {
-        this.base64Data = Convert.ToBase64String(ReadStreamBytes(stream));
+        this.base64Data = Convert.ToBase64String(DrawingHelpers.ReadStreamBytesOrLength(stream, true));
         this.isEmbedded = true;
         this.SetText(altDescription);
         // Decoded only to learn the format; the size comes from the argument.
@@ -232,7 +232,7 @@ internal sealed class ImageElement : TextElement3
 
     public ImageElement(string altDescription, System.IO.Stream stream, float width, float height)
     {
-        this.base64Data = Convert.ToBase64String(ReadStreamBytes(stream));
+        this.base64Data = Convert.ToBase64String(DrawingHelpers.ReadStreamBytesOrLength(stream, true));
         this.isEmbedded = true;
         this.SetText(altDescription);
         System.Drawing.Image image = System.Drawing.Image.FromStream(stream);
@@ -320,23 +320,6 @@ internal sealed class ImageElement : TextElement3
     public void SetRotation(Rotation value)
     {
         this._rotation = value;
-    }
-
-    private static byte[] ReadStreamBytes(System.IO.Stream stream)
-    {
-        System.IO.MemoryStream memStream = stream as System.IO.MemoryStream;
-        if (memStream != null)
-        {
-            return memStream.ToArray();
-        }
-        long start = stream.CanSeek ? stream.Position : 0;
-        memStream = new System.IO.MemoryStream();
-        stream.CopyTo(memStream);
-        if (stream.CanSeek)
-        {
-            stream.Position = start;
-        }
-        return memStream.ToArray();
     }
 
     /// <summary>

@@ -192,7 +192,7 @@ internal sealed class PathCache
 
                         target.TransformPoints(points);
 
-                        graphicsPath.AddBezier(points[0], new PointF(points[0].X + 2f * (points[1].X - points[0].X) / 3f, points[0].Y + 2f * (points[1].Y - points[0].Y) / 3f), new PointF(points[2].X + 2f * (points[1].X - points[2].X) / 3f, points[2].Y + 2f * (points[1].Y - points[2].Y) / 3f), points[2]);
+                        graphicsPath.AddBezier(points[0], OpenTypeFontReader.TwoThirdsToward(points[0], points[1]), OpenTypeFontReader.TwoThirdsToward(points[2], points[1]), points[2]);
 
                         current = new(((float)quad.GetEndPoint().GetX()), ((float)quad.GetEndPoint().GetY()));
                     }
