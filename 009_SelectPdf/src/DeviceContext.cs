@@ -438,10 +438,6 @@ internal sealed class DeviceContext : IDisposable {
 		// the handle and the Graphics exist.
 		if (_hdc != IntPtr.Zero && _graphics != null) {
 			_graphics.ReleaseHdc(_hdc);
-			_graphics.Dispose();
-			_graphics = null;
-
-			_parentBitmap.Dispose();
 		}
 
 		if (_graphics != null) {

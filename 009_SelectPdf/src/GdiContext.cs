@@ -377,10 +377,6 @@ sealed class GdiContext : IDisposable
         if ((deviceHandle != System.IntPtr.Zero) && (graphics != null))
         {
             graphics.ReleaseHdc(this.deviceHandle);
-            graphics.Dispose();
-            graphics = null;
-            /// Here must release bitmap depended by Graphics.
-            canvas.Dispose();
         }
 
         if (graphics != null)
@@ -389,8 +385,8 @@ sealed class GdiContext : IDisposable
             graphics = null;
         }
 
-        // This step also covers a canvas whose handle was never taken. Setting it to null makes a
-        // second Dispose skip this step.
+        // The canvas the Graphics depended on goes after it. Setting it to null makes a second
+        // Dispose skip this step.
         if (canvas != null)
         {
             canvas.Dispose();
