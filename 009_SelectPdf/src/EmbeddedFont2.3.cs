@@ -764,9 +764,10 @@ internal sealed partial class EmbeddedFont2
 											for (int count = this.ariv.Count, k = 0; k < count; k += 3)
 											{
 												char c3 = (char)long.Parse(this.ariv[k + 2], global::System.Globalization.NumberStyles.HexNumber);
-												if (!map.ContainsKey((double)long.Parse(this.ariv[k], global::System.Globalization.NumberStyles.HexNumber)))
+												double sourceCode = (double)long.Parse(this.ariv[k], global::System.Globalization.NumberStyles.HexNumber);
+												if (!map.ContainsKey(sourceCode))
 												{
-													map.Add((double)long.Parse(this.ariv[k], global::System.Globalization.NumberStyles.HexNumber), c3.ToString());
+													map.Add(sourceCode, c3.ToString());
 												}
 											}
 										}

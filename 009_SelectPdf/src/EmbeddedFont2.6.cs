@@ -57,7 +57,6 @@ internal sealed partial class EmbeddedFont2
 		a = string.Empty;
 		foreach (string text5 in array)
 		{
-			text5.Trim();
 			// Every segment, including the last, is followed by the joining string.
 			a = string.Concat(a, text5.Trim(), StringResolver.Decode(-75665965));
 		}
