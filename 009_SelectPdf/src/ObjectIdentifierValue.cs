@@ -156,13 +156,37 @@ sealed class ObjectIdentifierValue : EncodedValue
     {
         StringBuilder builder = new StringBuilder();
         long value = 0L;
+        System.Numerics.BigInteger bigValue = System.Numerics.BigInteger.Zero;
+        bool big = false;
         bool first = true;
         for (int k = 0; k != bytes.Length; k++)
         {
             int b = bytes[k];
-            // Once value reaches 2^55, another 7-bit shift could overflow a long, so no more bytes
-            // are added. Value is not reset after that, so the rest of the input adds nothing to
-            // the text.
+            // Once value reaches 2^55, another 7-bit shift could overflow a long, so the rest of
+            // that arc is gathered in a BigInteger, and value is reset at the arc's last byte.
+            if (value >= 36028797018963968L)
+            {
+                if (!big)
+                {
+                    bigValue = value;
+                    big = true;
+                }
+                bigValue = bigValue * 128 + (b & 127);
+                if ((b & 128) == 0)
+                {
+                    if (first)
+                    {
+                        builder.Append('2');
+                        bigValue -= 80;
+                        first = false;
+                    }
+                    builder.Append('.');
+                    builder.Append(bigValue.ToString());
+                    big = false;
+                    value = 0L;
+                }
+                continue;
+            }
             if (value < 36028797018963968L)
             {
                 value = value * 128L + (b & 127);
