@@ -73,10 +73,18 @@ internal sealed class ObjectList3
 
     internal void RemoveAt(int index)
     {
-        // Only the list and the set are updated here; the index map keeps its entry, so its count
-        // no longer matches and FindIndex uses the linear scan from then on.
+        // The list, the set and the stored positions are updated here; the index map keeps its entry,
+        // so its count no longer matches and FindIndex uses the linear scan from then on.
         itemSet.Remove(items[index].GetSource());
+        items[index].GetSource().Position(-1);
+        if (items[index].GetTarget() != null) items[index].GetTarget().Position(-1);
         items.RemoveAt(index);
+        // Only positions that were stored are moved down; a cleared (-1) position stays cleared.
+        for (int ix = index; ix < items.Count; ix++)
+        {
+            if (items[ix].GetSource().Position() != -1) items[ix].GetSource().Position(ix);
+            if (items[ix].GetTarget() != null && items[ix].GetTarget().Position() != -1) items[ix].GetTarget().Position(ix);
+        }
     }
 
     internal bool Contains(PdfObject2 item)
@@ -129,14 +137,14 @@ internal sealed class ObjectList3
         if (entriesByKey.Count == 0)
         {
             if (items.Count == 0) return i;
-            for (int ix = 0; ix < items.Count - 1; ix++)
-                entriesByKey.Add(items[ix].GetTarget().ith, items[ix]);
+            for (int ix = 0; ix < items.Count; ix++)
+                if (items[ix].GetTarget() != null) entriesByKey.Add(items[ix].GetTarget().ith, items[ix]);
 
             if (!entriesByKey.ContainsKey(key.ith)) return i;
-            return 0;
+            return items.IndexOf(entriesByKey[key.ith]);
         }
         if (!entriesByKey.ContainsKey(key.ith)) return i;
-        return 0;
+        return items.IndexOf(entriesByKey[key.ith]);
     }
 
     /// <summary>
@@ -171,7 +179,7 @@ internal sealed class ObjectList3
         ChangeTracker tracker = items[index];
         // When the item changes, the old item's map and set entries are swapped for the new one,
         // so lookups by the new item work and the old one is no longer found through them.
-        if (tracker.GetSource() != item) { indexByItem.Remove(tracker.GetSource()); indexByItem.Add(item, index); itemSet.Remove(tracker.GetSource()); itemSet.Add(item); }
+        if (tracker.GetSource() != item) { tracker.GetSource().Position(-1); indexByItem.Remove(tracker.GetSource()); indexByItem.Add(item, index); itemSet.Remove(tracker.GetSource()); itemSet.Add(item); }
         tracker.SetSource(item); item.Position(index);
     }
 
