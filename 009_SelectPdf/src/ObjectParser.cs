@@ -244,7 +244,7 @@ internal sealed class ObjectParser
             {
                 // Operator handlers run immediately with this parser, so they see every value
                 // appended before them.
-                HandlerRegistry.GetHandler(GetLexer().Text()).Apply(this);
+                HandlerRegistry.GetHandler(GetLexer().Text())?.Apply(this);
             }
             else if (kind != TokenKind2.Unknown)
             {
