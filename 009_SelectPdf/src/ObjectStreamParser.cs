@@ -175,7 +175,7 @@ internal sealed class ObjectStreamParser
         case TokenKind3.Operator:
           // Handlers run at once, in stream order, and can act on the values already collected in
           // the result.
-          CommandHandler.Find(this.GetReader().TokenText()).Execute(this);
+          CommandHandler.Find(this.GetReader().TokenText())?.Execute(this);
           continue;
         default:
           this.GetResult().Append(ObjectStreamParser.ReadValue(kind, this.GetReader()));
