@@ -59,7 +59,7 @@ internal class OctetStringValue : EncodedValue, IStreamProvider, IMetadataProvid
 	}
 	public override string ToString()
 	{
-		return Octets.ToString();
+		return BitConverter.ToString(Octets);
 	}
 	internal byte[] GetOctetsCopy()
 	{
