@@ -62,7 +62,7 @@ internal sealed class OutlineItem : NamedElement3
 				PdfName fitName = array[1] as PdfName;
 				if (fitName != null)
 				{
-					if (fitName.GetName() == "XYZ" || fitName.GetName() == "FitH")
+					if (fitName.GetName() == "FitH" || fitName.GetName() == "FitBH")
 					{
 						if (array.GetCount() > 2)
 						{
@@ -82,7 +82,7 @@ internal sealed class OutlineItem : NamedElement3
 							}
 						}
 					}
-					else if (fitName.GetName() == "FitBH" && array.GetCount() > 3)
+					else if (fitName.GetName() == "XYZ" && array.GetCount() > 3)
 					{
 						NumericValue left = array[2] as NumericValue;
 						NumericValue top2 = array[3] as NumericValue;
