@@ -373,6 +373,8 @@ internal sealed partial class PackageLoader
 						could_create_process_with_user_token = false;
 					}
 
+					if (hNewToken != IntPtr.Zero) NativeMethods2.CloseHandle(hNewToken);
+
 					if(could_create_process_with_user_token == false)
 					{
 						// Uses the same inheritance and creation flag as the token launch. Only
@@ -422,6 +424,8 @@ internal sealed partial class PackageLoader
 						return;
 					}
 
+					stdInRead = IntPtr.Zero;
+
 					if (NativeMethods2.CloseHandle(stdOutWrite) == 0)
 					{
 						errorMessage = string.Format(StringResolver.Decode(-75733894));
@@ -432,6 +436,8 @@ internal sealed partial class PackageLoader
 						stdOutRead = IntPtr.Zero;
 						return;
 					}
+
+					stdOutWrite = IntPtr.Zero;
 
 					// The raw process and thread handles are released; the helper is tracked
 					// through a Process object looked up by pid instead.
@@ -803,6 +809,8 @@ internal sealed partial class PackageLoader
 					buffer = Marshal.AllocHGlobal(length);
 					ReadPipe(stdOutRead, buffer, (uint)length, settings.GetExtendedTimeout());
 					_parse_data = ConversionOptions.ReadNativeResult(buffer);												
+					Marshal.FreeHGlobal(buffer);
+					buffer = IntPtr.Zero;
 					for (int i = 0; i < _parse_data.Red; i++)
 					{
 						// Each image is a SequenceHolder whose Length says how many bytes of image
