@@ -219,9 +219,8 @@ internal sealed class PackageReader3 : IDisposable
 						}
 						index = FindMatchingEntry(regex2, index + 1);
 					}
-					// The joined text is encoded with the system default code page here, while the
-					// string overload below encodes with UTF-8.
-					MemoryStream stream = new MemoryStream(Encoding.Default.GetBytes(text));
+					// The joined text is encoded as UTF-8 here, as in the string overload below.
+					MemoryStream stream = new MemoryStream(Encoding.UTF8.GetBytes(text));
 					XmlSerializer xmlSerializer = new XmlSerializer(type);
 					result = xmlSerializer.Deserialize(stream);
 				}
