@@ -129,11 +129,13 @@ class PageCacheEntry : NamedObjectTable
             if (nodes.Count > 0)
             {
                 // Count is the total number of descendants, not the number of top-level nodes;
-                // with no nodes the entry is neither added nor removed.
+                // with no nodes any Count entry left from an earlier write is removed.
                 FixedValue count = new FixedValue((long)nodes.CountDescendants());
                 AddNamedItem("Count", count);
+                return;
             }
         }
+        RemoveNamed("Count");
     }
 
     private void AttachPageMode(CatalogBuilder catalog)
