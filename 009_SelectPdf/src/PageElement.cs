@@ -648,7 +648,7 @@ public sealed class PageElement : DocumentCanvas
                                     // one instead loses its link from this entry.
                                     if (!parent.ContainsKey2(StringResolver.Decode(-75577849)))
                                     {
-                                        if (reference.GetKey() != null && !fieldIds.Contains(reference.GetKey().ith) && !pdf.GetAcroForm().mha().Contains(parent))
+                                        if (reference != null && reference.GetKey() != null && !fieldIds.Contains(reference.GetKey().ith) && !pdf.GetAcroForm().mha().Contains(parent))
                                         {
                                             pdf.GetAcroForm().mha().Add(parent);
                                         }
@@ -705,7 +705,7 @@ public sealed class PageElement : DocumentCanvas
                                 children.Add(annot);
                             }
                         }
-                        else if (annot != null && reference.GetKey() != null && !fieldIds.Contains(reference.GetKey().ith) && !children.Contains(annot))
+                        else if (annot != null && reference.GetKey() != null && (fieldIds == null || !fieldIds.Contains(reference.GetKey().ith)) && !children.Contains(annot))
                         {
                             children.Add(annot);
                         }
@@ -1219,7 +1219,7 @@ public sealed class PageElement : DocumentCanvas
                             PdfName baseFont = DocumentWriter2.UnwrapIndirect(descriptor.GetValue(StringResolver.Decode(-75597650))) as PdfName;
                             if (baseFont != null)
                             {
-                                FontProperties2 fontProperties = CreateFontProperties(descendant, fontSize, baseFont);
+                                FontProperties2 fontProperties = CreateFontProperties(descendant ?? properties, fontSize, baseFont);
                                 string family = baseFont.GetName().Substring(baseFont.GetName().IndexOf('+') + 1);
                                 FontStyle style = FontStyle.Regular;
                                 if (family.Contains(StringResolver.Decode(-75567551)))
