@@ -81,6 +81,7 @@ internal sealed class PageFlattener
         MemoryStream memoryStream;
         // The bitmap is only a drawing target for the interpreter. The content bytes come back as
         // the MemoryStream from RenderContent.
+        using (bitmap)
         using (Graphics g = Graphics.FromImage(bitmap))
         {
             // Setting the invariant culture makes number formatting and parsing on this thread use
@@ -558,8 +559,8 @@ internal sealed class PageFlattener
         {
             FormFieldCollection fields = acroForm.GetFields();
             // removeField is reset to true after each field. It is cleared only when single
-            // text-field widgets have already been removed, so that such a field keeps its
-            // remaining widgets and is not removed whole.
+            // text-field widgets or radio-button kids have already been removed, so that such a
+            // field keeps its remaining widgets and is not removed whole.
             bool removeField = true;
 
             for (int f = 0; f < fields.GetCount(); f++)
@@ -649,6 +650,7 @@ internal sealed class PageFlattener
                                             // k is decremented because RemoveAt shifts the next
                                             // kid into slot k.
                                             k--;
+                                            removeField = false;
                                         }
                                     }
                                 }
@@ -775,11 +777,13 @@ internal sealed class PageFlattener
             rectangle.Width *= scale;
             rectangle.Height *= scale;
             Bitmap tileBitmap = tile.Image() as Bitmap;
+            bool converted = false;
             // Graphics.FromImage throws for indexed pixel formats and for some others. For those
             // formats, new Bitmap(Image) makes a 32-bit ARGB copy that can be drawn on.
             if (tileBitmap.PixelFormat == PixelFormat.Undefined || tileBitmap.PixelFormat == PixelFormat.Format1bppIndexed || tileBitmap.PixelFormat == PixelFormat.Format8bppIndexed || tileBitmap.PixelFormat == PixelFormat.Format16bppArgb1555 || tileBitmap.PixelFormat == PixelFormat.DontCare || tileBitmap.PixelFormat == PixelFormat.Format16bppGrayScale || tileBitmap.PixelFormat == PixelFormat.Format4bppIndexed)
             {
                 tileBitmap = new Bitmap(tile.Image());
+                converted = true;
             }
             bool changed = false;
             using (Graphics graphics = Graphics.FromImage(tileBitmap))
@@ -840,6 +844,10 @@ internal sealed class PageFlattener
             if (changed)
             {
                 page.BindContent(tile.Index(), new FrameImage(tileBitmap));
+            }
+            else if (converted)
+            {
+                tileBitmap.Dispose();
             }
         }
 
