@@ -49,9 +49,10 @@ public sealed class PageLayout2
     internal void RaiseLayoutChanged(MessageEventArgs args)
     {
         // With no subscribers this does nothing.
-        if (this.layoutChanged != null)
+        LayoutChangedHandler handler = Volatile.Read(ref this.layoutChanged);
+        if (handler != null)
         {
-            this.layoutChanged(this, args);
+            handler(this, args);
         }
     }
 
