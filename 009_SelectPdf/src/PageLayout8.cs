@@ -169,7 +169,7 @@ internal sealed class PageLayout8 : PageLayoutEngine2
 				{
 					shapeHeight = shapeBottom - position.Y;
 				}
-				if (shapeHeight == 0f || GetBreakRows().GetCount() == 0)
+				if (shapeHeight == 0f || GetBreakRows() == null || GetBreakRows().GetCount() == 0)
 				{
 					rectangleF.Height = height;
 				}
@@ -501,14 +501,14 @@ internal sealed class PageLayout8 : PageLayoutEngine2
 					comboBox.SetBounds(comboBounds);
 					comboBox.sll(item4.GetForeColor());
 					// Each row supplies a pair from its first two entries. The row whose index
-					// equals the first entry of GetIndexes is selected, so that array must not be
-					// empty.
+					// equals the first entry of GetIndexes is selected; an empty array selects
+					// none.
 					for (int i = 0; i < item4.GetRows().Count; i++)
 					{
 						ArrayList row = item4.GetRows()[i];
 						TextPair entry = new TextPair(row[0].ToString(), row[1].ToString());
 						comboBox.GetItems().aqdn(entry);
-						if (item4.GetIndexes()[0] == i)
+						if (item4.GetIndexes().Length > 0 && item4.GetIndexes()[0] == i)
 						{
 							comboBox.SetSelectedIndex(i);
 						}
@@ -614,10 +614,15 @@ internal sealed class PageLayout8 : PageLayoutEngine2
 				bottom = GetBreakRows().GetLowestValueOrZero(bottom);
 				bottom = converter.FromBase(bottom, MeasureUnit2.Point);
 				bool rowHit = bottom != 0f;
+				float rowBottom = bottom;
 				bottom = converter.ToBase(bottom, MeasureUnit2.Point);
 				bottom = GetBreakShapes().HitDistanceOrZero(bottom);
 				bottom = converter.FromBase(bottom, MeasureUnit2.Point);
 				bool shapeHit = bottom != 0f;
+				if (!shapeHit)
+				{
+					bottom = rowBottom;
+				}
 				found = rowHit || shapeHit;
 				if (found)
 				{
