@@ -284,17 +284,16 @@ internal static partial class PageLayoutBuilder
                         if (linkUri != null)
                         {
                             string url = linkUri.GetText();
-                            if (options.IsEnabled && url.StartsWith(StringResolver.Decode(-75727317)))
+                            Uri parsedUrl;
+                            if (options.IsEnabled && url.StartsWith(StringResolver.Decode(-75727317)) && Uri.TryCreate(url, UriKind.Absolute, out parsedUrl))
                             {
-                                Uri parsedUrl = new Uri(url);
                                 // The extracted page-link target is cut to options.Index
                                 // characters, where 0 or less means no limit.
                                 linkTarget = Truncate(GetQueryParam(parsedUrl.Query, StringResolver.Decode(-75665529)), options.Index);
                                 isPageLink = true;
                             }
-                            if (linkContext.allowInternalLinks && url.StartsWith(StringResolver.Decode(-75726900)))
+                            if (linkContext.allowInternalLinks && url.StartsWith(StringResolver.Decode(-75726900)) && Uri.TryCreate(url, UriKind.Absolute, out parsedUrl))
                             {
-                                Uri parsedUrl = new Uri(url);
                                 destinationName = GetQueryParam(parsedUrl.Query, StringResolver.Decode(-75951662));
                                 isInternalLink = true;
                             }
@@ -311,7 +310,7 @@ internal static partial class PageLayoutBuilder
                 {
                     continue;
                 }
-                if (rect == null)
+                if (rect == null || rect.Count < 4)
                 {
                     continue;
                 }
@@ -383,8 +382,9 @@ internal static partial class PageLayoutBuilder
                 }
             }
         }
-        catch
+        catch (Exception ex)
         {
+            DiagnosticLog.Write(string.Format("Annotations on page {0} could not be copied: {1}", pageIndex, ex.Message));
         }
     }
 
