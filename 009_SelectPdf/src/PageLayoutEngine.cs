@@ -320,7 +320,7 @@ internal sealed class PageLayoutEngine : ShapeMeasurerBase
                 if (this.page != null &&
                     this.page.GetRootContent() != null &&
                     this.page.GetRootContent().GetEmbedAttachments() ||
-                    item.Layout() != null)
+                    item.Layout() != null || this.currentList.GetStyle() != null)
                 {
                     AnnotationObject.GetSharedCache().zkq(true);
                     if (item.Layout() == null) item.Layout(new StyleSettings(AnnotationKind.ListItem));
