@@ -448,7 +448,7 @@ internal class PageLayoutEngine2 : ShapeMeasurerBase
         }
         // Without a shape offset or without any break values, the height computed before shape
         // snapping is restored.
-        if ((double) shapeOffset == 0.0 || this.GetBreakValues().GetCount() == 0)
+        if ((double) shapeOffset == 0.0 || this.GetBreakValues() == null || this.GetBreakValues().GetCount() == 0)
         {
           result.Height = originalHeight;
         }
