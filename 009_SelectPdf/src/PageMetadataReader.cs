@@ -120,7 +120,7 @@ internal sealed class PageMetadataReader
 				}
 				// Reaching the node just left stops the walk. With node set to null, the two
 				// Collect calls below return empty dictionaries and the while condition fails.
-				if (node.Equals(previous))
+				if (node != null && node.Equals(previous))
 				{
 					node = null;
 					previous = null;
@@ -315,7 +315,7 @@ internal sealed class PageMetadataReader
 						}
 						else if (!(keyValuePair.Value is PropertyBag3))
 						{
-							entries.Add(keyValuePair.Key.GetName(), new EmbeddedFont2(keyValuePair.Value, (keyValuePair.Value as ValueReference).GetKey().ToString()));
+							entries.Add(keyValuePair.Key.GetName(), new EmbeddedFont2(keyValuePair.Value));
 						}
 						else
 						{
@@ -341,7 +341,8 @@ internal sealed class PageMetadataReader
 
 	/// <summary>
 	/// Page-level entries are added first. The entries of the document node's shared dictionary,
-	/// read through an ImageResourceCache, are then added to the same dictionary.
+	/// read through an ImageResourceCache, are then added to the same dictionary unless the name is
+	/// already present.
 	/// </summary>
 	internal Dictionary<string, object> CollectResolvedEntries(PropertyBag3 a, DocumentCanvas c)
 	{
@@ -371,7 +372,7 @@ internal sealed class PageMetadataReader
 						}
 						else if (!(keyValuePair.Value is PropertyBag3))
 						{
-							entries.Add(keyValuePair.Key.GetName(), new EmbeddedFont2(keyValuePair.Value, (keyValuePair.Value as ValueReference).GetKey().ToString()));
+							entries.Add(keyValuePair.Key.GetName(), new EmbeddedFont2(keyValuePair.Value));
 						}
 						else
 						{
@@ -394,9 +395,14 @@ internal sealed class PageMetadataReader
 					{
 						foreach (KeyValuePair<PdfName, PdfObject2> keyValuePair1 in sharedFonts.GetEntries())
 						{
+							if (entries.ContainsKey(keyValuePair1.Key.GetName()))
+							{
+								continue;
+							}
 							if (keyValuePair1.Value is PropertyBag3)
 							{
-								entries.Add(keyValuePair1.Key.GetName(), (keyValuePair1.Value as ValueReference).GetValue());
+								entries.Add(keyValuePair1.Key.GetName(), new EmbeddedFont2(keyValuePair1.Value));
+								continue;
 							}
 							entries.Add(keyValuePair1.Key.GetName(), new EmbeddedFont2(keyValuePair1.Value, (keyValuePair1.Value as ValueReference).GetKey().ToString()));
 						}
