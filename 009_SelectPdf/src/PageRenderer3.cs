@@ -684,9 +684,9 @@ internal sealed class PageRenderer3
 		Pen2 pen = new Pen2(Color.Black, 1f);
 		float x = location.X;
 		float num = location.Y;
-		currentPage.GetCurrentRecord().DrawLineSegment(pen, x, num, row.size.Width, num);
+		currentPage.GetCurrentRecord().DrawLineSegment(pen, x, num, x + row.size.Width, num);
 		num += row.size.Height;
-		currentPage.GetCurrentRecord().DrawLineSegment(pen, x, num, row.size.Width, num);
+		currentPage.GetCurrentRecord().DrawLineSegment(pen, x, num, x + row.size.Width, num);
 		x = location.X;
 		num = location.Y;
 		currentPage.GetCurrentRecord().DrawLineSegment(pen, x, num, x, location.Y + row.size.Height);
@@ -1703,8 +1703,8 @@ internal sealed class PageRenderer3
 		float x = 0f;
 		float num2 = 0f;
 		form.GetOrCreateWriter().DrawLineSegment(pen, x, num2, form.GetWidth(), num2);
-		// The loop runs over every child entry, reading one height per entry from the list.
-		for (int i = 0; i < count; i++)
+		// The loop runs over every row block, reading one height per row from the list.
+		for (int i = 0; i < list.Count; i++)
 		{
 			num2 += list[i];
 			form.GetOrCreateWriter().DrawLineSegment(pen, x, num2, form.GetWidth(), num2);
@@ -1734,14 +1734,17 @@ internal sealed class PageRenderer3
 			if (config.GetItemSection() != null && config.GetItemSection().GetPageName() != string.Empty)
 			{
 				nextPageName = item.resultSet.GetItemSection().GetPageName();
+				pendingPageName = nextPageName;
 			}
 			else if (config.GetListSection() != null)
 			{
 				nextPageName = config.GetListSection().GetPageName();
+				pendingPageName = nextPageName;
 			}
 			else if (config.GetPrimaryValue() != string.Empty)
 			{
 				nextPageName = config.GetPrimaryValue();
+				pendingPageName = nextPageName;
 			}
 		}
 		foreach (KeyValuePair<string, TextElement3> entry in item.Children().GetItems())
@@ -2167,9 +2170,9 @@ internal sealed class PageRenderer3
 				}
 				else if (item.FlowDirection() == BlockDirection.LeftToRight || item.FlowDirection() == BlockDirection.RightToLeft || item.FlowDirection() == BlockDirection.Row)
 				{
-					// Group wraps here compare the cursor directly against the extent width,
-					// without subtracting reference.X.
-					if (item.origin.X + group.GetWidth() > item.extent.Width - item.GetFormat().GetRight())
+					// Group wraps here compare the cursor against the extent width after
+					// subtracting reference.X, as in RenderItems.
+					if (item.origin.X + group.GetWidth() - item.reference.X > item.extent.Width - item.GetFormat().GetRight())
 					{
 						item.origin.X = item.anchor.X + item.reference.X;
 						item.origin.Y += item.offsetX;
