@@ -13,6 +13,7 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Drawing.Imaging;
+using System.Globalization;
 using System.IO;
 
 internal sealed partial class PageRenderer4
@@ -253,8 +254,8 @@ internal sealed partial class PageRenderer4
                             {
                                 savedShadowBrush = GetTopLayer().ShadowBrush();
                                 savedHighlightBrush = GetTopLayer().HighlightBrush();
-                                GetTopLayer().SetFillStyle(new Pen(Color.Transparent).Brush);
-                                GetTopLayer().SetOutlineStyle(new Pen(Color.Transparent).Brush);
+                                GetTopLayer().SetFillStyle(new SolidBrush(Color.Transparent));
+                                GetTopLayer().SetOutlineStyle(new SolidBrush(Color.Transparent));
                                 invisibleText = true;
                                 continue;
                             }
@@ -273,13 +274,13 @@ internal sealed partial class PageRenderer4
                                     // If no brush was saved by an earlier mode 3, black is used,
                                     // so text hidden by transparency becomes visible in a default
                                     // colour.
-                                    GetTopLayer().SetFillStyle(savedShadowBrush != null ? savedShadowBrush : new Pen(Color.Black).Brush);
+                                    GetTopLayer().SetFillStyle(savedShadowBrush != null ? savedShadowBrush : new SolidBrush(Color.Black));
                                 }
                             }
                             if (GetTopLayer().HighlightBrush() != null && !(GetTopLayer().HighlightBrush() is TextureBrush) && !(GetTopLayer().HighlightBrush() is LinearGradientBrush)
                                 && (new Pen(GetTopLayer().HighlightBrush()).Color == Color.Transparent || new Pen(GetTopLayer().HighlightBrush()).Color == Color.FromArgb(0, 255, 255, 255)))
                             {
-                                GetTopLayer().SetOutlineStyle(savedHighlightBrush != null ? savedHighlightBrush : new Pen(Color.Black).Brush);
+                                GetTopLayer().SetOutlineStyle(savedHighlightBrush != null ? savedHighlightBrush : new SolidBrush(Color.Black));
                             }
                             continue;
                         }
@@ -965,7 +966,10 @@ internal sealed partial class PageRenderer4
                             {
                                 continue;
                             }
-                            currentSubpath.SetIsEnabled(true);
+                            if (currentSubpath != null)
+                            {
+                                currentSubpath.SetIsEnabled(true);
+                            }
                             AffineTransform offset = GetTopOffset();
                             Matrix topMatrix = GetTopMatrix();
                             AffineTransform combined = new AffineTransform(topMatrix.Elements[0], topMatrix.Elements[1], topMatrix.Elements[2], topMatrix.Elements[3], topMatrix.OffsetX, topMatrix.OffsetY) * offset;
@@ -981,7 +985,7 @@ internal sealed partial class PageRenderer4
                             // The stroke pen is made from GetFillBrush, or black when there is
                             // none. Its width is the current line width kept in the top layer
                             // ascent.
-                            Pen pen = new Pen(GetFillBrush() == null ? new Pen(Color.Black).Brush : GetFillBrush());
+                            Pen pen = new Pen(GetFillBrush() == null ? new SolidBrush(Color.Black) : GetFillBrush());
                             pen.Width = GetTopLayerAscent();
                             // The fill rule comes from comparing the trimmed operator with one
                             // fixed spelling: that spelling gives Winding and the other gives
@@ -1063,7 +1067,7 @@ internal sealed partial class PageRenderer4
                             }
                             else
                             {
-                                GetGraphics().FillPath(new Pen(Color.Black).Brush, path);
+                                GetGraphics().FillPath(new SolidBrush(Color.Black), path);
                             }
                             GetGraphics().DrawPath(pen, path);
                             GetGraphics().PageUnit = savedUnit;
@@ -1307,7 +1311,12 @@ internal sealed partial class PageRenderer4
                                 }
                                 else if (!decoder.needsPhotometricFix)
                                 {
-                                    image = TintBlackPixels(image);
+                                    Image tinted = TintBlackPixels(image);
+                                    if (tinted != image)
+                                    {
+                                        image.Dispose();
+                                    }
+                                    image = tinted;
                                 }
                             }
                             if (image != null)
@@ -1328,6 +1337,7 @@ internal sealed partial class PageRenderer4
                                 }
                                 GetGraphics().PixelOffsetMode = savedOffsetMode;
                                 GetGraphics().InterpolationMode = savedInterpolation;
+                                image.Dispose();
                             }
                             GetGraphics().Transform = savedTransform;
                             GetGraphics().PageUnit = savedUnit;
@@ -1353,7 +1363,7 @@ internal sealed partial class PageRenderer4
                                 // When the paint's brush is a GradientFillPainter whose own brush
                                 // is a PenColorSource, the painter's bounds are used instead of
                                 // the gradient rectangle to size the filled area.
-                                if (paint.GetBrush2() is GradientFillPainter)
+                                if (paint != null && paint.GetBrush2() is GradientFillPainter)
                                 {
                                     GradientFillPainter painter = paint.GetBrush2() as GradientFillPainter;
                                     if (painter.GetBrush() is PenColorSource)
@@ -1361,7 +1371,7 @@ internal sealed partial class PageRenderer4
                                         shadingBounds = painter.bounds;
                                     }
                                 }
-                                if (gradient != null)
+                                if (gradient != null && paint != null)
                                 {
                                     float x;
                                     float y;
@@ -1519,8 +1529,8 @@ internal sealed partial class PageRenderer4
                             {
                                 savedShadowBrush = GetTopLayer().ShadowBrush();
                                 savedHighlightBrush = GetTopLayer().HighlightBrush();
-                                GetTopLayer().SetFillStyle(new Pen(Color.Transparent).Brush);
-                                GetTopLayer().SetOutlineStyle(new Pen(Color.Transparent).Brush);
+                                GetTopLayer().SetFillStyle(new SolidBrush(Color.Transparent));
+                                GetTopLayer().SetOutlineStyle(new SolidBrush(Color.Transparent));
                                 invisibleText = true;
                                 continue;
                             }
@@ -1528,13 +1538,13 @@ internal sealed partial class PageRenderer4
                             {
                                 if (new Pen(GetTopLayer().ShadowBrush()).Color == Color.Transparent || new Pen(GetTopLayer().ShadowBrush()).Color == Color.FromArgb(0, 255, 255, 255))
                                 {
-                                    GetTopLayer().SetFillStyle(savedShadowBrush != null ? savedShadowBrush : new Pen(Color.Black).Brush);
+                                    GetTopLayer().SetFillStyle(savedShadowBrush != null ? savedShadowBrush : new SolidBrush(Color.Black));
                                 }
                             }
                             if (GetTopLayer().HighlightBrush() != null
                                 && (new Pen(GetTopLayer().HighlightBrush()).Color == Color.Transparent || new Pen(GetTopLayer().HighlightBrush()).Color == Color.FromArgb(0, 255, 255, 255)))
                             {
-                                GetTopLayer().SetOutlineStyle(savedHighlightBrush != null ? savedHighlightBrush : new Pen(Color.Black).Brush);
+                                GetTopLayer().SetOutlineStyle(savedHighlightBrush != null ? savedHighlightBrush : new SolidBrush(Color.Black));
                             }
                             continue;
                         }
@@ -1546,12 +1556,12 @@ internal sealed partial class PageRenderer4
                         {
                             try
                             {
-                                float m11 = float.Parse(operands[0]);
-                                float m12 = float.Parse(operands[1]);
-                                float m21 = float.Parse(operands[2]);
-                                float m22 = float.Parse(operands[3]);
-                                float dx = float.Parse(operands[4]);
-                                float dy = float.Parse(operands[5]);
+                                float m11 = float.Parse(operands[0], CultureInfo.InvariantCulture);
+                                float m12 = float.Parse(operands[1], CultureInfo.InvariantCulture);
+                                float m21 = float.Parse(operands[2], CultureInfo.InvariantCulture);
+                                float m22 = float.Parse(operands[3], CultureInfo.InvariantCulture);
+                                float dx = float.Parse(operands[4], CultureInfo.InvariantCulture);
+                                float dy = float.Parse(operands[5], CultureInfo.InvariantCulture);
                                 if (isWrapping)
                                 {
                                     GetGraphics().Restore(savedStates.Pop());
@@ -1610,12 +1620,12 @@ internal sealed partial class PageRenderer4
                         // 12 0 0 12 100 700 translates by 100 and -712 and then scales by 12.
                         if (key == StringResolver.Decode(-75668017))
                         {
-                            float m11 = float.Parse(operands[0]);
-                            float m12 = float.Parse(operands[1]);
-                            float m21 = float.Parse(operands[2]);
-                            float m22 = float.Parse(operands[3]);
-                            float dx = float.Parse(operands[4]);
-                            float dy = float.Parse(operands[5]);
+                            float m11 = float.Parse(operands[0], CultureInfo.InvariantCulture);
+                            float m12 = float.Parse(operands[1], CultureInfo.InvariantCulture);
+                            float m21 = float.Parse(operands[2], CultureInfo.InvariantCulture);
+                            float m22 = float.Parse(operands[3], CultureInfo.InvariantCulture);
+                            float dx = float.Parse(operands[4], CultureInfo.InvariantCulture);
+                            float dy = float.Parse(operands[5], CultureInfo.InvariantCulture);
                             SetTopMatrix(BuildMatrix(m11, m12, m21, m22, dx, dy));
                             if ((m11 != 1f || m22 != 1f) && m11 != 0f && m22 != 0f)
                             {
@@ -1746,21 +1756,21 @@ internal sealed partial class PageRenderer4
                         {
                             // float.Parse is used here, so an operand that fails to parse throws
                             // and the outer catch ends the render.
-                            float newX = GetCursorPosition().X + float.Parse(operands[0]);
-                            SetCursorPosition(new PointF(newX, GetCursorPosition().Y - float.Parse(operands[1])));
+                            float newX = GetCursorPosition().X + float.Parse(operands[0], CultureInfo.InvariantCulture);
+                            SetCursorPosition(new PointF(newX, GetCursorPosition().Y - float.Parse(operands[1], CultureInfo.InvariantCulture)));
                             ApplyTextOffset(operands);
                             continue;
                         }
                         if (key == StringResolver.Decode(-75525646))
                         {
-                            float newX = GetCursorPosition().X + float.Parse(operands[0]);
-                            SetCursorPosition(new PointF(newX, GetCursorPosition().Y - float.Parse(operands[1])));
-                            ApplyTranslation(float.Parse(operands[0]), float.Parse(operands[1]));
+                            float newX = GetCursorPosition().X + float.Parse(operands[0], CultureInfo.InvariantCulture);
+                            SetCursorPosition(new PointF(newX, GetCursorPosition().Y - float.Parse(operands[1], CultureInfo.InvariantCulture)));
+                            ApplyTranslation(float.Parse(operands[0], CultureInfo.InvariantCulture), float.Parse(operands[1], CultureInfo.InvariantCulture));
                             continue;
                         }
                         if (key == StringResolver.Decode(-75525760))
                         {
-                            MoveTextNegated(float.Parse(operands[0]));
+                            MoveTextNegated(float.Parse(operands[0], CultureInfo.InvariantCulture));
                             continue;
                         }
                         if (key == StringResolver.Decode(-75525724))
@@ -1971,7 +1981,7 @@ internal sealed partial class PageRenderer4
                         }
                         if (key == StringResolver.Decode(-75525972))
                         {
-                            SpaceMatrix = new AffineTransform(float.Parse(operands[0]), float.Parse(operands[1]), float.Parse(operands[2]), float.Parse(operands[3]), float.Parse(operands[4]), float.Parse(operands[5]));
+                            SpaceMatrix = new AffineTransform(float.Parse(operands[0], CultureInfo.InvariantCulture), float.Parse(operands[1], CultureInfo.InvariantCulture), float.Parse(operands[2], CultureInfo.InvariantCulture), float.Parse(operands[3], CultureInfo.InvariantCulture), float.Parse(operands[4], CultureInfo.InvariantCulture), float.Parse(operands[5], CultureInfo.InvariantCulture));
                             continue;
                         }
                         // Graphics-state operator for the direct branch. It has no clip,
@@ -2056,10 +2066,10 @@ internal sealed partial class PageRenderer4
                             // end the render.
                             if (hasPendingRect)
                             {
-                                float rectX = float.Parse(pendingRectOperands[0]);
-                                float rectY = float.Parse(pendingRectOperands[1]);
-                                float rectWidth = float.Parse(pendingRectOperands[2]);
-                                float rectHeight = float.Parse(pendingRectOperands[3]);
+                                float rectX = float.Parse(pendingRectOperands[0], CultureInfo.InvariantCulture);
+                                float rectY = float.Parse(pendingRectOperands[1], CultureInfo.InvariantCulture);
+                                float rectWidth = float.Parse(pendingRectOperands[2], CultureInfo.InvariantCulture);
+                                float rectHeight = float.Parse(pendingRectOperands[3], CultureInfo.InvariantCulture);
                                 MoveTo(rectX, rectY);
                                 AddLineTo(rectX + rectWidth, rectY);
                                 AddLineTo(rectX + rectWidth, rectY + rectHeight);
@@ -2083,7 +2093,7 @@ internal sealed partial class PageRenderer4
                                 shapeState.SetIsLocked(true);
                             }
                             GraphicsPath path = BuildGraphicsPath(currentShape, new AffineTransform(1d, 0d, 0d, 1d, 0d, 0d));
-                            Pen pen = new Pen(GetFillBrush() == null ? new Pen(Color.Black).Brush : GetFillBrush());
+                            Pen pen = new Pen(GetFillBrush() == null ? new SolidBrush(Color.Black) : GetFillBrush());
                             pen.Width = GetTopLayerAscent();
                             // Here the outline is drawn before the fill, the reverse of the
                             // default branch, so the fill covers the inner half of the stroke.
@@ -2124,10 +2134,10 @@ internal sealed partial class PageRenderer4
                             // brush. The Graphics transform and page unit are restored afterwards.
                             if (hasPendingRect)
                             {
-                                float rectX = float.Parse(pendingRectOperands[0]);
-                                float rectY = float.Parse(pendingRectOperands[1]);
-                                float rectWidth = float.Parse(pendingRectOperands[2]);
-                                float rectHeight = float.Parse(pendingRectOperands[3]);
+                                float rectX = float.Parse(pendingRectOperands[0], CultureInfo.InvariantCulture);
+                                float rectY = float.Parse(pendingRectOperands[1], CultureInfo.InvariantCulture);
+                                float rectWidth = float.Parse(pendingRectOperands[2], CultureInfo.InvariantCulture);
+                                float rectHeight = float.Parse(pendingRectOperands[3], CultureInfo.InvariantCulture);
                                 MoveTo(rectX, rectY);
                                 AddLineTo(rectX + rectWidth, rectY);
                                 AddLineTo(rectX + rectWidth, rectY + rectHeight);
@@ -2170,7 +2180,7 @@ internal sealed partial class PageRenderer4
                             {
                                 path.FillMode = FillMode.Alternate;
                             }
-                            GetGraphics().FillPath(new Pen(GetStrokeBrush()).Brush, path);
+                            GetGraphics().FillPath(new Pen(GetStrokeBrush() == null ? new SolidBrush(Color.Black) : GetStrokeBrush()).Brush, path);
                             GetGraphics().PageUnit = savedUnit;
                             GetGraphics().Transform = savedTransform;
                             currentShape = new ShapeCollection3();
@@ -2211,7 +2221,7 @@ internal sealed partial class PageRenderer4
                         }
                         if (key == "w")
                         {
-                            SetTopLayerAscent(float.Parse(operands[0]));
+                            SetTopLayerAscent(float.Parse(operands[0], CultureInfo.InvariantCulture));
                             continue;
                         }
                         // The nonzero clip in this branch only narrows the stored bounds to their
@@ -2248,10 +2258,10 @@ internal sealed partial class PageRenderer4
                             }
                             if (hasPendingRect)
                             {
-                                float rectX = float.Parse(pendingRectOperands[0]);
-                                float rectY = float.Parse(pendingRectOperands[1]);
-                                float rectWidth = float.Parse(pendingRectOperands[2]);
-                                float rectHeight = float.Parse(pendingRectOperands[3]);
+                                float rectX = float.Parse(pendingRectOperands[0], CultureInfo.InvariantCulture);
+                                float rectY = float.Parse(pendingRectOperands[1], CultureInfo.InvariantCulture);
+                                float rectWidth = float.Parse(pendingRectOperands[2], CultureInfo.InvariantCulture);
+                                float rectHeight = float.Parse(pendingRectOperands[3], CultureInfo.InvariantCulture);
                                 MoveTo(rectX, rectY);
                                 AddLineTo(rectX + rectWidth, rectY);
                                 AddLineTo(rectX + rectWidth, rectY + rectHeight);
@@ -2269,10 +2279,10 @@ internal sealed partial class PageRenderer4
                             }
                             if (hasPendingRect)
                             {
-                                float rectX = float.Parse(pendingRectOperands[0]);
-                                float rectY = float.Parse(pendingRectOperands[1]);
-                                float rectWidth = float.Parse(pendingRectOperands[2]);
-                                float rectHeight = float.Parse(pendingRectOperands[3]);
+                                float rectX = float.Parse(pendingRectOperands[0], CultureInfo.InvariantCulture);
+                                float rectY = float.Parse(pendingRectOperands[1], CultureInfo.InvariantCulture);
+                                float rectWidth = float.Parse(pendingRectOperands[2], CultureInfo.InvariantCulture);
+                                float rectHeight = float.Parse(pendingRectOperands[3], CultureInfo.InvariantCulture);
                                 MoveTo(rectX, rectY);
                                 AddLineTo(rectX + rectWidth, rectY);
                                 AddLineTo(rectX + rectWidth, rectY + rectHeight);
@@ -2291,10 +2301,10 @@ internal sealed partial class PageRenderer4
                             }
                             if (hasPendingRect)
                             {
-                                float rectX = float.Parse(pendingRectOperands[0]);
-                                float rectY = float.Parse(pendingRectOperands[1]);
-                                float rectWidth = float.Parse(pendingRectOperands[2]);
-                                float rectHeight = float.Parse(pendingRectOperands[3]);
+                                float rectX = float.Parse(pendingRectOperands[0], CultureInfo.InvariantCulture);
+                                float rectY = float.Parse(pendingRectOperands[1], CultureInfo.InvariantCulture);
+                                float rectWidth = float.Parse(pendingRectOperands[2], CultureInfo.InvariantCulture);
+                                float rectHeight = float.Parse(pendingRectOperands[3], CultureInfo.InvariantCulture);
                                 MoveTo(rectX, rectY);
                                 AddLineTo(rectX + rectWidth, rectY);
                                 AddLineTo(rectX + rectWidth, rectY + rectHeight);
@@ -2401,12 +2411,18 @@ internal sealed partial class PageRenderer4
                                 }
                                 else if (!decoder.needsPhotometricFix)
                                 {
-                                    image = TintBlackPixels(image);
+                                    Image tinted = TintBlackPixels(image);
+                                    if (tinted != image)
+                                    {
+                                        image.Dispose();
+                                    }
+                                    image = tinted;
                                 }
                             }
                             if (image != null)
                             {
                                 GetGraphics().DrawImage(image, new RectangleF(0f, 0f, 1f, 1f));
+                                image.Dispose();
                             }
                             GetGraphics().Transform = savedTransform;
                             GetGraphics().PageUnit = savedUnit;
@@ -2425,7 +2441,7 @@ internal sealed partial class PageRenderer4
                             }
                             LinearGradientBrush gradient = GetStrokeBrush() as LinearGradientBrush;
                             float height = 0f;
-                            if (gradient != null)
+                            if (gradient != null && paint != null)
                             {
                                 float x = gradient.Rectangle.X;
                                 float y = gradient.Rectangle.Y;
