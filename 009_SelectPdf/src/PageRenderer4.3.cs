@@ -79,12 +79,12 @@ internal sealed partial class PageRenderer4
     }
 
     /// <summary>
-    /// Pen(color).Brush yields a solid brush of the pen's colour, so only the colour reaches
+    /// A solid brush of the colour is passed, so only the colour reaches
     /// OutlineStyle.
     /// </summary>
     private void ApplyColorBrush(Color color)
     {
-        GetTopLayer().OutlineStyle(new Pen(color).Brush);
+        GetTopLayer().OutlineStyle(new SolidBrush(color));
     }
 
     private void AddBrushFill(Brush brush)
@@ -99,7 +99,7 @@ internal sealed partial class PageRenderer4
 
     private void SetColorStroke(Color color)
     {
-        GetTopLayer().FillStyle(new Pen(color).Brush);
+        GetTopLayer().FillStyle(new SolidBrush(color));
     }
 
     /// <summary>
@@ -619,7 +619,7 @@ internal sealed partial class PageRenderer4
             }
             else
             {
-                drawer.SetStrokeBrush(new Pen(Color.Black).Brush);
+                drawer.SetStrokeBrush(new SolidBrush(Color.Black));
             }
 
             if (GetFillBrush() != null)
@@ -628,7 +628,7 @@ internal sealed partial class PageRenderer4
             }
             else
             {
-                drawer.SetFillBrush(new Pen(Color.Black).Brush);
+                drawer.SetFillBrush(new SolidBrush(Color.Black));
             }
 
             drawer.SetOffsetY(GetTopLayer().OffsetY());
@@ -772,6 +772,7 @@ internal sealed partial class PageRenderer4
                     Font measureFont = new Font(GetTopLayerText(), fontHeight);
 
                     SizeF textSize = GetGraphics().MeasureString(displayText, measureFont);
+                    measureFont.Dispose();
 
                     GetTopLayerExtent();
 
