@@ -41,14 +41,15 @@ internal sealed partial class PageRenderer4
             string hexName = string.Empty;
             string hexKey = string.Empty;
             // This hex-name lookup only runs for single-character input, which is how
-            // EmitSpacedText calls this method. The string map must contain the character code as
-            // a decimal string (for example "65" for 'A'), or the indexer throws
-            // KeyNotFoundException.
+            // EmitSpacedText calls this method. The string map is looked up with the character
+            // code as a decimal string (for example "65" for 'A'); a missing entry leaves the hex
+            // name empty.
             if (c.Length == 1)
             {
                 Dictionary<string, string> stringMap = a.GetStringMap();
                 int code = c.ToCharArray()[0];
-                hexName = stringMap[code.ToString()];
+                if (!stringMap.TryGetValue(code.ToString(), out hexName))
+                    hexName = string.Empty;
                 // Only a seven-character value with the given prefix is parsed. The raw value is
                 // kept in hexKey so that the glyph stream can be fetched under that key later.
                 if (hexName.Length == 7 && hexName.ToLowerInvariant().StartsWith(StringResolver.Decode(-75509702)))
@@ -250,7 +251,7 @@ internal sealed partial class PageRenderer4
                 drawer.agua(GetStrokeBrush());
         }
         else
-            drawer.agua(new Pen(Color.Black).Brush);
+            drawer.agua(new SolidBrush(Color.Black));
         if (GetFillBrush() != null)
             drawer.aguf(GetFillBrush());
         drawer.aguf(GetTopLayer().OffsetY());
@@ -333,6 +334,7 @@ internal sealed partial class PageRenderer4
             float size = (float)GetTopPivot().M11() * GetTopLayerWidth();
             Font font2 = new Font(GetTopLayerText(), size);
             SizeF sizeF = GetGraphics().MeasureString(text, font2);
+            font2.Dispose();
             // Position is transform times pivot, shifted down by the baseline converted to points.
             // The Y axis is then negated and lowered by the font size to get TextOrigin.
             AffineTransform position = GetTopTransform() * GetTopPivot();
@@ -415,7 +417,7 @@ internal sealed partial class PageRenderer4
         if (GetStrokeBrush() != null)
             drawer.agua(GetStrokeBrush());
         else
-            drawer.agua(new Pen(Color.Black).Brush);
+            drawer.agua(new SolidBrush(Color.Black));
         if (GetFillBrush() != null)
             drawer.aguf(GetFillBrush());
         drawer.aguf(GetTopLayer().OffsetY());
@@ -569,7 +571,7 @@ internal sealed partial class PageRenderer4
             }
         }
         else
-            drawer.agua(new Pen(Color.Black).Brush);
+            drawer.agua(new SolidBrush(Color.Black));
         if (GetFillBrush() != null)
             drawer.aguf(GetFillBrush());
         drawer.aguf(GetTopLayer().OffsetY());
@@ -643,6 +645,7 @@ internal sealed partial class PageRenderer4
             }
             Font font2 = new Font(GetTopLayerText(), size);
             SizeF sizeF = GetGraphics().MeasureString(text, font2);
+            font2.Dispose();
             AffineTransform origin = GetTopTransform() * GetTopPivot();
             // For a rotated pivot the origin takes the pivot's Y translation as X and its negated
             // X translation as Y, with no baseline shift. Otherwise it takes the pivot's own
@@ -838,9 +841,9 @@ internal sealed partial class PageRenderer4
             left -= clipWidth;
             flippedX = true;
         }
-        // The clip rectangle is rebuilt from the normalized values only when both width and height
-        // were negative. Otherwise it keeps the values from before normalization.
-        if (flippedY & flippedX)
+        // The clip rectangle is rebuilt from the normalized values when either width or height
+        // was negative. Otherwise it keeps the values from before normalization.
+        if (flippedY | flippedX)
             clip = new RectangleF(left, top, clipWidth, clipHeight);
         // When GetBounds() is not empty, asre is intersected with the new clip. Otherwise asre is
         // replaced with the normalized rectangle.
