@@ -28,7 +28,7 @@ internal sealed partial class PageRenderer4
 	/// </summary>
 	private void StrokeCurrentPath()
 	{
-		Pen pen = new Pen((GetFillBrush() == null) ? new Pen(Color.Black).Brush : GetFillBrush());
+		Pen pen = new Pen((GetFillBrush() == null) ? new SolidBrush(Color.Black) : GetFillBrush());
 		float[] array;
 		AffineTransform offset = GetTopOffset();
 		// The top matrix is combined with the top offset and applied as the whole graphics
@@ -245,7 +245,7 @@ internal sealed partial class PageRenderer4
 			subpath.SetIsEnabled(true);
 			subpath.SetIsLocked(true);
 		}
-		this.astl.Style((fillRule == "Even-Odd") ? FillRule.Nonzero : FillRule.EvenOdd);
+		this.astl.Style((fillRule == "Even-Odd") ? FillRule.EvenOdd : FillRule.Nonzero);
 		GraphicsPath gp;
 		if (this.astc)
 		{
@@ -665,7 +665,7 @@ internal sealed partial class PageRenderer4
 			}
 			else
 			{
-				drawer.SetBrush(new Pen(Color.Black).Brush);
+				drawer.SetBrush(new SolidBrush(Color.Black));
 			}
 			drawer.SetOffsetY(this.GetTopLayer().OffsetY());
 			drawer.SetOffsetX(this.GetTopLayer().OffsetX());
@@ -726,7 +726,7 @@ internal sealed partial class PageRenderer4
 			}
 			else
 			{
-				drawer.SetBrush(new Pen(Color.Black).Brush);
+				drawer.SetBrush(new SolidBrush(Color.Black));
 			}
 			drawer.SetOffsetY(this.GetTopLayer().OffsetY());
 			drawer.SetOffsetX(this.GetTopLayer().OffsetX());
