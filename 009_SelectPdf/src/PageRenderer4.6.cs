@@ -54,7 +54,7 @@ internal sealed partial class PageRenderer4
             }
             else
             {
-                element.SetStrokeBrush(new Pen(Color.Black).Brush);
+                element.SetStrokeBrush(new SolidBrush(Color.Black));
             }
             element.SetScale(this.BuildBaseTransform());
             element.SetSpacing((double)this.GetIndentWidth());
@@ -118,8 +118,8 @@ internal sealed partial class PageRenderer4
         // collection.
         for (int j = 0; j < polygons.Count; j++)
         {
-            this.MoveTo((float)list[0], (float)list[1]);
             List<int> list3 = polygons[j];
+            this.MoveTo((float)list3[0], (float)list3[1]);
             this.AddLineTo((float)list3[0], (float)list3[1]);
             for (int k = 2; k < list3.Count; k += 2)
             {
@@ -138,6 +138,12 @@ internal sealed partial class PageRenderer4
             graphicsPath.AddPath(list2[l], false);
         }
         graphics.FillPath(pen.Brush, graphicsPath);
+        graphicsPath.Dispose();
+        for (int m = 0; m < list2.Count; m++)
+        {
+            list2[m].Dispose();
+        }
+        pen.Dispose();
     }
 
     /// <summary>
@@ -286,6 +292,7 @@ internal sealed partial class PageRenderer4
             // Image.FromStream needs its stream to stay open for the image's lifetime.
             this.astk = new MemoryStream();
             bitmap.Save(this.astk, System.Drawing.Imaging.ImageFormat.Png);
+            bitmap.Dispose();
             result = Image.FromStream(this.astk);
         }
         catch
@@ -596,7 +603,7 @@ internal sealed partial class PageRenderer4
             PageRenderer4.Commands.Add(item);
             // Text that contains either marker string, or that is an adjustment token, is also
             // recorded as a TextPlacement in TextRuns.
-            bool flag22 = decoded.Contains(StringResolver.Decode(-75586000)) || drawer.agrw.Contains(StringResolver.Decode(-75666535)) || this.IsAdjustmentToken(decoded);
+            bool flag22 = decoded.Contains(StringResolver.Decode(-75586000)) || decoded.Contains(StringResolver.Decode(-75666535)) || this.IsAdjustmentToken(decoded);
             if (flag22)
             {
                 this.asqr = this.GetGraphics().Transform;
@@ -842,7 +849,7 @@ internal sealed partial class PageRenderer4
             if (flag23)
             {
                 drawer.agub(drawer.agua());
-                new Font(EmbeddedFont2.StripStyleWords(drawer.agua()), drawer.ague(), drawer.agud());
+                new Font(EmbeddedFont2.StripStyleWords(drawer.agua()), drawer.ague(), drawer.agud()).Dispose();
             }
             TextRun item;
             // When y + extent - width is not zero, the run is placed at y - width; when it is
