@@ -129,8 +129,8 @@ internal sealed class PageSearcher
         {
             graphics.TranslateTransform(0, 0);
             // The background is painted before any transform is applied, so this rectangle is in
-            // plain bitmap pixels and sized from the page bounds alone.
-            graphics.FillRectangle(Brushes.White, 0, 0, layout.GetPageBounds().Width, layout.GetPageBounds().Height);
+            // plain bitmap pixels and covers the whole bitmap.
+            graphics.FillRectangle(Brushes.White, 0, 0, bitmap.Width, bitmap.Height);
             // This uses the same test as the sizing branch: the media box's origin is moved to the
             // top-left when the media box is distinct, otherwise the crop box's origin is. The
             // offset is the box's X and Y times 1.333, negated.
@@ -225,6 +225,7 @@ internal sealed class PageSearcher
         // The frame spans the whole reference bitmap in pixels; a 1200 by 1500 bitmap gives a
         // frame of 0, 0, 1200, 1500 with MetafileFrameUnit.Pixel.
         var frame = new RectangleF(0f, 0f, bitmap.Size.Width, bitmap.Size.Height);
+        using (bitmap)
         using (var referenceGraphics = Graphics.FromImage(bitmap))
         {
             // GetHdc locks the reference Graphics until ReleaseHdc is called, so the handle is
@@ -243,7 +244,7 @@ internal sealed class PageSearcher
                 using (var graphics = Graphics.FromImage(metafile))
                 {
                     graphics.TranslateTransform(0, 0);
-                    graphics.FillRectangle(Brushes.White, 0, 0, layout.GetPageBounds().Width, layout.GetPageBounds().Height);
+                    graphics.FillRectangle(Brushes.White, 0, 0, frame.Width, frame.Height);
                     if (layout.GetMediaBox() != RectangleF.Empty && layout.GetMediaBox() != layout.GetCropBox())
                     {
                         graphics.TranslateTransform(-(float)(layout.GetMediaBox().X * 1.333), -(float)(layout.GetMediaBox().Y * 1.333));
@@ -325,9 +326,8 @@ internal sealed class PageSearcher
         try
         {
             graphics.TranslateTransform(0, 0);
-            // The background uses the same dpi-over-screen-DPI ratio as the page-bounds sizing, in
-            // untransformed bitmap pixels.
-            graphics.FillRectangle(Brushes.White, 0, 0, layout.GetPageBounds().Width * dpiX / screen.DpiX, layout.GetPageBounds().Height * dpiY / screen.DpiY);
+            // The background is painted in untransformed bitmap pixels and covers the whole bitmap.
+            graphics.FillRectangle(Brushes.White, 0, 0, bitmap.Width, bitmap.Height);
             if (layout.GetMediaBox() != RectangleF.Empty && layout.GetMediaBox() != layout.GetCropBox())
             {
                 graphics.TranslateTransform(-(float)(layout.GetMediaBox().X * 1.333), -(float)(layout.GetMediaBox().Y * 1.333));
@@ -391,7 +391,7 @@ internal sealed class PageSearcher
             renderer.Reset(false);
             renderer = null;
         }
-        finally { if (graphics != null) ((IDisposable)graphics).Dispose(); }
+        finally { if (graphics != null) ((IDisposable)graphics).Dispose(); screen.Dispose(); }
         return bitmap;
     }
 
@@ -1079,21 +1079,27 @@ internal sealed class PageSearcher
         for (int page = firstPage; page <= lastPage; page++)
         {
             // 缓存页面文本，避免重复提取
-            if (!pageTextCache.ContainsKey(page))
+            string pageContent;
+            bool cached;
+            lock (pageTextCache)
             {
-                // RenderContent(true) may return null, which is cached like any other value so the
-                // page is not extracted again; the term loop then skips it.
-                pageTextCache.Add(page, document.GetPages()[page].RenderContent(true));
+                if (!pageTextCache.ContainsKey(page))
+                {
+                    // RenderContent(true) may return null, which is cached like any other value so the
+                    // page is not extracted again; the term loop then skips it.
+                    pageTextCache.Add(page, document.GetPages()[page].RenderContent(true));
+                }
+                cached = pageTextCache.TryGetValue(page, out pageContent);
             }
 
             foreach (string candidate in terms)
             {
                 term = candidate;
-                if (!pageTextCache.ContainsKey(page))
+                if (!cached)
                 {
                     continue;
                 }
-                else if (pageTextCache[page] == null)
+                else if (pageContent == null)
                 {
                     continue;
                 }
@@ -1101,7 +1107,7 @@ internal sealed class PageSearcher
                 // later inside FindHighlightsOnPage.
                 if ((options & SearchOptions.CaseSensitive) != SearchOptions.CaseSensitive)
                 {
-                    if (pageTextCache.ContainsKey(page) && pageTextCache[page].ToLower().Contains(term.ToLower()))
+                    if (cached && pageContent.ToLower().Contains(term.ToLower()))
                     {
                         // The out parameter replaces highlights with a fresh dictionary holding
                         // only this page, so the loop below adds nothing left over from an earlier
@@ -1115,7 +1121,7 @@ internal sealed class PageSearcher
                 }
                 else
                 {
-                    if (pageTextCache.ContainsKey(page) && pageTextCache[page].Contains(term))
+                    if (cached && pageContent.Contains(term))
                     {
                         FindHighlightsOnPage(document, term, options, page, out highlights);
                     }
@@ -1136,7 +1142,7 @@ internal sealed class PageSearcher
                         item.SetTint(highlight.jtm());
                         item.SetLabel(term);
 
-                        matches.Add(item);
+                        lock (matches) { matches.Add(item); }
                     }
                 }
 
@@ -1157,27 +1163,33 @@ internal sealed class PageSearcher
         for (int page = firstPage; page <= lastPage; page++)
         {
             // 缓存页面文本，避免重复提取
-            if (!pageTextCache.ContainsKey(page))
+            string pageContent;
+            bool cached;
+            lock (pageTextCache)
             {
-                // The cache entry is shared with SearchPageRange and lives until a CollectResults
-                // call clears it.
-                pageTextCache.Add(page, document.GetPages()[page].RenderContent(true));
+                if (!pageTextCache.ContainsKey(page))
+                {
+                    // The cache entry is shared with SearchPageRange and lives until a CollectResults
+                    // call clears it.
+                    pageTextCache.Add(page, document.GetPages()[page].RenderContent(true));
+                }
+                cached = pageTextCache.TryGetValue(page, out pageContent);
             }
 
             foreach (NamedEntry candidate in entries)
             {
                 entry = candidate;
-                if (!pageTextCache.ContainsKey(page))
+                if (!cached)
                 {
                     continue;
                 }
-                else if (pageTextCache[page] == null)
+                else if (pageContent == null)
                 {
                     continue;
                 }
                 if ((entry.abje() & SearchOptions.CaseSensitive) != SearchOptions.CaseSensitive)
                 {
-                    if (pageTextCache.ContainsKey(page) && pageTextCache[page].ToLower().Contains(entry.abjd().ToLower()))
+                    if (cached && pageContent.ToLower().Contains(entry.abjd().ToLower()))
                     {
                         FindHighlightsOnPage(document, entry.abjd(), entry.abje(), page, out highlights);
                     }
@@ -1188,7 +1200,7 @@ internal sealed class PageSearcher
                 }
                 else
                 {
-                    if (pageTextCache.ContainsKey(page) && pageTextCache[page].Contains(entry.abjd()))
+                    if (cached && pageContent.Contains(entry.abjd()))
                     {
                         FindHighlightsOnPage(document, entry.abjd(), entry.abje(), page, out highlights);
                     }
@@ -1209,7 +1221,7 @@ internal sealed class PageSearcher
                         // used for screening.
                         item.SetLabel(entry.abjd());
 
-                        matches.Add(item);
+                        lock (matches) { matches.Add(item); }
                     }
                 }
 
@@ -1260,6 +1272,7 @@ internal sealed class PageSearcher
             bitmap = new Bitmap((int)(current.GetPageBounds().Width * zoom), (int)(current.GetPageBounds().Height * zoom));
         }
 
+        using (bitmap)
         using (Graphics graphics = Graphics.FromImage(bitmap))
         {
             if (helper == null)
@@ -1325,6 +1338,7 @@ internal sealed class PageSearcher
             {
                 ExtractPageText(layout, document, pageIndex, text, out elements);
             }
+            elements.RemoveAll(candidate => string.IsNullOrEmpty(candidate.GetTitle()));
             foreach (var element in elements)
             {
                 // pageText starts as null and concatenating a null string with a title yields the
@@ -1420,6 +1434,7 @@ internal sealed class PageSearcher
                                     height += elements[start + offset].GetSegment().aila;
                                     if (elements[start + offset].GetSegment().ailb > maxHeight)
                                     {
+                                        maxHeight = elements[start + offset].GetSegment().ailb;
                                         width = elements[start + offset].GetSegment().ailb;
                                     }
                                 }
@@ -1467,14 +1482,14 @@ internal sealed class PageSearcher
     }
 
     /// <summary>
-    /// Loads a layout for every page when the text is non-empty, clears each layout's alif
-    /// collection, then calls FindTextRectangles for each page index below the layout count. Every
-    /// page gets an entry in the output dictionary, empty or not. The return value is true if any
-    /// page produced a rectangle.
+    /// Loads a layout for every page when the text is non-empty or no layouts are loaded yet, clears
+    /// each layout's alif collection, then calls FindTextRectangles for each page index below the
+    /// layout count. Every page gets an entry in the output dictionary, empty or not. The return
+    /// value is true if any page produced a rectangle.
     /// </summary>
     internal bool FindTextRectanglesInDocument(PdfDocument3 document, string text, out Dictionary<int, List<RectangleF>> rectangles)
     {
-        if (text != string.Empty)
+        if (text != string.Empty || pageLayouts == null)
         {
             LoadPageLayouts(document);
         }
@@ -1575,6 +1590,7 @@ internal sealed class PageSearcher
                         {
                             layout.LoadPageContent(document.GetPages()[page], true);
                         }
+                        var culture = Thread.CurrentThread.CurrentCulture;
                         Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.InvariantCulture;
                         renderer = new PageRenderer4(layout.GetPageData(), layout.GetResourceMap(), graphics, false, layout.GetPageHeight(), layout.aljr, helper);
                         // The static command list is cleared after the renderer is built and
@@ -1584,6 +1600,7 @@ internal sealed class PageSearcher
                         renderer.IsFilled = true;
                         renderer.Render();
                         renderer.IsFilled = false;
+                        Thread.CurrentThread.CurrentCulture = culture;
                         pageText = string.Empty;
                         positions = new List<int>();
                         // Removing an element shifts the later ones down, so the index steps back
@@ -1664,6 +1681,7 @@ internal sealed class PageSearcher
                                                 height += renderer.assp[start + offset].GetSegment().aila;
                                                 if (renderer.assp[start + offset].GetSegment().ailb > maxHeight)
                                                 {
+                                                    maxHeight = (float)renderer.assp[start + offset].GetSegment().ailb;
                                                     width = renderer.assp[start + offset].GetSegment().ailb;
                                                 }
                                             }
