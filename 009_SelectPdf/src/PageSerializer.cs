@@ -327,7 +327,7 @@ internal sealed class PageSerializer
             else if (intValue.IsLongValue())
             {
                 BufferWriter.sob(ref builder, encDictionary.SingleOneBytes(), 1);
-                holder = BitConverter.GetBytes(intValue.LongValue());
+                holder = BitConverter.GetBytes((int)intValue.LongValue());
                 holder = RevertByteOrder(holder);
                 BufferWriter.sob(ref builder, holder, 4);
                 return;
@@ -429,7 +429,7 @@ internal sealed class PageSerializer
 
         // Dictionaries follow the array layout: a SingleSixBytes marker, the entry count, then the
         // entries, or the aeoc bytes when the dictionary is already on the recursion path.
-        if (value is PropertyBag3)
+        if (value is PropertyBag3 && !(value is PdfStream2))
         {
             ByteBuffer3 builder2 = default(ByteBuffer3);
             BufferWriter.sob(ref builder2);
@@ -626,6 +626,10 @@ internal sealed class PageSerializer
                 ComputeEncryptionKey(value as PropertyBag3, ref innerBuilder, visitedObjects);
             }
             value = widgetDictionary.GetValue(StringResolver.Decode(-75576905));
+            if (value is ValueReference)
+            {
+                value = (value as ValueReference).GetValue();
+            }
             // A missing or non-numeric entry is written as a new NumericValue(0).
             if (!(value is NumericValue))
             {
@@ -634,13 +638,17 @@ internal sealed class PageSerializer
             else
             {
                 flags = (int)(value as NumericValue).FloatValue();
-                // The lowest bit is cleared, so 5 becomes 4 and 6 stays 6; the result is passed to
-                // nqv on the same NumericValue before it is written.
+                // The lowest bit is cleared, so 5 becomes 4 and 6 stays 6; the result is written
+                // as a new NumericValue.
                 flags = flags & -2;
-                (value as NumericValue).nqv((float)flags);
+                value = new NumericValue(flags);
             }
             ComputeEncryptionKey(value, ref innerBuilder, visitedObjects);
             value = widgetDictionary.GetValue(StringResolver.Decode(-75684969));
+            if (value is ValueReference)
+            {
+                value = (value as ValueReference).GetValue();
+            }
             if (!(value is NumericValue))
             {
                 value = new NumericValue(0);
@@ -651,7 +659,7 @@ internal sealed class PageSerializer
                 // Only the low seven bits are kept: 200 (binary 11001000) becomes 72, and anything
                 // up to 127 is unchanged.
                 flags2 = flags2 & 127;
-                (value as NumericValue).nqv((float)flags2);
+                value = new NumericValue(flags2);
             }
             ComputeEncryptionKey(value, ref innerBuilder, visitedObjects);
 
@@ -815,9 +823,9 @@ internal sealed class PageSerializer
                     field = (field as PropertyBag3).GetValue(StringResolver.Decode(-75576719));
                     if (field != null)
                     {
-                        visitedObjects.Add(field);
+                        visitedObjects.Add(form[count]);
                         ComputeEncryptionKey(field, ref innerBuilder, visitedObjects);
-                        visitedObjects.Remove(field);
+                        visitedObjects.Remove(form[count]);
                     }
                 }
             }
