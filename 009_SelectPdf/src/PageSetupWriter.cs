@@ -37,8 +37,8 @@ public sealed class PageSetupWriter
         // Example: a 612 by 792 size with acfc and acfe of 36 and acfd and acff of 18 gives an
         // inner size of 540 by 756.
         SizeF c = new SizeF(b.Width - (PageSetup.Settings().acfc() + PageSetup.Settings().acfe()), b.Height - (PageSetup.Settings().acfd() + PageSetup.Settings().acff()));
-        // For any orientation other than portrait the inner width and height trade places, so the
-        // example above writes MediaBoxURx 756 and MediaBoxURy 540.
+        // For any orientation other than portrait the page width and height trade places before the
+        // margins are taken off, so the example above writes MediaBoxURx 720 and MediaBoxURy 576.
         if (PageSetup.Layout() == PageOrientation.Portrait)
         {
             a.CurrentWriter().WriteAttributeString("MediaBoxURx", "" + c.Width + "");
@@ -46,8 +46,8 @@ public sealed class PageSetupWriter
         }
         else
         {
-            a.CurrentWriter().WriteAttributeString("MediaBoxURx", "" + c.Height + "");
-            a.CurrentWriter().WriteAttributeString("MediaBoxURy", "" + c.Width + "");
+            a.CurrentWriter().WriteAttributeString("MediaBoxURx", "" + (b.Height - (PageSetup.Settings().acfc() + PageSetup.Settings().acfe())) + "");
+            a.CurrentWriter().WriteAttributeString("MediaBoxURy", "" + (b.Width - (PageSetup.Settings().acfd() + PageSetup.Settings().acff())) + "");
         }
 
         a.CurrentWriter().WriteEndElement();
