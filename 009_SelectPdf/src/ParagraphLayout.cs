@@ -470,7 +470,7 @@ internal sealed class ParagraphLayout
                                 prevText.Append(current.GetChars());
 
                             sourceText.Append(sourceWord);
-                            if (current.GetChars().Length > 1)
+                            if (current.GetChars() != null && current.GetChars().Length > 1)
                             {
                                 // A glyph standing for several characters moves the scanner over
                                 // each of them, which keeps source text and glyphs aligned.
@@ -560,7 +560,6 @@ internal sealed class ParagraphLayout
             // Whatever remains becomes the last line of the paragraph.
             if (glyphLine.Count > 0)
             {
-                currentLineWidth = currentLineWidth + sizeFm;
                 this.AddLine(cs, wrappedLines, sourceText.ToString(), currentLineWidth + wordSpacing + totalSpacings, LineBreakFlags.NewLineBreak | LineBreakFlags.LastParagraphLine, new GlyphRun(glyphLine));
             }
         }
@@ -637,6 +636,7 @@ internal sealed class ParagraphLayout
                             stringBuilder.Remove(stringBuilder.Length - 1, 1);
                             break;
                         }
+                        totalWidth = totalWithNextChar;
                     }
 
                     break;
