@@ -184,6 +184,7 @@ internal sealed class ParsedPathCommand : CellGrid
                 if (emptyCount != 0)
                 {
                     value = writer.GetDefaults().GetValue(key);
+                    found = false;
                     for (allowedIndex = allowedValues.Length - 1; allowedIndex >= 0; allowedIndex--)
                     {
                         if (value.ToUpper().Equals(allowedValues[allowedIndex].ToUpper()))
