@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
@@ -296,7 +297,7 @@ internal class PathPaintSource : ColorParser
                         }
                         case "w":
                         {
-                            this.SetLineWidth(float.Parse(operands[0]));
+                            this.SetLineWidth(float.Parse(operands[0], CultureInfo.InvariantCulture));
                             break;
                         }
                         case "W":
@@ -322,7 +323,7 @@ internal class PathPaintSource : ColorParser
                         }
                         case "J":
                         {
-                            this.lineCap = float.Parse(operands[0]);
+                            this.lineCap = float.Parse(operands[0], CultureInfo.InvariantCulture);
                             break;
                         }
                         case "m":
@@ -352,6 +353,11 @@ internal class PathPaintSource : ColorParser
                             break;
                         }
                         case "s":
+                        {
+                            this.ClosePath();
+                            StrokePath();
+                            break;
+                        }
                         case "S":
                         {
                             StrokePath();
@@ -381,12 +387,12 @@ internal class PathPaintSource : ColorParser
                             }
                             else if (operatorName == StringResolver.Decode(-75668017))
                             {
-                                var m11 = float.Parse(operands[0]);
-                                var m12 = float.Parse(operands[1]);
-                                var m21 = float.Parse(operands[2]);
-                                var m22 = float.Parse(operands[3]);
-                                var offsetX = float.Parse(operands[4]);
-                                var offsetY = float.Parse(operands[5]);
+                                var m11 = float.Parse(operands[0], CultureInfo.InvariantCulture);
+                                var m12 = float.Parse(operands[1], CultureInfo.InvariantCulture);
+                                var m21 = float.Parse(operands[2], CultureInfo.InvariantCulture);
+                                var m22 = float.Parse(operands[3], CultureInfo.InvariantCulture);
+                                var offsetX = float.Parse(operands[4], CultureInfo.InvariantCulture);
+                                var offsetY = float.Parse(operands[5], CultureInfo.InvariantCulture);
                                 this.SetCurrentMatrix(new Matrix(m11, m12, m21, m22, offsetX, offsetY));
                             }
                             else if (operatorName == StringResolver.Decode(-75525979))
@@ -445,7 +451,10 @@ internal class PathPaintSource : ColorParser
                                                     }
 
                                                     imageGraphics.DrawImage(image, new Rectangle(0, 0, 1, 1));
+                                                    this.graphics.Dispose();
+                                                    this.bitmap.Dispose();
                                                     bitmap = imageBitmap;
+                                                    this.graphics = Graphics.FromImage(this.bitmap);
                                                 }
                                                 finally
                                                 {
@@ -468,6 +477,7 @@ internal class PathPaintSource : ColorParser
         }
 
         stream.GetStream().Dispose();
+        this.graphics.Dispose();
         renderer.SetPicture(bitmap);
     }
 
@@ -520,20 +530,29 @@ internal class PathPaintSource : ColorParser
         this.shapes.Style(fillOperator == StringResolver.Decode(-75566736) ? FillRule.Nonzero : FillRule.EvenOdd);
         GraphicsPath path = this.BuildGraphicsPath(this.shapes, new AffineTransform(1, 0, 0, 1, 0, 0));
         path.FillMode = this.shapes.Style() == FillRule.Nonzero ? FillMode.Winding : FillMode.Alternate;
-        this.graphics.FillPath(pen.Brush, path);
+        this.graphics.FillPath(pen != null ? pen.Brush : this.GetFillBrush(), path);
+        if (pen != null)
+        {
+            pen.Dispose();
+        }
+
+        path.Dispose();
 
         this.shapes = new ShapeCollection3();
         this.currentSubpath = null;
         this.graphics.Transform = savedTransform;
         this.graphics.PageUnit = savedUnit;
+        savedTransform.Dispose();
+        fillMatrix.Dispose();
+        combinedMatrix.Dispose();
     }
 
     private void AddRectangle(string[] operands)
     {
-        var x = float.Parse(operands[0]);
-        var y = float.Parse(operands[1]);
-        var width = float.Parse(operands[2]);
-        var height = float.Parse(operands[3]);
+        var x = float.Parse(operands[0], CultureInfo.InvariantCulture);
+        var y = float.Parse(operands[1], CultureInfo.InvariantCulture);
+        var width = float.Parse(operands[2], CultureInfo.InvariantCulture);
+        var height = float.Parse(operands[3], CultureInfo.InvariantCulture);
         this.MoveTo(x, y);
         this.LineTo(x + width, y);
         this.LineTo(x + width, y + height);
@@ -563,7 +582,7 @@ internal class PathPaintSource : ColorParser
         System.Drawing.Brush strokeBrush ;
         if (this.GetStrokeBrush() == null)
         {
-            strokeBrush = new Pen(Color.Black).Brush;
+            strokeBrush = new SolidBrush(Color.Black);
         }
         else
         {
@@ -575,7 +594,11 @@ internal class PathPaintSource : ColorParser
         GraphicsUnit savedUnit = graphics.PageUnit;
         graphics.PageUnit = GraphicsUnit.Pixel;
         graphics.Transform = new Matrix(1, 0, 0, 1, 0, 0);
-        graphics.Transform = this.GetCurrentMatrix();
+        AffineTransform strokeTransform = new AffineTransform(GetCurrentMatrix().Elements[0], GetCurrentMatrix().Elements[1], GetCurrentMatrix().Elements[2],
+            GetCurrentMatrix().Elements[3], GetCurrentMatrix().OffsetX, GetCurrentMatrix().OffsetY) * this.GetBaseTransform();
+        Matrix strokeMatrix = new Matrix((float) strokeTransform.M11(), (float) strokeTransform.M12(), (float) strokeTransform.M21(),
+            (float) strokeTransform.M22(), (float) strokeTransform.M31(), (float) strokeTransform.M32());
+        graphics.Transform = strokeMatrix;
         GraphicsPath path = BuildGraphicsPath(this.shapes, new AffineTransform(1, 0, 0, 1, 0, 0));
         if (GetLineWidth() != 0)
         {
@@ -606,13 +629,13 @@ internal class PathPaintSource : ColorParser
             {
                 if (dashValues[i] != string.Empty)
                 {
-                    pattern[i] = float.Parse(dashValues[i]);
+                    pattern[i] = float.Parse(dashValues[i], CultureInfo.InvariantCulture);
                 }
             }
 
             if (pattern.Length > 0)
             {
-                if (this.GetLineWidth() < pattern[0])
+                if (this.GetLineWidth() > 0)
                 {
                     if (this.GetLineWidth() != 0)
                     {
@@ -640,16 +663,20 @@ internal class PathPaintSource : ColorParser
         this.shapes.Style(FillRule.Nonzero);
         path.FillMode = FillMode.Alternate;
         this.graphics.DrawPath(pen, path);
+        pen.Dispose();
+        path.Dispose();
 
         this.shapes = new ShapeCollection3();
         this.currentSubpath = null;
         this.graphics.Transform = savedTransform;
         this.graphics.PageUnit = savedUnit;
+        savedTransform.Dispose();
+        strokeMatrix.Dispose();
     }
 
     private void LineToFromArgs(string[] operands)
     {
-        this.SetCurrentPoint(new PointF(float.Parse(operands[0]), float.Parse(operands[1])));
+        this.SetCurrentPoint(new PointF(float.Parse(operands[0], CultureInfo.InvariantCulture), float.Parse(operands[1], CultureInfo.InvariantCulture)));
         List<ExpressionNode> items = this.currentSubpath.GetItems();
         LineSegment segment = new LineSegment();
         segment.SetState((PointD) this.GetCurrentPoint());
@@ -658,7 +685,7 @@ internal class PathPaintSource : ColorParser
 
     private void MoveToFromArgs(string[] operands)
     {
-        this.SetCurrentPoint(new PointF(float.Parse(operands[0]), float.Parse(operands[1])));
+        this.SetCurrentPoint(new PointF(float.Parse(operands[0], CultureInfo.InvariantCulture), float.Parse(operands[1], CultureInfo.InvariantCulture)));
         if (this.currentSubpath != null)
         {
             if (this.currentSubpath.GetItems().Count == 0)
@@ -739,16 +766,16 @@ internal class PathPaintSource : ColorParser
         float alpha = 1;
         if (componentModel == StringResolver.Decode(-75501184) && components.Length == 3)
         {
-            red = float.Parse(components[0]);
-            green = float.Parse(components[1]);
-            blue = float.Parse(components[2]);
+            red = float.Parse(components[0], CultureInfo.InvariantCulture);
+            green = float.Parse(components[1], CultureInfo.InvariantCulture);
+            blue = float.Parse(components[2], CultureInfo.InvariantCulture);
         }
         else if (componentModel == StringResolver.Decode(-75501238) && components.Length == 4)
         {
-            float.TryParse(components[0], out float cyan);
-            float.TryParse(components[1], out float magenta);
-            float.TryParse(components[2], out float yellow);
-            float.TryParse(components[3], out float black);
+            float.TryParse(components[0], NumberStyles.Float, CultureInfo.InvariantCulture, out float cyan);
+            float.TryParse(components[1], NumberStyles.Float, CultureInfo.InvariantCulture, out float magenta);
+            float.TryParse(components[2], NumberStyles.Float, CultureInfo.InvariantCulture, out float yellow);
+            float.TryParse(components[3], NumberStyles.Float, CultureInfo.InvariantCulture, out float black);
             return CmykToRgb(cyan, magenta, yellow, black);
         }
 
@@ -830,7 +857,12 @@ internal class PathPaintSource : ColorParser
             else if (this.textureRenderer.Source().ContainsKey2(StringResolver.Decode(-75522340)))
             {
                 PropertyBag3 objects = this.textureRenderer.Source().GetValue(StringResolver.Decode(-75522340)) as PropertyBag3;
-                if (objects.ContainsKey2(operands[0].Replace(StringResolver.Decode(-75671065), string.Empty)))
+                if (objects == null && this.textureRenderer.Source().GetValue(StringResolver.Decode(-75522340)) is ValueReference objectsReference)
+                {
+                    objects = objectsReference.GetValue() as PropertyBag3;
+                }
+
+                if (objects != null && objects.ContainsKey2(operands[0].Replace(StringResolver.Decode(-75671065), string.Empty)))
                 {
                     if (objects.GetValue(operands[0].Replace(StringResolver.Decode(-75671065), string.Empty)) is ValueReference reference)
                     {
