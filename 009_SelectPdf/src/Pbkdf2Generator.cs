@@ -69,12 +69,13 @@ internal sealed class Pbkdf2Generator
         salt = c;
         iterations = e;
 
-        SetKey(a);
-
         state = new uint[5];
         block = new byte[64];
         schedule = new uint[80];
         InitializeState();
+
+        SetKey(a);
+
         ResetBuffer();
     }
 
@@ -251,7 +252,10 @@ internal sealed class Pbkdf2Generator
 
         if (a.Length > blockSize)
         {
-            key = ComputeHmac(a);
+            UpdateAndFinish(a, 0, a.Length);
+            key = digest;
+            digest = null;
+            ResetHash();
         }
         else
         {
