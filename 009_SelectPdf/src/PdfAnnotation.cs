@@ -93,7 +93,7 @@ using Select.Pdf;
             {
                 PropertyBag3 properties = ResolveNode(GetProperties(), Resolver());
                 PropertyBag3 richContent = Resolver().WriteObject(properties.GetValue("RC")) as PropertyBag3;
-                if (richContent.GetEntries().ContainsKey(new PdfName("DS")))
+                if (richContent != null && richContent.GetEntries().ContainsKey(new PdfName("DS")))
                 {
                     LabelItem label = new LabelItem(((richContent.GetEntries()[new PdfName("DS")] as PropertyBag3).GetEntries()[new PdfName("Content")] as TextValue).acky());
                     appearance = label;
@@ -691,7 +691,10 @@ using Select.Pdf;
                     {
                         size = 0f;
                         ParseFontSize(appearanceText.acky(), out size);
-                        font = new PdfFont2(new System.Drawing.Font("Courier", size), size);
+                        if ((size > 0f))
+                        {
+                            font = new PdfFont2(new System.Drawing.Font("Courier", size), size);
+                        }
                         resolved = true;
                     }
                     // An unresolved font name is replaced by Helvetica-Bold in the stored DR text,
@@ -734,7 +737,7 @@ using Select.Pdf;
                 style.SetSize(Font.GetBaseSize());
                 style.SetColor(Contents());
                 properties["DR"] = new TextValue(style.ToString());
-                var fontResources = DocumentWriter2.UnwrapIndirect(__n5230b0ab818c1e4beeb5a503().__nb8f4731b74d6808b3730d0fc().GetValue("DR")) as PropertyBag3;
+                var fontResources = (__n5230b0ab818c1e4beeb5a503() != null) ? DocumentWriter2.UnwrapIndirect(__n5230b0ab818c1e4beeb5a503().__nb8f4731b74d6808b3730d0fc().GetValue("DR")) as PropertyBag3 : null;
                 if ((fontResources != null))
                 {
                     if ((!(fontResources.ContainsKey2(style.GetFamily()))))
@@ -1077,7 +1080,7 @@ using Select.Pdf;
                     {
                         pen.DashPattern(new float[]
                         {
-                            3 / width
+                            3f / width
                         });
                     }
                 }
@@ -1951,7 +1954,7 @@ using Select.Pdf;
                         case 7:
                             if ((suffix == "Regular"))
                             {
-                                style = FontStyle2.Italic;
+                                style = FontStyle2.Regular;
                             }
                             break;
                         case 8:
@@ -1979,7 +1982,7 @@ using Select.Pdf;
                             }
                             break;
                         case 11:
-                            if ((suffix == "BoldOblique"))
+                            if ((suffix == "BoldOblique" || suffix == "MTExtraBold"))
                             {
                                 style = FontStyle2.Bold | FontStyle2.Italic;
                             }
@@ -2063,7 +2066,7 @@ using Select.Pdf;
                 {
                     if ((name.Contains(otherName)))
                     {
-                        standardFont = (Standard14Font) Enum.Parse(typeof(Standard14Font), otherName, true);
+                        standardFont = (Standard14Font) Enum.Parse(typeof(Standard14Font), name, true);
                         otherName = null;
                         break;
                     }
@@ -2122,6 +2125,10 @@ using Select.Pdf;
                 if ((properties.ContainsKey2("BS")))
                 {
                     pattern = Resolver().WriteObject(properties.GetValue("BS")) as ObjectArray2;
+                    if ((pattern == null))
+                    {
+                        return result;
+                    }
                     if ((pattern.GetCount() == 2))
                     {
                         result = new float[2];
@@ -2443,7 +2450,7 @@ using Select.Pdf;
                     }
                     else if ((width > 0))
                     {
-                        pen.DashPattern(new float[] { 3 / width });
+                        pen.DashPattern(new float[] { 3f / width });
                     }
                 }
             }
