@@ -44,7 +44,7 @@ public sealed class PdfAnnotationDictionary : ISource
             this.action = value;
             // The action is written to the annotation object, not to this instance's properties
             // bag.
-            PropertyBag3.PutWrapped(this.annotation, "Encrypt", this.action);
+            PropertyBag3.PutWrapped(this.annotation, "A", this.action);
         }
     }
 
