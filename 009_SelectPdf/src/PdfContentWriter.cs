@@ -727,6 +727,7 @@ internal sealed class PdfContentWriter : IValueAccessor {
 
 			case ColorSpace3.GrayScale:
 				this.stream.AppendString( NumericValue.FormatFloat( color.GetGrayValue() ) );
+				this.stream.AppendString( StringResolver.Decode( -75665965 ) );
 			break;
 
 			// Three normalized component values are written, each followed by a separator.
@@ -821,9 +822,9 @@ internal sealed class PdfContentWriter : IValueAccessor {
 		if (item is TextValue)
 			this.WriteTextBytes( item as TextValue );
 		else if (item is string)
-			this.WriteListItem( ( object )( item as string ) );
+			this.WriteStringText( item as string, false );
 		else if (item is byte[])
-			this.WriteListItem( ( object )( item as byte[] ) );
+			this.WriteStringBytes( item as byte[], false );
 		else
 			throw new ArgumentException(
 				StringResolver.Decode( -75572622 ), StringResolver.Decode( -75572712 )
