@@ -61,6 +61,8 @@ public abstract partial class DocumentCanvas : ISource
         // ProcessContent, which is called from inside this walk, parses under the same setting.
         CultureInfo culture = Thread.CurrentThread.CurrentCulture;
         Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
+        try
+        {
 
         rectangle = default(RectangleF);
         transformationMatrix = null;
@@ -156,6 +158,7 @@ public abstract partial class DocumentCanvas : ISource
                     // These are cleared for each image command, so values from an earlier image
                     // never carry over to this one.
                     xo = null;
+                    angle = 0;
                     pageSource = null;
                     ilib = null;
 
@@ -494,7 +497,7 @@ public abstract partial class DocumentCanvas : ISource
                         // If an image with the same name already sits at an identical rectangle,
                         // ReplaceImage swaps in the new bitmap and no entry is added. The parallel
                         // lists keep one slot per placement.
-                        if (Bounds.Contains(rectangle) && ImageNames.Contains(sri.Label()))
+                        if (HasPlacement(rectangle, sri.Label()))
                         {
                             ReplaceImage(imgRes, sri.Label());
                             continue;
@@ -526,9 +529,10 @@ public abstract partial class DocumentCanvas : ISource
                 }
                 else if (elType == StringResolver.Decode(-75685724))
                 {
-                    // Pops the top state. Every other state on the stack was pushed by a command,
-                    // so the walk depends on pops matching earlier pushes.
-                    GraphicsStack.Pop();
+                    // Pops the top state, but never the base state pushed before the walk, so an
+                    // extra restore leaves Peek a state to return.
+                    if (GraphicsStack.Count > 1)
+                        GraphicsStack.Pop();
                 }
             }
         }
@@ -570,10 +574,6 @@ public abstract partial class DocumentCanvas : ISource
             }
         }
 
-        // Puts back the culture saved before the walk.
-        Thread.CurrentThread.CurrentCulture = culture;
-
-        IsRendering = false;
         // doc stays null when the page had no content key, so Reset is called only when content
         // was actually parsed.
         if (doc != null)
@@ -582,6 +582,14 @@ public abstract partial class DocumentCanvas : ISource
         ClearCaches();
 
         return imgArr;
+        }
+        finally
+        {
+            // Puts back the culture saved before the walk.
+            Thread.CurrentThread.CurrentCulture = culture;
+
+            IsRendering = false;
+        }
     }
 
     /// <summary>
@@ -662,6 +670,7 @@ public abstract partial class DocumentCanvas : ISource
             else if (elType == StringResolver.Decode(-75525979))
             {
                 xo = null;
+                angle = 0;
                 pageSource = null;
                 ilib = null;
 
@@ -767,6 +776,8 @@ public abstract partial class DocumentCanvas : ISource
 
                         if (ilib.ReadRemaining().Contains(pdfRenderingErrorMessage))
                         {
+                            ms.Position = 0;
+                            ilib.SetPosition(0);
                             if (GetRotation() == RotationAngle.RotateAngle90)
                             {
                                 pageSource = new FontMetricsReader(ilib, pdfRenderingErrorMessage, __n2233a72ebfd72adeb1235ea9());
@@ -945,7 +956,7 @@ public abstract partial class DocumentCanvas : ISource
 
                     // The same rectangle and name means ReplaceImage is called and no entry is
                     // added. Otherwise one item goes into each of the six parallel lists.
-                    if (Bounds.Contains(rectangle) && ImageNames.Contains(sri.Label()))
+                    if (HasPlacement(rectangle, sri.Label()))
                     {
                         ReplaceImage(imgRes, sri.Label());
                         continue;
@@ -966,10 +977,21 @@ public abstract partial class DocumentCanvas : ISource
             }
             else if (elType == StringResolver.Decode(-75685724))
             {
-                GraphicsStack.Pop();
+                if (GraphicsStack.Count > 1)
+                    GraphicsStack.Pop();
             }
         }
 
+    }
+
+    private bool HasPlacement(RectangleF rect, string label)
+    {
+        for (int n = 0; n < Bounds.Count && n < ImageNames.Count; n++)
+        {
+            if (Bounds[n].Equals(rect) && string.Equals(ImageNames[n], label))
+                return true;
+        }
+        return false;
     }
 
     /// <summary>
