@@ -33,7 +33,7 @@ internal class PdfDate : EncodedValue
 	internal PdfDate(DateTime d_date)
 		: base()
 	{
-		time = d_date.ToString(StringResolver.Decode(-75932281)) + StringResolver.Decode(-75685461);
+		time = d_date.ToString(StringResolver.Decode(-75932281), DateTimeFormatInfo.InvariantInfo) + StringResolver.Decode(-75685461);
 	}
 
 	internal PdfDate(byte[] bytes)
