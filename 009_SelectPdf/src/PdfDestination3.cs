@@ -101,8 +101,9 @@ internal sealed class PdfDestination3 : PdfArray, ActionTarget
         if (writer == null)
             throw new Exception(StringResolver.Decode(-75901133));
 
-        // Items are added only at write time, so the values set before this call are the ones that
+        // Items are rebuilt at each write, so the values set before this call are the ones that
         // reach the output.
+        Clear();
         SetDefaultFit();
         base.WriteTo(writer);
     }
