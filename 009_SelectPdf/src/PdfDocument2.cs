@@ -491,8 +491,8 @@ public sealed partial class PdfDocument2 : Document3, IDisposable
 	}
 
 	/// <summary>
-	/// Builds 8-point Helvetica metrics under the lock. The return happens after the lock is
-	/// released, so a concurrent Dispose2 can null the field between the two.
+	/// Builds 8-point Helvetica metrics under the lock. The return also happens under the lock,
+	/// which Dispose2 takes to null the field.
 	/// </summary>
 	internal static MeasuredText GetDefaultFont()
 	{
@@ -502,8 +502,8 @@ public sealed partial class PdfDocument2 : Document3, IDisposable
 			{
 				defaultFont = new StandardFontMetrics(Standard14Font.Helvetica, 8f);
 			}
+			return defaultFont;
 		}
-		return defaultFont;
 	}
 
 	internal Dictionary<string, ImageSource2> GetFontRegistry()
@@ -709,7 +709,10 @@ public sealed partial class PdfDocument2 : Document3, IDisposable
 			}
 			// Clears the shared default font for all threads; GetDefaultFont recreates it on
 			// demand.
-			defaultFont = null;
+			lock (syncRoot)
+			{
+				defaultFont = null;
+			}
 		}
 		base.Dispose2(disposing);
 		conformance = PdfConformance.None;
