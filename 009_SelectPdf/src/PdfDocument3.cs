@@ -55,8 +55,8 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	}
 
 	/// <summary>
-	/// Also forwards realPdf, which the stream constructor stores in isRealPdf; Save then always
-	/// applies the AcroForm settings before writing.
+	/// Also forwards realPdf, which the stream constructor stores in isRealPdf; Save then applies
+	/// the AcroForm settings before writing whenever a form exists.
 	/// </summary>
 	internal PdfDocument3(string path, bool loadInMemory, bool realPdf) : this(OpenFileStream(path), loadInMemory, realPdf)
 	{
@@ -379,7 +379,7 @@ public sealed class PdfDocument3 : Document3, IDisposable
 				TextValue n = loc.GetValue(StringResolver.Decode(-75684883)) as TextValue;
 				if (n != null && !string.IsNullOrEmpty(n.GetString()))
 				{
-					foreach (DataCompressor r in GetBookmarks())
+					foreach (DataCompressor r in GetBookmarks() ?? new EmbeddedFileCollection())
 					{
 						if (n.GetString() == r.Path())
 						{
@@ -708,9 +708,12 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	private static Stream CreateMemoryStream(byte[] raw)
 	{
 		if (raw == null) throw new ArgumentNullException(StringResolver.Decode(-75568549));
-		// MemoryStream(byte[]) works on the caller's array directly without copying it, so any
-		// in-place save writes into that array.
-		return new MemoryStream(raw);
+		// The bytes are copied into an expandable MemoryStream, so an in-place save can append
+		// to it without touching the caller's array.
+		MemoryStream stream = new MemoryStream(raw.Length);
+		stream.Write(raw, 0, raw.Length);
+		stream.Position = 0;
+		return stream;
 	}
 
 	/// <summary>
@@ -731,6 +734,7 @@ public sealed class PdfDocument3 : Document3, IDisposable
 			// Otherwise the whole document is saved to outputBuffer, which is then copied in
 			// 8190-byte chunks over sourcePath; FileMode.Create truncates the file first. Without
 			// a sourcePath the bytes stay only in outputBuffer.
+			outputBuffer.SetLength(0);
 			Save(outputBuffer);
 			
 			if (!string.IsNullOrEmpty(sourcePath)) 
@@ -1009,10 +1013,18 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	public bool FindText(string textToFind, int pageIndex, out List<RectangleF> results)
 	{
 		searcher = new PageSearcher();
-		// Sets the calling thread's culture to invariant before searching; the thread keeps that
-		// culture after the method returns.
+		// Sets the calling thread's culture to invariant before searching; the previous culture
+		// is put back when the method returns.
+		CultureInfo culture = Thread.CurrentThread.CurrentCulture;
 		Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
-		return searcher.FindTextRectangles(pageIndex, this, textToFind, out results);
+		try
+		{
+			return searcher.FindTextRectangles(pageIndex, this, textToFind, out results);
+		}
+		finally
+		{
+			Thread.CurrentThread.CurrentCulture = culture;
+		}
 	}
 
 	/// <summary>
@@ -1026,8 +1038,16 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	public bool FindText(string textToFind, out Dictionary<int, List<RectangleF>> results)
 	{
 		searcher = new PageSearcher();
+		CultureInfo culture = Thread.CurrentThread.CurrentCulture;
 		Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
-		return searcher.FindTextRectanglesInDocument(this, textToFind, out results);
+		try
+		{
+			return searcher.FindTextRectanglesInDocument(this, textToFind, out results);
+		}
+		finally
+		{
+			Thread.CurrentThread.CurrentCulture = culture;
+		}
 	}
 
 	/// <summary>
@@ -1039,10 +1059,18 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	public bool FindText(List<string> texts, out HitMap result)
 	{
 		searcher = new PageSearcher();
+		CultureInfo culture = Thread.CurrentThread.CurrentCulture;
 		Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
 		// Plain string search over the whole document, with SearchOptions.None and the all-terms
 		// flag fixed to true.
-		return searcher.SearchDocument(this, texts, SearchOptions.None, out result, true);
+		try
+		{
+			return searcher.SearchDocument(this, texts, SearchOptions.None, out result, true);
+		}
+		finally
+		{
+			Thread.CurrentThread.CurrentCulture = culture;
+		}
 	}
 
 	/// <summary>
@@ -1055,8 +1083,16 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	public bool FindText(List<string> texts, int pageIndex, out List<DrawItem> results)
 	{
 		searcher = new PageSearcher();
+		CultureInfo culture = Thread.CurrentThread.CurrentCulture;
 		Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
-		return searcher.FindMatches(this, texts, pageIndex, SearchOptions.None, out results);
+		try
+		{
+			return searcher.FindMatches(this, texts, pageIndex, SearchOptions.None, out results);
+		}
+		finally
+		{
+			Thread.CurrentThread.CurrentCulture = culture;
+		}
 	}
 
 	/// <summary>
@@ -1068,10 +1104,18 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	public bool FindText(List<NamedEntry> regex, out HitMap result)
 	{
 		searcher = new PageSearcher();
+		CultureInfo culture = Thread.CurrentThread.CurrentCulture;
 		Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
 		// Regular-expression lists go through SearchTermsInParallel rather than SearchDocument,
 		// with the flag fixed to true.
-		return searcher.SearchTermsInParallel(this, regex, out result, true);
+		try
+		{
+			return searcher.SearchTermsInParallel(this, regex, out result, true);
+		}
+		finally
+		{
+			Thread.CurrentThread.CurrentCulture = culture;
+		}
 	}
 
 	/// <summary>
@@ -1084,9 +1128,17 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	public bool FindText(List<NamedEntry> regex, int pageIndex, out List<DrawItem> results)
 	{
 		searcher = new PageSearcher();
+		CultureInfo culture = Thread.CurrentThread.CurrentCulture;
 		Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
 		// Per-page regular-expression search returns DrawItem results instead of a HitMap.
-		return searcher.FindMatchesForTerms(this, regex, pageIndex, out results);
+		try
+		{
+			return searcher.FindMatchesForTerms(this, regex, pageIndex, out results);
+		}
+		finally
+		{
+			Thread.CurrentThread.CurrentCulture = culture;
+		}
 	}
 
 	/// <summary>
@@ -1099,8 +1151,16 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	public bool FindText(List<string> texts, SearchOptions searchOption, out HitMap result)
 	{
 		searcher = new PageSearcher();
+		CultureInfo culture = Thread.CurrentThread.CurrentCulture;
 		Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
-		return searcher.SearchDocument(this, texts, searchOption, out result, true);
+		try
+		{
+			return searcher.SearchDocument(this, texts, searchOption, out result, true);
+		}
+		finally
+		{
+			Thread.CurrentThread.CurrentCulture = culture;
+		}
 	}
 
 	/// <summary>
@@ -1114,8 +1174,16 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	public bool FindText(List<string> texts, int pageIndex, SearchOptions searchOption, out List<DrawItem> results)
 	{
 		searcher = new PageSearcher();
+		CultureInfo culture = Thread.CurrentThread.CurrentCulture;
 		Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
-		return searcher.FindMatches(this, texts, pageIndex, searchOption, out results);
+		try
+		{
+			return searcher.FindMatches(this, texts, pageIndex, searchOption, out results);
+		}
+		finally
+		{
+			Thread.CurrentThread.CurrentCulture = culture;
+		}
 	}
 
 	/// <summary>
@@ -1128,9 +1196,17 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	public bool FindText(List<string> texts, out HitMap result, bool anyTextMustBeFound)
 	{
 		searcher = new PageSearcher();
+		CultureInfo culture = Thread.CurrentThread.CurrentCulture;
 		Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
 		// Same as the string-list overload, except the caller chooses the search-mode flag.
-		return searcher.SearchDocument(this, texts, SearchOptions.None, out result, anyTextMustBeFound);
+		try
+		{
+			return searcher.SearchDocument(this, texts, SearchOptions.None, out result, anyTextMustBeFound);
+		}
+		finally
+		{
+			Thread.CurrentThread.CurrentCulture = culture;
+		}
 	}
 
 	/// <summary>
@@ -1143,8 +1219,16 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	public bool FindText(List<NamedEntry> regex, out HitMap result, bool anyRegexMustBeFound)
 	{
 		searcher = new PageSearcher();
+		CultureInfo culture = Thread.CurrentThread.CurrentCulture;
 		Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
-		return searcher.SearchTermsInParallel(this, regex, out result, anyRegexMustBeFound);
+		try
+		{
+			return searcher.SearchTermsInParallel(this, regex, out result, anyRegexMustBeFound);
+		}
+		finally
+		{
+			Thread.CurrentThread.CurrentCulture = culture;
+		}
 	}
 
 	/// <summary>
@@ -1158,15 +1242,25 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	public bool FindText(List<string> texts, SearchOptions searchOption, out HitMap result, bool anyTextMustBeFound)
 	{
 		searcher = new PageSearcher();
+		CultureInfo culture = Thread.CurrentThread.CurrentCulture;
 		Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
-		return searcher.SearchDocument(this, texts, searchOption, out result, anyTextMustBeFound);
+		try
+		{
+			return searcher.SearchDocument(this, texts, searchOption, out result, anyTextMustBeFound);
+		}
+		finally
+		{
+			Thread.CurrentThread.CurrentCulture = culture;
+		}
 	}
 
 	private void ResolveMissingFonts(PageLayout2 layout)
 	{
 		// Names of installed font families are gathered once per call and then compared for exact
 		// equality with the composed names below.
-		FontFamily[] installedFonts = new InstalledFontCollection().Families;
+		FontFamily[] installedFonts;
+		using (InstalledFontCollection fontCollection = new InstalledFontCollection())
+			installedFonts = fontCollection.Families;
 		int installedFontsCount = installedFonts.Length;
 		List<string> localfonts = new List<string>();
 		for (int i = 0; i < installedFontsCount; i++)
@@ -1176,8 +1270,8 @@ public sealed class PdfDocument3 : Document3, IDisposable
 		}
 		string fontName = string.Empty;
 		bool valid = false;
-		// GetWidgets returns a new array each time it is called; the loop stops at the first
-		// document font whose composed name is installed, so fonts after it are not examined.
+		// GetWidgets returns a new array each time it is called; a document font whose composed
+		// name is installed is skipped, and the loop goes on to the fonts after it.
 		for (int i = 0; i < GetWidgets().Length; i++)
 		{
 			valid = false;
@@ -1191,7 +1285,7 @@ public sealed class PdfDocument3 : Document3, IDisposable
 			if (localfonts.Contains(fontName))
 			{
 				valid = true;
-				break;
+				continue;
 			}
 			if (!valid)
 			{
@@ -1378,9 +1472,9 @@ public sealed class PdfDocument3 : Document3, IDisposable
 		BufferedWriter2 writer = new BufferedWriter2(stream);
 		try
 		{
-			// The AcroForm settings are applied whenever isRealPdf is set, or when the load-time
-			// override flag is on, the form has changed and a template exists.
-			if (isRealPdf || (HasFormOverride() && GetAcroForm().IsChanged() && GetAcroForm() != null && GetAcroForm().GetSettings() != null && GetAcroForm().GetSettings().GetTemplate() != null))
+			// When a form exists, its settings are applied whenever isRealPdf is set, or when the
+			// load-time override flag is on, the form has changed and a template exists.
+			if (GetAcroForm() != null && (isRealPdf || (HasFormOverride() && GetAcroForm().IsChanged() && GetAcroForm().GetSettings() != null && GetAcroForm().GetSettings().GetTemplate() != null)))
 			{
 				GetAcroForm().GetSettings().Apply(this);
 			}
@@ -2228,10 +2322,10 @@ public sealed class PdfDocument3 : Document3, IDisposable
 			{
 				// The source is closed only when the static openedFromFile flag is set, and the
 				// flag is cleared first.
-				if (SourceStream != null && openedFromFile)
+				if (stream != null && openedFromFile)
 				{
 					openedFromFile = false;
-					SourceStream.Close();
+					stream.Close();
 				}
 				// Password failures keep their own exception type and bypass error collection; all
 				// other failures are recorded when collecting, otherwise rethrown as FontException
@@ -2789,7 +2883,17 @@ public sealed class PdfDocument3 : Document3, IDisposable
 		// and false is returned.
 		Stream stream = CreateOutputFile(path);
 		bool result = true;
-		if (this.ExportAnnotations(stream, format, fileName))
+		bool exported;
+		try
+		{
+			exported = this.ExportAnnotations(stream, format, fileName);
+		}
+		catch
+		{
+			stream.Close();
+			throw;
+		}
+		if (exported)
 		{
 			stream.Close();
 		}
@@ -2813,7 +2917,17 @@ public sealed class PdfDocument3 : Document3, IDisposable
 		bool result = true;
 		// Same create, export and delete-on-failure sequence as above, limited to the given items.
 		Stream stream = CreateOutputFile(path);
-		if (this.ExportAnnotations(stream, format, fileName, items))
+		bool exported;
+		try
+		{
+			exported = this.ExportAnnotations(stream, format, fileName, items);
+		}
+		catch
+		{
+			stream.Close();
+			throw;
+		}
+		if (exported)
 		{
 			stream.Close();
 		}
@@ -2957,10 +3071,12 @@ public sealed class PdfDocument3 : Document3, IDisposable
 	public void ImportAnnotations(string path, AnnotationFormat format)
 	{
 		// Opened read-only with shared reading and closed once the import returns.
-		FileStream stream = new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.Read);
-		ImportAnnotations(stream, format);
-		if (stream != null)
-			stream.Close();
+		using (FileStream stream = new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.Read))
+		{
+			ImportAnnotations(stream, format);
+			if (stream != null)
+				stream.Close();
+		}
 	}
 
 	public void ImportAnnotations(Stream stream, AnnotationFormat format)
