@@ -141,8 +141,17 @@ internal sealed class PdfDocumentWriter : ImageFrameCollection, IDisposable
         {
             WriteObject((PdfObject)_objectStream, dw);
         }
+        int written = Count;
         InsertAcroformWidgetAnnotations();
         InsertInfo();
+        for (int i = written; i < Count; i++)
+        {
+            WriteObject((PdfObject)this[i], dw);
+        }
+        if (_objectStream != null)
+        {
+            WriteObject((PdfObject)_objectStream, dw);
+        }
         _writer.WriteDocument(dw);
     }
 
