@@ -1323,7 +1323,7 @@ internal sealed class PdfEnumConverter
     }
 
     /// <summary>
-    /// Converts the six listed PdfConformance2 members back to their public standards. For example,
+    /// Converts the nine listed PdfConformance2 members back to their public standards. For example,
     /// Pdf_A_2b becomes PdfA2B.
     /// </summary>
     public static SelectPdf.PdfStandard ToPdfStandard(PdfConformance2 input)
@@ -1342,6 +1342,12 @@ internal sealed class PdfEnumConverter
                 return SelectPdf.PdfStandard.PdfSiqQLevelB;
             case PdfConformance2.Pdf_A_2b:
                 return SelectPdf.PdfStandard.PdfA2B;
+            case PdfConformance2.Pdf_A_3b:
+                return SelectPdf.PdfStandard.PdfA3B;
+            case PdfConformance2.Pdf_A_3u:
+                return SelectPdf.PdfStandard.PdfA3U;
+            case PdfConformance2.Pdf_A_3a:
+                return SelectPdf.PdfStandard.PdfA3A;
         }
         // Every PdfConformance2 value not named in the cases returns Full.
         return SelectPdf.PdfStandard.Full;
