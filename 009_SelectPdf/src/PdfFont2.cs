@@ -500,7 +500,7 @@ internal sealed class PdfFont2 : MeasuredText, IDisposable
     {
         float width = 0f;
         run = null;
-        if (GetGlyphMap().HasGlyphTables())
+        if (GetGlyphMap() != null && GetGlyphMap().HasGlyphTables())
         {
             ScriptShaper shaper = new ScriptShaper();
             List<Glyph> glyphs = new List<Glyph>();
@@ -650,9 +650,11 @@ internal sealed class PdfFont2 : MeasuredText, IDisposable
     {
         // Asks for the font data size on the screen DC with a null buffer and compares the
         // returned value with a fixed status code.
-        IntPtr dc = GdiNativeMethods.GetDC(IntPtr.Zero);
+        Graphics screen = Graphics.FromHwnd(IntPtr.Zero);
+        IntPtr dc = screen.GetHdc();
         uint result = GdiNativeMethods.GetFontData(dc, 0u, 0u, null, 0u);
-        GdiNativeMethods.DeleteDC(dc);
+        screen.ReleaseHdc(dc);
+        screen.Dispose();
         if (result == 0xC0000022u)
         {
             return true;
@@ -760,9 +762,18 @@ internal sealed class PdfFont2 : MeasuredText, IDisposable
 
         if (IsUnicodeMode())
         {
-            // Unicode mode copies the source's embedder; otherwise a new PdfTrueTypeFont is built
+            // Unicode mode copies the source's embedder, or builds a Type0 embedder from the
+            // source's GDI font when the source has none; otherwise a new PdfTrueTypeFont is built
             // from the source's GDI font at this size.
-            FontData = new PdfFontEmbedder(sourceFont.GetFontProgram() as PdfFontEmbedder);
+            PdfFontEmbedder sourceEmbedder = sourceFont.GetFontProgram() as PdfFontEmbedder;
+            if (sourceEmbedder != null)
+            {
+                FontData = new PdfFontEmbedder(sourceEmbedder);
+            }
+            else
+            {
+                FontData = new PdfFontEmbedder(sourceFont.GetSystemFont(), GetBaseSize(), FontEmbedMode.Type0, IsFontAccessDenied());
+            }
         }
         else
         {
