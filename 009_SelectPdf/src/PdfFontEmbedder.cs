@@ -936,6 +936,8 @@ internal sealed partial class PdfFontEmbedder : FontProgram2
                 }
             }
 
+            targetKey.Close();
+
             if (path != null && path != string.Empty)
             {
                 // Registry values usually hold a bare file name. Path.Combine returns the value
@@ -966,6 +968,9 @@ internal sealed partial class PdfFontEmbedder : FontProgram2
 			hdc = GdiNativeMethods.CreateDC(StringResolver.Decode(-75600190), null, null, System.IntPtr.Zero);
 			hfont = sourceFont.ToHfont();
 			oldFont = GdiNativeMethods.SelectObject(hdc, hfont);
+			byte[] bytes;
+			try
+			{
             // Table 0 with a null buffer asks GDI for the size of the entire font file. The second
             // call below then fills a buffer of exactly that size.
             dataSize = GdiNativeMethods.GetFontData(hdc, 0u, 0u, null, 0u);
@@ -978,7 +983,7 @@ internal sealed partial class PdfFontEmbedder : FontProgram2
 				throw new FontException(StringResolver.Decode(-75600164));
 			}
 
-			byte[] bytes = new byte[(int)dataSize];
+			bytes = new byte[(int)dataSize];
 			dataSize = GdiNativeMethods.GetFontData(hdc, 0u, 0u, bytes, dataSize);
 
 			if (dataSize == System.UInt32.MaxValue)
@@ -987,11 +992,15 @@ internal sealed partial class PdfFontEmbedder : FontProgram2
 				throw new FontException(StringResolver.Decode(-75600164));
 			}
 
+			}
+			finally
+			{
 			// The old font is selected back into the DC before the font handle and the DC are
 			// deleted.
 			GdiNativeMethods.SelectObject(hdc, oldFont);
 			GdiNativeMethods.DeleteObject(hfont);
 			GdiNativeMethods.DeleteDC(hdc);
+			}
 
 			// The cache is checked again under the lock, so when two threads extract the same
 			// font, only the first adds its bytes and Add never sees a duplicate key.
@@ -1138,10 +1147,10 @@ internal sealed partial class PdfFontEmbedder : FontProgram2
                 fontDataStream[StringResolver.Decode(-75600133)] = new NumericValue(bytes.Length);
                 s.Read(bytes, 0, (int)s.Length);
 
-                // The stream is disposed only when auto-compress is on and fontStream is null.
+                // The stream is disposed only when fontStream is null.
                 // When fontStream is set, the stream read here can be that same caller-owned
                 // stream, so it stays open.
-                if (PdfDocument2.GetAutoCompress() && fontStream == null)
+                if (fontStream == null)
                 {
                     s.Dispose();
                 }
@@ -1920,7 +1929,7 @@ internal sealed partial class PdfFontEmbedder : FontProgram2
         {
 			if (usedChars != null && usedChars.Count > 0 || glyphChars != null && glyphChars.Count > 0)
 			{
-				if (!descriptorDictionary.ContainsKey2(StringResolver.Decode(-75528085)))
+				if (!type0Dictionary.ContainsKey2(StringResolver.Decode(-75528085)))
                     type0Dictionary[StringResolver.Decode(-75528085)] = new ValueReference(unicodeMapStream);
 			}
 		}
