@@ -487,9 +487,9 @@ internal sealed class PdfHighlightAnnotation : Annotation3
         int num2 = num;
         for (int i = 0; i < width; i += 2)
         {
-            // X uses integer division num / 2, and Y alternates between height and height - num,
+            // X is the loop position i, and Y alternates between height and height - num,
             // starting at height; for height 14 the points are (0,14), (2,12), (4,14), (6,12).
-            array[i / 2] = new PointF(i * (num / 2), height - num + num2);
+            array[i / 2] = new PointF(i, height - num + num2);
             if (num2 == 0)
             {
                 num2 = num;
