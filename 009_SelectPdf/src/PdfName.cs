@@ -22,7 +22,7 @@ public sealed class PdfName: PdfObject2 {
     /// Characters that EncodeName replaces. The string constructor encodes only when at least one
     /// of them is present; any other text is stored exactly as given.
     /// </summary>
-    private static readonly char[] UNSUPPORTED_CHARACTERS = new char[] { (char)0x09, (char)0x0a, (char)0x0c, (char)0x0d, (char)0x20, '#' };
+    private static readonly char[] UNSUPPORTED_CHARACTERS = new char[] { '#', (char)0x09, (char)0x0a, (char)0x0c, (char)0x0d, (char)0x20 };
 
     #region fields
 
@@ -171,7 +171,7 @@ public sealed class PdfName: PdfObject2 {
     private static string Encode(string value, char character) {
         // The {0:X} format writes the character code in uppercase hexadecimal, e.g. Encode("a b",
         // ' ') returns "a#20b".
-        return value.Replace(character.ToString(), string.Format("#{0:X}", (int)character));
+        return value.Replace(character.ToString(), string.Format("#{0:X2}", (int)character));
     }
 
     /// <summary>
@@ -235,10 +235,10 @@ public sealed class PdfName: PdfObject2 {
     /// <param name="writer">The document writer.</param>
     /// <returns>The copy.</returns>
     public PdfObject2 Duplicate(DocumentWriter2 writer) {
-        // The copy takes only the name, through SetName. Its parent, hidden flag, generation and
+        // The copy takes only the stored name text, as is. Its parent, hidden flag, generation and
         // position stay at their defaults: null, false, 0 and -1.
         PdfName copy = new PdfName();
-        copy.SetName(m_name);
+        copy.m_name = m_name;
         return copy;
     }
 
