@@ -304,12 +304,15 @@ internal sealed class PointSymbol : Formatting2 {
 		Render(page.GetCurrentRecord(), location, format, fill);
 	}
 	/// <summary>
-	/// Kinds with no case here, including the custom ones, give an empty string.
+	/// Kinds with no case here, including the custom image and template ones, give an empty string.
 	/// </summary>
 	internal string SymbolName() {
 		string name = string.Empty;
 		switch (kind) {
 		default:
+			break;
+		case ElementKind.CustomString:
+			name = symbolText ?? string.Empty;
 			break;
 		case ElementKind.Disk:
 			name = StringResolver.Decode(-75685075);
