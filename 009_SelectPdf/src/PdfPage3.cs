@@ -428,7 +428,7 @@ public sealed class PdfPage3 : BoundedElement3, ISource
         PointF bottomRight = TransformPoint(rect.Right, rect.Bottom, matrix);
         xs[3] = bottomRight.X;
         ys[3] = bottomRight.Y;
-        return new RectangleF(Min(xs), Min(ys), Max(xs), Max(ys));
+        return new RectangleF(Min(xs), Min(ys), Max(xs) - Min(xs), Max(ys) - Min(ys));
     }
 
     /// <summary>
