@@ -154,9 +154,9 @@ public sealed class PdfPage4 : DocumentCanvas
 
 	protected void OnRendered(EventArgs a)
 	{
-		if (rendered != null)
+		EventHandler handler = rendered;
+		if (handler != null)
 		{
-			EventHandler handler = rendered;
 			handler(this, a);
 		}
 	}
@@ -429,6 +429,10 @@ public sealed class PdfPage4 : DocumentCanvas
 		if (TryFindShared(a.GetStream(), c, out s))
 		{
 			PropertyBag3 x = c.Resources().GetSharedObjects()[s] as PropertyBag3;
+			if (x == null)
+			{
+				return;
+			}
 			if (e.Priority() != x.Priority())
 			{
 				MarkShared(e);
