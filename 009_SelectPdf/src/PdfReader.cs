@@ -253,6 +253,8 @@ internal sealed class PdfReader
             throw new Exception(StringResolver.Decode(-75618587));
         }
         PropertyBag3 current = this.trailer;
+        HashSet<long> visited = new HashSet<long>();
+        visited.Add(position);
         while (current.ContainsKey2(StringResolver.Decode(-75618658)))
         {
             long previous;
@@ -263,6 +265,10 @@ internal sealed class PdfReader
                 this.repaired = true;
             }
             previous = ((NumericValue) current.GetValue(StringResolver.Decode(-75618658))).IntValue();
+            if (!visited.Add(previous))
+            {
+                break;
+            }
             SeekableStreamReader probe = new SeekableStreamReader(this.lexer.GetBaseStream());
             probe.SetPosition(previous);
             if (!probe.ReadToken().Equals(StringResolver.Decode(-75618608)))
@@ -793,6 +799,10 @@ internal sealed class PdfReader
             }
             this.stream.Read(buffer, 0, count);
             index = Encoding.Default.GetString(buffer).IndexOf(StringResolver.Decode(-75618364));
+            if (index >= 0)
+            {
+                index += (int) offset;
+            }
             offset = this.stream.Position;
         }
         while ((index < 0) && (this.GetStream().Position != this.GetStream().Length));
