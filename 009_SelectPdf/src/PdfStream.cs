@@ -423,7 +423,11 @@ internal sealed class PdfStream : PropertyBag3, IFlagSource
 				throw new LayoutException(StringResolver.Decode(-75618656));
 			}
 			int num = 1;
-			num = (parameters.GetValue(StringResolver.Decode(-75502442)) as NumericValue).IntValue();
+			value = parameters.GetValue(StringResolver.Decode(-75502442));
+			if (value != null)
+			{
+				num = (value as NumericValue).IntValue();
+			}
 			if (num == 1)
 			{
 				return a;
@@ -464,7 +468,6 @@ internal sealed class PdfStream : PropertyBag3, IFlagSource
 	/// </summary>
 	private byte[] CompressContent(IValueAccessor a)
 	{
-		a.GetPayload().apns(CompressionLevel2.AboveNormal);
 		CompressionLevel2 level = a.GetPayload().GetRecalcMode();
 		bool compress = !(level == CompressionLevel2.BestSpeed);
 		byte[] numArray = this.ToByteArray();
