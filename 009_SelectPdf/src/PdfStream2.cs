@@ -387,7 +387,14 @@ public class PdfStream2 : PropertyBag3, IFlagSource
             if (filter is PdfName)
             {
                 PdfName name = (PdfName)filter;
-                decoded = DecodeWithFilter(GetBytes(), name.GetName());
+                if (name.GetName() == StringResolver.Decode(-75573730))
+                {
+                    decoded = HexDecode(decoded);
+                }
+                else
+                {
+                    decoded = DecodeWithFilter(GetBytes(), name.GetName());
+                }
             }
             else if (filter is ObjectArray2)
             {
@@ -456,7 +463,7 @@ public class PdfStream2 : PropertyBag3, IFlagSource
                 break;
             }
 
-            byte low = data[index + 1];
+            byte low = index + 1 < data.Length ? data[index + 1] : (byte)'0';
             index += 2;
             if (low == (byte)'>')
             {
@@ -1112,8 +1119,9 @@ public class PdfStream2 : PropertyBag3, IFlagSource
     private byte[] EncryptForWrite(byte[] data, IValueAccessor writer)
     {
         Document3 document = writer.GetPayload();
-        StandardSecurityHandler security = document.GetEncryptionSettings().GetDictionary();
-        if (security.RequiresPassword())
+        EncryptionSettings settings = document.GetEncryptionSettings();
+        StandardSecurityHandler security = settings != null ? settings.GetDictionary() : null;
+        if (security != null && security.RequiresPassword())
         {
             if (!_filtersDisabled)
             {
