@@ -475,7 +475,7 @@ internal sealed class PdfTextExtractor
                     {
                         isMultiByte = true;
                     }
-                    if (ch == ']' && stream[stream_index - 1] == ')' && stream[stream_index + 1] == ' ' && stream[stream_index + 2] == 'T' && stream[stream_index + 2] == 'J')
+                    if (ch == ']' && stream[stream_index - 1] == ')' && stream[stream_index + 1] == ' ' && stream[stream_index + 2] == 'T' && stream[stream_index + 3] == 'J')
                     {
                         isMultiByte = false;
                     }
@@ -529,12 +529,12 @@ internal sealed class PdfTextExtractor
                             // always stored for the next comparison.
                             if (fTD_command)
                             {
-                                old_td_float = Convert.ToSingle(temp_string);
+                                old_td_float = Convert.ToSingle(temp_string, CultureInfo.InvariantCulture);
                                 fTD_command = false;
                             }
                             else
                             {
-                                float temp_float = Convert.ToSingle(temp_string);
+                                float temp_float = Convert.ToSingle(temp_string, CultureInfo.InvariantCulture);
                                 if ((old_td_float - temp_float != 0) && temp_float != 0)
                                 {
                                     text += Environment.NewLine;
@@ -563,19 +563,22 @@ internal sealed class PdfTextExtractor
                                 TD_string += last_command.ToString();
                             }
                         }
-                        if (fTD_command)
+                        if (td_string != string.Empty)
                         {
-                            old_td_float = Convert.ToSingle(td_string);
-                            fTD_command = false;
-                        }
-                        else
-                        {
-                            float temp_float = Convert.ToSingle(td_string);
-                            if ((old_td_float - temp_float != 0) && temp_float != 0)
+                            if (fTD_command)
                             {
-                                text += Environment.NewLine;
+                                old_td_float = Convert.ToSingle(td_string, CultureInfo.InvariantCulture);
+                                fTD_command = false;
                             }
-                            old_td_float = temp_float;
+                            else
+                            {
+                                float temp_float = Convert.ToSingle(td_string, CultureInfo.InvariantCulture);
+                                if ((old_td_float - temp_float != 0) && temp_float != 0)
+                                {
+                                    text += Environment.NewLine;
+                                }
+                                old_td_float = temp_float;
+                            }
                         }
                     }
                     else if (EndsWithCommand(new string[] { StringResolver.Decode(-75668445), StringResolver.Decode(-75525800), StringResolver.Decode(-75673161) }, last_command_chars))
@@ -989,12 +992,12 @@ internal sealed class PdfTextExtractor
                         // breaks but -14 followed by 0 does not.
                         if (fTD_command)
                         {
-                            old_td_float = Convert.ToSingle(temp_string);
+                            old_td_float = Convert.ToSingle(temp_string, CultureInfo.InvariantCulture);
                             fTD_command = false;
                         }
                         else
                         {
-                            float temp_float = Convert.ToSingle(temp_string);
+                            float temp_float = Convert.ToSingle(temp_string, CultureInfo.InvariantCulture);
                             if ((old_td_float - temp_float != 0) && temp_float != 0)
                             {
                                 text += Environment.NewLine;
@@ -1022,19 +1025,22 @@ internal sealed class PdfTextExtractor
                                 TD_string += last_command.ToString();
                             }
                         }
-                        if (fTD_command)
+                        if (td_string != string.Empty)
                         {
-                            old_td_float = Convert.ToSingle(td_string);
-                            fTD_command = false;
-                        }
-                        else
-                        {
-                            float temp_float = Convert.ToSingle(td_string);
-                            if ((old_td_float - temp_float != 0) && temp_float != 0)
+                            if (fTD_command)
                             {
-                                text += Environment.NewLine;
+                                old_td_float = Convert.ToSingle(td_string, CultureInfo.InvariantCulture);
+                                fTD_command = false;
                             }
-                            old_td_float = temp_float;
+                            else
+                            {
+                                float temp_float = Convert.ToSingle(td_string, CultureInfo.InvariantCulture);
+                                if ((old_td_float - temp_float != 0) && temp_float != 0)
+                                {
+                                    text += Environment.NewLine;
+                                }
+                                old_td_float = temp_float;
+                            }
                         }
                     }
                     else if (EndsWithCommand(new string[] { StringResolver.Decode(-75668445), StringResolver.Decode(-75525800), StringResolver.Decode(-75673161) }, last_command_chars))
@@ -1388,8 +1394,8 @@ internal sealed class PdfTextExtractor
             {
                 char ch = (char)stream[streamCounter];
 
-                // Unlike ExtractText, every font switch is examined. The scan stops at the first
-                // 'T' followed by 'f', and the last '/' before it starts the name.
+                // Unlike ExtractText, every font switch is examined. The scan keeps the last 'T'
+                // followed by 'f', and the last '/' in the window starts the name.
                 if (EndsWithCommand(new string[] { StringResolver.Decode(-75525749) }, last_command_chars))
                 {
                     int name_of_tf_section_start_index = 0;
@@ -1403,7 +1409,6 @@ internal sealed class PdfTextExtractor
                         else if (position > 0 && last_command_chars[position] == 'f' && last_command_chars[position - 1] == 'T')
                         {
                             name_of_tf_section_end_index = position;
-                            break;
                         }
                     }
 
@@ -1419,7 +1424,7 @@ internal sealed class PdfTextExtractor
                     {
                         ValueReference Ds_Key = font_references[font_names.IndexOf((PdfName)font)] as ValueReference;
                         PropertyBag3 old_fnt = writer.WriteObject(Ds_Key) as PropertyBag3;
-                        old_fnt.GetValue(StringResolver.Decode(-75528016)).ToString();
+                        old_fnt.GetValue(StringResolver.Decode(-75528016))?.ToString();
                         if (old_fnt.GetValue(StringResolver.Decode(-75527467)).ToString() == StringResolver.Decode(-75528098))
                         {
                             font_kind = StringResolver.Decode(-75528626);
@@ -1530,7 +1535,7 @@ internal sealed class PdfTextExtractor
     /// <summary>
     /// Works in two phases. First, for every font it reads the -75528085 stream, cuts out one
     /// section, collects all angle-bracket tokens and builds a map from source code to target code.
-    /// Second, it scans the content stream: hex strings are decoded through the first font's token
+    /// Second, it scans the content stream: hex strings are decoded through the current font's token
     /// list, literal strings through the current font's map, and buffered literal bytes are decoded
     /// when a command follows. The first phase runs outside any try block, so its failures reach
     /// the caller.
@@ -1541,9 +1546,9 @@ internal sealed class PdfTextExtractor
         if (font_names != null)
         {
             List<ObjectArray2> descendant_widths = new List<ObjectArray2>();
-            // tj_list_of_ranges and tj_list_of_maps grow only for fonts with a -75528085
-            // reference. Position font_index in them therefore matches font_names[font_index] only
-            // when every earlier font has one.
+            // tj_list_of_ranges and tj_list_of_maps get one entry per font, left empty for fonts
+            // without a -75528085 reference, so position font_index in them matches
+            // font_names[font_index].
             List<List<string>> tj_list_of_ranges = new List<List<string>>();
             List<Dictionary<double, double>> tj_list_of_maps = new List<Dictionary<double, double>>();
 
@@ -1687,6 +1692,11 @@ internal sealed class PdfTextExtractor
                     tj_list_of_maps.Add(map);
                     tj_list_of_ranges.Add(global_array_item_keys_2);
                 }
+                else
+                {
+                    tj_list_of_maps.Add(new Dictionary<double, double>());
+                    tj_list_of_ranges.Add(new List<string>());
+                }
             }
 
             // The null-or-empty check comes after the font parsing, so a bad font stream still
@@ -1707,8 +1717,8 @@ internal sealed class PdfTextExtractor
                 {
                     last_command_chars[last_commands] = ' ';
                 }
-                // is_literal turns on at the first '(' and is never cleared. After any literal
-                // string, the '<' branch therefore no longer decodes hex strings.
+                // is_literal turns on at each '(' and is cleared when the string closes, so the
+                // '<' branch decodes hex strings that appear outside literal strings.
                 bool is_literal = false;
                 // font is the name from the last font switch. font_index is found by comparing the
                 // decoded -75671065 value plus that name with each font_names entry, and it keeps
@@ -1807,6 +1817,7 @@ internal sealed class PdfTextExtractor
                         }
                         string_state = 0;
                         literal_started = false;
+                        is_literal = false;
                     }
 
                     if (text_array)
@@ -1826,6 +1837,15 @@ internal sealed class PdfTextExtractor
                             if (!is_literal)
                             {
                                 string_state = 1;
+                                string hex_font_key_name = StringResolver.Decode(-75671065) + font;
+                                for (int name_index = 0; name_index < font_names.Count; name_index++)
+                                {
+                                    if (hex_font_key_name.Equals(font_names[name_index].ToString()))
+                                    {
+                                        font_index = name_index;
+                                        break;
+                                    }
+                                }
                                 for (int tt = streamCounter; tt < stream.Length - 1; tt++)
                                 {
                                     if (stream[tt] == '>')
@@ -1864,15 +1884,17 @@ internal sealed class PdfTextExtractor
                                                             code += hex_chars[pair_index].ToString();
                                                             pair_index++;
                                                         }
-                                                        // The lookup uses the first font's token list and
+                                                        // The lookup uses the current font's token list and
                                                         // takes the token after the match as the target.
                                                         // With tokens "01", "0041", the pair "01" gives
-                                                        // 0x41, which is 'A'. A pair not in the list gives
-                                                        // IndexOf -1, so the first token itself is used as
-                                                        // the target.
-                                                        int code_index = tj_list_of_ranges[0].IndexOf(code);
+                                                        // 0x41, which is 'A'. A pair not in the list emits
+                                                        // nothing.
+                                                        int code_index = tj_list_of_ranges[font_index].IndexOf(code);
                                                         code_index++;
-                                                        text += ((char)long.Parse(tj_list_of_ranges[0][code_index], NumberStyles.HexNumber)).ToString();
+                                                        if (code_index > 0)
+                                                        {
+                                                            text += ((char)long.Parse(tj_list_of_ranges[font_index][code_index], NumberStyles.HexNumber)).ToString();
+                                                        }
                                                     }
                                                     iter = 0;
                                                 }
@@ -1903,9 +1925,12 @@ internal sealed class PdfTextExtractor
                                                 string code = null;
                                                 code += hex_chars[0].ToString();
                                                 code += hex_chars[1].ToString();
-                                                int code_index = tj_list_of_ranges[0].IndexOf(code);
+                                                int code_index = tj_list_of_ranges[font_index].IndexOf(code);
                                                 code_index++;
-                                                text += ((char)long.Parse(tj_list_of_ranges[0][code_index], NumberStyles.HexNumber)).ToString();
+                                                if (code_index > 0)
+                                                {
+                                                    text += ((char)long.Parse(tj_list_of_ranges[font_index][code_index], NumberStyles.HexNumber)).ToString();
+                                                }
                                                 iter = 0;
                                             }
                                             else
@@ -1945,6 +1970,7 @@ internal sealed class PdfTextExtractor
                             {
                                 string_state = 0;
                                 literal_started = false;
+                                is_literal = false;
                             }
 
                             // '>' ends a hex string and discards a half-built digit pair; in
@@ -2096,7 +2122,7 @@ internal sealed class PdfTextExtractor
                                         }
                                     }
                                     font_subtype = ((font_references[font_index] as ValueReference).GetValue() as PropertyBag3).GetValue(StringResolver.Decode(-75527467)).ToString();
-                                    if (tj_list_of_ranges.Count > font_index)
+                                    if (tj_list_of_ranges.Count > font_index && tj_list_of_ranges[font_index].Count > 0)
                                     {
                                         List<string> ranges = tj_list_of_ranges[font_index];
                                         char[] source_codes = new char[ranges.Count];
@@ -2260,7 +2286,6 @@ internal sealed class PdfTextExtractor
                         else if (position > 0 && last_command_chars[position] == 'f' && last_command_chars[position - 1] == 'T')
                         {
                             name_of_tf_section_end_index = position;
-                            break;
                         }
                     }
 
@@ -2273,7 +2298,7 @@ internal sealed class PdfTextExtractor
                     {
                         ValueReference Ds_Key = font_references[font_names.IndexOf((PdfName)font)] as ValueReference;
                         PropertyBag3 old_fnt = writer.WriteObject(Ds_Key) as PropertyBag3;
-                        old_fnt.GetValue(StringResolver.Decode(-75528016)).ToString();
+                        old_fnt.GetValue(StringResolver.Decode(-75528016))?.ToString();
                         if (old_fnt.GetValue(StringResolver.Decode(-75527467)).ToString() == StringResolver.Decode(-75528098))
                         {
                             font_kind = StringResolver.Decode(-75528626);
