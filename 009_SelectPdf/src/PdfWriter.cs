@@ -696,7 +696,7 @@ internal sealed partial class PdfWriter : IDisposable
 			PdfObject parent = dictionary.GetItem(StringResolver.Decode(-75609455));
 			if (parent != null)
 			{
-				parent = WriteObjectSimple(parent, true);
+				parent = WriteObjectSimple(parent, false);
 				if (parent != null)
 				{
 					NamedObjectTable parentDictionary = parent as NamedObjectTable;
