@@ -434,9 +434,9 @@ public sealed class PdfaMetadataWriter : ISource
             // item.
             AppendArrayProperty(rdf, pdfDesc, StringResolver.Decode(-75592145), info.GetAuthor(), true, ArrayKind.Alt);
             AppendArrayProperty(rdf, pdfDesc, StringResolver.Decode(-75634059), info.GetSubject(), true, ArrayKind.Alt);
-            if (!string.IsNullOrEmpty(info.GetSubject()))
+            if (!string.IsNullOrEmpty(info.GetKeywords()))
             {
-                AppendArrayProperty(rdf, pdfDesc, StringResolver.Decode(-75591779), info.GetSubject(), false, ArrayKind.Bag);
+                AppendArrayProperty(rdf, pdfDesc, StringResolver.Decode(-75591779), info.GetKeywords(), false, ArrayKind.Bag);
             }
             AppendArrayProperty(rdf, pdfDesc, StringResolver.Decode(-75954393), info.GetTitle(), false, ArrayKind.Seq);
             // Attaching rdf, which now holds every description, is the last step of the enabled
