@@ -360,9 +360,9 @@ public sealed class Pen2 : ICloneable
     /// </summary>
     public CloneableNode Brush()
     {
-        // Returns the stored brush itself, not the clone. When a brush is set, ReleaseBrush clears
-        // the mark that LockBrush put on the stored brush, so reading the brush has that side
-        // effect; the comparisons in EmitChanges trigger it too.
+        // Returns a clone of the stored brush, not the brush itself. When a brush is set,
+        // ReleaseBrush clears the mark on the clone, so the stored brush keeps the mark that
+        // LockBrush put on it; the comparisons in EmitChanges read the brush this way too.
         CloneableNode iBrushToReturn = (fBrush != null) ? fBrush.CloneNode() :
             null;
 
@@ -371,7 +371,7 @@ public sealed class Pen2 : ICloneable
             this.ReleaseBrush(iBrushToReturn);
         }
 
-        return fBrush;
+        return iBrushToReturn;
     }
 
     /// <summary>
@@ -779,10 +779,10 @@ public sealed class Pen2 : ICloneable
     /// <param name="iBrush"></param>
     private void ReleaseBrush(CloneableNode iBrush)
     {
-        // The mark is cleared on the stored fBrush; iBrush is tested for being a ColorStyle only
-        // when fBrush is neither texture nor gradient.
-        LayoutItem3 iTextureBrush = this.fBrush as LayoutItem3;
-        ColorSpaceResource iGradientBrush = this.fBrush as ColorSpaceResource;
+        // The mark is cleared on iBrush; iBrush is tested for being a ColorStyle only
+        // when it is neither texture nor gradient.
+        LayoutItem3 iTextureBrush = iBrush as LayoutItem3;
+        ColorSpaceResource iGradientBrush = iBrush as ColorSpaceResource;
 
         if (iTextureBrush != null)
         {
