@@ -53,24 +53,27 @@ internal sealed class PostScriptCalculatorFunction : RangeMapper
         System.IO.MemoryStream decoded = new System.IO.MemoryStream();
         if (GetFilters() != null)
         {
+            System.IO.MemoryStream source = programStream.GetStream();
             for (int index = 0; index < GetFilters().Length; index++)
             {
                 string filter = GetFilters()[index];
                 if (filter == StringResolver.Decode(-75518807) || filter == StringResolver.Decode(-75518809))
                 {
-                    decoded = DecodeAscii85(programStream.GetStream());
+                    decoded = DecodeAscii85(source);
                     decoded.Position = 0L;
                 }
                 else
                 {
                     try
                     {
-                        decoded = Inflate(programStream.GetStream());
+                        decoded = Inflate(source);
                     }
                     catch
                     {
                     }
                 }
+
+                source = decoded;
             }
 
             return decoded.ToArray();
@@ -547,21 +550,28 @@ internal sealed class PostScriptCalculatorFunction : RangeMapper
             }
             else if (op == StringResolver.Decode(-75590934))
             {
+                value2 = Pop();
                 value1 = Pop();
-                Push(System.Math.Atan(value1), 2);
+                double angle = System.Math.Atan2(value1, value2) * 180.0 / System.Math.PI;
+                if (angle < 0)
+                {
+                    angle += 360.0;
+                }
+
+                Push(angle, 2);
             }
             else if (op == StringResolver.Decode(-75591034))
             {
-                shiftValue = (int)Pop();
-                type1 = lastType;
                 shiftCount = (int)Pop();
                 type2 = lastType;
-                if (shiftValue > 0)
+                shiftValue = (int)Pop();
+                type1 = lastType;
+                if (shiftCount > 0)
                 {
                     shiftValue <<= shiftCount;
                 }
 
-                if (shiftValue < 0)
+                if (shiftCount < 0)
                 {
                     shiftValue >>= -shiftCount;
                 }
@@ -581,7 +591,7 @@ internal sealed class PostScriptCalculatorFunction : RangeMapper
             else if (op == StringResolver.Decode(-75590316))
             {
                 value1 = Pop();
-                Push(System.Math.Cos(value1), lastType);
+                Push(System.Math.Cos(value1 * System.Math.PI / 180.0), lastType);
             }
             else if (op == StringResolver.Decode(-75590388))
             {
@@ -656,7 +666,7 @@ internal sealed class PostScriptCalculatorFunction : RangeMapper
             {
                 value2 = Pop();
                 value1 = Pop();
-                Push(value1 / value2, 2);
+                Push(System.Math.Truncate(value1 / value2), 2);
             }
             else if (op == StringResolver.Decode(-75564224))
             {
@@ -676,7 +686,7 @@ internal sealed class PostScriptCalculatorFunction : RangeMapper
             else if (op == StringResolver.Decode(-75590364))
             {
                 value1 = Pop();
-                Push(System.Math.Log(value1), 2);
+                Push(System.Math.Log10(value1), 2);
             }
             else if (op == StringResolver.Decode(-75590221))
             {
@@ -711,11 +721,11 @@ internal sealed class PostScriptCalculatorFunction : RangeMapper
             {
                 value1 = Pop();
                 type1 = lastType;
-                if (value1 == 0 && type1 == 1)
+                if (value1 == 0 && type1 == 4)
                 {
                     Push(1, 4);
                 }
-                else if (value1 == 1 && type1 == 1)
+                else if (value1 == 1 && type1 == 4)
                 {
                     Push(0, 4);
                 }
@@ -750,12 +760,12 @@ internal sealed class PostScriptCalculatorFunction : RangeMapper
             else if (op == StringResolver.Decode(-75591090))
             {
                 value1 = Pop();
-                Push(System.Math.Round(value1), 2);
+                Push(System.Math.Floor(value1 + 0.5), 2);
             }
             else if (op == StringResolver.Decode(-75590948))
             {
                 value1 = Pop();
-                Push(System.Math.Sin(value1), 2);
+                Push(System.Math.Sin(value1 * System.Math.PI / 180.0), 2);
             }
             else if (op == StringResolver.Decode(-75591029))
             {
