@@ -358,7 +358,7 @@ public sealed class PrintableElement : ISource
                 resources.SetEntry(parentPage.Path.TrimStart(new char[] { '/' }), parentPage.Content);
             }
         }
-        else
+        else if (resources != null)
         {
             resources.SetEntry(parentPage.Path.TrimStart(new char[] { '/' }), parentPage.Content);
         }
