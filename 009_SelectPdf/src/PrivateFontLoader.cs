@@ -18,11 +18,15 @@ internal sealed class PrivateFontLoader : IDisposable
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
 	private ArrayList tempFiles;
 
+	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
+	private ArrayList fontBuffers;
+
 	public PrivateFontLoader()
 	{
 		this.fontCollection = new PrivateFontCollection();
 		this.memoryHandles = new ArrayList();
 		this.tempFiles = new ArrayList();
+		this.fontBuffers = new ArrayList();
 	}
 
 	public void Dispose()
@@ -45,6 +49,11 @@ internal sealed class PrivateFontLoader : IDisposable
 			this.fontCollection.Dispose();
 			this.fontCollection = null;
 		}
+		for (int k = 0; k < this.fontBuffers.Count; k++)
+		{
+			Marshal.FreeCoTaskMem((IntPtr)this.fontBuffers[k]);
+		}
+		this.fontBuffers.Clear();
 		for (int i = 0; i < this.MemoryHandles().Count; i++)
 		{
 			try
@@ -120,6 +129,7 @@ internal sealed class PrivateFontLoader : IDisposable
 	[SecuritySafeCritical]
 	public void AddFontFromStream(MemoryStream fontTTFStream)
 	{
+		IntPtr intPtr2 = IntPtr.Zero;
 		try
 		{
 			fontTTFStream.Position = 0L;
@@ -127,11 +137,12 @@ internal sealed class PrivateFontLoader : IDisposable
 			fontTTFStream.Read(array, 0, array.Length);
 			uint num = 0u;
 			IntPtr intPtr = IntPtr.Zero;
-			IntPtr intPtr2 = Marshal.AllocCoTaskMem(array.Length);
+			intPtr2 = Marshal.AllocCoTaskMem(array.Length);
 			Marshal.Copy(array, 0, intPtr2, array.Length);
 			intPtr = GdiNative.AddFontMemResourceEx(array, array.Length, IntPtr.Zero, ref num);
 			this.FontCollection().AddMemoryFont(intPtr2, array.Length);
-			Marshal.FreeCoTaskMem(intPtr2);
+			this.fontBuffers.Add(intPtr2);
+			intPtr2 = IntPtr.Zero;
 			if (intPtr != IntPtr.Zero)
 			{
 				this.MemoryHandles().Add(intPtr);
@@ -139,6 +150,10 @@ internal sealed class PrivateFontLoader : IDisposable
 		}
 		catch (Exception ex)
 		{
+			if (intPtr2 != IntPtr.Zero)
+			{
+				Marshal.FreeCoTaskMem(intPtr2);
+			}
 			DiagnosticLog.Write(StringResolver.Decode(-75918122) + ex.Message + StringResolver.Decode(-75751888) + ex.StackTrace + StringResolver.Decode(-75918093) + fontTTFStream.Length.ToString());
 		}
 	}
