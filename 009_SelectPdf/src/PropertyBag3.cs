@@ -517,16 +517,23 @@ public class PropertyBag3 : PdfObject2, IModifiable
 									if (j == i)
 										continue;
 
-									// Unlike the outer loop, this loop expects every other element
-									// to be a ValueReference to a PropertyBag3 whose entry under
-									// that key is a TextValue.
-									PropertyBag3 other = (array.GetChildren()[j] as ValueReference).GetValue() as PropertyBag3;
+									// Like the outer loop, this loop skips other elements that are
+									// not a ValueReference to a PropertyBag3, and expects their entry
+									// under that key to be a TextValue.
+									ValueReference otherReference = array.GetChildren()[j] as ValueReference;
+									PropertyBag3 other = otherReference == null ? null : otherReference.GetValue() as PropertyBag3;
+									if (other == null)
+										continue;
 									if (other.GetEntries().ContainsKey(new PdfName(StringResolver.Decode(-75685771))) && child.GetEntries().ContainsKey(new PdfName(StringResolver.Decode(-75685771))))
 									{
 										TextValue otherTitle = other.GetEntries()[new PdfName(StringResolver.Decode(-75685771))] as TextValue;
 										TextValue childTitle = child.GetEntries()[new PdfName(StringResolver.Decode(-75685771))] as TextValue;
 										if (otherTitle.GetText() == childTitle.GetText())
+										{
 											array.Remove(reference);
+											i--;
+											break;
+										}
 									}
 								}
 							}
