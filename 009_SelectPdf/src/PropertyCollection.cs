@@ -20,7 +20,7 @@ internal sealed class PropertyCollection : NotifyingList, IFormFieldList, System
                 throw new System.Exception(StringResolver.Decode(-75903441));
             }
             object cachedIndex = nameIndexCache[name];
-            if (cachedIndex == null)
+            if (cachedIndex == null || (int)cachedIndex >= Count || ItemAt((int)cachedIndex).Name() != name)
             {
                 for (int index = 0; index < Count; index++)
                 {
