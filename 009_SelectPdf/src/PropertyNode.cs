@@ -202,10 +202,16 @@ public abstract class PropertyNode : ISource
     // ReadOnly
     public virtual bool IsReadOnly() { return readOnly; }
     /// <summary>
-    /// Only the field is stored here; the ReadOnly bit reaches the export flags later, through
-    /// UpdateReadOnly.
+    /// Setting stores only the field; the ReadOnly bit reaches the export flags later, through
+    /// UpdateReadOnly. Clearing a set value also clears that bit here, since UpdateReadOnly only
+    /// adds it.
     /// </summary>
-    public virtual void SetReadOnly(bool value) { this.readOnly = value; }
+    public virtual void SetReadOnly(bool value)
+    {
+        if (readOnly && !value)
+            this.SetExportFlags(GetExportFlags() & ~ControlStyle.ReadOnly);
+        this.readOnly = value;
+    }
 
     // Required
     public virtual bool IsRequired() { return required; }
@@ -352,6 +358,8 @@ public abstract class PropertyNode : ISource
                     control = (this as TextFieldWidget).CreateChild(copy, canvas as PdfPage4);
                 else if (copy.ContainsKey2(StringResolver.Decode(-75618882)) == false && this is PdfAnnotation)
                     control = (this as PdfAnnotation).Create(copy, canvas as PdfPage4);
+                if (control == null)
+                    return null;
 
                 // The original's settings are re-applied through the setters so that each one also
                 // updates the new dictionary. Calling SetExportFlags after SetEnabled installs the
