@@ -203,7 +203,7 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
         y = 0;
         Bitmap bitmap;
         Graphics graphics;
-        Brush lightBrush;
+        Brush lightBrush = null;
         Brush darkBrush;
         Color backColor;
         SizeF codeSize = SizeF.Empty;
@@ -212,6 +212,7 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
         // (200 - 100) / 2 = 50 and y at 0.
         if (Size() != SizeF.Empty)
         {
+            this.usePixelScale = false;
             codeSize = MeasureSize(Size());
             width = Size().Width;
             height = Size().Height;
@@ -257,7 +258,7 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
                     if (Appearance().GetAlphaByte() != 0)
                     {
                         backColor = Color.FromArgb(Appearance().ToArgb3());
-                        if (backColor != Color.White)
+                        if (backColor != Color.White && lightBrush == Brushes.White)
                         {
                             lightBrush = new SolidBrush(backColor);
                         }
@@ -318,8 +319,11 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
         }
         finally
         {
-            // Only the Graphics is disposed here; the bitmap is returned to the caller.
+            // The Graphics and any light brush made here are disposed; the bitmap is returned to
+            // the caller.
             if (graphics != null) ((IDisposable)graphics).Dispose();
+            if (lightBrush != null && lightBrush != Brushes.White) lightBrush.Dispose();
+            this.usePixelScale = false;
         }
         return bitmap;
     }
@@ -346,11 +350,12 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
         moduleWidth = 0; moduleHeight = 0;
         Graphics graphics;
         Brush brush;
+        Brush lightBrush = Brushes.White;
         graphics = Graphics.FromImage(bitmap);
         try
         {
             graphics.Clear(Color.White);
-            Brush lightBrush = Brushes.White;
+            lightBrush = Brushes.White;
             Brush darkBrush = Brushes.Black;
             int rows = 2 * quietZone + this.sideModuleCount;
             int columns = 2 * quietZone + this.sideModuleCount;
@@ -368,7 +373,7 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
                     if (Appearance().GetAlphaByte() != 0)
                     {
                         backColor = Color.FromArgb(Appearance().ToArgb3());
-                        if (backColor != Color.White)
+                        if (backColor != Color.White && lightBrush == Brushes.White)
                         {
                             lightBrush = new SolidBrush(backColor);
                         }
@@ -425,6 +430,7 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
         finally
         {
             if (graphics != null) ((IDisposable)graphics).Dispose();
+            if (lightBrush != Brushes.White) lightBrush.Dispose();
         }
         return bitmap;
     }
@@ -438,7 +444,8 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
         Graphics graphics;
         Brush brush;
         // Scratch bitmap of the requested size, used only as a surface to paint on here.
-        graphics = Graphics.FromImage(new Bitmap((int)size.Width, (int)size.Height));
+        Bitmap scratch = new Bitmap((int)size.Width, (int)size.Height);
+        graphics = Graphics.FromImage(scratch);
         // Runs a full build again, so CreateImage with a Size builds the matrix twice.
         BuildMatrix();
         float width, height, moduleSize;
@@ -493,6 +500,12 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
         // x is reset only at the start of each row, so it ends at columns * moduleSize, and y at
         // rows * moduleSize. Example: size 200 x 100 with 25 cells gives 4-unit modules and
         // returns 100 x 100.
+        graphics.Dispose();
+        scratch.Dispose();
+        if (lightBrush != Brushes.White)
+        {
+            lightBrush.Dispose();
+        }
         return new SizeF(x, y);
     }
     /// <summary>
@@ -686,9 +699,16 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
     /// </summary>
     internal void BuildMatrix()
     {
-        // An explicit MixingMode starts segmenting right away and holds off version selection
-        // until every segment's bit cost is known.
-        if (mode == EncodingMode.MixingMode)
+        string originalText = Text();
+        bool searchVersion = !this.versionSet || this.version == default(QrVersion);
+        this.segments.Clear();
+        this.segmentModes.Clear();
+        this.mixedBitCount = 0;
+        this.useEci = false;
+        this.eciAssignment = 3;
+        // An explicit MixingMode, or a build that already went mixed, starts segmenting right
+        // away and holds off version selection until every segment's bit cost is known.
+        if (mode == EncodingMode.MixingMode || this.isMixed)
         {
             this.isMixed = true;
             resolveSettings = false;
@@ -701,8 +721,8 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
         if (isMixed)
         {
             // Per-segment costs use the 4-bit mode indicator and the count-field widths that
-            // EncodeData uses below Version10 (10, 9 and 8 bits), whatever version is chosen
-            // later.
+            // EncodeData uses below Version10 (10, 9 and 8 bits); the total is recomputed for the
+            // chosen version after the loop.
             int modeBits = 4;
             int numericCountBits = 10;
             int alphaCountBits = 9;
@@ -770,6 +790,18 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
                 }
                 this.DetectMode();
             }
+            // The total is recomputed with the count widths of the chosen version and the ECI
+            // headers, and the settings are resolved again until both agree.
+            while (this.MixedBits() != this.mixedBitCount)
+            {
+                this.mixedBitCount = this.MixedBits();
+                if (searchVersion)
+                {
+                    Version(default(QrVersion));
+                }
+                mode = EncodingMode.MixingMode;
+                this.DetectMode();
+            }
         }
         // Tables are built only now, after DetectMode has fixed the version and level; everything
         // below reads them.
@@ -827,6 +859,7 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
                 segmentIndex++;
             }
             dataBits = allBits.ToArray();
+            Text(originalText);
         }
         else
         {
@@ -1526,10 +1559,10 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
                 {
                     if (!modules[column, row].IsReserved)
                     {
-                        // A bit is taken only while bitIndex + 1 < bits.Length; once that fails,
+                        // A bit is taken only while bitIndex < bits.Length; once that fails,
                         // the remaining data cells keep their light start value and are still
                         // masked.
-                        if (bitIndex + 1 < bits.Length)
+                        if (bitIndex < bits.Length)
                         {
                             maskedModules[column, row].IsDark = bits[bitIndex++];
                         }
@@ -1563,7 +1596,7 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
                     }
                     if (!modules[column - 1, row].IsReserved)
                     {
-                        if (bitIndex + 1 < bits.Length)
+                        if (bitIndex < bits.Length)
                         {
                             maskedModules[column - 1, row].IsDark = bits[bitIndex++];
                         }
@@ -1609,7 +1642,7 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
                 {
                     if (!modules[column, upwardRow].IsReserved)
                     {
-                        if (bitIndex + 1 < bits.Length)
+                        if (bitIndex < bits.Length)
                         {
                             maskedModules[column, upwardRow].IsDark = bits[bitIndex++];
                         }
@@ -1639,7 +1672,7 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
                     }
                     if (!modules[column - 1, upwardRow].IsReserved)
                     {
-                        if (bitIndex + 1 < bits.Length)
+                        if (bitIndex < bits.Length)
                         {
                             maskedModules[column - 1, upwardRow].IsDark = bits[bitIndex++];
                         }
@@ -2194,9 +2227,9 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
                 else
                 {
                     // Fixed version, level unset: the mode's four capacities are compared with the
-                    // text length from High down to Low, and the first one strictly greater picks
-                    // the level. A short text therefore gets the strongest correction that fits;
-                    // if none is greater, this throws.
+                    // text length (mixedBitCount in mixed mode) from High down to Low, and the
+                    // first one strictly greater picks the level. A short text therefore gets the
+                    // strongest correction that fits; if none is greater, this throws.
                     int lowCapacity = 0;
                     int mediumCapacity = 0;
                     int quartileCapacity = 0;
@@ -2229,22 +2262,23 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
                         quartileCapacity = QrCodeTables.TotalCodewordsPerBlock(this.version, ErrorCorrectionLevel.Quartile);
                         highCapacity = QrCodeTables.TotalCodewordsPerBlock(this.version, ErrorCorrectionLevel.High);
                     }
-                    if (highCapacity > Text().Length)
+                    int required = mode == EncodingMode.MixingMode ? this.mixedBitCount : Text().Length;
+                    if (highCapacity > required)
                     {
                         this.errorCorrection = ErrorCorrectionLevel.High;
                         return;
                     }
-                    if (quartileCapacity > Text().Length)
+                    if (quartileCapacity > required)
                     {
                         this.errorCorrection = ErrorCorrectionLevel.Quartile;
                         return;
                     }
-                    if (mediumCapacity > Text().Length)
+                    if (mediumCapacity > required)
                     {
                         this.errorCorrection = ErrorCorrectionLevel.Medium;
                         return;
                     }
-                    if (lowCapacity > Text().Length)
+                    if (lowCapacity > required)
                     {
                         this.errorCorrection = ErrorCorrectionLevel.Low;
                         return;
@@ -2253,6 +2287,32 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
                 }
             }
         }
+    }
+    /// <summary>
+    /// Sums the bits of all stored segments with the count-field widths of the current version,
+    /// including the ECI header EncodeData writes before each byte segment when useEci is set.
+    /// </summary>
+    private int MixedBits()
+    {
+        int[] countBits = version < QrVersion.Version10 ? new int[] { 10, 9, 8 } : (version < QrVersion.Version27 ? new int[] { 12, 11, 16 } : new int[] { 14, 13, 16 });
+        int total = 0;
+        for (int n = 0; n < segments.Count; n++)
+        {
+            int length = segments[n].Length;
+            if (segmentModes[n] == EncodingMode.NumericMode)
+            {
+                total += 4 + countBits[0] + 10 * (length / 3) + (length % 3 == 1 ? 4 : (length % 3 == 2 ? 7 : 0));
+            }
+            else if (segmentModes[n] == EncodingMode.AlphaNumericMode)
+            {
+                total += 4 + countBits[1] + 11 * (length / 2) + 6 * (length % 2);
+            }
+            else if (segmentModes[n] == EncodingMode.BinaryMode)
+            {
+                total += 4 + countBits[2] + 8 * length + (useEci ? 12 : 0);
+            }
+        }
+        return total;
     }
     /// <summary>
     /// Copies the first count entries of one row of a 2-D codeword array into a new array.
