@@ -318,7 +318,7 @@ internal sealed partial class RasterOps
 		List<int> indices = state.GetIndices();
 		int wordsPerRow = (width + 31) / 32;
 		int rowBytes = wordsPerRow * 4;
-		uint encodeRow = 0U;
+		uint encodeRow = 1U;
 		uint typicalBit = 0U;
 		for (int row = 0; row < height; row++)
 		{
@@ -333,14 +333,14 @@ internal sealed partial class RasterOps
 				above1 = rows[(row - 1) * wordsPerRow];
 				if (typical)
 				{
-					if (rowBytes == 0)
+					if (this.RowsDiffer(rows, (row - 1) * wordsPerRow, row * wordsPerRow, wordsPerRow))
 					{
 						typicalBit = encodeRow ^ 1U;
 						encodeRow = 1U;
 					}
 					else
 					{
-						Array.Copy(rows, (row - 1) * wordsPerRow, rows, row * wordsPerRow, rowBytes);
+						Array.Copy(rows, (row - 1) * wordsPerRow, rows, row * wordsPerRow, wordsPerRow);
 						typicalBit = encodeRow;
 						encodeRow = 0U;
 					}
@@ -438,6 +438,21 @@ internal sealed partial class RasterOps
 			}
 		}
 		state.SetIndices(indices);
+	}
+
+	/// <summary>
+	/// Returns true when the count words starting at first differ from those starting at second.
+	/// </summary>
+	private bool RowsDiffer(uint[] rows, int first, int second, int count)
+	{
+		for (int i = 0; i < count; i++)
+		{
+			if (rows[first + i] != rows[second + i])
+			{
+				return true;
+			}
+		}
+		return false;
 	}
 
 	/// <summary>
