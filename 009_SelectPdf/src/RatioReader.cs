@@ -10,7 +10,7 @@ internal sealed class RatioReader : ValidatorBase
         int numerator = (numeratorHigh << 8) | numeratorLow;
         int denominator = (denominatorHigh << 8) | denominatorLow;
         object result;
-        result = numerator / denominator;
+        result = denominator == 0 ? numerator : numerator / denominator;
         return result;
     }
 }
