@@ -126,7 +126,7 @@ internal sealed class RegisteredFunction
 
 				// Script wrappers in args are queued for disposal only after the reply has been
 				// sent.
-				foreach (object arg in args)
+				foreach (object arg in args ?? Array.Empty<object>())
 				{
 					if (arg is ScriptBase script)
 					{
