@@ -84,7 +84,7 @@ internal sealed class RemoteObjectHandle : ScriptBase, IRemoteObject, IScriptObj
         }
         catch
         {
-            return default(T);
+            throw;
         }
     }
 
