@@ -33,9 +33,9 @@ public abstract class ReportElement : XmlElementWrapper2
                 if (Definition != ArrayKind.None)
                 {
                         base.BuildContent();
-                        string arg = GetContainerKind();
-                        // The container name comes from GetContainerKind, not from Definition, so
-                        // an element without Seq or Alt markup always gets Bag.
+                        string arg = Definition.ToString();
+                        // The container name comes from Definition, since the element has no
+                        // container markup yet.
                         XmlElement container = GetDefinition().CreateElement("rdf", arg, "http://www.w3.org/1999/02/22-rdf-syntax-ns#");
                         GetElement().AppendChild(container);
                 }
