@@ -120,16 +120,16 @@ internal sealed partial class ReportPage
         {
             pageSettings.Size(new SizeF(pgWidth, pgHeight));
             pageSettings.Settings().Left(left);
-            pageSettings.Settings().Top(right);
+            pageSettings.Settings().Top(top);
             if (pageSettings.Layout() == PageOrientation.Landscape)
             {
-                pageSettings.Settings().Bottom(pgWidth - (right + top));
-                pageSettings.Settings().Right(pgHeight - (bottom + left));
+                pageSettings.Settings().Bottom(bottom);
+                pageSettings.Settings().Right(right);
             }
             else
             {
-                pageSettings.Settings().Bottom(pgHeight - (right + top));
-                pageSettings.Settings().Right(pgWidth - (bottom + left));
+                pageSettings.Settings().Bottom(bottom);
+                pageSettings.Settings().Right(right);
             }
         }
         // The page model takes its text, full name and data document from the parent before its
