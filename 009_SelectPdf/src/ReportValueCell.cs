@@ -80,9 +80,9 @@ internal sealed class ReportValueCell : AnnotationBase2 {
 				}
 				if (typeNode != null) {
 					if (typeNode.Value != null) {
-						SetNumericValue(float.Parse(typeNode.Value));
+						SetNumericValue(double.Parse(typeNode.Value));
 					} else if (!string.IsNullOrEmpty(typeNode.InnerText)) {
-						SetNumericValue(float.Parse(typeNode.InnerText));
+						SetNumericValue(double.Parse(typeNode.InnerText));
 					}
 					// The type is taken even when empty content left the number unchanged.
 					dataType = type;
