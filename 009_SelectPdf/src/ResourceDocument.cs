@@ -117,6 +117,10 @@ internal sealed partial class ResourceDocument
 				throw new Exception(StringResolver.Decode(-75891585));
 			}
 			// An unknown name gives null rather than throwing.
+			if (parts == null)
+			{
+				return null;
+			}
 			return parts[name] as BufferedPayload;
 		}
 	}
