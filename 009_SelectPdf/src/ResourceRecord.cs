@@ -46,7 +46,7 @@ internal sealed class ResourceRecord : DerEncodableBase
 		return options;
 	}
 
-	public ResourceRecord Convert(object a)
+	public static ResourceRecord Convert(object a)
 	{
 		if (a == null || a is ResourceRecord)
 		{

@@ -25,8 +25,7 @@ internal sealed class ValueReader {
         }
         if (pair.GetFirst().Equals(ErrorMessages.AltName)) {
             try {
-                ResourceRecord record = new ResourceRecord();
-                SignedDataReader reader = new SignedDataReader(record.Convert(EncodedValue.FromBytes(pair.GetSecond().__nd3cae43ebca0c108e501507f())));
+                SignedDataReader reader = new SignedDataReader(ResourceRecord.Convert(EncodedValue.FromBytes(pair.GetSecond().__nd3cae43ebca0c108e501507f())));
                 return reader;
             } catch (System.Exception) {
                 throw new System.Exception(StringResolver.Decode(-75934404));
