@@ -354,6 +354,7 @@ sealed class RichTextRenderer
         System.Drawing.RectangleF rect = new System.Drawing.RectangleF(point, new System.Drawing.SizeF(du.FromBase(width, MeasureUnit2.Point), du.FromBase(mf.Height, MeasureUnit2.Point)));
 
         rtb.Dispose();
+        mf.Dispose();
 
         if (explicitBounds != RectangleF.Empty)
             explicitBounds = new RectangleF(explicitBounds.X, explicitBounds.Y, rect.Width, rect.Height - explicitBounds.Y);
