@@ -70,10 +70,12 @@ internal sealed partial class RowPaginator : ShapeMeasurerBase
   /// </summary>
   private List<int> columnStack;
   /// <summary>
-  /// Static, so it is shared by every paginator. It holds the body index of the row that could not
-  /// be drawn at the top of a page. LayoutRow draws that row even when it overflows, which stops
-  /// the page loop from advancing forever.
+  /// Thread-static, so it is shared by every paginator on one thread; LayoutRows resets it, since
+  /// the initializer runs on the first thread only. It holds the body index of the row that could
+  /// not be drawn at the top of a page. LayoutRow draws that row even when it overflows, which
+  /// stops the page loop from advancing forever.
   /// </summary>
+  [ThreadStatic]
   internal static int FocusedRowIndex = -1;
   /// <summary>
   /// Inclusive {first, last} column pairs; each pair is laid out as a separate pass over all rows.
@@ -156,7 +158,7 @@ internal sealed partial class RowPaginator : ShapeMeasurerBase
       float width = this.page.GetDisplaySize().Width;
       // Display size is used for portrait pages, or for a landscape frame when the context uses
       // the default FitMode. Every other case takes the size from the other page accessor.
-      if (height > width || layout.GetPaint().GetFrameLayout() == Orientation.Landscape && context.GetPixelSource() == default(FitMode))
+      if (height > width || layout.GetPaint().GetFrameLayout() == Orientation.Landscape && context != null && context.GetPixelSource() == default(FitMode))
         this.pageSize = this.page.GetDisplaySize();
       else
         this.pageSize = this.page.__n2233a72ebfd72adeb1235ea9();
@@ -252,6 +254,7 @@ internal sealed partial class RowPaginator : ShapeMeasurerBase
     // The column range currently being drawn; it is also the value stored in pageRanges for pages
     // reached from inside that range.
     int[] current = null;
+    RowPaginator.FocusedRowIndex = -1;
     LayoutContext context = this.ToLayoutContext(layout.GetTransform());
     // Maps each page reached by a top-of-page break to its column range; used by ReorderPages at
     // the end when nja is set with the default flow mode.
@@ -996,7 +999,8 @@ internal sealed partial class RowPaginator : ShapeMeasurerBase
                     this.CurrentContainer().GetHeaderRows()[next].GetChildren()[column].aflo(this.CurrentContainer().GetHeaderRows()[start].GetChildren()[column].afls());
                     this.CurrentContainer().GetHeaderRows()[next].GetChildren()[column].aflp(this.CurrentContainer().GetHeaderRows()[start].GetChildren()[column].aflr());
                     this.CurrentContainer().GetHeaderRows()[next].GetChildren()[column].aflo(this.CurrentContainer().GetHeaderRows()[start].GetChildren()[column].aflu());
-                    this.CurrentContainer().GetHeaderRows()[next - 1].SetHidden(false);
+                    if (next > 0)
+                      this.CurrentContainer().GetHeaderRows()[next - 1].SetHidden(true);
                     this.CurrentContainer().GetHeaderRows()[next].GetChildren()[column].afmd(false);
                     this.CurrentContainer().GetHeaderRows()[next].GetChildren()[column].afmb(true);
                   }
