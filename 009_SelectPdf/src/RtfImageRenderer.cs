@@ -48,34 +48,40 @@ internal sealed partial class RtfImageRenderer
             // ContentsResized.
             _rect = Rectangle.Empty;
             RichTextBox richTextBox = new RichTextBox();
-            richTextBox.AutoSize = true;
-            richTextBox.AcceptsTab = true;
-            richTextBox.DetectUrls = false;
-            richTextBox.BorderStyle = BorderStyle.FixedSingle;
-            richTextBox.BackColor = Color.FromArgb(255, Color.White);
-            richTextBox.Rtf = string.Empty;
-            richTextBox.ScrollBars = RichTextBoxScrollBars.None;
-            richTextBox.ContentsResized += new ContentsResizedEventHandler(RtfImageRenderer.OnContentsResized);
-            // A height of 1 keeps the control smaller than any content, so the resize event
-            // reports the full height needed at this width.
-            richTextBox.Bounds = new Rectangle(0, 0, (int)width, 1);
-            RtfImageRenderer.SetContent(richTextBox, text);
-            // If no resize event arrived, the content is cleared and loaded again, so the change
-            // from empty raises one.
-            if (RtfImageRenderer._rect.IsEmpty)
+            try
             {
-                RtfImageRenderer.SetContent(richTextBox, string.Empty);
+                richTextBox.AutoSize = true;
+                richTextBox.AcceptsTab = true;
+                richTextBox.DetectUrls = false;
+                richTextBox.BorderStyle = BorderStyle.FixedSingle;
+                richTextBox.BackColor = Color.FromArgb(255, Color.White);
+                richTextBox.Rtf = string.Empty;
+                richTextBox.ScrollBars = RichTextBoxScrollBars.None;
+                richTextBox.ContentsResized += new ContentsResizedEventHandler(RtfImageRenderer.OnContentsResized);
+                // A height of 1 keeps the control smaller than any content, so the resize event
+                // reports the full height needed at this width.
+                richTextBox.Bounds = new Rectangle(0, 0, (int)width, 1);
                 RtfImageRenderer.SetContent(richTextBox, text);
+                // If no resize event arrived, the content is cleared and loaded again, so the change
+                // from empty raises one.
+                if (RtfImageRenderer._rect.IsEmpty)
+                {
+                    RtfImageRenderer.SetContent(richTextBox, string.Empty);
+                    RtfImageRenderer.SetContent(richTextBox, text);
+                }
+                // A zero width becomes 1, so the image frame is never zero wide; a positive height
+                // passed by the caller takes precedence over the measured one.
+                width = (width == 0f ? 1f : width);
+                height = (height <= 0f ? (float)RtfImageRenderer._rect.Height : height);
+                GdiNativeMethods.SendMessage(richTextBox.Handle, 1228, new IntPtr(4), new IntPtr(4));
+                result = RtfImageRenderer.RenderImage(richTextBox, width, height, format);
             }
-            // A zero width becomes 1, so the image frame is never zero wide; a positive height
-            // passed by the caller takes precedence over the measured one.
-            width = (width == 0f ? 1f : width);
-            height = (height <= 0f ? (float)RtfImageRenderer._rect.Height : height);
-            GdiNativeMethods.SendMessage(richTextBox.Handle, 1228, new IntPtr(4), new IntPtr(4));
-            result = RtfImageRenderer.RenderImage(richTextBox, width, height, format);
-            // The control is disposed only after the image is complete, because rendering sends
-            // messages to its handle.
-            richTextBox.Dispose();
+            finally
+            {
+                // The control is disposed only after the image is complete, because rendering sends
+                // messages to its handle.
+                richTextBox.Dispose();
+            }
         }
         return result;
     }
