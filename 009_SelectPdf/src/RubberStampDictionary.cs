@@ -452,8 +452,12 @@ internal sealed class RubberStampDictionary : Annotation3
       // The style value 2 is FontStyle.Italic. The text outline is centred on (stampWidth/2, 15)
       // with centred alignment, which is roughly the middle of the 26-unit frame that starts at
       // y=1.
-      textPath.AddString(stampText, GetStampFont().FontFamily, 2, GetStampFont().Size, new PointF(stampWidth / 2f, 15f), format);
+      Font stampFont = GetStampFont();
+      textPath.AddString(stampText, stampFont.FontFamily, 2, stampFont.Size, new PointF(stampWidth / 2f, 15f), format);
+      stampFont.Dispose();
       BezierPath outline = new BezierPath(textPath.PathPoints, textPath.PathTypes);
+      textPath.Dispose();
+      format.Dispose();
       path = outline;
       if(path != null)
       {
@@ -596,7 +600,7 @@ internal sealed class RubberStampDictionary : Annotation3
          }
          else if(Rotation() == Rotation2.RotateAngle270)
          {
-            matrix = new ObjectArray2(new float[] { 0f, (-1f), 1f, 0f, ((NumericValue) box[1]).FloatValue(), ((NumericValue) box[2]).FloatValue() });
+            matrix = new ObjectArray2(new float[] { 0f, (-1f), 1f, 0f, (-((NumericValue) box[1]).FloatValue()), ((NumericValue) box[2]).FloatValue() });
          }
          else if(Rotation() == Rotation2.RotateAngle180)
          {
