@@ -273,7 +273,7 @@ internal sealed class ScanDecoder2 : ArrangementBase
 							if (column == bytesPerRow - 1)
 							{
 								short current = rows[row][column];
-								for (int bit = 7; bit >= spareBits; bit--)
+								for (int bit = 7; bit >= (spareBits == 0 ? 0 : 8 - spareBits); bit--)
 								{
 									short mask = (short)(1 << bit);
 									int pixel = (current & mask) >> bit;
