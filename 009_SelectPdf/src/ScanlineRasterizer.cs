@@ -12,11 +12,13 @@ internal sealed class ScanlineRasterizer : TransformBase
 	private int[] bottoms;
 	private int[] counts;
 	private SpanSet[] spanSets;
+	private bool[] kindHasSpans;
 	public ScanlineRasterizer(CoordinateToken[] rect, int totalColors) : base(rect, totalColors)
 	{
 		int length = rect.Length;
 		this.counts = new int[totalColors];
 		this.spanSets = new SpanSet[totalColors];
+		this.kindHasSpans = new bool[totalColors];
 		for (int i = length - 1; i >= 0; i--)
 		{
 			// Kind must be below totalColors, because it is used directly as an index.
@@ -48,7 +50,7 @@ internal sealed class ScanlineRasterizer : TransformBase
 			this.CollectSpans(mask, sourceColor, destColor);
 			this.prepared[destColor] = true;
 		}
-		if (!this.hasSpans)
+		if (!this.kindHasSpans[destColor])
 		{
 			return false;
 		}
@@ -200,6 +202,7 @@ internal sealed class ScanlineRasterizer : TransformBase
 		{
 			hasSpans = true;
 		}
+		kindHasSpans[destColor] = hasSpans;
 		spanSets[destColor] = new SpanSet(mask, lefts, tops, rights, bottoms, count);
 	}
 }
