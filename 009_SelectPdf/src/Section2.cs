@@ -1,9 +1,9 @@
 /*
  * Models one node of a sorted name tree that is written as a dictionary. A leaf keeps a flat names
  * array that alternates a name with its wrapped value, and an inner node keeps kids that wrap
- * child Section2 nodes. GetFirstName and GetLastName read the root's own names but follow the
- * first or last kid down in any other node. WriteTo calls UpdateEntries first, so the stored
- * entries always match the arrays at the moment of writing.
+ * child Section2 nodes. GetFirstName and GetLastName read the own names of the root or a leaf
+ * but follow the first or last kid down in any other node. WriteTo calls UpdateEntries first, so
+ * the stored entries always match the arrays at the moment of writing.
  */
 using System;
 
@@ -185,9 +185,9 @@ internal sealed partial class Section2 : NamedObjectTable
     private TextString GetLimit(bool first)
     {
         TextString limit = null;
-        // The root needs at least one name-value pair; the last name sits at Count - 2 because the
-        // final slot holds a value.
-        if (this.IsRoot())
+        // The root or a leaf needs at least one name-value pair; the last name sits at Count - 2
+        // because the final slot holds a value.
+        if (this.IsRoot() || kids == null)
         {
             if (names != null && names.Count > 1)
             {
@@ -205,8 +205,8 @@ internal sealed partial class Section2 : NamedObjectTable
         else
         {
             Section2 section;
-            // A non-root node asks its first or last kid recursively, so a non-root node without
-            // kids returns null.
+            // A non-root node with kids asks its first or last kid recursively, so a non-root
+            // node with an empty kids array returns null.
             if (kids != null && kids.Count > 0)
             {
                 WrappedSource kid;
