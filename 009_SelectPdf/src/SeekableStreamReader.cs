@@ -30,6 +30,7 @@ internal sealed class SeekableStreamReader : TextReader
 
 	public void SetPosition(long position)
 	{
+		this.hasPeeked = false;
 		this.stream.Position = position;
 	}
 
@@ -60,7 +61,7 @@ internal sealed class SeekableStreamReader : TextReader
 	public override string ReadLine()
 	{
 		string text = string.Empty;
-		int num = this.stream.ReadByte();
+		int num = this.Read();
 		while (num != -1 && !this.IsNewLineChar((char)num))
 		{
 			string text2 = text;
@@ -69,7 +70,7 @@ internal sealed class SeekableStreamReader : TextReader
 			text = text2.Insert(startIndex, c.ToString());
 			num = this.stream.ReadByte();
 		}
-		if (num == 13 && this.stream.ReadByte() != 10)
+		if (num == 13 && (num = this.stream.ReadByte()) != 10 && num != -1)
 		{
 			this.stream.Position -= 1L;
 		}
@@ -328,6 +329,10 @@ internal sealed class SeekableStreamReader : TextReader
 				{
 					flag = true;
 					this.SetPosition(num3 += 1L);
+				}
+				else
+				{
+					this.SetPosition(num3 + 1L);
 				}
 			}
 			else if (num == -1)
