@@ -2,7 +2,7 @@
  * Applies attachment positioning read from binary font tables. ReadGroup builds one group per
  * subtable, mapping mark glyph ids to anchor records and base glyph ids to anchor arrays indexed
  * by mark class. ApplyRule looks up the run's current glyph, steps a cursor past fellow marks to a
- * base and inserts a positioned copy of the glyph.
+ * base and replaces the glyph with a positioned copy.
  */
 using System.Collections.Generic;
 
@@ -78,10 +78,7 @@ internal sealed class SegmentRewriter : ContextRule
 					// The offset is the mark anchor minus the base anchor on each axis; a mark at
 					// (100, 500) against a base at (300, 700) gives (-200, -200).
 					Glyph positioned = new Glyph(run.GetGlyphs()[run.GetIndex()], markAnchor.agjd - baseAnchor.agjd, markAnchor.agje - baseAnchor.agje);
-					run.GetGlyphs().Insert(run.GetIndex(), positioned);
-					// A null text entry keeps the texts list aligned index for index with the
-					// glyphs.
-					run.GetTexts().Insert(run.GetIndex(), null);
+					run.ReplaceGlyph(run.GetIndex(), positioned);
 					result = true;
 					break;
 				}
