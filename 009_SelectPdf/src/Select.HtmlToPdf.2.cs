@@ -343,6 +343,8 @@ sealed class CellBorderElement : Annotation3
         GraphicsPath path = new GraphicsPath();
         RectangleF borderRect = new RectangleF(rect.X + halfWidth, rect.Y, rect.Width - GetBorderStyle().GetWidth(), rect.Height);
         path.AddRectangle(borderRect);
+        PointF[] points = path.PathPoints;
+        path.Dispose();
 
         float radius = 0f;
         if (GetProperties().ContainsKey2(StringResolver.Decode(-75575528)))
@@ -358,7 +360,7 @@ sealed class CellBorderElement : Annotation3
         {
             // The rounded outline uses the state's current brush and layout pen with the four
             // corner points of the path.
-            BuildOutline(canvas, state.GetCurrent(), state.GetLayout(), radius, 0.833f, path.PathPoints, true);
+            BuildOutline(canvas, state.GetCurrent(), state.GetLayout(), radius, 0.833f, points, true);
             return;
         }
         BorderPainter.DrawPatternRectFill(canvas, state, rect.X + halfWidth, rect.Y, rect.Width - GetBorderStyle().GetWidth(), rect.Height);
