@@ -267,17 +267,17 @@ internal sealed partial class ConcatenatedStream : IRandomAccessStream, IDisposa
                 break;
             }
             int num3 = segment.SourceStream.ReadAt(num, buffer, offset, num2);
-            if (num3 == -1)
+            if (num3 <= 0)
             {
                 break;
             }
             offset += num3;
             position += (long)num3;
             num2 -= num3;
-            // Every later read starts at local offset zero, which is the start of the next segment
-            // when the previous segment was read to its end.
-            num = 0L;
+            // Every later read starts at the local offset of the new global position, which is
+            // zero when the previous segment was read to its end.
             segment = this.FindSegment(position);
+            num = segment == null ? 0L : segment.nmm(position);
         }
         // The method returns -1 only when no byte at all was read; a partial read returns its byte
         // count.
