@@ -724,21 +724,27 @@ internal sealed class UrlFetcher
 				Stream responseStream = ((HttpWebResponse)((HttpWebRequest)WebRequest.Create(target)).GetResponse()).GetResponseStream();
 				byte[] buffer = new byte[1024];
 				MemoryStream content = new MemoryStream();
-				while (true)
-				{
-					int read = responseStream.Read(buffer, 0, buffer.Length);
-					if (read <= 0)
-					{
-						break;
-					}
-					content.Write(buffer, 0, read);
-				}
 				try
 				{
-					responseStream.Close();
+					while (true)
+					{
+						int read = responseStream.Read(buffer, 0, buffer.Length);
+						if (read <= 0)
+						{
+							break;
+						}
+						content.Write(buffer, 0, read);
+					}
 				}
-				catch
+				finally
 				{
+					try
+					{
+						responseStream.Close();
+					}
+					catch
+					{
+					}
 				}
 				results.Add(content.ToArray());
 			}
@@ -785,15 +791,10 @@ internal sealed class HexDumpDecoder
 				digits.Append(ch);
 				if (pending == 1)
 				{
-					// Each pair is written as a 4-byte little-endian int. For "4f" the value is
-					// 0x4F, so the bytes written are 4F 00 00 00.
+					// Each pair is written as a single byte. For "4f" the value is 0x4F, so the
+					// byte written is 4F.
 					int value = Convert.ToInt32(digits.ToString(), 16);
-					byte[] bytes = new byte[4];
-					bytes[0] = (byte)value;
-					bytes[1] = (byte)(value >> 8);
-					bytes[2] = (byte)(value >> 16);
-					bytes[3] = (byte)(value >> 24);
-					output.Write(bytes, 0, 4);
+					output.WriteByte((byte)value);
 					pending = 0;
 					digits = new StringBuilder();
 				}
@@ -812,15 +813,10 @@ internal sealed class HexDumpDecoder
 		{
 			digits.Append('0');
 			int last = Convert.ToInt32(digits.ToString(), 16);
-			byte[] lastBytes = new byte[4];
-			lastBytes[0] = (byte)last;
-			lastBytes[1] = (byte)(last >> 8);
-			lastBytes[2] = (byte)(last >> 16);
-			lastBytes[3] = (byte)(last >> 24);
-			output.Write(lastBytes, 0, 4);
+			output.WriteByte((byte)last);
 		}
 		output.Close();
-		return output.GetBuffer();
+		return output.ToArray();
 	}
 }
 
