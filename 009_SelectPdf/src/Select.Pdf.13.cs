@@ -100,7 +100,7 @@ internal abstract class ColorSpaceResource : CloneableNode, ISource
 
     public bool ReadBooleanFlag()
     {
-        bool result = ((object)GetColorDictionary().GetValue(StringResolver.Decode(-75622520)) as AnnotationItem).IsHidden();
+        bool result = ((object)GetColorDictionary().GetValue(StringResolver.Decode(-75622520)) as AnnotationItem)?.IsHidden() ?? false;
         return result;
     }
 
