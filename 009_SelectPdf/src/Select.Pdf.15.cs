@@ -39,8 +39,8 @@ internal sealed class PaintSettings : ISource {
     /// </summary>
     public void SetWeights(float[] value)
     {
+        if (value == null || value.Length < 3) throw new System.ArgumentOutOfRangeException(StringResolver.Decode(-75573889), StringResolver.Decode(-75574013));
         weights = value;
-        if (weights == null || weights.Length < 3) throw new System.ArgumentOutOfRangeException(StringResolver.Decode(-75573889), StringResolver.Decode(-75574013));
     }
 
     public DeviceColor GetFillColor() { return fillColor; }
@@ -65,8 +65,8 @@ internal sealed class PaintSettings : ISource {
     /// </summary>
     public void SetLabels(object[] value)
     {
+        if (value == null || value.Length < 3) throw new System.ArgumentOutOfRangeException(StringResolver.Decode(-75573968), StringResolver.Decode(-75574567));
         labels = value;
-        if (labels == null || labels.Length < 3) throw new System.ArgumentOutOfRangeException(StringResolver.Decode(-75573968), StringResolver.Decode(-75574567));
     }
     #endregion
 
