@@ -612,6 +612,19 @@ internal sealed partial class EmbeddedFont2
 	}
 	
 	/// <summary>
+	/// True when an odd number of backslashes directly precede the character at index.
+	/// </summary>
+	private static bool IsEscapedAt(string text, int index)
+	{
+		int count = 0;
+		for (int k = index - 1; k >= 0 && text[k] == '\\'; k--)
+		{
+			count++;
+		}
+		return count % 2 == 1;
+	}
+	
+	/// <summary>
 	/// The first character picks the operand kind: '(' literal, '&lt;' hex, '[' array; anything
 	/// else yields an empty string before the later steps. The operand must be non-empty and its
 	/// last character is taken to be the closing delimiter.
@@ -735,7 +748,7 @@ internal sealed partial class EmbeddedFont2
 							// A ')' preceded by a backslash is escaped, so the end moves to the
 							// next ')'. For example in "(a\)b)" the end moves from index 3 to 5
 							// and the piece is "a\)b".
-							while (text[end - 1] == '\\')
+							while (IsEscapedAt(text, end))
 							{
 								if (text.IndexOf(')', end + 1) < 0)
 								{
@@ -957,7 +970,7 @@ internal sealed partial class EmbeddedFont2
 					{
 						if (end > 0)
 						{
-							while (text[end - 1] == '\\')
+							while (IsEscapedAt(text, end))
 							{
 								if (text.IndexOf(')', end + 1) < 0)
 								{
