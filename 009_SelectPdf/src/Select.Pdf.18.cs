@@ -959,7 +959,7 @@ internal sealed class CanvasProxy : IGraphicsContext, ITextRenderer2
 		IGraphicsContext graphics = GetGraphicsFor(bottom, out offset);
 		// The segments are copied into a new, shifted array before being passed on.
 		PathSegment2[] shifted = Offset(segments, offset);
-		((ITextRenderer2)graphics).DrawGlyphs(point, shifted, context, clip);
+		((ITextRenderer2)graphics).DrawGlyphs(Offset(point, offset), shifted, context, clip);
 	}
 
 	/// <summary>
@@ -1054,20 +1054,20 @@ internal sealed class CanvasProxy : IGraphicsContext, ITextRenderer2
 	}
 
 	/// <summary>
-	/// The page comes from the larger of y and height, and the same page top is subtracted from
-	/// both values before the page fills the rectangle.
+	/// The page comes from the bottom edge, y plus height, and the page top is subtracted from y
+	/// before the page fills the rectangle.
 	/// </summary>
 	public void FillRectangleXYWH(float x, float y, float width, float height)
 	{
 		int offset = 0;
-		IGraphicsContext graphics = GetGraphicsFor(Max(y, height), out offset);
+		IGraphicsContext graphics = GetGraphicsFor(y + height, out offset);
 		float shiftedY = Offset(y, offset);
-		float shiftedHeight = Offset(height, offset);
+		float shiftedHeight = height;
 		graphics.FillRectangleXYWH(x, shiftedY, width, shiftedHeight);
 	}
 
 	/// <summary>
-	/// The styled form checks the context first, then uses the same Max(y, height) routing and
+	/// The styled form checks the context first, then uses the same bottom-edge routing and
 	/// shifting as FillRectangleXYWH.
 	/// </summary>
 	public void FillRectangleXYWHStyled(float x, float y, float width, float height, RenderContext2 context)
@@ -1077,9 +1077,9 @@ internal sealed class CanvasProxy : IGraphicsContext, ITextRenderer2
 			throw new Exception(StringResolver.Decode(-75901179));
 		}
 		int offset = 0;
-		IGraphicsContext graphics = GetGraphicsFor(Max(y, height), out offset);
+		IGraphicsContext graphics = GetGraphicsFor(y + height, out offset);
 		float shiftedY = Offset(y, offset);
-		float shiftedHeight = Offset(height, offset);
+		float shiftedHeight = height;
 		graphics.FillRectangleXYWHStyled(x, shiftedY, width, shiftedHeight, context);
 	}
 
@@ -1133,7 +1133,7 @@ internal sealed class CanvasProxy : IGraphicsContext, ITextRenderer2
 
 	/// <summary>
 	/// Checks the context, picks the page from the bottom edge and draws through the page's
-	/// DrawRectangleStyled.
+	/// DrawRect with the clip.
 	/// </summary>
 	public void DrawRect(RectangleF rect, RenderContext2 context, RectangleF clip)
 	{
@@ -1144,7 +1144,7 @@ internal sealed class CanvasProxy : IGraphicsContext, ITextRenderer2
 		int offset = 0;
 		IGraphicsContext graphics = GetGraphicsFor(rect.Bottom, out offset);
 		RectangleF shifted = Offset(rect, offset);
-		graphics.DrawRectangleStyled(shifted, context);
+		((ITextRenderer2)graphics).DrawRect(shifted, context, clip);
 	}
 
 	public void DrawRectangleAtStyled(PointF point, SizeF size, RenderContext2 context)
@@ -1911,7 +1911,7 @@ internal sealed class CanvasProxy : IGraphicsContext, ITextRenderer2
 		PointF shifted2 = Offset(p2, offset);
 		p3 = Offset(p3, offset);
 		p4 = Offset(p4, offset);
-		graphics.DrawQuadPointsStyled(shifted1, shifted2, p3, p4, context);
+		((ITextRenderer2)graphics).DrawCurve(shifted1, shifted2, p3, p4, context, clip);
 	}
 
 	/// <summary>
@@ -1999,12 +1999,12 @@ internal sealed class CanvasProxy : IGraphicsContext, ITextRenderer2
 	}
 
 	/// <summary>
-	/// Keeps X, width and height. In the usual case, where rect.Y is below the page top, the new Y
-	/// is rect.Y minus the offset, for example 1000 and 800 give 200.
+	/// Keeps X, width and height. The new Y is rect.Y minus the offset, for example 1000 and 800
+	/// give 200, and a top above the page top gives a negative Y.
 	/// </summary>
 	private RectangleF Offset(RectangleF rect, int offset)
 	{
-		float y = ((offset > rect.Y) ? (offset - rect.Y) : (rect.Y - offset));
+		float y = rect.Y - (float)offset;
 		return new RectangleF(rect.X, y, rect.Width, rect.Height);
 	}
 
@@ -2111,7 +2111,7 @@ internal sealed class CanvasProxy : IGraphicsContext, ITextRenderer2
 		int count = points.Length;
 		while (i < count)
 		{
-			max = (int)Math.Max(max, points[i].Y);
+			max = Math.Max(max, points[i].Y);
 			i++;
 		}
 		return max;
@@ -2136,7 +2136,7 @@ internal sealed class CanvasProxy : IGraphicsContext, ITextRenderer2
 		int count = segments.Length;
 		while (i < count)
 		{
-			max = (int)Math.Max(max, segments[i].ThirdPoint().Y);
+			max = Math.Max(max, segments[i].ThirdPoint().Y);
 			i++;
 		}
 		return max;
