@@ -455,11 +455,6 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
     /// </summary>
     public int GetCharWidthScaled(float a, Font2 c, RenderContext2 e)
     {
-        bool flag = e == null;
-        if (flag)
-        {
-            throw new Exception(StringResolver.Decode(-75895086));
-        }
         bool flag2 = c == null;
         if (flag2)
         {
