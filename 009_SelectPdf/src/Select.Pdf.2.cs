@@ -467,8 +467,9 @@ public abstract partial class DocumentCanvas : ISource
 		foreach (string item in runs)
 		{
 			string text2 = item;
-			// TryParse here uses the current culture, because no culture is passed.
-			if (double.TryParse(text2, out double result))
+			// TryParse here uses the invariant culture, so kerning numbers parse the same in every
+			// locale.
+			if (double.TryParse(text2, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out double result))
 			{
 				AdjustPosition(result);
 				// A move of one unit or less relative to the last glyph adds no space, and
