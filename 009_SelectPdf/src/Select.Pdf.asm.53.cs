@@ -187,14 +187,14 @@ internal sealed class DocumentTable : CanvasElement2
     }
 
     /// <summary>
-    /// Any non-null name passes this check, even one equal to the current name, and then the
-    /// columns are cleared and the rows rebuilt. A null name triggers the rebuild only when the
-    /// current name is not null. With no data source set, the rebuild finds neither an adapter nor
+    /// Only a name that differs from the current name passes this check, and then the columns are
+    /// cleared and the rows rebuilt. A null name triggers the rebuild only when the current name
+    /// is not null. With no data source set, the rebuild finds neither an adapter nor
     /// an enumerable and adds nothing.
     /// </summary>
     public void SetDataMember(string dataMember)
     {
-        if (dataMember != null || _dataMember != dataMember)
+        if (_dataMember != dataMember)
         {
             _dataMember = dataMember;
             GetColumnLayout().Clear();
