@@ -484,7 +484,9 @@ internal sealed partial class RasterOps
     }
     private WorkState CreateRaster(int width, int height, int depth)
     {
-        return CreateFilledRaster(width, height, depth);
+        WorkState raster = CreateFilledRaster(width, height, depth);
+        System.Array.Clear(raster.GetWords(), 0, raster.GetWords().Length);
+        return raster;
     }
     /// <summary>
     /// The index must lie in [0, stride) of the entry list, or a NullReferenceException is thrown.
