@@ -157,6 +157,7 @@ internal sealed class GraphicsRenderer
 				pageResources = reader.MergeEntries(pageResources, reader.CollectLinkedEntries(resourceBag));
 				pageResources = reader.MergeEntries(pageResources, reader.CollectMixedEntries(resourceBag));
 			}
+			GraphicsState objectState = graphics.Save();
 			AffineTransform matrix = AffineTransform.Identity();
 			if (contentBag.ContainsKey2(StringResolver.Decode(-75501347)))
 			{
@@ -245,8 +246,14 @@ internal sealed class GraphicsRenderer
 						// Handle, so the clip rectangle is placed in the object's own coordinates.
 						// Intersect means the clip can only shrink. PopState's Restore undoes both
 						// transform and clip, because the state was saved before them.
-						graphics.Transform = new Matrix(1f, 0f, 0f, 1f, 0f, 0f);
-						graphics.Transform = new Matrix((float)clipTransform.M11(), (float)clipTransform.M12(), (float)clipTransform.M21(), (float)clipTransform.M22(), (float)clipTransform.M31(), (float)clipTransform.M32());
+						using (Matrix identity = new Matrix(1f, 0f, 0f, 1f, 0f, 0f))
+						{
+							graphics.Transform = identity;
+						}
+						using (Matrix clipMatrix = new Matrix((float)clipTransform.M11(), (float)clipTransform.M12(), (float)clipTransform.M21(), (float)clipTransform.M22(), (float)clipTransform.M31(), (float)clipTransform.M32()))
+						{
+							graphics.Transform = clipMatrix;
+						}
 						graphics.SetClip(clip, CombineMode.Intersect);
 						lastClipName = Name();
 					}
@@ -272,6 +279,7 @@ internal sealed class GraphicsRenderer
 				// compose against the original.
 				styles.ToArray()[0].Anchor = baseTransform;
 			}
+			graphics.Restore(objectState);
 		}
 		return states;
 	}
@@ -579,12 +587,10 @@ internal sealed class PdfDocumentInfo : NamedObjectTable, IDocumentInfo
 
 	public void CreationDate(DateTime date)
 	{
-		// For PDF/A levels, only XMP is written and the method returns early, leaving the info
-		// entry untouched.
+		// For PDF/A levels, the date is also written to XMP; the info entry is always set.
 		if (document.GetConformanceLevel() == PdfConformance2.Pdf_A_1b || document.GetConformanceLevel() == PdfConformance2.Pdf_A_2b)
 		{
 			XmpMetadata().PropertyWriter().SetCreateDate(date);
-			return;
 		}
 		DateTimeSetting value = new DateTimeSetting(date);
 		SetNamed(StringResolver.Decode(-75526475), value);
@@ -631,7 +637,7 @@ internal sealed class PdfDocumentInfo : NamedObjectTable, IDocumentInfo
 
 	public void ModificationDate(DateTime date)
 	{
-		// Unlike the creation date, the modification date goes to both XMP and the info entry.
+		// Like the creation date, the modification date goes to both XMP and the info entry.
 		if (document.GetConformanceLevel() == PdfConformance2.Pdf_A_1b || document.GetConformanceLevel() == PdfConformance2.Pdf_A_2b)
 		{
 			XmpMetadata().PropertyWriter().SetModifyDate(date);
@@ -684,6 +690,7 @@ internal sealed class PdfDocumentInfo : NamedObjectTable, IDocumentInfo
 		}
 		target.Subject(Subject());
 		target.CreationDate(CreationDate());
+		target.ModificationDate(ModificationDate());
 		target.Title(Title());
 		target.Creator(Creator());
 		target.Keywords(Keywords());
