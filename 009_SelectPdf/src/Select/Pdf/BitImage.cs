@@ -701,7 +701,7 @@ namespace Select.Pdf
 
 		internal void FillAll(int value)
 		{
-			bits.Set(0, value == 1);
+			bits.SetAll(value == 1);
 		}
 
 		internal void Compose(BitImage source, int x, int y, long operation)
@@ -709,7 +709,7 @@ namespace Select.Pdf
 			int sourceWidth = source.width;
 			int sourceHeight = source.height;
 			int sourceY = 0;
-			for (int row = y; row < y + sourceHeight && y + sourceHeight <= height; row++)
+			for (int row = y; row < y + sourceHeight && row < height; row++)
 			{
 				int sourceX = 0;
 				for (int k = 0; k < sourceWidth; k++)
