@@ -43,6 +43,10 @@ namespace Select.Pdf
 				}
 				return result;
 			}
+			if (this.position + 1 >= this.buffer.Length)
+			{
+				return -1;
+			}
 			int high = (int)this.buffer[this.position++] << 8;
 			return high | (int)this.buffer[this.position++];
 		}
