@@ -756,15 +756,15 @@ namespace Select.Pdf
         /// <summary>
         /// For a PdfPage4, the page's annotation collection handles the element and nothing else is
         /// written. For a canvas, the existing annotation array is resolved through the document,
-        /// or a new one is made; the element gets a reference to the canvas, any reference to the
-        /// element is taken out of the array, and the array is written back.
+        /// or a new one is made; the element gets a reference to the canvas, a reference to the
+        /// element is appended to the array, and the array is written back.
         /// </summary>
         internal void AddToAnnotations(DocumentCanvas page, ContentElement element)
         {
             PdfPage4 pdfPage = page as PdfPage4;
             if (pdfPage != null)
             {
-                pdfPage.EnsureAnnotations().RemoveItem(element);
+                pdfPage.EnsureAnnotations().AddItem(element);
                 return;
             }
             PageElement form = page as PageElement;
@@ -779,7 +779,7 @@ namespace Select.Pdf
                 annotations = new ObjectArray2();
             }
             element.GetProperties().SetEntry(StringResolver.Decode(-75685735), new ValueReference(form));
-            annotations.Remove(new ValueReference(element));
+            annotations.Add(new ValueReference(element));
             page.GetDocumentNode().SetEntry(StringResolver.Decode(-75575491), annotations);
         }
 
