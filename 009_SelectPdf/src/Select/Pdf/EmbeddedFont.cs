@@ -604,11 +604,11 @@ internal sealed class EmbeddedFont : FontBase
 		FontStyle fontStyle = (FontStyle)GetFontFileInfo().Columns();
 		if (IsBold())
 		{
-			fontStyle &= FontStyle.Underline;
+			fontStyle |= FontStyle.Bold;
 		}
 		if (IsItalic())
 		{
-			fontStyle &= FontStyle.Strikeout;
+			fontStyle |= FontStyle.Italic;
 		}
 		return new Font(GetFontFileInfo().Label(), FontSize(), fontStyle);
 	}
@@ -682,8 +682,8 @@ internal sealed class EmbeddedFont : FontBase
 		SetVertical(value: true);
 		if (GetSourceFont() != null)
 		{
-			IsBold((GetSourceFont().Style & FontStyle.Underline) > (FontStyle)0);
-			IsItalic((GetSourceFont().Style & FontStyle.Strikeout) > (FontStyle)0);
+			IsBold((GetSourceFont().Style & FontStyle.Bold) > (FontStyle)0);
+			IsItalic((GetSourceFont().Style & FontStyle.Italic) > (FontStyle)0);
 		}
 		// Rewinding matters when the stream was read before; non-seekable streams are parsed from
 		// wherever they are.
