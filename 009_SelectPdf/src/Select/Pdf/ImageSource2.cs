@@ -240,8 +240,11 @@ namespace Select.Pdf
 			// SourceStream, and the name from GetFormatName is passed to the reader along with it.
 			if (UseOriginalData && ImageData == null)
 			{
-				DocumentReader2 reader = new DocumentReader2(this.FilePath != string.Empty ? new System.IO.FileStream(this.FilePath, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read) : this.SourceStream, this.GetFormatName());
-				ImageData = reader.ParseDocument();
+				using (System.IO.FileStream fileStream = this.FilePath != string.Empty ? new System.IO.FileStream(this.FilePath, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read) : null)
+				{
+					DocumentReader2 reader = new DocumentReader2(fileStream != null ? fileStream : this.SourceStream, this.GetFormatName());
+					ImageData = reader.ParseDocument();
+				}
 			}
 			return ImageData;
 		}
