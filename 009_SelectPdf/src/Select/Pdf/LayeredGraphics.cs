@@ -178,12 +178,13 @@ namespace Select.Pdf
 			return this.GetGraphics().BeginContainer();
 		}
 		/// <summary>
-		/// Pushes like the parameterless form but leaves the flag alone, so the next draw does not
-		/// resync unless something else marks the state.
+		/// Pushes like the parameterless form and raises the flag as well, so the next draw
+		/// resyncs.
 		/// </summary>
 		public GraphicsContainer BeginContainer(RectangleF destRect, RectangleF srcRect, GraphicsUnit unit)
 		{
 			this.PushLayerStates();
+			this.stateChanged = true;
 			return this.GetGraphics().BeginContainer(destRect, srcRect, unit);
 		}
 		/// <summary>
@@ -1741,7 +1742,8 @@ namespace Select.Pdf
 			}
 		}
 		/// <summary>
-		/// Breaks the region into scan rectangles under the current transform and fills them. An
+		/// Breaks the region into untransformed scan rectangles, since the output matrix applies
+		/// the current transform, and fills them. An
 		/// empty region gives no rectangles, and the second SyncState inside FillRectangles finds
 		/// nothing pending.
 		/// </summary>
@@ -1755,7 +1757,7 @@ namespace Select.Pdf
 			{
 				throw new Exception(StringResolver.Decode(-75891064));
 			}
-			Matrix matrix = this.GetGraphics().Transform;
+			Matrix matrix = new Matrix();
 			RectangleF[] regionScans = region.GetRegionScans(matrix);
 			this.SyncState();
 			this.FillRectangles(brush, regionScans);
@@ -1807,6 +1809,7 @@ namespace Select.Pdf
 			}
 			this.PopLayerStates();
 			this.GetGraphics().Restore(state);
+			this.stateChanged = true;
 		}
 		public void RotateTransform(float angle, MatrixOrder order)
 		{
