@@ -587,7 +587,7 @@ namespace Select.Pdf
 										foreach (KeyValuePair<int, List<TextLabel>> enumerator in toMove)
 										{
 											bool found = false;
-											if (enumerator.Key == myPdfCont)
+											if (enumerator.Key == myPdf)
 											{
 												foreach (TextLabel label in enumerator.Value)
 												{
@@ -773,7 +773,7 @@ namespace Select.Pdf
 
 			// Starting result with an empty rectangle. It is replaced after each drawn page.
 			PlacedItem r = new PlacedItem(page as PdfPage4, RectangleF.Empty);
-			FlagSet3 pdfOptions = options as FlagSet3;
+			FlagSet3 pdfOptions = (options as FlagSet3) ?? new FlagSet3();
 			PageItem printInfo = null;
 
 			try
@@ -1421,12 +1421,12 @@ namespace Select.Pdf
 						//if we don't have any annotation
 						if (!printInfo.Visible() && j < annots.Count + Layout().PageCount()) {
 							// Span groups are attached only while an entry exists for this page.
-							// Both checks are bounded by the count of annots.
+							// Each check is bounded by the count of its own list.
 							printInfo.Options(annots[j - Layout().PageCount()]);
 						}
 
 						//if we don't have any anchored page
-						if (!printInfo.Locked() && j < annots.Count + Layout().PageCount()) {
+						if (!printInfo.Locked() && j < anchorLocations.Count + Layout().PageCount()) {
 							printInfo.Attributes(anchorLocations[j - Layout().PageCount()]);
 						}
 
@@ -1806,7 +1806,7 @@ namespace Select.Pdf
 						EditableComboBox2 comboBox = new EditableComboBox2((DocumentCanvas)document.GetPdfaContext()[enhancementTag.GetFontSize()], enhancementTag.GetText());
 						foreach (TextBlockInfo next in textBlocks)
 						{
-							if (enhancementTag.GetBounds() == next.GetBounds() && next.GetBounds() != textBlocks[i - 1].GetBounds())
+							if (enhancementTag.GetBounds() == next.GetBounds() && (i == 0 || next.GetBounds() != textBlocks[i - 1].GetBounds()))
 							{
 								TextPair fi = new TextPair(next.GetFontName(), next.GetLanguage());
 								comboBox.SetBounds(next.GetBounds());
