@@ -60,7 +60,7 @@ sealed class CjkFontFactory
         // outside the ranges are left to WidthTable.
         WidthTable cFont = new WidthTable(1000);
         font.SetContainer(cFont);
-        cFont.AddEntry(new Range(0x0001, 0x007f, 500));
+        cFont.AddEntry(new Range(0x0001, 0x005f, 500));
         cFont.AddEntry(new Range(0x1F9E, 0x1FFE, 500));
         font.leftSpacingUnits = 880f;
         font.rightSpacingUnits = -120f;
