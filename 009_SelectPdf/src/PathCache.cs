@@ -61,7 +61,7 @@ internal sealed class PathCache
     {
         lock (syncRoot)
         {
-            drawing::Matrix target = ToMatrix(matrix);
+            using drawing::Matrix target = ToMatrix(matrix);
 
             drawing::GraphicsPath graphicsPath = new drawing::GraphicsPath();
 
@@ -110,7 +110,7 @@ internal sealed class PathCache
                 }
             }
 
-            return (drawing::GraphicsPath)graphicsPath.Clone();
+            return graphicsPath;
         }
     }
 
@@ -144,7 +144,7 @@ internal sealed class PathCache
     {
         lock (syncRoot)
         {
-            drawing::Matrix target = ToMatrix(matrix);
+            using drawing::Matrix target = ToMatrix(matrix);
             drawing::GraphicsPath graphicsPath = new drawing::GraphicsPath();
 
             // A glyph with no outline gets an empty path, and GetPath still caches it, so later
@@ -204,18 +204,34 @@ internal sealed class PathCache
                 }
             }
 
-            return (drawing::GraphicsPath)graphicsPath.Clone();
+            return graphicsPath;
         }
     }
 
     /// <summary>
-    /// Drops every cached path; clones that were already handed out remain separate objects and are
-    /// not affected.
+    /// Disposes and drops every cached path; clones that were already handed out remain separate
+    /// objects and are not affected.
     /// </summary>
     public void Clear()
     {
-        glyphPaths.Clear();
+        lock (syncRoot)
+        {
+            foreach (var inner in glyphPaths.Values)
+            {
+                foreach (var path in inner.Values)
+                {
+                    path.Dispose();
+                }
+            }
 
-        shapePaths.Clear();
+            glyphPaths.Clear();
+
+            foreach (var path in shapePaths.Values)
+            {
+                path.Dispose();
+            }
+
+            shapePaths.Clear();
+        }
     }
 }
