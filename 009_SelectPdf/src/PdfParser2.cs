@@ -218,7 +218,7 @@ internal static class PdfParser2
         while (depth > 0 && !source.__nfeff59a10fd578a8d682374e())
         {
             // A backslash starts an escape. A known escape letter maps through UnescapeChar, and a
-            // backslash before CR or LF joins lines by skipping that whitespace. An octal run is
+            // backslash before CR or LF joins lines by skipping that line break. An octal run is
             // decoded, and before any other character only the backslash is dropped.
             if (source.__nfeff59a10fd578a8d682374e(0) == 92)
             {
@@ -231,7 +231,10 @@ internal static class PdfParser2
                     }
                     else
                     {
-                        SkipWhitespace(source);
+                        if (source.__na8e2ea5a25f0d38f6bcc5f51() == 13 && !source.__nfeff59a10fd578a8d682374e() && source.__nfeff59a10fd578a8d682374e(0) == 10)
+                        {
+                            source.__na8e2ea5a25f0d38f6bcc5f51();
+                        }
                     }
                 }
                 else if (CharPredicates.IsOctalDigit(source.__nfeff59a10fd578a8d682374e(1)))
