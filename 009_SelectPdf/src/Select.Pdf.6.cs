@@ -470,16 +470,19 @@ internal sealed class Ascii85Codec : IBlobStore
       ch = System.Convert.ToChar(value);
       switch (ch)
       {
-        // NUL, backspace, tab, line feed, form feed and carriage return are skipped and don't
-        // advance the digit count.
+        // NUL, backspace, tab, line feed, form feed, carriage return and space are skipped and
+        // don't advance the digit count; '~' starts the end-of-data marker and stops decoding.
         case '\0':
         case '\b':
         case '\t':
         case '\n':
         case '\f':
         case '\r':
+        case ' ':
           isData = false;
           break;
+        case '~':
+          goto EndOfData;
         // 'z' stands for four zero bytes and is accepted only between groups; in the middle of a
         // group it throws FontException.
         case 'z':
@@ -514,6 +517,7 @@ internal sealed class Ascii85Codec : IBlobStore
     // For a partial group the count is lowered by one, powers at the new count is added as
     // padding, and that many bytes are written. For example, three leftover digits give count 2,
     // add powers[2] and write two bytes.
+    EndOfData:
     if (count != 0)
     {
       count--;
@@ -762,9 +766,9 @@ internal sealed class InflateState
           result = flush;
           stream.AvailIn--;
           stream.TotalIn++;
-          // The four id bytes go in most significant first. A first byte of 128 or more makes the
-          // int shift negative, so Accumulator becomes a sign-extended negative long.
-          stream.State.Accumulator = (stream.NextIn[stream.NextInIndex++] & 255) << 24 & -16777216;
+          // The four id bytes go in most significant first. The shift is done on a long, so a
+          // first byte of 128 or more still gives a positive Accumulator.
+          stream.State.Accumulator = (stream.NextIn[stream.NextInIndex++] & 255L) << 24 & 4278190080L;
           stream.State.Phase = 3;
           break;
         case 3:
