@@ -214,15 +214,18 @@ internal static class ContentTokenizer
                 {
                     toWrite.ReadByte();
 
-                    // A backslash followed by CR or LF joins lines. SkipWhitespace then drops that
-                    // line break together with any whitespace after it.
+                    // A backslash followed by CR or LF joins lines. Only that line break (CR, LF
+                    // or CR LF) is dropped.
                     if (toWrite.PeekByteAt(0) != 13 && toWrite.PeekByteAt(0) != 10)
                     {
                         tokenBytes.Add((byte)ContentTokenizer.UnescapeChar(toWrite.ReadByte()));
                     }
                     else
                     {
-                        ContentTokenizer.SkipWhitespace(toWrite);
+                        if (toWrite.ReadByte() == 13 && !toWrite.IsAtEnd() && toWrite.PeekByteAt(0) == 10)
+                        {
+                            toWrite.ReadByte();
+                        }
                     }
                 }
                 else if (CharRules.IsOctalDigit(toWrite.PeekByteAt(1)))
