@@ -174,9 +174,10 @@ internal static class AnnotationLayout
                     // A raw target with the matching prefix yields a selector from its query. A
                     // missing parameter gives an empty string, which still takes the selector
                     // branch below but registers nothing.
-                    if (linkTarget != null && linkTarget.GetRawText().StartsWith(StringResolver.Decode(-75726900)))
+                    Uri selectorUrl;
+                    if (linkTarget != null && linkTarget.GetRawText().StartsWith(StringResolver.Decode(-75726900)) && Uri.TryCreate(linkTarget.GetRawText(), UriKind.Absolute, out selectorUrl))
                     {
-                        selector = PageLayoutBuilder.GetQueryParam(new Uri(linkTarget.GetRawText()).Query, StringResolver.Decode(-75951662)) ?? string.Empty;
+                        selector = PageLayoutBuilder.GetQueryParam(selectorUrl.Query, StringResolver.Decode(-75951662)) ?? string.Empty;
                     }
                 }
 
@@ -189,9 +190,9 @@ internal static class AnnotationLayout
                         string value = anchorTarget.GetRawText();
                         // A matching target marks the link internal even when the query parameter
                         // is missing. The anchor name is cut to MaxAnchorLength.
-                        if (value.StartsWith(StringResolver.Decode(-75727317)))
+                        Uri url;
+                        if (value.StartsWith(StringResolver.Decode(-75727317)) && Uri.TryCreate(value, UriKind.Absolute, out url))
                         {
-                            Uri url = new Uri(value);
                             anchorName = PageLayoutBuilder.Truncate(PageLayoutBuilder.GetQueryParam(url.Query, StringResolver.Decode(-75665529)), options.MaxAnchorLength);
                             isInternal = true;
                         }
@@ -204,7 +205,7 @@ internal static class AnnotationLayout
                 {
                     continue;
                 }
-                if (rect == null)
+                if (rect == null || rect.Count < 4)
                 {
                     continue;
                 }
