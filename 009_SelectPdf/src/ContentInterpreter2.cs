@@ -1954,7 +1954,7 @@ internal sealed partial class ContentInterpreter2
 		{
 			if (drawer.GetRenderMode() == 3)
 			{
-				drawer.SetBrush(new Pen(Color.Transparent).Brush);
+				drawer.SetBrush(new SolidBrush(Color.Transparent));
 			}
 			else
 			{
@@ -1963,7 +1963,7 @@ internal sealed partial class ContentInterpreter2
 		}
 		else
 		{
-			drawer.SetBrush(new Pen(Color.Black).Brush);
+			drawer.SetBrush(new SolidBrush(Color.Black));
 		}
 		if (GetShadowBrush() != null)
 		{
@@ -1971,7 +1971,7 @@ internal sealed partial class ContentInterpreter2
 		}
 		else
 		{
-			drawer.SetStrokeBrush(new Pen(Color.Black).Brush);
+			drawer.SetStrokeBrush(new SolidBrush(Color.Black));
 		}
 		drawer.SetWordSpacing(CurrentStyle().OffsetY());
 		drawer.SetCharSpacing(CurrentStyle().OffsetX());
@@ -2110,7 +2110,7 @@ internal sealed partial class ContentInterpreter2
 		{
 			string item = parts[index];
 			double result;
-			if (double.TryParse(item, out result))
+			if (double.TryParse(item, System.Globalization.NumberStyles.Float | System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture, out result))
 			{
 				AdjustTextPosition(result);
 				SetOrigin(GetPivot());
@@ -2384,7 +2384,7 @@ internal sealed partial class ContentInterpreter2
 		}
 		else
 		{
-			drawer.SetBrush(new Pen(Color.Black).Brush);
+			drawer.SetBrush(new SolidBrush(Color.Black));
 		}
 		if (GetShadowBrush() != null)
 		{
@@ -2595,7 +2595,7 @@ internal sealed partial class ContentInterpreter2
 		{
 			if (drawer.GetRenderMode() == 3)
 			{
-				drawer.SetBrush(new Pen(Color.Transparent).Brush);
+				drawer.SetBrush(new SolidBrush(Color.Transparent));
 			}
 			else
 			{
@@ -2611,7 +2611,7 @@ internal sealed partial class ContentInterpreter2
 		}
 		else
 		{
-			drawer.SetBrush(new Pen(Color.Black).Brush);
+			drawer.SetBrush(new SolidBrush(Color.Black));
 		}
 		if (GetShadowBrush() != null)
 		{
@@ -3107,7 +3107,7 @@ internal sealed partial class ContentInterpreter2
 		}
 		else
 		{
-			drawer.SetBrush(new Pen(Color.Black).Brush);
+			drawer.SetBrush(new SolidBrush(Color.Black));
 		}
 		drawer.SetWordSpacing(CurrentStyle().OffsetY());
 		drawer.SetCharSpacing(CurrentStyle().OffsetX());
@@ -3283,7 +3283,7 @@ internal sealed partial class ContentInterpreter2
 			}
 			else
 			{
-				element.SetStrokeBrush(new Pen(Color.Black).Brush);
+				element.SetStrokeBrush(new SolidBrush(Color.Black));
 			}
 			element.SetScale(GetGlyphMatrix());
 			element.SetSpacing(GetHorizontalScaling());
