@@ -28,15 +28,21 @@ internal sealed class DistanceMapBuilder : TransformBase {
 	private int[] lineBuffer;
 
 	/// <summary>
-	/// Reflects only the most recent BuildTileMask call; FillResultTile returns false without
-	/// copying when it is clear.
+	/// Reflects only the most recent BuildTileMask call; FillResultTile keeps it per layer in
+	/// layerCoverage.
 	/// </summary>
 	private bool hasCoverage;
+
+	/// <summary>
+	/// Coverage of each layer's mask; FillResultTile returns false without copying when it is clear.
+	/// </summary>
+	private bool[] layerCoverage;
 
 	public DistanceMapBuilder(CoordinateToken[] regionList, int layerCount, WrapperBase bounds)
 		: base(regionList, layerCount)
 	{
 		masks = new int[layerCount][];
+		layerCoverage = new bool[layerCount];
 		source = bounds;
 	}
 
@@ -51,9 +57,10 @@ internal sealed class DistanceMapBuilder : TransformBase {
 		if (!prepared[layer])
 		{
 			BuildTileMask(node, value, layer);
+			layerCoverage[layer] = hasCoverage;
 			prepared[layer] = true;
 		}
-		if (!hasCoverage)
+		if (!layerCoverage[layer])
 		{
 			return false;
 		}
