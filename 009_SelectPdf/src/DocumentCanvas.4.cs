@@ -362,10 +362,10 @@ public abstract partial class DocumentCanvas : ISource
 						image.RotateFlip(RotateFlipType.Rotate180FlipNone);
 					}
 					tile.IsDirty(true);
-					// A picture whose rectangle and name were both seen before replaces the
+					// A picture whose rectangle and name were seen together before replaces the
 					// earlier bitmap instead of adding a duplicate entry. A null bitmap is never
 					// added.
-					if (Bounds.Contains(imageBounds) && ImageNames.Contains(tile.Label()))
+					if (HasPlacement(imageBounds, tile.Label()))
 					{
 						ReplaceImage(image, tile.Label());
 						image.Dispose();
@@ -504,7 +504,8 @@ public abstract partial class DocumentCanvas : ISource
 		}
 		else if (keyword == StringResolver.Decode(-75685724))
 		{
-			GraphicsStack.Pop();
+			if (GraphicsStack.Count > 1)
+				GraphicsStack.Pop();
 		}
 		return result;
 	}
