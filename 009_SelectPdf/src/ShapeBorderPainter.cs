@@ -313,6 +313,8 @@ internal sealed class ShapeBorderPainter : Annotation3
         GraphicsPath path = new GraphicsPath();
         RectangleF inner = new RectangleF(rect.X + halfWidth, rect.Y, rect.Width - GetFillStyle().GetWidth(), rect.Height);
         path.AddRectangle(inner);
+        PointF[] points = path.PathPoints;
+        path.Dispose();
         float intensity = 0f;
         if (GetProperties().ContainsKey2(StringResolver.Decode(-75575528)))
         {
@@ -326,7 +328,7 @@ internal sealed class ShapeBorderPainter : Annotation3
         // missing intensity falls back to the same plain fill used when there is no effect.
         if (intensity > 0f)
         {
-            BuildOutline(canvas, state.GetCurrent(), state.GetLayout(), intensity, 0.833f, path.PathPoints, true);
+            BuildOutline(canvas, state.GetCurrent(), state.GetLayout(), intensity, 0.833f, points, true);
             return;
         }
         BorderPainter.DrawPatternRectFill(canvas, state, rect.X + halfWidth, rect.Y, rect.Width - GetFillStyle().GetWidth(), rect.Height);
