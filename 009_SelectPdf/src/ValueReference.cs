@@ -233,7 +233,7 @@ internal sealed class ValueReference : PdfObject2
 			}
 			if ((object)this.GetValue() is PdfName)
 			{
-				return new PdfName(((object)this.GetValue() as PdfName).GetName());
+				return ((object)this.GetValue() as PdfName).Duplicate(target);
 			}
 			// A key already pending in target is written from the source writer instead of being
 			// resolved again. When target has no document or a detached one, the written object's
