@@ -2712,14 +2712,13 @@ internal sealed class XamlCanvasRenderer : IDisposable
                     bool isItalic = subsetter.GetRenderState().IsItalic();
                     stream.Position = 0L;
                     int length = (int)stream.Length;
-                    // The font bytes are copied into unmanaged memory only for AddMemoryFont, and
-                    // the block is freed right after the call.
+                    // The font bytes are copied into unmanaged memory for AddMemoryFont. The block
+                    // is not freed: the shared collection reads it for as long as it holds the font.
                     IntPtr fontData = Marshal.AllocCoTaskMem(length);
                     byte[] buffer = new byte[length];
                     stream.Read(buffer, 0, length);
                     Marshal.Copy(buffer, 0, fontData, length);
                     this.GetPrivateFonts().AddMemoryFont(fontData, length);
-                    Marshal.FreeCoTaskMem(fontData);
                     FontStyle style = FontStyle.Regular;
                     if (isBold)
                     {
