@@ -399,7 +399,7 @@ internal sealed class TextMarkup : ContentElement
 		int num2 = num;
 		int num3 = 0;
 		while ((float)num3 < pf) {
-			array[num3 / 2] = new PointF((float)(num3 * (num / 2)), ph - num + num2);
+			array[num3 / 2] = new PointF((float)num3, ph - num + num2);
 			if (num2 == 0) {
 				num2 = num;
 			} else {
