@@ -54,6 +54,9 @@ Public Module ActionRunner
             Dim objRoutine As MethodInfo = GetType(PeldeNor.PdfProcess.mMain).GetMethod(strRoutine, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
             objRoutine.Invoke(Nothing, If(strFile Is Nothing, {}, {strFile}))
         End Using
+        ' A dialog that ended after a message box of its own stays on the screen until the windows
+        ' are updated once more; the programs that later tests start would find it there.
+        Application.DoEvents()
         Assert.Equal("", strErrors)
         Assert.True(queSteps.Count = 0, "Steps left: " & queSteps.Count)
     End Sub
