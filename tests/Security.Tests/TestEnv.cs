@@ -56,13 +56,30 @@ namespace Security.Tests
                 }
         }
 
+        private static readonly Random ports = new Random();
+
+        /// <summary>
+        /// A free port below the system's ephemeral range (32768 and up), which the system hands to
+        /// outgoing connections and to other programs' port-0 listeners, so none of them takes the
+        /// port before the stand-in server binds it.
+        /// </summary>
         public static int FreePort()
         {
-            var listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-            return port;
+            while (true)
+            {
+                int port;
+                lock (ports) port = ports.Next(20000, 32768);
+                try
+                {
+                    var listener = new TcpListener(IPAddress.Loopback, port);
+                    listener.Start();
+                    listener.Stop();
+                    return port;
+                }
+                catch (SocketException)
+                {
+                }
+            }
         }
 
         /// <summary>Starts a stand-in server of stubs/servers and returns it once it listens on the port.</summary>

@@ -23,11 +23,27 @@ Public Module TestEnv
         Return dir
     End Function
 
+    Private ReadOnly objPorts As New Random()
+
+    ''' <summary>
+    ''' A free port below the system's ephemeral range (32768 and up), which the system hands to
+    ''' outgoing connections and to other programs' port-0 listeners, so none of them takes the port
+    ''' before the stand-in server binds it.
+    ''' </summary>
     Public Function FreePort() As Integer
-        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        listener.Start()
-        FreePort = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-        listener.Stop()
+        Do
+            Dim intPort As Integer
+            SyncLock objPorts
+                intPort = objPorts.Next(20000, 32768)
+            End SyncLock
+            Try
+                Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, intPort)
+                listener.Start()
+                listener.Stop()
+                Return intPort
+            Catch ex As Net.Sockets.SocketException
+            End Try
+        Loop
     End Function
 
     ''' <summary>Starts a stand-in server of stubs/servers and returns it once it listens on the port.</summary>
