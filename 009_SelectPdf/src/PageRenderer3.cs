@@ -1676,7 +1676,6 @@ internal sealed class PageRenderer3
 	/// </summary>
 	private void DrawTableGrid(ReportItem table, PdfPage3 form)
 	{
-		int count = table.Children().GetItems().Count;
 		List<float> list = new List<float>();
 		foreach (KeyValuePair<string, TextElement3> item in table.Children().GetItems())
 		{

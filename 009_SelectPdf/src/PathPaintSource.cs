@@ -596,8 +596,7 @@ internal class PathPaintSource : ColorParser
         graphics.Transform = new Matrix(1, 0, 0, 1, 0, 0);
         AffineTransform strokeTransform = new AffineTransform(GetCurrentMatrix().Elements[0], GetCurrentMatrix().Elements[1], GetCurrentMatrix().Elements[2],
             GetCurrentMatrix().Elements[3], GetCurrentMatrix().OffsetX, GetCurrentMatrix().OffsetY) * this.GetBaseTransform();
-        Matrix strokeMatrix = new Matrix((float) strokeTransform.M11(), (float) strokeTransform.M12(), (float) strokeTransform.M21(),
-            (float) strokeTransform.M22(), (float) strokeTransform.M31(), (float) strokeTransform.M32());
+        Matrix strokeMatrix = PathCache.ToMatrix(strokeTransform);
         graphics.Transform = strokeMatrix;
         GraphicsPath path = BuildGraphicsPath(this.shapes, new AffineTransform(1, 0, 0, 1, 0, 0));
         if (GetLineWidth() != 0)
@@ -637,12 +636,9 @@ internal class PathPaintSource : ColorParser
             {
                 if (this.GetLineWidth() > 0)
                 {
-                    if (this.GetLineWidth() != 0)
+                    for (int i = 0; i < pattern.Length; i++)
                     {
-                        for (int i = 0; i < pattern.Length; i++)
-                        {
-                            pattern[i] = pattern[i] / this.GetLineWidth();
-                        }
+                        pattern[i] = pattern[i] / this.GetLineWidth();
                     }
                 }
             }
@@ -856,11 +852,7 @@ internal class PathPaintSource : ColorParser
             }
             else if (this.textureRenderer.Source().ContainsKey2(StringResolver.Decode(-75522340)))
             {
-                PropertyBag3 objects = this.textureRenderer.Source().GetValue(StringResolver.Decode(-75522340)) as PropertyBag3;
-                if (objects == null && this.textureRenderer.Source().GetValue(StringResolver.Decode(-75522340)) is ValueReference objectsReference)
-                {
-                    objects = objectsReference.GetValue() as PropertyBag3;
-                }
+                PropertyBag3 objects = DocumentWriter2.UnwrapIndirect(this.textureRenderer.Source().GetValue(StringResolver.Decode(-75522340))) as PropertyBag3;
 
                 if (objects != null && objects.ContainsKey2(operands[0].Replace(StringResolver.Decode(-75671065), string.Empty)))
                 {

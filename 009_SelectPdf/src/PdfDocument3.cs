@@ -3074,8 +3074,6 @@ public sealed class PdfDocument3 : Document3, IDisposable
 		using (FileStream stream = new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.Read))
 		{
 			ImportAnnotations(stream, format);
-			if (stream != null)
-				stream.Close();
 		}
 	}
 

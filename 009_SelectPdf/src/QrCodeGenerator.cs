@@ -355,7 +355,6 @@ internal sealed partial class QrCodeGenerator : DrawableElement3
         try
         {
             graphics.Clear(Color.White);
-            lightBrush = Brushes.White;
             Brush darkBrush = Brushes.Black;
             int rows = 2 * quietZone + this.sideModuleCount;
             int columns = 2 * quietZone + this.sideModuleCount;

@@ -317,7 +317,6 @@ internal sealed partial class RasterOps
 	{
 		List<int> indices = state.GetIndices();
 		int wordsPerRow = (width + 31) / 32;
-		int rowBytes = wordsPerRow * 4;
 		uint encodeRow = 1U;
 		uint typicalBit = 0U;
 		for (int row = 0; row < height; row++)
@@ -340,7 +339,6 @@ internal sealed partial class RasterOps
 					}
 					else
 					{
-						Array.Copy(rows, (row - 1) * wordsPerRow, rows, row * wordsPerRow, wordsPerRow);
 						typicalBit = encodeRow;
 						encodeRow = 0U;
 					}

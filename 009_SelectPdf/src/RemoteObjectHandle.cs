@@ -67,25 +67,18 @@ internal sealed class RemoteObjectHandle : ScriptBase, IRemoteObject, IScriptObj
     /// <inheritdoc/>
     public override async Task<T> AwaitValueAsync<T>()
     {
-        try
+        // Disposed is tested first, so ConsumeMoved is only called for a handle that is still
+        // live.
+        if (Disposed || ConsumeMoved())
         {
-            // Disposed is tested first, so ConsumeMoved is only called for a handle that is still
-            // live.
-            if (Disposed || ConsumeMoved())
-            {
-                return default(T);
-            }
-
-            var result = await RemoteObject
-                .ConvertByValueAsync<T>(Client, Logger)
-                .ConfigureAwait(false);
-
-            return result;
+            return default(T);
         }
-        catch
-        {
-            throw;
-        }
+
+        var result = await RemoteObject
+            .ConvertByValueAsync<T>(Client, Logger)
+            .ConfigureAwait(false);
+
+        return result;
     }
 
     /// <inheritdoc/>

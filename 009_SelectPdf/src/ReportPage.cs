@@ -121,16 +121,8 @@ internal sealed partial class ReportPage
             pageSettings.Size(new SizeF(pgWidth, pgHeight));
             pageSettings.Settings().Left(left);
             pageSettings.Settings().Top(top);
-            if (pageSettings.Layout() == PageOrientation.Landscape)
-            {
-                pageSettings.Settings().Bottom(bottom);
-                pageSettings.Settings().Right(right);
-            }
-            else
-            {
-                pageSettings.Settings().Bottom(bottom);
-                pageSettings.Settings().Right(right);
-            }
+            pageSettings.Settings().Bottom(bottom);
+            pageSettings.Settings().Right(right);
         }
         // The page model takes its text, full name and data document from the parent before its
         // children are parsed, so the children can see them.

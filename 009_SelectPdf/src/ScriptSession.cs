@@ -528,7 +528,7 @@ public class ScriptSession : ISource
             var parent = (parentReference.GetValue() as PropertyBag3);
             if (parent.ContainsKey2(StringResolver.Decode(-75575491)))
             {
-                var parentKids = (parent.GetValue(StringResolver.Decode(-75575491)) as ValueReference) != null ? ((parent.GetValue(StringResolver.Decode(-75575491)) as ValueReference).GetValue() as ObjectArray2) : (parent.GetValue(StringResolver.Decode(-75575491)) as ObjectArray2);
+                var parentKids = (DocumentWriter2.UnwrapIndirect(parent.GetValue(StringResolver.Decode(-75575491))) as ObjectArray2);
                 parentKids.Remove(new ValueReference(itemProperties));
                 parentKids.MarkDirty();
                 parent.SetEntry(StringResolver.Decode(-75575491), parentKids);

@@ -328,12 +328,8 @@ internal sealed class SeekableStreamReader : TextReader
 				if (@string.CompareTo(utf.GetString(array2, 0, array2.Length)) == 0)
 				{
 					flag = true;
-					this.SetPosition(num3 += 1L);
 				}
-				else
-				{
-					this.SetPosition(num3 + 1L);
-				}
+				this.SetPosition(num3 + 1L);
 			}
 			else if (num == -1)
 			{

@@ -1062,8 +1062,7 @@ internal sealed class CanvasProxy : IGraphicsContext, ITextRenderer2
 		int offset = 0;
 		IGraphicsContext graphics = GetGraphicsFor(y + height, out offset);
 		float shiftedY = Offset(y, offset);
-		float shiftedHeight = height;
-		graphics.FillRectangleXYWH(x, shiftedY, width, shiftedHeight);
+		graphics.FillRectangleXYWH(x, shiftedY, width, height);
 	}
 
 	/// <summary>
@@ -1079,8 +1078,7 @@ internal sealed class CanvasProxy : IGraphicsContext, ITextRenderer2
 		int offset = 0;
 		IGraphicsContext graphics = GetGraphicsFor(y + height, out offset);
 		float shiftedY = Offset(y, offset);
-		float shiftedHeight = height;
-		graphics.FillRectangleXYWHStyled(x, shiftedY, width, shiftedHeight, context);
+		graphics.FillRectangleXYWHStyled(x, shiftedY, width, height, context);
 	}
 
 	/// <summary>
@@ -2148,11 +2146,6 @@ internal sealed class CanvasProxy : IGraphicsContext, ITextRenderer2
 	private float MaxY(PointF first, PointF second)
 	{
 		return (float)Math.Max(first.Y, second.Y);
-	}
-
-	private float Max(float first, float second)
-	{
-		return (float)Math.Max(first, second);
 	}
 
 	/// <summary>

@@ -246,10 +246,7 @@ internal sealed class GraphicsRenderer
 						// Handle, so the clip rectangle is placed in the object's own coordinates.
 						// Intersect means the clip can only shrink. PopState's Restore undoes both
 						// transform and clip, because the state was saved before them.
-						using (Matrix identity = new Matrix(1f, 0f, 0f, 1f, 0f, 0f))
-						{
-							graphics.Transform = identity;
-						}
+						graphics.ResetTransform();
 						using (Matrix clipMatrix = new Matrix((float)clipTransform.M11(), (float)clipTransform.M12(), (float)clipTransform.M21(), (float)clipTransform.M22(), (float)clipTransform.M31(), (float)clipTransform.M32()))
 						{
 							graphics.Transform = clipMatrix;
