@@ -1079,27 +1079,14 @@ internal sealed class PageSearcher
         for (int page = firstPage; page <= lastPage; page++)
         {
             // 缓存页面文本，避免重复提取
-            string pageContent;
-            bool cached;
-            lock (pageTextCache)
-            {
-                if (!pageTextCache.ContainsKey(page))
-                {
-                    // RenderContent(true) may return null, which is cached like any other value so the
-                    // page is not extracted again; the term loop then skips it.
-                    pageTextCache.Add(page, document.GetPages()[page].RenderContent(true));
-                }
-                cached = pageTextCache.TryGetValue(page, out pageContent);
-            }
+            // RenderContent(true) may return null, which is cached like any other value so the
+            // page is not extracted again; the term loop then skips it.
+            string pageContent = GetPageText(document, page);
 
             foreach (string candidate in terms)
             {
                 term = candidate;
-                if (!cached)
-                {
-                    continue;
-                }
-                else if (pageContent == null)
+                if (pageContent == null)
                 {
                     continue;
                 }
@@ -1107,7 +1094,7 @@ internal sealed class PageSearcher
                 // later inside FindHighlightsOnPage.
                 if ((options & SearchOptions.CaseSensitive) != SearchOptions.CaseSensitive)
                 {
-                    if (cached && pageContent.ToLower().Contains(term.ToLower()))
+                    if (pageContent.ToLower().Contains(term.ToLower()))
                     {
                         // The out parameter replaces highlights with a fresh dictionary holding
                         // only this page, so the loop below adds nothing left over from an earlier
@@ -1121,7 +1108,7 @@ internal sealed class PageSearcher
                 }
                 else
                 {
-                    if (cached && pageContent.Contains(term))
+                    if (pageContent.Contains(term))
                     {
                         FindHighlightsOnPage(document, term, options, page, out highlights);
                     }
@@ -1151,6 +1138,32 @@ internal sealed class PageSearcher
     }
 
     /// <summary>
+    /// The page's plain text from pageTextCache, extracted and cached on a miss. The page is
+    /// extracted outside the lock, so the search chunks extract their pages in parallel; only the
+    /// cache is touched under it.
+    /// </summary>
+    private string GetPageText(PdfDocument3 document, int page)
+    {
+        string pageContent;
+        lock (pageTextCache)
+        {
+            if (pageTextCache.TryGetValue(page, out pageContent))
+            {
+                return pageContent;
+            }
+        }
+        pageContent = document.GetPages()[page].RenderContent(true);
+        lock (pageTextCache)
+        {
+            if (!pageTextCache.ContainsKey(page))
+            {
+                pageTextCache.Add(page, pageContent);
+            }
+        }
+        return pageContent;
+    }
+
+    /// <summary>
     /// Same flow as SearchPageRange, but the search text comes from each entry's abjd() and the
     /// options from its abje(). Those per-entry options drive both the screening test and
     /// FindHighlightsOnPage.
@@ -1163,33 +1176,20 @@ internal sealed class PageSearcher
         for (int page = firstPage; page <= lastPage; page++)
         {
             // 缓存页面文本，避免重复提取
-            string pageContent;
-            bool cached;
-            lock (pageTextCache)
-            {
-                if (!pageTextCache.ContainsKey(page))
-                {
-                    // The cache entry is shared with SearchPageRange and lives until a CollectResults
-                    // call clears it.
-                    pageTextCache.Add(page, document.GetPages()[page].RenderContent(true));
-                }
-                cached = pageTextCache.TryGetValue(page, out pageContent);
-            }
+            // The cache entry is shared with SearchPageRange and lives until a CollectResults
+            // call clears it.
+            string pageContent = GetPageText(document, page);
 
             foreach (NamedEntry candidate in entries)
             {
                 entry = candidate;
-                if (!cached)
-                {
-                    continue;
-                }
-                else if (pageContent == null)
+                if (pageContent == null)
                 {
                     continue;
                 }
                 if ((entry.abje() & SearchOptions.CaseSensitive) != SearchOptions.CaseSensitive)
                 {
-                    if (cached && pageContent.ToLower().Contains(entry.abjd().ToLower()))
+                    if (pageContent.ToLower().Contains(entry.abjd().ToLower()))
                     {
                         FindHighlightsOnPage(document, entry.abjd(), entry.abje(), page, out highlights);
                     }
@@ -1200,7 +1200,7 @@ internal sealed class PageSearcher
                 }
                 else
                 {
-                    if (cached && pageContent.Contains(entry.abjd()))
+                    if (pageContent.Contains(entry.abjd()))
                     {
                         FindHighlightsOnPage(document, entry.abjd(), entry.abje(), page, out highlights);
                     }
