@@ -65,7 +65,7 @@ internal sealed class ScriptShaper
 
         System.Text.RegularExpressions.Regex regex = new System.Text.RegularExpressions.Regex(utils.GetPattern());
         // Matching runs over the text with a three-character prefix; each match index is then
-        // turned into a glyph index by adding the run offset and subtracting one.
+        // turned into a glyph index by adding the run offset and subtracting three.
         System.Text.RegularExpressions.Match match = regex.Match("XXX" + content);
 
         System.Text.StringBuilder sb;
@@ -78,7 +78,7 @@ internal sealed class ScriptShaper
             // Collects the cluster's text from its glyphs' code points. A glyph with a negative
             // code point sets sb to null, which also ends this loop, so that cluster gets null
             // text.
-            for (k = run.GetOffset() + match.Index - 1; k < run.GetOffset() + (match.Index + match.Length) - 1
+            for (k = run.GetOffset() + match.Index - 3; k < run.GetOffset() + (match.Index + match.Length) - 3
                                                               && sb != null; k++)
             {
                 chr = run.GetGlyphs()[k];
@@ -94,8 +94,8 @@ internal sealed class ScriptShaper
 
             // Start and end are glyph indices with an exclusive end. No matches yield an empty
             // list, which ApplyComplexScript treats as nothing to shape.
-            pairs.Add(new GlyphRunList(run, run.GetOffset() + match.Index - 1,
-                                       run.GetOffset() + (match.Index + match.Length) - 1, sb != null ? sb.ToString() : null));
+            pairs.Add(new GlyphRunList(run, run.GetOffset() + match.Index - 3,
+                                       run.GetOffset() + (match.Index + match.Length) - 3, sb != null ? sb.ToString() : null));
             match = match.NextMatch();
         }
 
