@@ -371,9 +371,17 @@ internal class PdfArray : CollectionBase, IList, ICloneable, PdfObject, IObjectC
 	/// <returns>The cloned object.</returns>
 	public object Clone()
 	{
-		// MemberwiseClone makes a shallow copy, so the clone shares this instance's inner element
-		// list as well as copying its field values.
-		return MemberwiseClone();
+		// A derived array keeps MemberwiseClone, so its type and own fields carry over and it
+		// still shares the element list. A plain array's copy gets its own element list holding
+		// the same element references, and the same field values.
+		if (GetType() != typeof(PdfArray))
+			return MemberwiseClone();
+		PdfArray copy = new PdfArray(this);
+		copy._ignore = _ignore;
+		copy._group = _group;
+		copy._tag = _tag;
+		copy._enabled = _enabled;
+		return copy;
 	}
 }
 /// <summary>
