@@ -348,14 +348,14 @@ namespace SelectPdf {
 			this.cells.Add(cell);
 		}
 		/// <summary>
-		/// Returns at once when the recorded size already equals targetCount. Otherwise the loop
-		/// bound makes it run once, appending one cell, and then records targetCount.
+		/// Returns at once when the recorded size already equals targetCount. Otherwise it
+		/// appends cells until there are targetCount, and then records targetCount.
 		/// </summary>
 		internal void SetSize(int targetCount) {
 			if (size == targetCount)
 				return;
 
-			for (int c = targetCount - 1; c < targetCount; c++) {
+			for (int c = cells.Count; c < targetCount; c++) {
 				var cell = new MouseInputState(table);
 				this.cells.Add(cell);
 			}
