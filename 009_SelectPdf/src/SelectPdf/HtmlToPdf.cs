@@ -71,10 +71,11 @@ namespace SelectPdf
 
 		/// <summary>
 		/// Each instance creates its own factory in the constructor. A Convert call adds a prefix
-		/// provider to it whenever a log file name is set, and the same factory is handed to the
-		/// renderer, the header and footer sections and the returned document.
+		/// provider to it the first time each log file name is used, and the same factory is handed
+		/// to the renderer, the header and footer sections and the returned document.
 		/// </summary>
 		private readonly Microsoft.Extensions.Logging.ILoggerFactory loggerFactory;
+		private readonly Hashtable addedProviderNames = new Hashtable();
 		private readonly Microsoft.Extensions.Logging.ILogger logger;
 
 		/// <summary>
@@ -179,10 +180,10 @@ namespace SelectPdf
 			PdfDocument pdf = null;
 
             // When a log file name is set, a prefix provider is added before rendering so loggers
-            // created from this factory later also write under that name. Every call adds another
-            // provider to the same factory.
+            // created from this factory later also write under that name. A provider is added
+            // only once per log file name on this factory.
             if (!String.IsNullOrEmpty(Options.LFN))
-                loggerFactory.AddProvider(new PrefixLoggerProvider(Options.LFN));
+                AddPrefixProvider(Options.LFN);
 
             // Engine choice: Blink and Chromium run only when explicitly selected. Otherwise the
             // restricted WebKit path runs when it is selected or when GlobalProperties reports it
@@ -222,7 +223,7 @@ namespace SelectPdf
 			PdfDocument pdf = null;
 
             if (!String.IsNullOrEmpty(Options.LFN))
-                loggerFactory.AddProvider(new PrefixLoggerProvider(Options.LFN));
+                AddPrefixProvider(Options.LFN);
 
             // Same engine selection as ConvertUrl, but with isUrl false, and with both the base
             // url and the html path passed as null.
@@ -257,7 +258,7 @@ namespace SelectPdf
 			PdfDocument pdf = null;
 
             if (!String.IsNullOrEmpty(Options.LFN))
-                loggerFactory.AddProvider(new PrefixLoggerProvider(Options.LFN));
+                AddPrefixProvider(Options.LFN);
 
             // baseUrl is passed in both the base url and the html path positions. The WebKit paths
             // forward the html path to the renderer's HtmlPath setting, the others ignore it.
@@ -279,6 +280,18 @@ namespace SelectPdf
 			}
 
 			return pdf;
+		}
+
+		/// <summary>
+		/// Adds a prefix provider for the given log file name unless one was already added
+		/// </summary>
+		/// <param name="lfn">The log file name</param>
+		private void AddPrefixProvider(string lfn)
+		{
+			if (addedProviderNames.ContainsKey(lfn))
+				return;
+			addedProviderNames.Add(lfn, null);
+			loggerFactory.AddProvider(new PrefixLoggerProvider(lfn));
 		}
 
 		/// <summary>
@@ -1590,8 +1603,8 @@ namespace SelectPdf
 
 			// The content size in pixels is OffsetX by OffsetY. It is converted to page units for
 			// the result.
-			pixelWebPageWidth = layoutDocument.GetOffsetX();
-			pixelWebPageHeight = layoutDocument.GetOffsetY();
+			pixelWebPageWidth = layoutDocument != null ? layoutDocument.GetOffsetX() : 0f;
+			pixelWebPageHeight = layoutDocument != null ? layoutDocument.GetOffsetY() : 0f;
 			pdfWebPageHeight = pdf.GetLastPage().GetGraphics().BlendBrushes(pixelWebPageHeight, MeasureUnit.Pixel, pdf.GetLastPage().GetGraphics().GetBrush());
 			pdfWebPageWidth = pdf.GetLastPage().GetGraphics().BlendBrushes(pixelWebPageWidth, MeasureUnit.Pixel, pdf.GetLastPage().GetGraphics().GetBrush());
 
@@ -1755,15 +1768,18 @@ namespace SelectPdf
             dy.Pretty = (Options.StartupMode == HtmlToPdfStartupMode.Manual);
 
             // The login page, the field selectors, the credentials and the delays travel in Prefix
-            // through Offset.
-            dy.Prefix = Options.LoginOptions.LoginPage;
-            dy.Suffix = Options.LoginOptions.UsernameFieldSelector;
-            dy.Separator = Options.LoginOptions.PasswordFieldSelector;
-            dy.Culture = Options.LoginOptions.SubmitButtonSelector;
-            dy.TimeZone = Options.LoginOptions.Username;
-            dy.Encoding = Options.LoginOptions.Password;
-            dy.Retries = Options.LoginOptions.DelayBefore;
-            dy.Offset = Options.LoginOptions.DelayAfter;
+            // through Offset. They are skipped when LoginOptions is null.
+            if (Options.LoginOptions != null)
+            {
+                dy.Prefix = Options.LoginOptions.LoginPage;
+                dy.Suffix = Options.LoginOptions.UsernameFieldSelector;
+                dy.Separator = Options.LoginOptions.PasswordFieldSelector;
+                dy.Culture = Options.LoginOptions.SubmitButtonSelector;
+                dy.TimeZone = Options.LoginOptions.Username;
+                dy.Encoding = Options.LoginOptions.Password;
+                dy.Retries = Options.LoginOptions.DelayBefore;
+                dy.Offset = Options.LoginOptions.DelayAfter;
+            }
 
             dy.Password = (Options.ExternalBrowserEndpoint);
 			dy.KeepAlive = (Options.DrawBackground);
