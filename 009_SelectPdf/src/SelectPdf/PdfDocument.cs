@@ -1254,18 +1254,19 @@ namespace SelectPdf
             // The file name depends on the schema first: Zugferd20 always gives
             // zugferd-invoice.xml, while FacturX10 with the XRechnung profile gives xrechnung.xml.
             string fileName = GetZugferdFileName(profile, schema);
-            AddAssociatedFile(xmlCopy, fileName, relationship, "Invoice data",
+            AddAssociatedFile(xmlCopy, fileName, relationship, "text/xml",
                 schema == ZugferdSchema.Zugferd20 ? "ZUGFeRD XML invoice" : "Factur-X XML invoice");
 
             Dictionary<string, string> zugferdProperties = new Dictionary<string, string>();
             zugferdProperties["rdf:about"] = "";
+            string zfPrefix = schema == ZugferdSchema.Zugferd20 ? "zf" : "fx";
             // The metadata points at the same file name that was used for the attachment, so the
             // two always match.
-            zugferdProperties["zf:DocumentFileName"] = fileName;
-            zugferdProperties["zf:DocumentType"] = schema == ZugferdSchema.Zugferd20 ? "INVOICE" : "INVOICE";
+            zugferdProperties[zfPrefix + ":DocumentFileName"] = fileName;
+            zugferdProperties[zfPrefix + ":DocumentType"] = schema == ZugferdSchema.Zugferd20 ? "INVOICE" : "INVOICE";
             // The level text comes from the profile, for example En16931 gives EN 16931. An
             // unknown profile throws here, after the XML has already been attached.
-            zugferdProperties["zf:ConformanceLevel"] = GetZugferdConformanceLevel(profile);
+            zugferdProperties[zfPrefix + ":ConformanceLevel"] = GetZugferdConformanceLevel(profile);
 
             // The prefix, namespace and schema name written to the metadata are chosen by schema.
             // Every schema other than Zugferd20 uses the Factur-X values.
