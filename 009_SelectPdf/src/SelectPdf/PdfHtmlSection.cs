@@ -301,8 +301,7 @@ namespace SelectPdf
 		[DebuggerBrowsable(DebuggerBrowsableState.Never)]
 		private string customCss;
 		/// <summary>
-		/// Created by default. The Chromium route skips the login fields when it is null; the Blink
-		/// route reads them without that check.
+		/// Created by default. The Blink and Chromium routes skip the login fields when it is null.
 		/// </summary>
 		[DebuggerBrowsable(DebuggerBrowsableState.Never)]
 		private LoginOptions loginOptions = new LoginOptions();
@@ -1640,14 +1639,16 @@ namespace SelectPdf
 			options.Password = this.ExternalBrowserEndpoint;
 			// The login settings fill the remaining option slots in the same order as the Chromium
 			// route.
-			options.Prefix = this.LoginOptions.LoginPage;
-			options.Suffix = this.LoginOptions.UsernameFieldSelector;
-			options.Separator = this.LoginOptions.PasswordFieldSelector;
-			options.Culture = this.LoginOptions.SubmitButtonSelector;
-			options.TimeZone = this.LoginOptions.Username;
-			options.Encoding = this.LoginOptions.Password;
-			options.Retries = this.LoginOptions.DelayBefore;
-			options.Offset = this.LoginOptions.DelayAfter;
+			if (this.LoginOptions != null) {
+				options.Prefix = this.LoginOptions.LoginPage;
+				options.Suffix = this.LoginOptions.UsernameFieldSelector;
+				options.Separator = this.LoginOptions.PasswordFieldSelector;
+				options.Culture = this.LoginOptions.SubmitButtonSelector;
+				options.TimeZone = this.LoginOptions.Username;
+				options.Encoding = this.LoginOptions.Password;
+				options.Retries = this.LoginOptions.DelayBefore;
+				options.Offset = this.LoginOptions.DelayAfter;
+			}
 			WebPageRenderer renderer = new WebPageRenderer(this.loggerFactory, false);
 			// The request is written into the renderer before SendRequest uses it.
 			ApiRequestHelper.WriteRequest(options, renderer);
