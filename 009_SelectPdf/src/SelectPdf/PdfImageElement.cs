@@ -202,7 +202,7 @@ namespace SelectPdf
                             RectangleF cs = canvas.ClientRectangle;
                             width = cs.Width - positionX;
                             float w1 = (float)((float)imageData.GetWidth() /
-                                (float)imageData.DpiY() * 72.0);
+                                (float)imageData.DpiX() * 72.0);
                             if (w1 < width)
                                 width = w1;
                         }
@@ -212,8 +212,8 @@ namespace SelectPdf
                         // height = 450 * 3.125 / 6.25 = 225.
                         if (imageHeight <= 0)
                         {
-                            float wcm = (float)imageData.GetWidth() / (float)imageData.DpiY();
-                            float hcm = (float)imageData.GetHeight() / (float)imageData.DpiX();
+                            float wcm = (float)imageData.GetWidth() / (float)imageData.DpiX();
+                            float hcm = (float)imageData.GetHeight() / (float)imageData.DpiY();
 
                             height = width * hcm / wcm;
                         }
@@ -269,15 +269,15 @@ namespace SelectPdf
                 RectangleF cs = canvas.ClientRectangle;
                 width = cs.Width - positionX;
                 float w1 = (float)((float)imageData.GetWidth() /
-                    (float)imageData.DpiY() * 72.0);
+                    (float)imageData.DpiX() * 72.0);
                 if (w1 < width)
                     width = w1;
             }
 
             if (imageHeight <= 0)
             {
-                float wcm = (float)imageData.GetWidth() / (float)imageData.DpiY();
-                float hcm = (float)imageData.GetHeight() / (float)imageData.DpiX();
+                float wcm = (float)imageData.GetWidth() / (float)imageData.DpiX();
+                float hcm = (float)imageData.GetHeight() / (float)imageData.DpiY();
                
                 height = width * hcm / wcm;
             }
