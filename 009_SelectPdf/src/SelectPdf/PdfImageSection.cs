@@ -179,7 +179,7 @@ namespace SelectPdf
             {
                 width = pdfGraphics.GetVisibleBounds().Width - positionX;
                 float w1 = (float)((float)imageData.GetWidth() /
-                    (float)imageData.DpiY() * 72.0);
+                    (float)imageData.DpiX() * 72.0);
                 if (w1 < width)
                     width = w1;
             }
@@ -188,8 +188,8 @@ namespace SelectPdf
             // the width was given or computed.
             if (imageHeight <= 0)
             {
-                float wcm = (float)imageData.GetWidth() / (float)imageData.DpiY();
-                float hcm = (float)imageData.GetHeight() / (float)imageData.DpiX();
+                float wcm = (float)imageData.GetWidth() / (float)imageData.DpiX();
+                float hcm = (float)imageData.GetHeight() / (float)imageData.DpiY();
 
                 height = width * hcm / wcm;
             }
