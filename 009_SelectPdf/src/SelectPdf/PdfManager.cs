@@ -236,6 +236,7 @@ namespace SelectPdf
             {
                 MemoryStream ms = new MemoryStream();
                 document.Save(ms);
+                ms.Position = 0;
 
                 // The password is applied to the bytes produced by document.Save, not to the
                 // source object.
