@@ -132,8 +132,28 @@ namespace SelectPdf
           this.printDocument.PrintPage -= new PrintPageEventHandler(this.OnPrintPage);
           this.printDocument.QueryPageSettings += new QueryPageSettingsEventHandler(this.OnQueryPageSettings);
           this.printDocument.PrintPage += new PrintPageEventHandler(this.OnPrintPage);
-          this.printDocument.Print();
+          try
+          {
+            this.printDocument.Print();
+          }
+          finally
+          {
+            this.DisposePageImages();
+          }
         }
+      }
+    }
+
+    private void DisposePageImages()
+    {
+      Image[] images = this.pageImages;
+      this.pageImages = null;
+      if (images == null)
+        return;
+      foreach (Image image in images)
+      {
+        if (image != null)
+          image.Dispose();
       }
     }
 
@@ -410,11 +430,15 @@ namespace SelectPdf
         PointF point = new PointF(0.0f, 0.0f);
         g.DrawString(text, font, solidBrush, point);
         // Images 100 px tall or less get only the top copy.
-        if (img.Height <= 100)
-          return;
-        // The measured text height places the second copy flush with the bottom edge.
-        SizeF sizeF = graphics.MeasureString(text, font);
-        graphics.DrawString(text, font, solidBrush, new PointF(0.0f, (float) img.Height - sizeF.Height));
+        if (img.Height > 100)
+        {
+          // The measured text height places the second copy flush with the bottom edge.
+          SizeF sizeF = graphics.MeasureString(text, font);
+          graphics.DrawString(text, font, solidBrush, new PointF(0.0f, (float) img.Height - sizeF.Height));
+        }
+        font.Dispose();
+        solidBrush.Dispose();
+        graphics.Dispose();
       }
       catch
       {
