@@ -227,6 +227,7 @@ namespace SelectPdf
 			// page so destinations can later be retargeted.
 			Dictionary<PdfObject2, object> pageMap = internalDoc.apod().GetObjectCache();
 			Dictionary<PageBase, object> pageOutlines = internalDoc.BuildObjectIndex();
+			Dictionary<PdfObject2, float[]> pageTransforms = new Dictionary<PdfObject2, float[]>();
 			int pageCount = 0;
 			bool hasOutlines = pageOutlines != null && pageOutlines.Count > 0;
 			float scaleX = 1f;
@@ -341,6 +342,7 @@ namespace SelectPdf
 				// page.
 				page.GetCurrentRecord().aonl(sourceNode, position, targetSize);
 				pageMap[((ISource)sourcePage).Provide()] = page;
+				pageTransforms[((ISource)sourcePage).Provide()] = new float[] { offsetX, offsetY, scaleX, scaleY };
 				pageCount++;
 				if (hasOutlines)
 				{
@@ -382,7 +384,17 @@ namespace SelectPdf
 					rect.Insert(3, new NumericValue(top));
 				}
 			}
-			RelocateDestinations(pageMap, destinations, offsetX, offsetY, scaleX, scaleY);
+			// Each destination is transformed with the scale and offsets of the page it points at.
+			foreach (ObjectArray2 destination in destinations)
+			{
+				float[] transform = null;
+				PropertyBag3 target = (destination != null && destination[0] is ValueReference) ? ((destination[0] as ValueReference).GetValue() as PropertyBag3) : null;
+				if (target == null || !pageTransforms.TryGetValue(target, out transform))
+				{
+					transform = new float[] { offsetX, offsetY, scaleX, scaleY };
+				}
+				RelocateDestinations(pageMap, new List<ObjectArray2> { destination }, transform[0], transform[1], transform[2], transform[3]);
+			}
 			if (hasOutlines)
 			{
 				// Outline relocation runs after all pages exist, so every outline target is
