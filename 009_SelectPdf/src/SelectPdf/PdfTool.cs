@@ -3,8 +3,8 @@
  * password, and reads page count and metadata from it on demand. GetPageCount and GetInfo build
  * the same extraction options from the stored bytes, password, page range and timeout, run the
  * extractor, and parse its secondary blocks into a DocumentInformation that is cached in docInfo.
- * Load must be called before either query. Load never clears docInfo, so after the first
- * successful parse both queries keep returning the cached values.
+ * Load must be called before either query. Each Load clears docInfo, so after the first
+ * successful parse both queries keep returning the cached values until the next Load.
  */
 using System;
 using System.Collections;
@@ -47,6 +47,7 @@ namespace SelectPdf
 			try
 			{
 				pdfBytes = File.ReadAllBytes(fileName);
+				docInfo = null;
 			}
 			catch (Exception ex)
 			{
@@ -71,6 +72,7 @@ namespace SelectPdf
 				pdfBytes = File.ReadAllBytes(fileName);
 				// Set only after the read succeeds, so a failed load keeps the previous password.
 				this.password = password;
+				docInfo = null;
 			}
 			catch (Exception ex)
 			{
@@ -87,6 +89,7 @@ namespace SelectPdf
 			try
 			{
 				pdfBytes = ReadAllBytes(stream);
+				docInfo = null;
 			}
 			catch (Exception ex)
 			{
@@ -108,6 +111,7 @@ namespace SelectPdf
 			{
 				pdfBytes = ReadAllBytes(stream);
 				this.password = password;
+				docInfo = null;
 			}
 			catch (Exception ex)
 			{
@@ -124,6 +128,7 @@ namespace SelectPdf
 			try
 			{
 				pdfBytes = fileBytes;
+				docInfo = null;
 			}
 			catch (Exception ex)
 			{
@@ -145,6 +150,7 @@ namespace SelectPdf
 			{
 				pdfBytes = fileBytes;
 				this.password = password;
+				docInfo = null;
 			}
 			catch (Exception ex)
 			{
@@ -289,9 +295,13 @@ namespace SelectPdf
 						// No secondary blocks leaves docInfo null, so the next call runs the
 						// extractor again.
 						docInfo = ParseDocInfo(task.GetSecondaryBlocks());
+						if (docInfo != null)
+						{
+							docInfo.PageCount = task.GetBaseOffset();
+						}
 					}
-					// The first call returns GetBaseOffset, while later calls return the parsed
-					// PageCount, which is 0 when that entry could not be read.
+					// The first call returns GetBaseOffset, and later calls return the cached
+					// PageCount, which holds the same value.
 					result = task.GetBaseOffset();
 				}
 				catch (Exception ex)
