@@ -1655,9 +1655,9 @@ namespace SelectPdf
 							if (target.GetSortOrder() > 0 && target.GetSortOrder() <= pageCount)
 							{
 								RectangleF bounds = target.GetBounds();
-								double top = bounds.Y * scale;
+								double top = bounds.Y * scale + offsetY;
 								top = Math.Round(top, 3);
-								double left = bounds.X * scale;
+								double left = bounds.X * scale + offsetX;
 								int targetPage = target.GetSortOrder() - 1;
 
 								// Uses half-open bounds, so a target exactly on the clip's bottom
@@ -1927,14 +1927,17 @@ namespace SelectPdf
 			options.PoolSize = PostLoadingScriptDelayAfter;
 			options.Footer = CustomCSS;
 			options.Pretty = StartupMode == HtmlToPdfStartupMode.Manual;
-			options.Prefix = LoginOptions.LoginPage;
-			options.Suffix = LoginOptions.UsernameFieldSelector;
-			options.Separator = LoginOptions.PasswordFieldSelector;
-			options.Culture = LoginOptions.SubmitButtonSelector;
-			options.TimeZone = LoginOptions.Username;
-			options.Encoding = LoginOptions.Password;
-			options.Retries = LoginOptions.DelayBefore;
-			options.Offset = LoginOptions.DelayAfter;
+			if (LoginOptions != null)
+			{
+				options.Prefix = LoginOptions.LoginPage;
+				options.Suffix = LoginOptions.UsernameFieldSelector;
+				options.Separator = LoginOptions.PasswordFieldSelector;
+				options.Culture = LoginOptions.SubmitButtonSelector;
+				options.TimeZone = LoginOptions.Username;
+				options.Encoding = LoginOptions.Password;
+				options.Retries = LoginOptions.DelayBefore;
+				options.Offset = LoginOptions.DelayAfter;
+			}
 			options.Password = ExternalBrowserEndpoint;
 			options.KeepAlive = DrawBackground;
 			options.Locale = ProxyOptions.HostName;
