@@ -220,8 +220,8 @@ namespace SelectPdf
                 parameters.Param[0] = parameter;
                 parameters.Param[1] = new EncoderParameter(System.Drawing.Imaging.Encoder.Compression, (long)EncoderValue.LastFrame);
                 image.SaveAdd(parameters);
-                // Returns the stream's underlying buffer rather than a copy made with ToArray.
-                return result.GetBuffer();
+                // Returns a copy of the written bytes made with ToArray.
+                return result.ToArray();
             }
             catch (Exception ex)
             {
@@ -329,6 +329,9 @@ namespace SelectPdf
                     // at the last pixel row.
                     g.DrawString(text, font, brush, new PointF(0, img.Height - stringSize.Height));
                 }
+                font.Dispose();
+                brush.Dispose();
+                g.Dispose();
             }
             catch
             {
