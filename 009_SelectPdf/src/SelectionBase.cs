@@ -78,7 +78,7 @@ abstract class SelectionBase : VisualElement
         }
 
         // Items are matched on their first value. If none match, voice keeps its previous value.
-        for (int i = 0; i < voices.GetCount(); i++)
+        for (int i = 0; i < GetItems().GetCount(); i++)
         {
             if (value == voices[i].GetFirst())
             {
@@ -88,7 +88,7 @@ abstract class SelectionBase : VisualElement
         }
 
         TextPair v = voices[voice];
-        if (v.GetSecond() != value)
+        if (v.GetFirst() != value && v.GetSecond() != value)
         {
             v.SetSecond(value);
         }
