@@ -14,12 +14,12 @@ internal sealed class SequencePair : DerEncodableBase
         second = OctetStringValue.GetInstance(seq[1]);
     }
 
-    public SequencePair FromTemplate(ResourceKey key, bool isExplicit)
+    public static SequencePair FromTemplate(ResourceKey key, bool isExplicit)
     {
         return FromObject(EncodableSequence.ParseEncodable(key, isExplicit));
     }
 
-    public SequencePair FromObject(object obj)
+    public static SequencePair FromObject(object obj)
     {
         if (obj == null || obj is SequencePair)
             return (SequencePair)obj;
