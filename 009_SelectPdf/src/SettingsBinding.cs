@@ -120,7 +120,7 @@ internal sealed class SettingsBinding : PdfObject
         // After a match is cached, later calls return it without scanning again. If no entry has a
         // name, defaultItem stays null, the scan repeats on the next call, and ApplyNameFlag(true)
         // throws from SetValueObject.
-        if (this.defaultItem == null)
+        if (this.defaultItem == null && this.GetParentTable() != null)
         {
             foreach (FormEntry entry in this.writer.WriteObject(this.GetParentTable().GetItem(StringResolver.Decode(-75685673))) as NamedObjectTable)
             {
