@@ -5,8 +5,8 @@
  * alignment sit in a nested dictionary that may be held inline or behind an indirect reference,
  * while the two names sit directly on the top-level dictionary. Each setter updates its cache
  * first and then writes to the same place. The settings field starts as an empty bag and points at
- * the annotation only after the first accessor call, and Provide hands out whichever it currently
- * holds.
+ * the annotation only after the first accessor call, and Provide hands out the annotation when there
+ * is one and the settings field otherwise.
  */
 using System;
 
@@ -501,11 +501,11 @@ public sealed class SettingsPanel : ISource
 	}
 
 	/// <summary>
-	/// Returns the empty initial bag until an accessor has run, and the annotation's dictionary
-	/// afterwards.
+	/// Returns the annotation's dictionary when the panel has an annotation, and the empty initial
+	/// bag otherwise.
 	/// </summary>
 	PdfObject2 ISource.Provide()
 	{
-		return this.settings;
+		return (PropertyBag3)this.annotation ?? this.settings;
 	}
 }
