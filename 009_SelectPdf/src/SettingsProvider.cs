@@ -41,7 +41,8 @@ public sealed class SettingsProvider : ISource
 
     internal SettingsMap BuildSnapshot()
     {
-        // Each call adds every pair into the same map object rather than a new one.
+        // Each call builds a new map object from the current pairs.
+        snapshot = new SettingsMap();
         foreach (KeyValuePair<string, string> kp in values)
             snapshot.Add(kp.Key, kp.Value);
         return snapshot;
