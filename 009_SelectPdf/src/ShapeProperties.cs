@@ -52,20 +52,20 @@ internal sealed class ShapeProperties : ISource
 	}
 
 	/// <summary>
-	/// Null is accepted; a non-null array must hold at least 12 values, and the check runs after
+	/// Null is accepted; a non-null array must hold at least 12 values, and the check runs before
 	/// the field is assigned.
 	/// </summary>
 	public void DashPattern(float[] value)
 	{
-		border = value;
-		if (border != null)
+		if (value != null)
 		{
-			if (border.Length < 12)
+			if (value.Length < 12)
 			{
 				throw new ArgumentOutOfRangeException(StringResolver.Decode(-75574411),
 					StringResolver.Decode(-75574486));
 			}
 		}
+		border = value;
 	}
 
 	public float Opacity()
@@ -194,7 +194,7 @@ internal sealed class ShapeProperties : ISource
 		if (uri != null && uri.Length > 0)
 		{
 			Values()[StringResolver.Decode(-75575051)] = new PdfName(StringResolver.Decode(-75575166));
-			Values()[StringResolver.Decode(-75575144)] = new PdfName(name);
+			Values()[StringResolver.Decode(-75575144)] = new PdfName(uri);
 		}
 		else
 		{
