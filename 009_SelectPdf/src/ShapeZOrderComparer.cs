@@ -1,7 +1,7 @@
 /*
  * Orders text regions for sorting. Lower priority comes first, then the higher top edge, then the
  * left edge; among equal positions, the taller region and then the wider region come first.
- * Position and size differences are returned as truncated ints, and regions that match on every
+ * Position and size differences are returned as their sign, and regions that match on every
  * key give -1.
  */
 using System;
@@ -34,8 +34,8 @@ internal sealed class ShapeZOrderComparer : IComparer
         {
             rectangle = diagnostic1.GetBounds();
             RectangleF rect = diagnostic2.GetBounds();
-            // Example: a Y of 10.0 against 4.5 returns 5, which places a after b.
-            return (int)(rectangle.Y - rect.Y);
+            // Example: a Y of 10.0 against 4.5 returns a positive value, which places a after b.
+            return Math.Sign(rectangle.Y - rect.Y);
         }
         rectangle = diagnostic2.GetBounds();
         left = rectangle.X;
@@ -44,7 +44,7 @@ internal sealed class ShapeZOrderComparer : IComparer
         {
             rectangle = diagnostic1.GetBounds();
             RectangleF rect = diagnostic2.GetBounds();
-            return (int)(rectangle.X - rect.X);
+            return Math.Sign(rectangle.X - rect.X);
         }
         rectangle = diagnostic2.GetBounds();
         left = rectangle.Height;
@@ -53,9 +53,9 @@ internal sealed class ShapeZOrderComparer : IComparer
         {
             rectangle = diagnostic1.GetBounds();
             RectangleF rect = diagnostic2.GetBounds();
-            // The reversed sign puts the larger box first: heights of 20 against 30 return 10, so
-            // a sorts after b.
-            return (int)(-rectangle.Height + rect.Height);
+            // The reversed sign puts the larger box first: heights of 20 against 30 return a positive
+            // value, so a sorts after b.
+            return Math.Sign(-rectangle.Height + rect.Height);
         }
         rectangle = diagnostic2.GetBounds();
         left = rectangle.Width;
@@ -64,7 +64,7 @@ internal sealed class ShapeZOrderComparer : IComparer
         {
             rectangle = diagnostic1.GetBounds();
             RectangleF rect = diagnostic2.GetBounds();
-            return (int)(-rectangle.Width + rect.Width);
+            return Math.Sign(-rectangle.Width + rect.Width);
         }
 
         return -1;
