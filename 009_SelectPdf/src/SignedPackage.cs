@@ -202,7 +202,7 @@ internal sealed class SignedPackage
         {
                 // Keeps the first element as the identifier; an element of another type stores
                 // null.
-                identifier = (response as EncodableSequence)[0] as ObjectIdentifierValue;
+                identifier = (response is EncodableSequence) ? (response as EncodableSequence)[0] as ObjectIdentifierValue : null;
                 return EncodeStored();
         }
 
