@@ -539,6 +539,16 @@ internal sealed class GraphicsCache
     public void Reset()
     {
         DisposeSlots();
+        if(canvas != null)
+        {
+            canvas.Dispose();
+            canvas = null;
+        }
+        if(canvasImage != null)
+        {
+            canvasImage.Dispose();
+            canvasImage = null;
+        }
     }
     
     public System.Drawing.Font GetFont(int a)
