@@ -233,6 +233,7 @@ internal partial class SortedList2 : IDictionary, ICloneable {
         public SortedList2 CloneDeep() {            
         int count = Count;
         SortedList2 clone = new SortedList2(count + 1);
+        clone.comparer = comparer;
 
         for (int i = 0; i < count; ++i)
         {
@@ -357,7 +358,7 @@ internal partial class SortedList2 : IDictionary, ICloneable {
         ide.Reset();
         
         while(ide.MoveNext()) {
-            if(ide.Value.Equals(value)) {
+            if(Object.Equals(ide.Value, value)) {
                 objKey = ide.Key;
                 break;
             }
@@ -872,6 +873,58 @@ internal partial class SortedList2 : IDictionary, ICloneable {
         /// </summary>
         public override IDictionaryEnumerator GetEnumerator() {
             lock(root) { return list.GetEnumerator(); }
+        }
+
+        public override bool ContainsKey(Object key) {
+            lock(root) { return list.ContainsKey(key); }
+        }
+
+        public override IList GetKeyList() {
+            lock(root) { return list.GetKeyList(); }
+        }
+
+        public override IList GetValueList() {
+            lock(root) { return list.GetValueList(); }
+        }
+
+        public override int IndexOfKey(Object key) {
+            lock(root) { return list.IndexOfKey(key); }
+        }
+
+        public override Object GetByIndex(int index) {
+            lock(root) { return list.GetByIndex(index); }
+        }
+
+        public override Object GetKey(int index) {
+            lock(root) { return list.GetKey(index); }
+        }
+
+        public override bool ContainsValue(Object value) {
+            lock(root) { return list.ContainsValue(value); }
+        }
+
+        public override int IndexOfValue(Object value) {
+            lock(root) { return list.IndexOfValue(value); }
+        }
+
+        public override void RemoveAt6(int index) {
+            lock(root) { list.RemoveAt6(index); }
+        }
+
+        public override void SetValueAt(int index, Object value) {
+            lock(root) { list.SetValueAt(index, value); }
+        }
+
+        public override int Capacity() {
+            lock(root) { return list.Capacity(); }
+        }
+
+        public override void SetCapacity(int value) {
+            lock(root) { list.SetCapacity(value); }
+        }
+
+        public override void TrimToSize() {
+            lock(root) { list.TrimToSize(); }
         }
 
         public override void Remove(Object key) {
