@@ -8,6 +8,7 @@ internal sealed class SourceFile : ISource
     private string displayName;
     private TimestampedRecord record;
     private PdfStream2 stream;
+    private bool dataEncoded;
 
     public SourceFile(string path)
     {
@@ -98,6 +99,7 @@ internal sealed class SourceFile : ISource
     public void SetFileData(byte[] data)
     {
         fileData = data;
+        dataEncoded = false;
     }
 
     public string GetDisplayName()
@@ -149,12 +151,14 @@ internal sealed class SourceFile : ISource
                 this.fileData = codec.Encode(reader.ReadBytes((int)file.Length));
                 reader.Close();
                 fromFile = true;
+                this.dataEncoded = true;
             }
         }
-        else
+        else if (!this.dataEncoded)
         {
             FlateCodec codec = new FlateCodec(CompressionLevel2.Best);
             this.fileData = codec.Encode(this.fileData);
+            this.dataEncoded = true;
         }
 
         this.stream.ClearContent();
@@ -162,7 +166,7 @@ internal sealed class SourceFile : ISource
         if (this.fileData != null)
         {
             this.stream.GetStream().Write(this.fileData, 0, this.fileData.Length);
-            if (fromFile)
+            if (fromFile || this.dataEncoded)
             {
                 this.stream.SetFilterName(StringResolver.Decode(-75501101));
             }
