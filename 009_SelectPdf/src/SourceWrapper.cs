@@ -138,8 +138,14 @@ internal sealed class SourceWrapper : NamedObjectTable, ImageSource, IResourcePr
 		{
 			return false;
 		}
-		// Non-wrappers are unequal; wrappers compare inner encoders with IsEquivalentTo.
-		return GetInnerVp().IsEquivalentTo(other.GetInnerVp());
+		// Non-wrappers are unequal; wrappers compare inner encoders with IsEquivalentTo,
+		// or their sources by reference when this source is not an encoder.
+		FrameImageEncoder inner = GetInnerVp();
+		if (inner == null)
+		{
+			return (object)source == (object)other.source;
+		}
+		return inner.IsEquivalentTo(other.GetInnerVp());
 	}
 
 	public override void WriteTo(CompressingWriter A_1)
