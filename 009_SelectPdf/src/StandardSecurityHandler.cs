@@ -206,7 +206,7 @@ public sealed class StandardSecurityHandler
     }
     
     internal string GetUserPassword() {
-        if ((encryptMetadata == true)) {
+        if ((userPassword == null)) {
             return string.Empty;
         }
         return userPassword;
@@ -356,15 +356,15 @@ public sealed class StandardSecurityHandler
         copy.SetOwnerPassword(GetOwnerPassword());
         copy.SetUserPassword(GetUserPassword());
         copy.SetPermissions(GetPermissions());
-        copy.documentId = (documentId.Clone() as byte[]);
+        copy.documentId = ((documentId != null) ? (documentId.Clone() as byte[]) : null);
         copy.rc4Box = (rc4Box.Clone() as byte[]);
         copy.revisionOverride = revisionOverride;
         if ((encryptionKey != null)) {
             copy.encryptionKey = (encryptionKey.Clone() as byte[]);
         }
         copy.rc4Box = (rc4Box.Clone() as byte[]);
-        copy.ownerEntry = (ownerEntry.Clone() as byte[]);
-        copy.userEntry = (userEntry.Clone() as byte[]);
+        copy.ownerEntry = ((ownerEntry != null) ? (ownerEntry.Clone() as byte[]) : null);
+        copy.userEntry = ((userEntry != null) ? (userEntry.Clone() as byte[]) : null);
         copy.entriesComputed = entriesComputed;
         copy.needsRebuild = needsRebuild;
         copy.permissionsSet = permissionsSet;
@@ -838,6 +838,7 @@ public sealed class StandardSecurityHandler
         array2 = CreateInitVector();
         CbcCipher engine;
         engine = new CbcCipher(key, array2, true);
+        stream.Write(array2, 0, array2.Length);
         array = new byte[engine.GetUpdateLength(data.Length)];
         engine.Update(data, 0, data.Length, array, 0);
         stream.Write(array, 0, array.Length);
