@@ -115,7 +115,7 @@ internal sealed class StatusStamp : ContentElement
 
             // A translucent stamp passes its opacity to the new overlay's form writer through
             // WriteFontSize.
-            if (this.Opacity() < 1.0F)
+            if (this.Opacity() < 1.0F && this.overlay != null && this.overlay.Fill() != null)
             {
                 this.overlay.Fill().GetOrCreateWriter().WriteFontSize(this.Opacity());
             }
@@ -423,8 +423,8 @@ internal sealed class StatusStamp : ContentElement
     /// <returns>The font used to draw the text.</returns>
     private Font CreateTextFont()
     {
-        // A new Font is created on every call, and CreateAppearance calls GetTextFont twice: once
-        // for the family and once for the size of 21.
+        // A new Font is created on every call, and CreateAppearance calls GetTextFont once for
+        // both the family and the size of 21.
         return new Font(StringResolver.Decode(-75563962), 21.0F);
     }
 
@@ -599,11 +599,17 @@ internal sealed class StatusStamp : ContentElement
         // The text is centered at (textWidth/2, 15) in the unscaled box, over the frame drawn from
         // x 2 to textWidth+2. Casting FontStyle.Italic to int selects the italic style for the
         // path.
-        pGraphPath.AddString(this.statusText, this.GetTextFont().FontFamily, (int) FontStyle.Italic, this.GetTextFont().Size, new PointF(this.textWidth / 2f, 15.0F), format);
+        using (Font textFont = this.GetTextFont())
+        {
+            pGraphPath.AddString(this.statusText, textFont.FontFamily, (int) FontStyle.Italic, textFont.Size, new PointF(this.textWidth / 2f, 15.0F), format);
+        }
 
         // The glyph outlines become a BezierPath so they can be filled as vector shapes rather
         // than drawn as text.
         path = new BezierPath(pGraphPath.PathPoints, pGraphPath.PathTypes);
+
+        pGraphPath.Dispose();
+        format.Dispose();
 
         if (path != null)
         {
@@ -698,7 +704,7 @@ internal sealed class StatusStamp : ContentElement
             {
                 // For 270, 180 and 90 degrees, the matrix rotates the contents and translates them
                 // by the pair of array values that belongs to that angle.
-                transMatrix = new ObjectArray2(new float[] { 0.0F, -1F, 1F, 0.0F, ((NumericValue) aTransform[1]).FloatValue(), ((NumericValue) aTransform[2]).FloatValue() });
+                transMatrix = new ObjectArray2(new float[] { 0.0F, -1F, 1F, 0.0F, -((NumericValue) aTransform[1]).FloatValue(), ((NumericValue) aTransform[2]).FloatValue() });
             }
             else if (this.Rotation() == Rotation2.RotateAngle180)
             {
