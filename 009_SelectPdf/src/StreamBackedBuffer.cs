@@ -45,9 +45,9 @@ using System.IO;
 
 		internal override long Size()
 		{
-			// A positive Length is used as is. Otherwise, asking for the byte at int.MaxValue
-			// forces the whole stream to be read, so totalLength becomes known.
-			if (this.stream.Length > 0L)
+			// A positive Length of a seekable stream is used as is. Otherwise, asking for the byte at
+			// int.MaxValue forces the whole stream to be read, so totalLength becomes known.
+			if (this.stream.CanSeek && this.stream.Length > 0L)
 			{
 				return this.stream.Length;
 			}
