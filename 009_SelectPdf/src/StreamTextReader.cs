@@ -81,6 +81,10 @@ internal sealed class StreamTextReader : TextReader
 	{
 		string text = string.Empty;
 		int current = stream.ReadByte();
+		if (current == -1)
+		{
+			return null;
+		}
 		while (current != -1 && !IsLineBreak((char)current))
 		{
 			text = text.Insert(text.Length, ((char)current).ToString());
@@ -88,9 +92,13 @@ internal sealed class StreamTextReader : TextReader
 		}
 		// After a carriage return, a following line feed is consumed as part of the same break;
 		// otherwise the extra byte read is given back.
-		if (current == 13 && stream.ReadByte() != 10)
+		if (current == 13)
 		{
-			stream.Position--;
+			int next = stream.ReadByte();
+			if (next != 10 && next != -1)
+			{
+				stream.Position--;
+			}
 		}
 		return text;
 	}
