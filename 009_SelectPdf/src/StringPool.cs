@@ -26,7 +26,7 @@ internal sealed class StringPool
 	private string[] names;
 	/// <summary>
 	/// Reverse of names, built once by BuildCodes. Two slots can hold equal strings, but each key
-	/// appears here once, paired with the highest index that carries it. Because BuildCodes never
+	/// appears here once, paired with the lowest index that carries it. Because BuildCodes never
 	/// rebuilds, this reflects names as they stood at the end of the Init method; a later change to
 	/// names would not show up here.
 	/// </summary>
@@ -161,8 +161,8 @@ internal sealed class StringPool
 	/// Builds the default table. Slots are written out of numeric order, but every index appears
 	/// once, so the order of the writes has no effect. Indices 0–23, 127, 159, 173 and 209 are
 	/// never written and keep the filler. If the filler equals none of the written strings, GetCode
-	/// on the filler returns 209, the highest unwritten index, because BuildCodes lets later
-	/// indices overwrite earlier ones.
+	/// on the filler returns 0, the lowest unwritten index, because BuildCodes keeps the first
+	/// index it meets for each string.
 	/// </summary>
 	private static void InitDefaultInstance()
 	{
@@ -422,7 +422,7 @@ internal sealed class StringPool
 	/// <summary>
 	/// Builds the page table with its own name. Slots 0–31, 127, 129, 141, 143, 144, 157 and 210
 	/// are never written and keep the filler. If the filler equals no written string, GetCode on it
-	/// returns 210, the highest of those indices.
+	/// returns 0, the lowest of those indices.
 	/// </summary>
 	private static void InitPageInstance()
 	{
@@ -432,8 +432,8 @@ internal sealed class StringPool
 		// name-to-instance round trip work for this table.
 		GetPageInstance().SetName(StringResolver.Decode(-75517404));
 		// Slot 173 gets the key also written to slot 45 below, and slot 160 gets the key written
-		// to slot 32. When two slots hold equal strings, BuildCodes keeps the higher index. So
-		// GetCode returns 173 and 160 for those strings, never 45 or 32.
+		// to slot 32. When two slots hold equal strings, BuildCodes keeps the lower index. So
+		// GetCode returns 45 and 32 for those strings, never 173 or 160.
 		GetPageInstance().names[ 173 ] = StringResolver.Decode(-75715380);
 		GetPageInstance().names[ 160 ] = StringResolver.Decode(-75561101);
 		// Slot 135 here takes the key that the default table puts at 130. The same string
@@ -590,8 +590,8 @@ internal sealed class StringPool
 		GetPageInstance().names[ 253 ] = StringResolver.Decode(-75506603);
 		GetPageInstance().names[ 254 ] = StringResolver.Decode(-75548460);
 		GetPageInstance().names[ 255 ] = StringResolver.Decode(-75506420);
-		// Repeats the key already written to slot 160. Since 160 is the higher index, BuildCodes
-		// maps that string to 160 and no name maps back to 32.
+		// Repeats the key already written to slot 160. Since 32 is the lower index, BuildCodes
+		// maps that string to 32 and no name maps back to 160.
 		GetPageInstance().names[ 32 ] = StringResolver.Decode(-75561101);
 		GetPageInstance().names[ 33 ] = StringResolver.Decode(-75725071);
 		GetPageInstance().names[ 34 ] = StringResolver.Decode(-75537633);
@@ -605,8 +605,8 @@ internal sealed class StringPool
 		GetPageInstance().names[ 42 ] = StringResolver.Decode(-75696652);
 		GetPageInstance().names[ 43 ] = StringResolver.Decode(-75535966);
 		GetPageInstance().names[ 44 ] = StringResolver.Decode(-75702076);
-		// Repeats the key written to slot 173 at the top, so GetCode for that string returns 173,
-		// not 45.
+		// Repeats the key written to slot 173 at the top, so GetCode for that string returns 45,
+		// not 173.
 		GetPageInstance().names[ 45 ] = StringResolver.Decode(-75715380);
 		GetPageInstance().names[ 46 ] = StringResolver.Decode(-75535007);
 		GetPageInstance().names[ 47 ] = StringResolver.Decode(-75561303);
@@ -669,7 +669,7 @@ internal sealed class StringPool
 	/// <summary>
 	/// Builds the script table. Slots 0–31, 127, 173, 176, 178, 179, 182–186, 189, 195, 197, 198,
 	/// 215 and 240 keep the filler. If the filler equals no written string, GetCode on it returns
-	/// 240, the highest of those.
+	/// 0, the lowest of those.
 	/// </summary>
 	private static void InitScriptInstance()
 	{
@@ -678,8 +678,8 @@ internal sealed class StringPool
 		// The key matches the script branch of FindByName and is also used by InitStyleInstance.
 		// As a result, both the script and style instances report the same name.
 		GetScriptInstance().SetName(StringResolver.Decode(-75517411));
-		// Slot 202 takes the key that slot 32 takes below, so BuildCodes maps that string to 202,
-		// the higher index.
+		// Slot 202 takes the key that slot 32 takes below, so BuildCodes maps that string to 32,
+		// the lower index.
 		GetScriptInstance().names[ 202 ] = StringResolver.Decode(-75561101);
 		// Slot 224 takes the key the default table puts at 130. The same string is code 130 in one
 		// table and 224 in this one.
@@ -831,7 +831,7 @@ internal sealed class StringPool
 		GetScriptInstance().names[ 253 ] = StringResolver.Decode(-75714786);
 		GetScriptInstance().names[ 254 ] = StringResolver.Decode(-75531871);
 		GetScriptInstance().names[ 255 ] = StringResolver.Decode(-75699957);
-		// Repeats the key of slot 202, so no string maps back to 32 in this table.
+		// Repeats the key of slot 202, so no string maps back to 202 in this table.
 		GetScriptInstance().names[ 32 ] = StringResolver.Decode(-75561101);
 		GetScriptInstance().names[ 33 ] = StringResolver.Decode(-75725071);
 		GetScriptInstance().names[ 34 ] = StringResolver.Decode(-75537633);
@@ -907,7 +907,7 @@ internal sealed class StringPool
 	/// Builds the style table. Up to the block near the end, it writes the same keys at the same
 	/// slots as the script table, except that it leaves 202 and 219 unwritten there. The closing
 	/// block then fills the script table's unwritten upper slots. That leaves only 0–31, 127 and
-	/// 202 at the filler, so GetCode on the filler returns 202 if it equals no written string.
+	/// 202 at the filler, so GetCode on the filler returns 0 if it equals no written string.
 	/// </summary>
 	private static void InitStyleInstance()
 	{
@@ -1224,17 +1224,17 @@ internal sealed class StringPool
 		for ( ; i < 256; i++ )
 		{
 			// Every slot receives the string from the same key, with one Decode call per slot, 256
-			// in all. Because BuildCodes walks upward and overwrites, the filler ends up mapped to
-			// the highest slot the Init method did not write: 209 for default, 210 for page, 240
-			// for script and 202 for style.
+			// in all. Because BuildCodes walks upward and keeps the first index, the filler ends up
+			// mapped to the lowest slot the Init method did not write: 0 for default, page, script
+			// and style.
 			names[ i ] = StringResolver.Decode(-75514211);
 		}
 	}
 	/// <summary>
-	/// Walks names from index 0 upward and sets codes[name] = index. The dictionary indexer
-	/// replaces the value on a repeated key instead of throwing, so when equal strings fill several
-	/// slots, the highest index wins. For example, page slots 45 and 173 share a key, index 45 is
-	/// written first and 173 then overwrites it, so GetCode returns 173.
+	/// Walks names from index 0 upward and sets codes[name] = index. A key already in the map is
+	/// skipped rather than replaced, so when equal strings fill several
+	/// slots, the lowest index wins. For example, page slots 45 and 173 share a key, index 45 is
+	/// written first and 173 is then skipped, so GetCode returns 45.
 	/// </summary>
 	private void BuildCodes()
 	{
@@ -1252,7 +1252,7 @@ internal sealed class StringPool
 		{
 			// Dictionary keys cannot be null, so a null slot is left out. GetCode can never return
 			// such an index, and GetStringsCopy still shows it as null.
-			if ( names[ i ] != null )
+			if ( names[ i ] != null && !codes.ContainsKey( names[ i ] ) )
 			{
 				// (byte)i is exact for 0–255. A longer array from KeyNameTable would wrap in an
 				// unchecked context, 256 to 0 and 300 to 44, and would throw OverflowException in
@@ -1273,7 +1273,7 @@ internal sealed class StringPool
 	/// Reads the map built by BuildCodes using the dictionary's default ordinal, case-sensitive
 	/// comparison. A string that is not in the table throws KeyNotFoundException and null throws
 	/// ArgumentNullException; neither case returns a default code. For a string held in several
-	/// slots, the result is the highest of those slots.
+	/// slots, the result is the lowest of those slots.
 	/// </summary>
 	public byte GetCode( string value )
 	{
