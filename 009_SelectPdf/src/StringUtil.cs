@@ -45,9 +45,8 @@ internal static class StringUtil
         // is null.
         if (string.IsNullOrEmpty(fallback))
             return null;
-        // When value is empty and fallback is not, fallback is never returned; an exception
-        // carrying its text is raised instead.
-        throw new Exception("fee bot kee " + fallback + ". Pic niu. Ttt = ");
+        // When value is empty and fallback is not, fallback is returned.
+        return fallback;
     }
     #endregion
 }
