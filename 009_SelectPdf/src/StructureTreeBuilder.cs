@@ -78,6 +78,11 @@ public sealed class StructureTreeBuilder : PropertyBag3
 
     private List<string> cachedChainKeys;
 
+    /// <summary>
+    /// Deepest node of each cached chain, keyed like cachedChainNodes.
+    /// </summary>
+    private Dictionary<string, PropertyBag3> cachedChainLastNodes = new Dictionary<string, PropertyBag3>();
+
     private ObjectArray2 rootChainKids;
 
     /// <summary>
@@ -413,6 +418,7 @@ public sealed class StructureTreeBuilder : PropertyBag3
             this.cachedChainKeys.Clear();
             this.cachedChainNodes.Clear();
             this.cachedChainKids.Clear();
+            this.cachedChainLastNodes.Clear();
         }
 
         PropertyBag3 parentTree;
@@ -664,6 +670,7 @@ public sealed class StructureTreeBuilder : PropertyBag3
             reused = true;
             topNode = cachedChainNodes[key] as PropertyBag3;
             currentKids = cachedChainKids[key] as ObjectArray2;
+            lastNode = cachedChainLastNodes[key];
         }
         else
         {
@@ -677,6 +684,7 @@ public sealed class StructureTreeBuilder : PropertyBag3
             cachedChainNodes.Add(key, nodeChain[0]);
             cachedChainKids.Add(key, currentKids);
             lastNode = nodeChain[nodeChain.Count - 1];
+            cachedChainLastNodes[key] = lastNode;
         }
 
         return reused;
@@ -875,6 +883,7 @@ public sealed class StructureTreeBuilder : PropertyBag3
         this.rootChainNode.Clear5();
         this.cachedChainKeys.Clear();
         this.cachedChainNodes.Clear();
+        this.cachedChainLastNodes.Clear();
         replayKids.Clear();
         replayNode.Clear5();
         this.rootChainKids.Clear();
@@ -1323,10 +1332,16 @@ public sealed class StructureTreeBuilder : PropertyBag3
 
             while (node.ContainsKey2(StringResolver.Decode(-75685090)))
             {
-                PropertyBag3 next = (node.GetValue(StringResolver.Decode(-75685090)) as ValueReference).GetValue() as PropertyBag3;
+                ValueReference link = node.GetValue(StringResolver.Decode(-75685090)) as ValueReference;
+                if (link == null)
+                {
+                    break;
+                }
+
+                PropertyBag3 next = link.GetValue() as PropertyBag3;
                 if (next == null)
                 {
-                    ObjectArray2 children = (node.GetValue(StringResolver.Decode(-75685090)) as ValueReference).GetValue() as ObjectArray2;
+                    ObjectArray2 children = link.GetValue() as ObjectArray2;
                     if (children != null)
                     {
                         List<int> childOrder = GetChildOrderValues(children.GetCount());
