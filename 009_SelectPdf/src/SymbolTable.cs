@@ -51,16 +51,15 @@ internal sealed class SymbolTable
 	}
 
 	/// <summary>
-	/// Recomputes the total from scratch as the sum of frequencies[0] through frequencies[index]
-	/// only. For example, with {3, 5, 2}, UpdateFrequency(1, 4) gives 3 + 4 = 7 and leaves out the
-	/// 2.
+	/// Recomputes the total from scratch as the sum of every entry in frequencies. For example,
+	/// with {3, 5, 2}, UpdateFrequency(1, 4) gives 3 + 4 + 2 = 9.
 	/// </summary>
 	public void UpdateFrequency(int index, int frequency)
 	{
 		frequencies[index] = frequency;
 		cumulativeTotal = 0;
 		int num = 0;
-		while (num <= index)
+		while (num < frequencies.Length)
 		{
 			cumulativeTotal += frequencies[num];
 			num++;
