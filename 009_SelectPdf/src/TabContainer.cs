@@ -32,7 +32,7 @@ internal sealed class TabContainer : DrawableElement2, IContainer, IFormField2
             // name.
             IWidget result = null;
             int i = 0;
-            for (result = (GetItems()[i] as IWidget); result.ResourceKey() != name && i < GetItems().Count; result = (GetItems()[i] as IWidget))
+            for (result = null; i < GetItems().Count && (result = (GetItems()[i] as IWidget)).ResourceKey() != name; result = null)
                 i++;
             return result;
         }
