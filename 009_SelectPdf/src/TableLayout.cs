@@ -1064,8 +1064,8 @@ internal sealed class TableLayout : ShapeMeasurerBase
                 {
                     this.ResetLayouts(layouts, count, texts);
                     this.lastSplitRow = row;
-                    height = 0f;
-                    break;
+                    this.lastEncodedRow = row;
+                    return 0f;
                 }
                 // A cell adds to the height when space remains or there is no page; on a full page
                 // it keeps all its text for the next page.
@@ -1979,6 +1979,7 @@ internal sealed class TableLayout : ShapeMeasurerBase
         Pen2 pdfClone = new Pen2(System.Drawing.Color.Empty);
         sTable.GetCache().AssignBrushes(pdfClone);
         sTable.GetCache().SetLineBrush(sClone);
+        bool headerEdges = false;
         // Header cells with showBorder get a toggled weight and colored edges, with side edges
         // drawn only under column banding and dropped on an emphasized first or last column.
         if (this.styleRow < 0)
@@ -1990,6 +1991,7 @@ internal sealed class TableLayout : ShapeMeasurerBase
                     if (this.styleColumn != this.GetOwner().GetColumns().GetCount() - 1 || !this.GetOwner().allowResize)
                     {
                         sTable.SetTransport(this.ToggleBold(this.GetOwner().GetOptions().GetOutline().GetTransport()));
+                        headerEdges = true;
                         sTable.GetCache().AssignBrushes(sClone);
                         sTable.GetCache().SetBackBrush(pdfClone);
                         sTable.GetCache().SetForeBrush(pdfClone);
@@ -2010,8 +2012,12 @@ internal sealed class TableLayout : ShapeMeasurerBase
                 }
             }
         }
-        // The edges are reset to the empty pen before the row and column rules below.
-        sTable.GetCache().AssignBrushes(pdfClone);
+        // Except on such header cells, the edges are reset to the empty pen before the row and
+        // column rules below.
+        if (!headerEdges)
+        {
+            sTable.GetCache().AssignBrushes(pdfClone);
+        }
         // Row banding draws a top and bottom line on every row.
         if (this.GetOwner().enabled)
         {
