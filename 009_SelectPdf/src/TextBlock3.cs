@@ -432,8 +432,8 @@ internal sealed partial class TextBlock3
 					canvas.SetLeading(-angle);
 				}
 				RectangleF textBounds = RectangleF.Empty;
-				// Offsets are taken from the moved origin for each angle. Example at 180 with a
-				// 200x15 area: the text box is (-200,-15,200,15), ending at the origin.
+				// Offsets are taken from the moved origin for each angle. Example at 180 with text
+				// width 60 and a 200x15 area: the text box is (-60,-15,200,15).
 				switch (angle)
 				{
 					case 0:
@@ -443,7 +443,7 @@ internal sealed partial class TextBlock3
 						textBounds = new RectangleF(-this.thickness, 0f, area.Width, area.Height);
 						break;
 					case 180:
-						textBounds = new RectangleF(-area.Width, -area.Height, area.Width, area.Height);
+						textBounds = new RectangleF(-textSize.Width, -area.Height, area.Width, area.Height);
 						break;
 					case 270:
 						textBounds = new RectangleF(0f, -area.Height, area.Width, area.Height);
