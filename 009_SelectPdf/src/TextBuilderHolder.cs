@@ -2,15 +2,15 @@ using System.Text;
 
 internal sealed class TextBuilderHolder
 {
-    private static StringBuilder _builder = new StringBuilder();
+    private StringBuilder _builder = new StringBuilder();
 
     public StringBuilder GetBuilder()
     {
-        return TextBuilderHolder._builder;
+        return this._builder;
     }
 
     public void SetBuilder(StringBuilder value)
     {
-        TextBuilderHolder._builder.Append(value);
+        this._builder = value;
     }
 }
