@@ -170,9 +170,11 @@ public abstract class TextElement3 {
 		if (result.Contains(StringResolver.Decode(-75954059)))
 		{
 			int start = result.IndexOf(StringResolver.Decode(-75954059));
-			// The end marker is searched from the start marker onward; if none follows, IndexOf
-			// gives -1 and Substring throws ArgumentOutOfRangeException.
+			// The end marker is searched from the start marker onward; if none follows, the cut
+			// runs to the end of the text.
 			int end = result.IndexOf(StringResolver.Decode(-75684635), start);
+			if (end < 0)
+				end = result.Length;
 			result = result.Substring(start, end - start);
 		}
 		else if (result.Contains(StringResolver.Decode(-75685055)))
@@ -208,6 +210,8 @@ public abstract class TextElement3 {
 		{
 			int start = result.IndexOf(StringResolver.Decode(-75954175));
 			int end = result.IndexOf(StringResolver.Decode(-75684635), start);
+			if (end < 0)
+				end = result.Length;
 			result = result.Substring(start, end - start);
 		}
 		else if (result.Contains(StringResolver.Decode(-75685055)))
