@@ -313,8 +313,8 @@ sealed class TextField2 : AnnotationBase2
             else if (Node.Attributes[StringResolver.Decode(-75685055)] == null)
             {
                 // This branch runs only when there is no min height and the decoded attribute is
-                // absent from Node. It sets the height on the control itself, so the local height
-                // stays 0. An empty value gets one font line plus 0.5.
+                // absent from Node. It sets the height on the control itself and then copies it
+                // into the local height. An empty value gets one font line plus 0.5.
                 if (GetFont() != null)
                 {
                     if (_isTextAreaControl)
@@ -324,6 +324,7 @@ sealed class TextField2 : AnnotationBase2
                     else if (GetFont().MeasureHeight() > GetHeight())
                         SetHeight(GetFont().MeasureHeight() + 0.5f);
                 }
+                height = GetHeight();
             }
             else
                 if (GetMaxHeight() > 0)
@@ -795,9 +796,10 @@ sealed class TextField2 : AnnotationBase2
                     if (_isTextAreaControl)
                         SetText2(_textAreaText);
 
+                    string displayText = GetText2();
                     // The value is replaced by a mask of the same length, for example "abc" with
-                    // '*' becomes "***". The mask is stored through SetText2, so GetText2 returns
-                    // it after Draw.
+                    // '*' becomes "***". Only the drawn text is masked, so GetText2 still returns
+                    // the value after Draw.
                     if (GetMode() == ControlType.Password)
                     {
                         int passwordLength = GetText2().Length;
@@ -818,7 +820,7 @@ sealed class TextField2 : AnnotationBase2
                                     finalStr += StringResolver.Decode(-75662560);
                                 }
                             }
-                            SetText2(finalStr);
+                            displayText = finalStr;
                         }
                     }
 
@@ -827,7 +829,7 @@ sealed class TextField2 : AnnotationBase2
                     // the rotated box.
                     if (GetRotation() == Rotation.NoRotation)
                     {
-                        graphics.DrawString(GetText2(), GetFont(), new ColorStyle(GetColor()), ApplyTextMargins(valueDisplayBounds), stringDrawOptions);
+                        graphics.DrawString(displayText, GetFont(), new ColorStyle(GetColor()), ApplyTextMargins(valueDisplayBounds), stringDrawOptions);
                         return;
                     }
 
@@ -836,7 +838,7 @@ sealed class TextField2 : AnnotationBase2
                     graphics.MoveTo(valueDisplayBounds.X, valueDisplayBounds.Y);
                     graphics.SetLeading((float)(-GetRotationDegrees()));
                     RectangleF rotatedBounds = RotateRectangle(valueDisplayBounds);
-                    graphics.DrawString(GetText2(), GetFont(), new ColorStyle(GetColor()), rotatedBounds, stringDrawOptions);
+                    graphics.DrawString(displayText, GetFont(), new ColorStyle(GetColor()), rotatedBounds, stringDrawOptions);
                     graphics.PopState();
                 }
             }
@@ -885,8 +887,8 @@ sealed class TextField2 : AnnotationBase2
             SetFloatAttribute(Node, StringResolver.Decode(-75950765), GetMaxWidth());
 
         // The container and plain child are created whenever there is a value or a max length.
-        // When the container already exists, a new plain child is added next to any other child it
-        // has.
+        // When the container already exists, a new plain child is added only when it has no
+        // text-area child.
         if (GetText2() != null || GetMaxLength() > 0)
         {
             if (Node[StringResolver.Decode(-75634055)] != null)
@@ -902,7 +904,7 @@ sealed class TextField2 : AnnotationBase2
                             SetAttribute(myNode, StringResolver.Decode(-75952461), GetMaxLength().ToString());
                     }
                 }
-                else
+                else if (Node[StringResolver.Decode(-75634055)][StringResolver.Decode(-75950910)] == null)
                 {
                     XmlNode myNode = Node.OwnerDocument.CreateNode(XmlNodeType.Element, StringResolver.Decode(-75665529), string.Empty);
                     if (GetMaxLength() > 0)
@@ -922,8 +924,8 @@ sealed class TextField2 : AnnotationBase2
             }
         }
 
-        // This lookup, and the ones below it, expect Node to have the mode element, because the
-        // chained indexers dereference it without a null check.
+        // This lookup, and the cell and style lookups below it, expect Node to have the mode
+        // element, because the chained indexers dereference it without a null check.
         if (GetPasswordChar() != (char)0 && GetMode() == ControlType.Password && Node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951365)] != null)
         {
             XmlNode myNode = Node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951365)];
@@ -964,7 +966,7 @@ sealed class TextField2 : AnnotationBase2
         }
 
         // Only Multiline mode writes the flag. Other modes leave an existing flag as it is.
-        if (Node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951384)] != null)
+        if (Node[StringResolver.Decode(-75950881)] != null && Node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951384)] != null)
         {
             XmlNode myNode = Node[StringResolver.Decode(-75950881)][StringResolver.Decode(-75951384)];
             if (GetMode() == ControlType.Multiline)
