@@ -92,7 +92,14 @@ internal sealed class TextFieldSettings:ISource
     }
     public override int GetHashCode()
     {
-        return base.GetHashCode();
+        unchecked
+        {
+            int hash = 17;
+            hash = hash * 31 + (GetWidth() + 0f).GetHashCode();
+            hash = hash * 31 + (GetHeight() + 0f).GetHashCode();
+            hash = hash * 31 + GetBlendMode().GetHashCode();
+            return hash;
+        }
     }
     /// <summary>
     ///check float var by key
