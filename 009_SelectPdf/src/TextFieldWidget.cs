@@ -32,6 +32,10 @@ internal sealed class TextFieldWidget : PdfAnnotation {
     /// </summary>
     private DeviceColor backgroundColor = new DeviceColor((byte)0, (byte)0, (byte)0);
     /// <summary>
+    /// Set once HandleRefresh is hooked to property changes.
+    /// </summary>
+    private bool refreshHooked;
+    /// <summary>
     /// Resolves each kid through the writer and wraps it with its index, so childWidgets starts
     /// aligned with the kids array. Without kids the list stays empty.
     /// </summary>
@@ -108,7 +112,10 @@ internal sealed class TextFieldWidget : PdfAnnotation {
             PropertyBag3 fonts = Resolver().WriteObject(Parent().GetSymbolTable().GetValue(StringResolver.Decode(-75596960))) as PropertyBag3;
             TextValue appearance = GetProperties().GetValue(StringResolver.Decode(-75519733)) as TextValue;
             fontName = ParseFontSize(appearance.Value(), out fontSize);
-            (fonts.GetValue(fontName) as ValueReference).GetValue();
+            ValueReference fontReference = fonts.GetValue(fontName) as ValueReference;
+            if (fontReference != null) {
+                fontReference.GetValue();
+            }
         }
         if (fontName != null) {
             TextStyle3 style = new TextStyle3();
@@ -136,7 +143,7 @@ internal sealed class TextFieldWidget : PdfAnnotation {
         // chain. The stored integer is cast as it stands to TextAlignment.
         PropertyBag3 node = ResolveNode(GetProperties(), Resolver());
         TextAlignment alignment = TextAlignment.Left;
-        if (node.ContainsKey2(StringResolver.Decode(-75685724))) {
+        if (node != null && node.ContainsKey2(StringResolver.Decode(-75685724))) {
             NumericValue value = node.GetValue(StringResolver.Decode(-75685724)) as NumericValue;
             alignment = (TextAlignment)value.IntValue();
         } else if (node != null) {
@@ -258,8 +265,9 @@ internal sealed class TextFieldWidget : PdfAnnotation {
             // When the form manager asks for a refresh, HandleRefresh is hooked to property
             // changes so that OnLoaded rebuilds appearances after later edits.
             FormDataManager manager = (object)Parent() as FormDataManager;
-            if (manager != null && manager.requiresRefresh) {
+            if (manager != null && manager.requiresRefresh && !refreshHooked) {
                 GetProperties().AddChangingHandler(new FrameHandler(HandleRefresh));
+                refreshHooked = true;
             }
         } else {
             SetDirty2(false);
@@ -628,6 +636,7 @@ internal sealed class TextFieldWidget : PdfAnnotation {
         copy.SetProperties(GetProperties().CreateCopy(Resolver()) as PropertyBag3);
         copy.Context().SetAttributes(Context().GetAttributes().CreateCopy(Resolver()) as PropertyBag3);
         copy.SetChildWidgets(new WidgetList());
+        copy.refreshHooked = false;
         for (int i = 0; i < GetChildWidgets().Count(); i++) {
             CopyableElement widget = new CopyableElement(copy, i, GetChildWidgets()[i].GetSource());
             copy.GetChildWidgets().Add(widget);
@@ -749,7 +758,7 @@ internal sealed class TextFieldWidget : PdfAnnotation {
                         DocumentCanvas mappedPage = Parent().PageMap[pageNode];
                         ObjectArray2 annotations = mappedPage.GetDocumentNode().GetValue(StringResolver.Decode(-75575491)) as ObjectArray2;
                         if (annotations != null) {
-                            for (int i = 0; i < annotations.GetCount() - 1; i++) {
+                            for (int i = annotations.GetCount() - 1; i >= 0; i--) {
                                 if (annotations[i] is ValueReference) {
                                     PropertyBag3 annotation = DocumentWriter2.UnwrapIndirect(annotations[i]) as PropertyBag3;
                                     if (annotation != null && annotation.ContainsKey2(StringResolver.Decode(-75609455))) {
@@ -915,7 +924,7 @@ internal sealed class TextFieldWidget : PdfAnnotation {
                         fonts[new PdfName(fontName)] = new ValueReference((ISource)Font2());
                         resources.SetValue(StringResolver.Decode(-75596960), new ValueReference((PdfObject2)fonts));
                     }
-                } else if (fonts == null) {
+                } else if (resources != null) {
                     fonts = new PropertyBag3();
                     fonts[new PdfName(fontName)] = new ValueReference((ISource)Font2());
                     resources.SetValue(StringResolver.Decode(-75596960), new ValueReference((PdfObject2)fonts));
