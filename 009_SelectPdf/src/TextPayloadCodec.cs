@@ -373,15 +373,16 @@ internal static class TextPayloadCodec
                     string text3 = list2[i];
                     i++;
                     int num5 = TextPayloadCodec.ReadFirstCodePoint(text3);
-                    bool flag2 = text3.Length > 8;
+                    bool flag2 = text3.Length > 4 && TextPayloadCodec.EncodeCodePoint(num5).Length != text3.Length;
                     for (long num6 = 0L; num6 < num3; num6++)
                     {
                         bool flag3;
                         string text4;
                         if (flag2)
                         {
-                            flag3 = TextPayloadCodec.ContainsPrivateUse(text3);
-                            text4 = (flag3 ? StringResolver.Decode(-75898322) : text3);
+                            string text5 = text3.Substring(0, text3.Length - 4) + TextPayloadCodec.FormatHex(TextPayloadCodec.ParseHex(text3.Substring(text3.Length - 4)) + num6, 4);
+                            flag3 = TextPayloadCodec.ContainsPrivateUse(text5);
+                            text4 = (flag3 ? StringResolver.Decode(-75898322) : text5);
                         }
                         else
                         {
