@@ -409,6 +409,8 @@ internal sealed partial class EmbeddedFont2
         }
 
         bh = UnescapeSequences(bh);
+        if (sr[0] == '(' || sr[0] == '<')
+            pr.Add(bh);
         return pr;
     }
 
@@ -616,6 +618,8 @@ internal sealed partial class EmbeddedFont2
         }
 
         bh = UnescapeSequences(bh);
+        if (sr[0] == '(' || sr[0] == '<')
+            pr.Add(bh);
         return pr;
     }
 
@@ -973,7 +977,7 @@ internal sealed partial class EmbeddedFont2
             var next = c[index + 1];
             if (next == '(' || next == ')')
             {
-                Regex.Unescape(c);
+                c = Regex.Unescape(c);
             }
             else if (!c.Contains(StringResolver.Decode(-75673243)))
             {
@@ -1187,7 +1191,7 @@ internal sealed partial class EmbeddedFont2
     {
         if (a.Substring(0, 2) == StringResolver.Decode(-75510831))
         {
-            if (a.Substring(2, 1) != StringResolver.Decode(-75684773) ||
+            if (a.Substring(2, 1) != StringResolver.Decode(-75684773) &&
                 a.Substring(2, 1) != StringResolver.Decode(-75684756))
             {
                 // Parses the whole group as hex and adds 29, so a value of 4096 becomes 4125
