@@ -1,6 +1,8 @@
 internal sealed class TextShaper
 {
     private static object syncRoot = new object();
+    [System.Runtime.InteropServices.DllImport("usp10.dll")]
+    private static extern uint ScriptFreeCache(ref System.IntPtr psc);
     private static System.Drawing.Bitmap measureBitmap = new System.Drawing.Bitmap(1, 1);
     public static string[] WrapLines(string text, Font2 font, RenderContext2 context)
     {
@@ -313,6 +315,10 @@ internal sealed class TextShaper
             graphics.Dispose();
             graphics = null;
             GdiNative.DeleteObject(hfont);
+            if (cache != System.IntPtr.Zero)
+            {
+                ScriptFreeCache(ref cache);
+            }
         }
         glyphs = (ushort[])allGlyphs.ToArray(typeof(ushort));
         return true;
@@ -609,7 +615,7 @@ internal sealed class TextShaper
             return false;
         }
         bool result = false;
-        if (index < types.Length - 1)
+        if (index < types.Length)
         {
             if (index >= 0)
             {
