@@ -13,6 +13,7 @@ using System;
 using System.Collections;
 using System.Drawing;
 using System.Collections.Generic;
+using System.Runtime.InteropServices;
 
 /// <summary>
 /// Text layout shaper.
@@ -26,6 +27,9 @@ internal sealed class TextShaper2 {
     /// Associates a pointer to HFONT with each Gdi+ Font.
     /// </summary>
     private static Dictionary<Font, IntPtr> fontHandles = new Dictionary<Font, IntPtr>();
+
+    [DllImport("usp10.dll")]
+    private static extern int ScriptFreeCache(ref IntPtr psc);
 
     #region Public methods
 
@@ -165,6 +169,7 @@ internal sealed class TextShaper2 {
             }
         }
 
+        Array.Resize(ref glyphIndexes, index);
         return true;
     }
 
@@ -479,100 +484,103 @@ internal sealed class TextShaper2 {
         IntPtr hFont = IntPtr.Zero;
         // GDI font handles are kept per GDI+ Font in the static dictionary and reused, so ToHfont
         // runs once per Font instance.
-        if (fontHandles.ContainsKey(font))
+        lock (fontHandles)
         {
-            hFont = fontHandles[font];
-        }
-        else
-        {
-            try
+            if (fontHandles.ContainsKey(font))
             {
-                hFont = font.ToHfont();
+                hFont = fontHandles[font];
             }
-            catch
+            else
             {
-                // If ToHfont throws, a replacement Font of the same size and style is built from a
-                // family name resolved at runtime, and the cache entry is keyed by that new Font,
-                // not by the one passed in.
-                font = new Font(StringResolver.Decode(-75598577), font.Size, font.Style);
-                hFont = font.ToHfont();
-            }
+                try
+                {
+                    hFont = font.ToHfont();
+                }
+                catch
+                {
+                    // If ToHfont throws, a replacement Font of the same size and style is built from a
+                    // family name resolved at runtime, and its handle is cached under the Font passed
+                    // in.
+                    hFont = new Font(StringResolver.Decode(-75598577), font.Size, font.Style).ToHfont();
+                }
 
-            if (!fontHandles.ContainsKey(font))
-            {
-                fontHandles.Add(font, hFont);
+                if (!fontHandles.ContainsKey(font))
+                {
+                    fontHandles.Add(font, hFont);
+                }
             }
         }
 
         Graphics graphics;
-        // Only the creation of the Graphics happens under the bitmap's lock; each call then works
-        // with its own Graphics and device context over the shared bitmap.
+        // The bitmap's lock is held for as long as each call works with its own Graphics and
+        // device context over the shared bitmap.
         lock (measureBitmap)
         {
             graphics = Graphics.FromImage(measureBitmap);
-        }
 
-        IntPtr hDC = graphics.GetHdc();
-        // The handle is selected into the device context so that ScriptShape maps glyphs with this
-        // font.
-        GdiNativeMethods.SelectObject(hDC, hFont);
+            IntPtr hDC = graphics.GetHdc();
+            // The handle is selected into the device context so that ScriptShape maps glyphs with this
+            // font.
+            GdiNativeMethods.SelectObject(hDC, hFont);
 
-        // scriptCache starts empty and is passed by reference to every ScriptShape call, so
-        // Uniscribe can keep font data between the runs of this call.
-        IntPtr scriptCache = IntPtr.Zero;
-        int maxRetries = 10;
-        ArrayList transformedResult = new ArrayList();
-        try {
-            for (int run = 0; run < count; run++)
-            {
-                // Runs are visited in visual order: run is the visual slot and index the logical
-                // item, whose text spans from its own start offset aplx to the next item's aplx.
-                int index = visualToLogical[run];
-                int end = items[index + 1].aplx;
-                string runText = text.Substring(items[index].aplx, end - items[index].aplx);
-                int tryCount = 0;
-                uint hr = 0u;
-                int size = 0;
-                UInt16[] glyphs = null;
-                int glyphCount = 0;
-                do {
-                    // The glyph buffer grows by one and a half times the run length on each
-                    // attempt: a 10-character run tries 15, then 30, then 45 slots. The cluster
-                    // and attribute arrays get the same size because ScriptShape fills them
-                    // alongside the glyphs.
-                    size += runText.Length * 3 / 2;
-                    glyphs = new UInt16[size];
-                    UInt16[] clusters = new UInt16[size];
-                    UniscribeNative2.GlyphAttribute[] attributes = new UniscribeNative2.GlyphAttribute[size];
-                    glyphCount = 0;
-                    hr = UniscribeNative2.ScriptShape(hDC, ref scriptCache, runText, runText.Length, size,
-                        ref items[index].aply, ref glyphs[0], ref clusters[0], ref attributes[0], ref glyphCount);
-                    // On a script-not-in-font reply, the low ten bits of aplv are cleared and the
-                    // run is shaped again. Any other error except out-of-memory, or an
-                    // out-of-memory reply once tryCount has reached maxRetries, ends the method
-                    // with false.
-                    if (hr == 0x80040200u) {
-                        // script not in font: shape the run as undefined script
-                        items[index].aply.aplv &= 0xFC00;
-                    } else if (hr != 0u && hr != 0x8007000Eu || hr != 0u && tryCount >= maxRetries) {
-                        // Returning from inside the try still runs the finally block, which
-                        // releases the device context and disposes the Graphics.
-                        glyphIndexes = null;
-                        return false;
+            // scriptCache starts empty and is passed by reference to every ScriptShape call, so
+            // Uniscribe can keep font data between the runs of this call.
+            IntPtr scriptCache = IntPtr.Zero;
+            int maxRetries = 10;
+            ArrayList transformedResult = new ArrayList();
+            try {
+                for (int run = 0; run < count; run++)
+                {
+                    // Runs are visited in visual order: run is the visual slot and index the logical
+                    // item, whose text spans from its own start offset aplx to the next item's aplx.
+                    int index = visualToLogical[run];
+                    int end = items[index + 1].aplx;
+                    string runText = text.Substring(items[index].aplx, end - items[index].aplx);
+                    int tryCount = 0;
+                    uint hr = 0u;
+                    int size = 0;
+                    UInt16[] glyphs = null;
+                    int glyphCount = 0;
+                    do {
+                        // The glyph buffer grows by one and a half times the run length on each
+                        // attempt: a 10-character run tries 15, then 30, then 45 slots. The cluster
+                        // and attribute arrays get the same size because ScriptShape fills them
+                        // alongside the glyphs.
+                        size += runText.Length * 3 / 2;
+                        glyphs = new UInt16[size];
+                        UInt16[] clusters = new UInt16[size];
+                        UniscribeNative2.GlyphAttribute[] attributes = new UniscribeNative2.GlyphAttribute[size];
+                        glyphCount = 0;
+                        hr = UniscribeNative2.ScriptShape(hDC, ref scriptCache, runText, runText.Length, size,
+                            ref items[index].aply, ref glyphs[0], ref clusters[0], ref attributes[0], ref glyphCount);
+                        // On a script-not-in-font reply, the low ten bits of aplv are cleared and the
+                        // run is shaped again. Any other error except out-of-memory, or an
+                        // out-of-memory reply once tryCount has reached maxRetries, ends the method
+                        // with false.
+                        if (hr == 0x80040200u) {
+                            // script not in font: shape the run as undefined script
+                            items[index].aply.aplv &= 0xFC00;
+                        } else if (hr != 0u && hr != 0x8007000Eu || hr != 0u && tryCount >= maxRetries) {
+                            // Returning from inside the try still runs the finally block, which
+                            // releases the device context and disposes the Graphics.
+                            glyphIndexes = null;
+                            return false;
+                        }
+
+                        tryCount++;
+                    } while (hr != 0u);
+
+                    if (hr == 0u) {
+                        // Only the first glyphCount entries hold real glyphs, and CopyGlyphs appends
+                        // just those, so spare buffer capacity never reaches the result.
+                        CopyGlyphs(transformedResult, glyphs, glyphCount);
                     }
-
-                    tryCount++;
-                } while (hr != 0u);
-
-                if (hr == 0u) {
-                    // Only the first glyphCount entries hold real glyphs, and CopyGlyphs appends
-                    // just those, so spare buffer capacity never reaches the result.
-                    CopyGlyphs(transformedResult, glyphs, glyphCount);
                 }
+            } finally {
+                ScriptFreeCache(ref scriptCache);
+                graphics.ReleaseHdc(hDC);
+                graphics.Dispose();
             }
-        } finally {
-            graphics.ReleaseHdc(hDC);
-            graphics.Dispose();
         }
 
         // The boxed UInt16 values from all runs become one array in visual order, which is the
