@@ -17,50 +17,35 @@ internal sealed class TextStyleDefaults : FontBase
     }
 
     ///<inheritdoc/>
-    public override int[] GetCharWidths
+    public override int[] GetCharWidths()
     {
-        get
-        {
-            return LookupTables3.Lookup1;
-        }
+        return LookupTables3.Lookup1;
     }
 
     ///<inheritdoc/>
-    public override string GetDefaultName
+    public override string GetDefaultName()
     {
-        get
-        {
-            return StringResolver.Decode(-75598043);
-        }
+        return StringResolver.Decode(-75598043);
     }
 
     ///<inheritdoc/>
-    protected internal override float Ascent
+    protected internal override float Ascent()
     {
-        get
-        {
-            float ratio = 0.962f;
-            return ratio * FontSize;
-        }
+        float ratio = 0.962f;
+        return ratio * FontSize;
     }
 
     ///<inheritdoc/>
-    protected internal override float Descent
+    protected internal override float Descent()
     {
-        get
-        {
-            float ratio = -0.228f;
-            return ratio * FontSize;
-        }
+        float ratio = -0.228f;
+        return ratio * FontSize;
     }
 
     ///<inheritdoc/>
-    protected internal override float Spacing
+    protected internal override float Spacing()
     {
-        get
-        {
-            return 0.0f;
-        }
+        return 0.0f;
     }
 
     ///<inheritdoc/>
