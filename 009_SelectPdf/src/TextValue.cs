@@ -93,7 +93,7 @@ internal sealed partial class TextValue : PdfObject2, IFlagSource
 			if (bytes.Length != 0)
 			{
 				// Example: FE FF 00 41 decodes the remaining two bytes as UTF-16BE and yields "A".
-				if (bytes[0] == 254 && bytes[1] == byte.MaxValue)
+				if (bytes.Length > 1 && bytes[0] == 254 && bytes[1] == byte.MaxValue)
 				{
 					text = Encoding.BigEndianUnicode.GetString(bytes, 2, bytes.Length - 2);
 				}
@@ -125,7 +125,7 @@ internal sealed partial class TextValue : PdfObject2, IFlagSource
 		// An empty buffer leaves text null while bytes holds the empty array.
 		if (bytes.Length != 0)
 		{
-			if (bytes[0] == 254 && bytes[1] == byte.MaxValue)
+			if (bytes.Length > 1 && bytes[0] == 254 && bytes[1] == byte.MaxValue)
 			{
 				text = Encoding.BigEndianUnicode.GetString(bytes, 2, bytes.Length - 2);
 			}
