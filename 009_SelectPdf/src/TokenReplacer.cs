@@ -179,8 +179,6 @@ internal sealed class RangeMap
 		// size for index 3.
 		this.bufferUsed[token] = outputSize >= 0 ? outputSize : this.stockOutputSize;
 		this.bufferLength[token] = inputSize >= 0 ? inputSize : this.stockInputSize;
-
-		throw new System.ArgumentException(StringResolver.Decode(-75950549));
 	}
 
 	/// <summary>
