@@ -168,6 +168,7 @@ public class TreeItemCollection : ISource, IEnumerable
             last.NextSibling(item);
         }
         GetChildren().Add(item);
+        _allItems = null;
         // Refreshes the count and the first- and last-child references so they include the new
         // node.
         UpdateProperties();
@@ -235,7 +236,7 @@ public class TreeItemCollection : ISource, IEnumerable
             }
             // Keeps the cache in step with _allItems so RemoveItemAt can remove the same index
             // from both.
-            if (_itemsCache == null || _itemsCache.Count < GetChildren().Count)
+            if (_itemsCache == null || _itemsCache.Count != _allItems.Count)
             {
                 _itemsCache = new List<TreeItemCollection>();
                 for (int i = 0; i < _allItems.Count; i++)
@@ -306,7 +307,7 @@ public class TreeItemCollection : ISource, IEnumerable
                     }
                 }
             }
-            if (_itemsCache == null || _itemsCache.Count < GetChildren().Count)
+            if (_itemsCache == null || _itemsCache.Count != _allItems.Count)
             {
                 _itemsCache = new List<TreeItemCollection>();
                 for (int i = 0; i < _allItems.Count; i++)
@@ -338,6 +339,10 @@ public class TreeItemCollection : ISource, IEnumerable
                 if (item.GetProperties().ContainsKey2(StringResolver.Decode(-75574824)))
                 {
                     _properties.SetEntry(StringResolver.Decode(-75618437), item.GetProperties().GetValue(StringResolver.Decode(-75574824)));
+                    if (item.NextSibling() != null)
+                    {
+                        item.NextSibling().GetProperties().Remove(StringResolver.Decode(-75618658));
+                    }
                 }
                 else if (!item.GetProperties().ContainsKey2(StringResolver.Decode(-75618658)))
                 {
@@ -390,11 +395,11 @@ public class TreeItemCollection : ISource, IEnumerable
                 item.Owner().GetProperties().Remove(StringResolver.Decode(-75618437));
             }
         }
-        // Indexes at or beyond the child count name nodes that exist only in the flat list, so
-        // only the two lists lose them.
-        if (index < _children.Count)
+        // Nodes that are not direct children exist only in the flat list, so only the two lists
+        // lose them.
+        if (_children.Remove(_allItems[index]))
         {
-            _children.RemoveAt(index);
+            UpdateProperties();
         }
         _allItems.RemoveAt(index);
         // Removing the same index here relies on _itemsCache matching _allItems in order.
@@ -406,13 +411,14 @@ public class TreeItemCollection : ISource, IEnumerable
     /// </summary>
     public void ClearChildren()
     {
-        // Only the child list and the cache are emptied; _allItems and the bag entries keep their
-        // old values.
+        // The child list and the cache are emptied, _allItems is dropped and the bag is refreshed.
         GetChildren().Clear();
         if (_itemsCache != null)
         {
             _itemsCache.Clear();
         }
+        _allItems = null;
+        UpdateProperties();
     }
 
     /// <summary>
@@ -443,6 +449,7 @@ public class TreeItemCollection : ISource, IEnumerable
             ControlNode previous = index == 0 ? null : this[index - 1];
             item = new ControlNode(title, this, previous, next);
             GetChildren().Insert(index, item);
+            _allItems = null;
             if (previous != null)
             {
                 previous.NextSibling(item);
@@ -500,9 +507,11 @@ public class TreeItemCollection : ISource, IEnumerable
         }
         else
         {
-            // With no children the bag is emptied through Clear5 rather than left holding old
-            // references.
-            _properties.Clear5();
+            // With no children the count and the first- and last-child entries are removed rather
+            // than left holding old references; the node's own entries stay.
+            _properties.Remove(StringResolver.Decode(-75619106));
+            _properties.Remove(StringResolver.Decode(-75618437));
+            _properties.Remove(StringResolver.Decode(-75577112));
         }
         // Marks the bag changed in both branches.
         _properties.MarkDirty();
