@@ -250,6 +250,14 @@ internal sealed class Type1FontReader
 				break;
 		}
 
+		if (startin != -1 && ii == startin + n * 2)
+		{
+			cmp = HexToBytes(cmp, startin, iii);
+			startin = 0;
+			index = cmp.Length;
+			iii = cmp.Length;
+		}
+
 		mem = new MemoryStream(iii - startin);
 
 		if (startin != -1)
@@ -258,11 +266,11 @@ internal sealed class Type1FontReader
 			{
 				// Each plain byte is the cipher byte XORed with the key's high byte. The key then
 				// advances from the cipher byte, not the plain one, so the bytes must be processed
-				// in order from startin. Bytes up to startin + n only advance the key and are not
+				// in order from startin. Bytes before startin + n only advance the key and are not
 				// written.
 				byte temp = (byte)(cmp[k] ^ (eend >> 8));
 				eend = ((cmp[k] + eend) * 0xCE6D + 0x58BF) & 0xFFFF;
-				if (k > (startin + n))
+				if (k >= (startin + n))
 				{
 					mem.WriteByte(temp);
 				}
@@ -561,6 +569,24 @@ internal sealed class Type1FontReader
 				stout.WriteByte(temp);
 		}
 		return stout.ToArray();
+	}
+
+	private static byte[] HexToBytes(byte[] src, int start, int end)
+	{
+		MemoryStream outp = new MemoryStream();
+		int hi = -1;
+		for (int i = start; i < end && i < src.Length; i++)
+		{
+			int c = src[i];
+			int v;
+			if (c >= '0' && c <= '9') v = c - '0';
+			else if (c >= 'A' && c <= 'F') v = c - 'A' + 10;
+			else if (c >= 'a' && c <= 'f') v = c - 'a' + 10;
+			else continue;
+			if (hi < 0) hi = v;
+			else { outp.WriteByte((byte)((hi << 4) | v)); hi = -1; }
+		}
+		return outp.ToArray();
 	}
 
 	#endregion
