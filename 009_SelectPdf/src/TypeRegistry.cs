@@ -169,11 +169,14 @@ internal sealed class TypeRegistry
 
     internal string GetMappedNameFor(ObjectIdentifier identifier)
     {
-        if (handlerTable.Contains(identifier))
+        foreach (System.Collections.DictionaryEntry entry in handlerTable)
         {
-            return (string)handlerTable[identifier];
+            if (((ObjectIdentifier)entry.Value).GetText() == identifier.GetText())
+            {
+                return (string)entry.Key;
+            }
         }
-        // When handlerTable has no entry keyed by the identifier object, the identifier's own text
+        // When no handlerTable entry holds the identifier, the identifier's own text
         // is returned.
         return identifier.GetText();
     }
