@@ -6,6 +6,7 @@
  */
 using System;
 using System.Drawing.Imaging;
+using System.Globalization;
 
 internal sealed partial class UpcAEncoder : GlyphTextRenderer
 {
@@ -38,8 +39,8 @@ internal sealed partial class UpcAEncoder : GlyphTextRenderer
     protected internal override char[] GetCheckCharacters()
     {
         // Text that does not parse as a number, or is not 11 or 12 characters long, yields null.
-        if ((double.TryParse(GetText(), out _) && GetText().Length == 11) ||
-            (double.TryParse(GetText(), out _) && GetText().Length == 12))
+        if ((ulong.TryParse(GetText(), NumberStyles.None, CultureInfo.InvariantCulture, out _) && GetText().Length == 11) ||
+            (ulong.TryParse(GetText(), NumberStyles.None, CultureInfo.InvariantCulture, out _) && GetText().Length == 12))
         {
             var temp = ((GetCaption().Equals(string.Empty)) ? GetText() : GetCaption());
 
