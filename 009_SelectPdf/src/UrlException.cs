@@ -29,7 +29,7 @@ internal sealed class UrlException : ParseException
         {
             if (string.IsNullOrEmpty(this.Url))
                 return base.Message;
-            return base.Message + ". URL: \"" + this.Url;
+            return base.Message + ". URL: \"" + this.Url + "\"";
         }
     }
 
