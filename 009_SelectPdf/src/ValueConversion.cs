@@ -63,7 +63,7 @@ internal static class ValueConversion
 
 	public static byte[] CopyBytes(byte[] src)
 	{
-		byte[] dst = src;
+		byte[] dst = src == null ? null : (byte[])src.Clone();
 
 		return dst;
 	}
