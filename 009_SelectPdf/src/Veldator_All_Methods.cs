@@ -257,8 +257,9 @@ internal sealed class ContainerElement : ListSelectionBase
                     // sets it back to false.
                     foreach (ValueReference item in arrOpt.GetChildren()) // Iterate through all available options
                     {
-                        if (item != null)
-                            ra_DefaultAp = item.GetValue() as PropertyBag3;
+                        ra_DefaultAp = (item != null) ? item.GetValue() as PropertyBag3 : null;
+                        if (ra_DefaultAp == null)
+                            continue;
 
                         if (ra_DefaultAp != null && ra_DefaultAp.ContainsKey2(StringResolver.Decode(-75519733)) == false)
                         {
@@ -664,6 +665,7 @@ internal sealed class ContainerElement : ListSelectionBase
             gs = new StandardFontMetrics(wrContext, 12f);
 
             conts = gs.MeasureText(GetItems()[0].GetName()).Width;
+            options.Add(conts);
 
             for (int i = 1, count = GetItems().GetCount();
                         i < count;
@@ -677,6 +679,8 @@ internal sealed class ContainerElement : ListSelectionBase
         }
 
         {
+            if (options.Count == 0)
+                return result;
             // sorting for Longest length option
             options.Sort();
             float first_Size = 0;
@@ -862,7 +866,7 @@ internal sealed class InvariantParser
 
         // A zero result from text starting with '-' is returned as negative zero, so the sign of
         // "-0" is kept.
-        if (result == 0f && s[0] == '-')
+        if (result == 0f && s.Length > 0 && s[0] == '-')
             return -0f;
         return result;
     }
@@ -883,7 +887,7 @@ internal sealed class InvariantParser
                                  NumberFormatInfo.InvariantInfo, out result))
             result = ParseScaled(s, double.MaxValue);
 
-        if (result == 0.0 && s[0] == '-')
+        if (result == 0.0 && s.Length > 0 && s[0] == '-')
             return -0.0;
         return result;
     }
@@ -900,8 +904,7 @@ internal sealed class InvariantParser
     }
 
     /// <summary>
-    /// Reads the first regex match with the current culture, since no format provider is passed. No
-    /// match or a failed parse gives 0.
+    /// Reads the first regex match with the invariant culture. No match or a failed parse gives 0.
     /// </summary>
     internal static double ParseScaled(string s, double def)
     {
@@ -912,7 +915,7 @@ internal sealed class InvariantParser
         {
             // Only values above def are reduced, by modulo. For example, with def 255 a match of
             // 300 gives 300 % 255 = 45. Negative values are returned unchanged.
-            if (double.TryParse(m.Value, out result))
+            if (double.TryParse(m.Value, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out result))
                 if (result > def)
                     result %= def;   // Modulo max value
         }
