@@ -178,9 +178,14 @@ internal sealed class WaveletTileDecoder : NodeFactory
             }
             data = floats;
         }
-        // After CombineState attaches the cached component, the buffer chosen above is put back in
-        // its place with offset 0 and the window width as row step.
+        // After CombineState attaches the cached component, the window is copied into the buffer
+        // chosen above, which is put back in its place with offset 0 and the window width as row step.
         a = this.CombineState(a, c);
+        object cached = a.GetValue();
+        for (int i = 0; i < a.height; i++)
+        {
+            Array.Copy((Array)cached, a.offset + i * a.bytesPerPixel, (Array)data, i * a.stride, a.stride);
+        }
         a.SetValue(data);
         a.offset = 0;
         a.bytesPerPixel = a.stride;
