@@ -1015,7 +1015,7 @@ internal sealed partial class WebPageRenderer
 		string text = LongPathHelper.NormalizePath(GetExecutablePath());
 		// Captured before SetExecutablePath below, because that call resets executableNotFound.
 		bool notFound = executableNotFound;
-		if (RuntimeInformation.IsOSPlatform(OSPlatform.Windows))
+		if (RuntimeInformation.IsOSPlatform(OSPlatform.Windows) && !LongPathHelper.FileExists(text))
 		{
 			SetExecutablePath(Path.Combine(text, dxb.ajdo(-75671282)));
 		}
@@ -1096,7 +1096,7 @@ internal sealed partial class WebPageRenderer
 		ResolveExecutablePath(dxb.ajdo(-75727853));
 		string text = LongPathHelper.NormalizePath(GetExecutablePath());
 		bool notFound = executableNotFound;
-		if (RuntimeInformation.IsOSPlatform(OSPlatform.Windows))
+		if (RuntimeInformation.IsOSPlatform(OSPlatform.Windows) && !LongPathHelper.FileExists(text))
 		{
 			SetExecutablePath(Path.Combine(text, dxb.ajdo(-75671282)));
 		}
@@ -1178,7 +1178,7 @@ internal sealed partial class WebPageRenderer
 				baseUrl = dxb.ajdo(-75674306);
 			}
 			Match match = Regex.Match(html, dxb.ajdo(-75728243), RegexOptions.IgnoreCase);
-			if (match != null && !string.IsNullOrEmpty(baseUrl))
+			if (match.Success && !string.IsNullOrEmpty(baseUrl))
 			{
 				Group group = match.Groups[dxb.ajdo(-75728193)];
 				html = html.Insert(group.Index + group.Length, string.Format(dxb.ajdo(-75728320), baseUrl));
@@ -1193,16 +1193,22 @@ internal sealed partial class WebPageRenderer
 		}
 		// allowFile is true because the input is this method's own temporary file, which
 		// restrictFileUris would otherwise reject.
-		byte[] result = RenderUrlBytes(text, allowFile: true, out layout, out message);
-		// This cleanup runs only after the render returns. An exception from RenderUrlBytes
-		// propagates before it is reached.
-		DeleteFileIfExists(text);
-		if (!string.IsNullOrEmpty(GetFileStem()))
+		byte[] result;
+		try
 		{
-			// Parent of the file path is the GUID folder created above. It exists only in the stem
-			// branches, which is why the folder is deleted only when a stem is set.
-			DirectoryInfo directoryInfo = new DirectoryInfo(text);
-			Directory.Delete(directoryInfo.Parent.FullName, recursive: true);
+			result = RenderUrlBytes(text, allowFile: true, out layout, out message);
+		}
+		finally
+		{
+			// This cleanup runs whether the render returns or throws.
+			DeleteFileIfExists(text);
+			if (!string.IsNullOrEmpty(GetFileStem()))
+			{
+				// Parent of the file path is the GUID folder created above. It exists only in the stem
+				// branches, which is why the folder is deleted only when a stem is set.
+				DirectoryInfo directoryInfo = new DirectoryInfo(text);
+				Directory.Delete(directoryInfo.Parent.FullName, recursive: true);
+			}
 		}
 		return result;
 	}
@@ -1249,7 +1255,7 @@ internal sealed partial class WebPageRenderer
 				baseUrl = dxb.ajdo(-75674306);
 			}
 			Match match = Regex.Match(html, dxb.ajdo(-75728243), RegexOptions.IgnoreCase);
-			if (match != null && !string.IsNullOrEmpty(baseUrl))
+			if (match.Success && !string.IsNullOrEmpty(baseUrl))
 			{
 				Group group = match.Groups[dxb.ajdo(-75728193)];
 				html = html.Insert(group.Index + group.Length, string.Format(dxb.ajdo(-75728320), baseUrl));
@@ -1260,12 +1266,19 @@ internal sealed partial class WebPageRenderer
 			byte[] bytes = GetTextEncoding().GetBytes(html);
 			fileStream.Write(bytes, 0, bytes.Length);
 		}
-		Image result = RenderUrlImage(text, allowFile: true);
-		DeleteFileIfExists(text);
-		if (!string.IsNullOrEmpty(GetFileStem()))
+		Image result;
+		try
 		{
-			DirectoryInfo directoryInfo = new DirectoryInfo(text);
-			Directory.Delete(directoryInfo.Parent.FullName, recursive: true);
+			result = RenderUrlImage(text, allowFile: true);
+		}
+		finally
+		{
+			DeleteFileIfExists(text);
+			if (!string.IsNullOrEmpty(GetFileStem()))
+			{
+				DirectoryInfo directoryInfo = new DirectoryInfo(text);
+				Directory.Delete(directoryInfo.Parent.FullName, recursive: true);
+			}
 		}
 		return result;
 	}
@@ -1568,7 +1581,7 @@ internal sealed partial class WebPageRenderer
 						// for later requests.
 						Owner.SetRequestHeaders(new Dictionary<string, string>());
 					}
-					Owner.GetRequestHeaders().Add(dxb.ajdo(-75665143), dxb.ajdo(-75652296));
+					Owner.GetRequestHeaders()[dxb.ajdo(-75665143)] = dxb.ajdo(-75652296);
 					ContinueOverrides overrides = new ContinueOverrides
 					{
 						Method = HttpMethod.Post,
