@@ -51,7 +51,15 @@ internal static class WebSocketFactory
 	public static async Task<WebSocket> ConnectAsync(Uri uri, CancellationToken cancellationToken)
 	{
 		WebSocket webSocket = Create();
-		await ConnectAsync(webSocket, uri, cancellationToken);
+		try
+		{
+			await ConnectAsync(webSocket, uri, cancellationToken);
+		}
+		catch
+		{
+			webSocket.Dispose();
+			throw;
+		}
 		return webSocket;
 	}
 
