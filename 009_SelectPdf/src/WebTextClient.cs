@@ -25,11 +25,11 @@ internal sealed class WebTextClient {
         StreamReader streamReader = null;
         try {
             httpWebResponse = (HttpWebResponse)request.GetResponse();
-            // With no encoding given, the response's ContentEncoding header names it. When
-            // Encoding.GetEncoding rejects that name, for example an empty header, UTF-8 is used.
+            // With no encoding given, the response's CharacterSet (the Content-Type charset) names it. When
+            // Encoding.GetEncoding rejects that name, for example an empty charset, UTF-8 is used.
             if (encoding == null) {
                 try {
-                    encoding = Encoding.GetEncoding(httpWebResponse.ContentEncoding);
+                    encoding = Encoding.GetEncoding(httpWebResponse.CharacterSet);
                 }
                 catch {
                     encoding = Encoding.UTF8;
