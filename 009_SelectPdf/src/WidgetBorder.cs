@@ -90,7 +90,7 @@ internal sealed class WidgetBorder : Annotation3
 			if (borderStyle.ContainsKey2("D"))
 			{
 				var dashes = borderStyle.GetValue("D") as ObjectArray2;
-				if (!dashCaptured)
+				if (!dashCaptured && dashArray == null)
 				{
 					dashArray = dashes.CopyFor(GetResolver()) as ObjectArray2;
 					dashCaptured = true;
@@ -282,6 +282,7 @@ internal sealed class WidgetBorder : Annotation3
 	{
 		System.Drawing.Drawing2D.GraphicsPath graphicsPath = new System.Drawing.Drawing2D.GraphicsPath();
 		graphicsPath.AddEllipse(new RectangleF(drawboxRect.X + borderOffset, -drawboxRect.Y - drawboxRect.Height, drawboxRect.Width - (float)GetBorder().GetWidth(), drawboxRect.Height));
+		graphicsPath.Dispose();
 		var num = 0f;
 		// Only the first RD entry is read here. A positive value selects the rounded outline, and
 		// anything else draws a plain rectangle with Y and height negated.
@@ -363,9 +364,9 @@ internal sealed class WidgetBorder : Annotation3
 				var bottom = rectDifferences.GetChildren()[3] as NumericValue;
 				drawboxRect.X += left.FloatValue();
 				drawboxRect.Y = drawboxRect.Y + borderOffset + top.FloatValue();
-				drawboxRect.Width -= 2f * right.FloatValue();
+				drawboxRect.Width -= left.FloatValue() + right.FloatValue();
 				drawboxRect.Height -= GetBorder().GetWidth();
-				drawboxRect.Height -= 2f * bottom.FloatValue();
+				drawboxRect.Height -= top.FloatValue() + bottom.FloatValue();
 			}
 		}
 		else
