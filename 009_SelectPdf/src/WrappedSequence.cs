@@ -15,7 +15,7 @@ internal sealed class WrappedSequence : DerEncodableBase
         this.transaction = transaction;
     }
 
-    internal WrappedSequence Wrap(object value)
+    internal static WrappedSequence Wrap(object value)
     {
         if (value == null || value is WrappedSequence)
         {
