@@ -208,11 +208,11 @@ internal sealed class XmlDateField : AnnotationBase2 {
 			this.FormatSource = node["format"]["picture"].InnerText;
 		}
 
-		if (node["value"]["dateTime"]["text"] != null) {
+		if (node["value"]?["dateTime"]?["text"] != null) {
 			LoadAction((XmlNode)node["value"]["dateTime"]["text"], false);
 		}
 
-		if (node["value"]["dateTime"]["speak"] != null) {
+		if (node["value"]?["dateTime"]?["speak"] != null) {
 			// A fresh Margins is filled from the speak node's attributes and is later applied
 			// around the drawn text.
 			this.textMargins = new Margins();
@@ -220,7 +220,7 @@ internal sealed class XmlDateField : AnnotationBase2 {
 		}
 
 		// The value text is used as the format source only when no picture was found.
-		if (this.FormatSource == string.Empty && this.FormatSource == string.Empty && node["value"]["dateTime"]["text"] != null) {
+		if (this.FormatSource == string.Empty && this.FormatSource == string.Empty && node["value"]?["dateTime"]?["text"] != null) {
 			this.FormatSource = node["value"]["dateTime"]["text"].InnerText;
 		}
 
@@ -306,8 +306,8 @@ internal sealed class XmlDateField : AnnotationBase2 {
 						// description plus the field name, even if an items presence was given.
 						probableParent = probableParent.Replace("/form1", string.Empty);
 						valueName = this.Parent.Description + "." + this.GetText();
-						valueName = valueName.Replace('.', '/');
 						valueName = valueName.Replace("xfa.", string.Empty);
+						valueName = valueName.Replace('.', '/');
 						probableParent = probableParent + "/" + valueName;
 						probableParent = "/" + probableParent;
 
@@ -420,11 +420,17 @@ internal sealed class XmlDateField : AnnotationBase2 {
 		
 		SaveToXml();
 
-		// Date yields "date", Time yields "time" and DateTime yields "dateTimeEdit", and these
+		// Date yields "text", Time yields "timeEdit" and DateTime yields "dateTimeEdit", and these
 		// names are what the existing ui children are compared against.
 		string fieldType = this.GetFormatKind().ToString().ToLower();
 		if (this.GetFormatKind() == DateFormatKind.DateTime) {
 			fieldType = "dateTimeEdit";
+		}
+		else if (this.GetFormatKind() == DateFormatKind.Date) {
+			fieldType = "text";
+		}
+		else if (this.GetFormatKind() == DateFormatKind.Time) {
+			fieldType = "timeEdit";
 		}
 
 		if (this.Node["ui"] != null) {
@@ -457,7 +463,7 @@ internal sealed class XmlDateField : AnnotationBase2 {
 
 		// make value node
 		if (GetAction() != null) {
-			if (this.Node["value"]["dateTime"]["text"] != null) {
+			if (this.Node["value"]?["dateTime"]?["text"] != null) {
 				GetAction().SaveToNode((XmlNode)this.Node["value"]["dateTime"]["text"]);
 			}
 			else if (this.Node["format"] != null) {
@@ -467,6 +473,12 @@ internal sealed class XmlDateField : AnnotationBase2 {
 				XmlNode node;
 				node = this.Node.OwnerDocument.CreateNode(XmlNodeType.Element, "format", string.Empty);
 				GetAction().SaveToNode(node);
+				if (this.Node["value"] == null) {
+					this.Node.AppendChild(this.Node.OwnerDocument.CreateNode(XmlNodeType.Element, "value", string.Empty));
+				}
+				if (this.Node["value"]["dateTime"] == null) {
+					this.Node["value"].AppendChild(this.Node.OwnerDocument.CreateNode(XmlNodeType.Element, "dateTime", string.Empty));
+				}
 				this.Node["value"]["dateTime"].AppendChild(node);
 			}
 		}
@@ -474,16 +486,16 @@ internal sealed class XmlDateField : AnnotationBase2 {
 
 	private void AppendUiNode(string nodeName) {
 		XmlNode newNode = this.Node.OwnerDocument.CreateNode(XmlNodeType.Element, nodeName, string.Empty);
-		// A nullable with no value turns into an empty string; otherwise the text uses the current
-		// culture's default format.
-		newNode.InnerText = this.DateValue.ToString();
+		// A nullable with no value turns into an empty string; otherwise the text uses the
+		// invariant culture's default format.
+		newNode.InnerText = this.DateValue.HasValue ? this.DateValue.Value.ToString(CultureInfo.InvariantCulture) : string.Empty;
 		this.Node["ui"].AppendChild(newNode);
 	}
 
 	/// <summary>
 	/// Uses the same formatting rules as WriteXml: the stored custom pattern, normalized, overrides
-	/// the name-resolved pattern. DateTime without a pattern shows only the date part, in the
-	/// current culture.
+	/// the name-resolved pattern. Unlike WriteXml, DateTime without a pattern shows only the date
+	/// part, in the current culture.
 	/// </summary>
 	private string FormatDateValue() {
 		string result = string.Empty;
@@ -605,15 +617,13 @@ internal sealed class XmlDateField : AnnotationBase2 {
 					}
 
 					if (this.GetRotation() == 0) {
-						owner.DrawString(valueString, this.GetFont(), new ColorStyle(this.GetColor()), this.heightAdjusted? boundsIner : ApplyTextMargins(boundsIner), def);
+						owner.DrawString(valueString, this.GetFont(), new ColorStyle(this.GetColor()), ApplyTextMargins(boundsIner), def);
 					}
 					else {
 						// The move and SetLeading calls, and drawing into the RotateRectangle box,
 						// are bracketed by PushState and PopState.
 						owner.PushState();
-						if (!this.heightAdjusted) {
-							boundsIner = ApplyTextMargins(boundsIner);
-						}
+						boundsIner = ApplyTextMargins(boundsIner);
 						owner.MoveTo(boundsIner.X, boundsIner.Y);
 						owner.SetLeading((float) (-this.GetRotationDegrees()));
 						RectangleF boundsField = RotateRectangle(boundsIner);
@@ -645,12 +655,12 @@ internal sealed class XmlDateField : AnnotationBase2 {
 	internal SizeF MeasureSize() {
 		float h = 0;
 		
-		// When both are given, minW is read after w and overwrites it.
+		// When both are given, minW is read after w and overwrites it only when larger.
 		if (this.GetWidth() <= 0) {
 			if (this.Node.Attributes["w"] != null) {
 				this.SetWidth(ParseMeasurement(this.Node.Attributes["w"].Value));
 			}
-			if (this.Node.Attributes["minW"] != null) {
+			if (this.Node.Attributes["minW"] != null && ParseMeasurement(this.Node.Attributes["minW"].Value) > this.GetWidth()) {
 				this.SetWidth(ParseMeasurement(this.Node.Attributes["minW"].Value));
 			}
 		}
@@ -734,9 +744,7 @@ internal sealed class XmlDateField : AnnotationBase2 {
 						break;
 
 					case DateFormatKind.DateTime:
-						DateTime dateTimeVal = this.DateValue.Value;
-						dateTimeVal = dateTimeVal.Date;
-						dateStringValue = dateTimeVal.ToString();
+						dateStringValue = this.DateValue.Value.ToString();
 						if (!string.IsNullOrEmpty(GetCustomFormat())) {
 							dateStringValue = this.DateValue.Value.ToString(NormalizeLabel(GetCustomFormat()), System.Globalization.CultureInfo.InvariantCulture);
 						}
