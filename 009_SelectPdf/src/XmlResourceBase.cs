@@ -185,7 +185,10 @@ public abstract class XmlResourceBase : XmlNodeAdapter
                 {
                     if (xmlNode.ChildNodes[num2].LocalName.Equals(name))
                     {
-                        XmlResourceBase.registeredNodes[xmlNode.ChildNodes[num2].Prefix] = xmlNode;
+                        lock (XmlResourceBase.registeredNodes)
+                        {
+                            XmlResourceBase.registeredNodes[xmlNode.ChildNodes[num2].Prefix] = xmlNode;
+                        }
                     }
                 }
             }
@@ -193,20 +196,27 @@ public abstract class XmlResourceBase : XmlNodeAdapter
     }
 
     /// <summary>
-    /// Runs at most once per instance. Each registered node, whichever instance recorded it, is
-    /// deep-copied into this node's owner document through ImportNode and appended, leaving the
-    /// original in place.
+    /// Runs at most once per instance. Each registered node from this node's document, whichever
+    /// instance recorded it, is deep-copied through ImportNode and appended, leaving the original
+    /// in place. Nodes registered from other documents are skipped.
     /// </summary>
     internal void FlushImports()
     {
         if (!this.importsFlushed)
         {
             this.importsFlushed = true;
-            foreach (KeyValuePair<string, XmlNode> current in XmlResourceBase.registeredNodes)
+            lock (XmlResourceBase.registeredNodes)
             {
-                XmlNode xmlNode = current.Value;
-                xmlNode = this.GetNode().OwnerDocument.ImportNode(xmlNode, true);
-                this.GetNode().AppendChild(xmlNode);
+                foreach (KeyValuePair<string, XmlNode> current in XmlResourceBase.registeredNodes)
+                {
+                    XmlNode xmlNode = current.Value;
+                    if (xmlNode.OwnerDocument != this.GetNode().OwnerDocument)
+                    {
+                        continue;
+                    }
+                    xmlNode = this.GetNode().OwnerDocument.ImportNode(xmlNode, true);
+                    this.GetNode().AppendChild(xmlNode);
+                }
             }
         }
     }
