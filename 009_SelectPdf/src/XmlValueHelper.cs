@@ -117,7 +117,7 @@ internal sealed class XmlValueHelper
 		{
 			throw new ArgumentNullException("xmlElement");
 		}
-		string c2 = c.ToString("yyyy'-'MM'-'dd'T'HH':'mm':'ss");
+		string c2 = c.ToString("yyyy'-'MM'-'dd'T'HH':'mm':'ss", CultureInfo.InvariantCulture);
 		SetValue(a, c2);
 	}
 
@@ -135,10 +135,10 @@ internal sealed class XmlValueHelper
 		if (a != string.Empty)
 		{
 			string format = "yyyyMMddHHmmss";
-			// Separators are stripped only from text longer than 14 characters. A 19-character
-			// value with four dashes or colons, one T and no dot loses 5 characters and becomes 14
-			// digits.
-			if (a.Length > 14)
+			// Separators are stripped from text longer than 14 characters or containing a dash. A
+			// 19-character value with four dashes or colons, one T and no dot loses 5 characters
+			// and becomes 14 digits.
+			if (a.Length > 14 || a.Contains("-"))
 			{
 				string[] array = new string[4] { "-", ":", ".", "T" };
 				for (int i = 0; i < array.Length; i++)
