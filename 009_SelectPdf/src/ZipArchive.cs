@@ -485,7 +485,15 @@ internal sealed class ZipArchive : IDisposable
 		filePath = Path.GetFileName(filePath);
 
 		// Ownership is passed as true, so closing the FileStream becomes the entry's job.
-		return AddEntryFromFile(filePath, stream, true, fi);
+		try
+		{
+			return AddEntryFromFile(filePath, stream, true, fi);
+		}
+		catch
+		{
+			stream.Close();
+			throw;
+		}
 	}
 
 
@@ -828,6 +836,9 @@ internal sealed class ZipArchive : IDisposable
 
 		// Read entries in order of names in central directory
 		LoadEntries(stream);
+
+		if (!leaveOpen)
+			stream.Close();
 	}
 
 	/// <summary>
@@ -845,8 +856,8 @@ internal sealed class ZipArchive : IDisposable
 
 		_entries.Clear();
 		_entriesDict.Clear();
-		// After this the dictionary reference is null.
-		_entriesDict = null;
+		// After this the dictionary is a new empty one with the same comparer.
+		_entriesDict = new Dictionary<string, ArchiveEntry>(StringComparer.OrdinalIgnoreCase);
 	}
 
 
@@ -1009,7 +1020,7 @@ internal sealed class ZipArchive : IDisposable
 		if (!inputStream.CanSeek || !inputStream.CanRead)
 			throw new ArgumentOutOfRangeException(StringResolver.Decode(-75758471), StringResolver.Decode(-75758476));
 
-		int i = 0, count = _entries.Count;
+		int i = _entriesDict.Count, count = _entries.Count;
 		while (i < count)
 		{
 			ArchiveEntry e = _entries[i];
