@@ -676,7 +676,7 @@ internal sealed class HatchPainter : LayoutItem3 {
 			float yCell = y * cellSize;
 			for (int x = 0; x < columns; x++) {
 				float xCell = x * cellSize;
-				renderer.FillRectangleSegment(brush, xCell, yCell, cellSize, cellSize);
+				if ((x + y) % 2 == 0) renderer.FillRectangleSegment(brush, xCell, yCell, cellSize, cellSize);
 			}
 		}
 	}
@@ -864,9 +864,26 @@ internal sealed class GraphicsResourceCache {
 	/// Releases all cache
 	/// </summary>
 	public void ClearAll() {			
-		// Releases only the main slots; altSlots, the Graphics object and the bitmap are not
-		// touched.
-		ReleaseSlots();						
+		// Releases the main slots, the disposable occupants of altSlots, the Graphics object and
+		// the bitmap.
+		ReleaseSlots();
+		if (altSlots != null) {
+			for (int i = 0, n = altSlots.Length; i < n; i++) {
+				System.IDisposable disposable = altSlots[i] as System.IDisposable;
+				if (disposable != null) {
+					disposable.Dispose();
+					altSlots[i] = null;
+				}
+			}
+		}
+		if (graphics != null) {
+			graphics.Dispose();
+			graphics = null;
+		}
+		if (image != null) {
+			image.Dispose();
+			image = null;
+		}
 	}
 	
 	/// <summary>
