@@ -26,6 +26,7 @@ internal sealed class TaskQueue {
         // An already-completed task is never added, so a drain in progress never waits on it.
         if (task.IsCompleted)
         {
+            await task.ConfigureAwait(false);
             return;
         }
         try
