@@ -308,7 +308,7 @@ internal sealed class CompositeGlyphComponent
 	}
 
 	/// <summary>
-	/// Computes x' = Elements[0]*x + Elements[1]*y + OffsetX and y' = Elements[2]*x + Elements[3]*y
+	/// Computes x' = Elements[0]*x + Elements[2]*y + OffsetX and y' = Elements[1]*x + Elements[3]*y
 	/// + OffsetY. With a scale of 2 on both axes and offset (10, 0), the point (3, 4) becomes (16,
 	/// 8).
 	/// </summary>
@@ -316,8 +316,8 @@ internal sealed class CompositeGlyphComponent
 	{
 		double num = p.X;
 		double num2 = p.Y;
-		double offsetX = _transform.Elements[0] * num + _transform.Elements[1] * num2 + _transform.OffsetX;
-		double offsetY = _transform.Elements[2] * num + _transform.Elements[3] * num2 + _transform.OffsetY;
+		double offsetX = _transform.Elements[0] * num + _transform.Elements[2] * num2 + _transform.OffsetX;
+		double offsetY = _transform.Elements[1] * num + _transform.Elements[3] * num2 + _transform.OffsetY;
 		return new PointF((float)offsetX, (float)offsetY);
 	}
 
