@@ -277,9 +277,17 @@ internal sealed class ChartPlot : DevToolsSessionBase, ISource
 					{
 						InterpolatingCurve curve = axis as InterpolatingCurve;
 						curve.Bag().SetEntry(StringResolver.Decode(-75501956), new NumericValue(2));
+						curve.Bag().SetEntry(StringResolver.Decode(-75502077), new ObjectArray2(new double[] { 0, 1 }));
 						// Unlike the other branches, this one copies Start() into the entry, skips
-						// both two-element array entries and requires four values in End().
-						curve.Bag().SetEntry(StringResolver.Decode(-75502052), new ObjectArray2(curve.Start()));
+						// the range array entry and requires four values in Start() and End().
+						if (curve.Start().Length == 4)
+						{
+							curve.Bag().SetEntry(StringResolver.Decode(-75502052), new ObjectArray2(curve.Start()));
+						}
+						else
+						{
+							throw new ArgumentOutOfRangeException();
+						}
 						if (curve.End().Length == 4)
 						{
 							curve.Bag().SetEntry(StringResolver.Decode(-75502059), new ObjectArray2(curve.End()));
