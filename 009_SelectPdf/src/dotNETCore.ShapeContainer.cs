@@ -309,15 +309,15 @@ public sealed partial class ShapeContainer : ISource, IEnumerable
     internal void InsertItem(int index, DocumentCanvas canvas)
     {
         ValueReference reference = new ValueReference((ISource) canvas);
+        // Throws when the canvas is already referenced.
+        if (this.childReferences.Contains(reference))
+            throw new ArgumentException(StringResolver.Decode(-75594462), StringResolver.Decode(-75579526));
         this.canvases.Insert(index, canvas);
         if (canvas.GetDocumentNode().ContainsKey2(StringResolver.Decode(-75609455)))
         {
             canvas.GetDocumentNode().GetEntries().Remove((PdfName) StringResolver.Decode(-75609455));
             canvas.GetDocumentNode()[StringResolver.Decode(-75609455)] = new ValueReference((ISource) this);
         }
-        // Throws when the canvas is already referenced.
-        if (this.childReferences.Contains(reference))
-            throw new ArgumentException(StringResolver.Decode(-75594462), StringResolver.Decode(-75579526));
         this.childReferences.Insert(index, reference);
         this.countValue.SetInteger(this.CountItems());
     }
@@ -374,6 +374,8 @@ public sealed partial class ShapeContainer : ISource, IEnumerable
         for (int index = this.canvases.Count - 1; index > -1; index--)
         {
             PdfPage4 page = this.canvases[index] as PdfPage4;
+            if (page == null)
+                continue;
             this.RemoveChild(page);
             page.ReleaseResources();
         }
