@@ -308,6 +308,7 @@ public abstract partial class SerializableNode : ContentElement
             if (current.ContainsKey2(key))
             {
                 value = writer.WriteObject(current.GetValue(key));
+                break;
             }
             else if (current.ContainsKey2(StringResolver.Decode(-75609455)))
             {
@@ -634,7 +635,7 @@ public abstract partial class SerializableNode : ContentElement
             {
                 // Numbers are written as floats after a separator label.
                 float number = (value as NumericValue).FloatValue();
-                writer.SetLabel(string.Concat(StringResolver.Decode(-75665965), number.ToString()));
+                writer.SetLabel(string.Concat(StringResolver.Decode(-75665965), number.ToString(System.Globalization.CultureInfo.InvariantCulture)));
             }
             else if (value is AnnotationItem)
             {
