@@ -362,18 +362,18 @@ internal sealed class ChoiceField4 : TextElement6
             };
         stream.WriteFullElement("ChoiceField", extraAttribs, this.Margins(), 0, this.GetMargin());
         stream.WriteList(this.GetOptions(), "Options");
-        if (this.selectedValue != null)
+        if (!string.IsNullOrEmpty(this.selectedValue))
         {
-            // The selected value is written only when it is one of the options, so an empty or
-            // unknown value writes nothing.
+            // The selected value is written only when it is one of the options, so an unknown
+            // value writes nothing.
             if (this.GetOptions().Contains(this.selectedValue))
             {
                 stream.WriteCountedText(this.selectedValue, 0);
             }
         }
-        else if (this.selectedIndex > 0 && this.selectedIndex - 1 <= this.GetOptions().Count)
+        else if (this.selectedIndex >= 0 && this.selectedIndex < this.GetOptions().Count)
         {
-            stream.WriteCountedText(this.GetOptions()[this.selectedIndex - 1], 0);
+            stream.WriteCountedText(this.GetOptions()[this.selectedIndex], 0);
         }
         this.WriteTo(stream);
         if (this.GetStyle() != null)
