@@ -100,8 +100,8 @@ internal sealed class QrCodeWriter : CompressedTableBase
 				for (int col = 0; col < gridWidth; col++) {
 					int x = gridX + row * vectorY + col * vectorX;
 					int y = gridY + row * vectorX - col * vectorY;
-					if (x + patternWidth >> 8 <= 0 || x >> 8 >= FirstIndex || y + patternHeight >> 8 <= 0 || y >> 8 >= SecondIndex) {
-						skip.SetPixel(row, col, 1);
+					if ((x >> 8) + patternWidth <= 0 || x >> 8 >= FirstIndex || (y >> 8) + patternHeight <= 0 || y >> 8 >= SecondIndex) {
+						skip.SetPixel(col, row, 1);
 					}
 				}
 			}
@@ -146,7 +146,7 @@ internal sealed class QrCodeWriter : CompressedTableBase
 			int x = gridX + row * vectorY;
 			int y = gridY + row * vectorX;
 			for (int col = 0; col < gridWidth; col++) {
-				if (!enableSkip || skip.GetPixel(row, col) != 1) {
+				if (!enableSkip || skip.GetPixel(col, row) != 1) {
 					int grayValue = grayValues[index];
 					// A decoded index with no matching pattern stops decoding instead of indexing
 					// past the dictionary.
