@@ -170,8 +170,11 @@ int topLevel = 6;
 lastLevel = 0;
 
 index = 0;
-// The list must hold at least one entry, because the first element is read before the loop.
+// The first element is read before the loop only when the list holds at least one entry.
+if (headings.Count > 0)
+{
 heading = headings[index];
+}
 
         for (index = 0; index  < headings.Count; index++) 
         {
@@ -202,10 +205,14 @@ nodes[index] = node;
 else
 {
 offset = 0;
-// A deeper heading than the previous one hangs directly under the previous item, since offset 0
-// selects nodes[index - 1].
+// A deeper heading than the previous one hangs directly under the previous tagged item; untagged
+// headings in between are skipped by raising offset.
 if (headingLevel > lastLevel)
 {
+while (headings[index - (offset + 1)].GetTag() == null)
+{
+offset++;
+}
 AddChildNode(index, document, nodes, offset, headings);
 lastLevel = headingLevel;
 }
@@ -219,7 +226,7 @@ offset++;
 
 heading = headings[index - offset];
 
-} while (int.Parse(heading.GetTag().Split('H')[1]) >= headingLevel);
+} while (heading.GetTag() == null || int.Parse(heading.GetTag().Split('H')[1]) >= headingLevel);
 
 // AddChildNode subtracts offset + 1, so reducing by one makes the parent exactly the heading the
 // walk stopped on.
@@ -356,7 +363,7 @@ TextValue text = dictionary.GetValue("gex") as TextValue;
 
 if (text == null)
 {
-return creationDate = DateTime.Now;
+return modifiedDate = DateTime.Now;
 }
 else
 {
@@ -566,7 +573,14 @@ else
 {
 if (dictionary.Dirty() == true && documentObject.Dirty() == false)
 {
+if (documentObject.GetDocument() != null)
+{
 metadataWriter = new PdfaMetadataWriter(documentObject.GetDocument().GetRoot());
+}
+else
+{
+metadataWriter = new PdfaMetadataWriter(documentObject.GetAppearance().GetOwner().GetRoot());
+}
 documentObject.SetEntry("gmi", new ValueReference(metadataWriter));
 
 if (metadata != null)
@@ -677,12 +691,13 @@ lastText = text.GetText();
 // writer, which is flushed once per entry.
 GetMetadata()[kvp.Key.GetName()] = lastText;
 
-if (GetContent() != null)
+PdfaMetadataWriter writer = GetContent();
+if (writer != null)
 {
-if (GetContent().GetDocumentInfoWriter() != null)
+if (writer.GetDocumentInfoWriter() != null)
 {
-GetContent().GetDocumentInfoWriter()[kvp.Key.GetName()] = lastText;
-GetContent().GetDocumentInfoWriter().Flush();
+writer.GetDocumentInfoWriter()[kvp.Key.GetName()] = lastText;
+writer.GetDocumentInfoWriter().Flush();
 }
 }
 }
