@@ -270,7 +270,7 @@ internal sealed class ChangeTracker
     /// </summary>
     public static bool operator ==(ChangeTracker a, object c)
     {
-        bool result = false;
+        bool result = (object)c == null;
         if ((object)a != null)
         {
             result = a.Equals(c);
