@@ -992,6 +992,10 @@ internal sealed class LineDecoration
 		{
 			fillPath.Scale(halfWidth, halfWidth);
 			canvas.FillPath((CloneableNode)new ColorStyle(pen.Color()), fillPath);
+			if (halfWidth != 0f)
+			{
+				fillPath.Scale(1f / halfWidth, 1f / halfWidth);
+			}
 		}
 		if (strokePath != null)
 		{
@@ -1004,6 +1008,10 @@ internal sealed class LineDecoration
 			outlinePen.EndCapBrush(pen.EndCapBrush());
 			outlinePen.StartCapBrush(pen.StartCapBrush());
 			canvas.StrokePath(outlinePen, strokePath);
+			if (halfWidth != 0f)
+			{
+				strokePath.Scale(1f / halfWidth, 1f / halfWidth);
+			}
 		}
 		canvas.RestoreState(state);
 	}
