@@ -702,8 +702,15 @@ internal sealed class PdfPage5 : DocumentPage
 			{
 				box = FindInherited(StringResolver.Decode(-75623388));
 			}
-			box = writer.WriteObject(box);
-			innerBounds = new ShapeBounds(ReadRectangle(box as PdfArray));
+			if (box == null)
+			{
+				innerBounds = new ShapeBounds(bounds.GetBounds());
+			}
+			else
+			{
+				box = writer.WriteObject(box);
+				innerBounds = new ShapeBounds(ReadRectangle(box as PdfArray));
+			}
 		}
 		return innerBounds;
 	}
