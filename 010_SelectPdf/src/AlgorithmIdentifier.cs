@@ -1,5 +1,5 @@
 /*
- * Holds an algorithm's object identifier and its parameters, read from a two-item sequence or
+ * Holds an algorithm's object identifier and its optional parameters, read from a sequence or
  * given directly, and writes them back as a DER sequence in the same order.
  */
 using System;
@@ -22,10 +22,10 @@ internal sealed class AlgorithmIdentifier
 
     public AlgorithmIdentifier(ItemCollection seq)
     {
-        // Reads exactly the first two items. The first must be an ObjectIdentifier2 or the cast
+        // Reads the first item and, when present, the second. The first must be an ObjectIdentifier2 or the cast
         // throws, and any further items are ignored.
         algorithm = (ObjectIdentifier2)seq[0];
-        parameters = seq[1];
+        parameters = seq.Count() > 1 ? seq[1] : null;
     }
 
     public AlgorithmIdentifier(
