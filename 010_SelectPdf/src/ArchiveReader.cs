@@ -28,6 +28,7 @@ internal sealed class ArchiveReader : ContentParserBase
 		: base(stream)
 	{
 		sectionsPending = true;
+		attachmentsPending = true;
 		Container = new ContentParser((IWrappedReader)ContentSequence.GetObject(16u));
 		IAttributeValue header = IAttributeValue.GetInstance(Container.GetHeader().ToAsn1Object());
 		source = Container.GetAlgorithm();
