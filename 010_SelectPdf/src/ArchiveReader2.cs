@@ -26,7 +26,14 @@ internal sealed class ArchiveReader2
         }
         decoder = new ByteStreamReader(new ContentEncoder().Open(path));
         filePath = path;
-        ReadHeader();
+        try
+        {
+            ReadHeader();
+        }
+        finally
+        {
+            decoder.rav();
+        }
     }
     public RenderNodeBase GetEntry(int index)
     {
