@@ -65,19 +65,19 @@ internal abstract class BitMath {
 
       /// <summary> Circularly shifts the value of an integer by the specified number of bit positions to the left, wrapping the shifted-out
       /// bits around to the right.  </summary>
-      public static int RotateLeft(int value, int distance) { return (value << distance) ^ (int)((uint)value >> -distance); }
+      public static int RotateLeft(int value, int distance) { return (value << distance) | (int)((uint)value >> -distance); }
 
       /// <summary> Circularly shifts the value of an uint by the specified number of bit positions to the left, wrapping the shifted-out
       /// bits around to the right.  </summary>
       [CLSCompliant(false)]
-      public static uint RotateLeft(uint value, int distance) { return (value << distance) ^ (value >> -distance); }
+      public static uint RotateLeft(uint value, int distance) { return (value << distance) | (value >> -distance); }
 
       /// <summary> Circularly shifts the value of an integer by the specified number of bit positions to the right, wrapping the shifted-out
       /// bits around to the left. </summary>
-      public static int RotateRight(int value, int distance) { return (int)((uint)value >> distance) ^ (value << -distance); }
+      public static int RotateRight(int value, int distance) { return (int)((uint)value >> distance) | (value << -distance); }
 
       /// <summary> Circularly shifts the value of an uint by the specified number of bit positions to the right, wrapping the shifted-out
       /// bits around to the left. </summary>
       [CLSCompliant(false)]
-      public static uint RotateRight(uint value, int distance) { return (value >> distance) ^ (value << -distance); }
+      public static uint RotateRight(uint value, int distance) { return (value >> distance) | (value << -distance); }
 }
