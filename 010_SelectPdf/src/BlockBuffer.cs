@@ -50,7 +50,7 @@ internal sealed class BlockBuffer
 		// With a 16-byte buffer holding 10 bytes and 40 new bytes: 6 fill and flush the buffer,
 		// the next 32 go to HexDecode straight from the input, and the last 2 stay buffered with
 		// Position 2.
-		if (length > num2)
+		if (length >= num2)
 		{
 			System.Array.Copy(input, inputOffset, Data, Position, num2);
 			num += Transformer.HexDecode(Data, 0, Data.Length, output, outputOffset);
