@@ -21,28 +21,27 @@ internal sealed class BorderDecorator
         // four checks below.
         new HalfScale(GetColor(), width).DrawBorder(canvas, x1, y1, x2, y2, direction, startInset, endInset);
         float inset = GetHalfWidth();
-        // With a half width of 2, doubleInset is 4, and each strip is drawn 2 units wide with both
-        // end insets set to 2.
-        float doubleInset = inset + inset;
+        // With a half width of 2, each strip is drawn 2 units wide, moved 2 units in from the edge
+        // and shortened by 2 at each end, with both end insets set to 2.
         ColorValue2 shade = accentColor != null ? Darker(accentColor) : Defaults2.Shadow;
         if (DrawableBase.ArrowDirection.TOP.Equals(direction))
         {
-            new HalfScale(Defaults2.Highlight, inset).DrawBorder(canvas, doubleInset, y1 - inset, x2 - inset, y2 - inset, DrawableBase.ArrowDirection.TOP, inset, inset);
+            new HalfScale(Defaults2.Highlight, inset).DrawBorder(canvas, x1 + inset, y1 - inset, x2 - inset, y2 - inset, DrawableBase.ArrowDirection.TOP, inset, inset);
             return;
         }
         if (DrawableBase.ArrowDirection.BOTTOM.Equals(direction))
         {
-            new HalfScale(shade, inset).DrawBorder(canvas, x1 - inset, doubleInset, doubleInset, doubleInset, DrawableBase.ArrowDirection.BOTTOM, inset, inset);
+            new HalfScale(shade, inset).DrawBorder(canvas, x1 - inset, y1 + inset, x2 + inset, y2 + inset, DrawableBase.ArrowDirection.BOTTOM, inset, inset);
             return;
         }
         if (DrawableBase.ArrowDirection.LEFT.Equals(direction))
         {
-            new HalfScale(Defaults2.Highlight, inset).DrawBorder(canvas, doubleInset, doubleInset, doubleInset, y2 - inset, DrawableBase.ArrowDirection.LEFT, inset, inset);
+            new HalfScale(Defaults2.Highlight, inset).DrawBorder(canvas, x1 + inset, y1 + inset, x2 + inset, y2 - inset, DrawableBase.ArrowDirection.LEFT, inset, inset);
             return;
         }
         if (DrawableBase.ArrowDirection.RIGHT.Equals(direction))
         {
-            new HalfScale(shade, inset).DrawBorder(canvas, x1 - inset, y1 - inset, x2 - inset, doubleInset, DrawableBase.ArrowDirection.RIGHT, inset, inset);
+            new HalfScale(shade, inset).DrawBorder(canvas, x1 - inset, y1 - inset, x2 - inset, y2 + inset, DrawableBase.ArrowDirection.RIGHT, inset, inset);
         }
     }
     public override void DrawEdge(Canvas canvas, float x1, float y1, float x2, float y2, DrawableBase.ArrowDirection direction)
