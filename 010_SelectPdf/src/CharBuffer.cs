@@ -92,9 +92,9 @@ internal sealed class CharBuffer
   }
 
   /// <summary>
-  /// Returns the old length as the start of the reserved span and grows by one step when the new
-  /// length would reach capacity. For example, with capacity 2048, growth 2048 and length 2000,
-  /// Reserve(48) grows the array to 4096 and returns 2000.
+  /// Returns the old length as the start of the reserved span and grows by one step, or by as many
+  /// steps as needed, when the new length would reach capacity. For example, with capacity 2048,
+  /// growth 2048 and length 2000, Reserve(48) grows the array to 4096 and returns 2000.
   /// </summary>
   public int Reserve(int len)
   {
@@ -102,7 +102,12 @@ internal sealed class CharBuffer
     int capacity = buffer.Length;
     if (length + len >= capacity)
     {
-      var newBuffer = new char[capacity + growth];
+      int newCapacity = capacity + growth;
+      while (newCapacity <= length + len)
+      {
+        newCapacity += growth;
+      }
+      var newBuffer = new char[newCapacity];
       Array.Copy(buffer, 0, newBuffer, 0, capacity);
       buffer = newBuffer;
     }
