@@ -66,7 +66,7 @@ internal sealed partial class DocumentWriter {
 				log.GetScope().Pop();
 				// The snapshot is flushed inside both using blocks, before the context and the
 				// writer are disposed.
-				ReportRegistry.GetInstance().Submit((ITitleProvider) CompressionPreset.ForLevel(level), new DocumentWriter.WriteReport(), this.GetType()); snapshot = entries.Flush();
+				ReportRegistry.GetInstance().Submit((ITitleProvider) CompressionPreset.ForLevel(level), (DocumentWriter.WriteReport) report, this.GetType()); snapshot = entries.Flush();
 			}
 		} return snapshot; }
 	public void SetOptions(EntryLog options) { this.options = options; }
