@@ -108,7 +108,7 @@ internal partial class DoubleArrayTrie
 	/// </summary>
 	public virtual void AddSequence(char[] key, int start, char val)
 	{
-		int len = Length(key) + 1;
+		int len = LengthAt(key, start) + 1;
 		if ((this.nextFree + len) > this.outputArray.Length)
 		{
 			this.Resize(this.outputArray.Length + 0x800);
