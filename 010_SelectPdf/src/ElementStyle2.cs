@@ -402,9 +402,9 @@ public class ElementStyle2
             // number.
             AttributeSet fontAttributes = paintValue.wlc(0);
             // Compares by reference, not equality, so reloading the same AttributeSet object
-            // reuses the existing paint, and context.hvq runs only when there is no paint yet or
-            // the set object has changed.
-            if (paint == null || !ReferenceEquals(paint.lqq(), fontAttributes))
+            // reuses the existing paint. With a context, context.hvq runs only when there is no
+            // paint yet or the set object has changed; without one the paint is kept.
+            if (context != null && (paint == null || !ReferenceEquals(paint.lqq(), fontAttributes)))
             {
                 paint = context.hvq(fontAttributes);
             }
