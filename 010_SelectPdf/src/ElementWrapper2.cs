@@ -91,11 +91,11 @@ public sealed partial class ElementWrapper2 : NodeBase3<AttributeSet> {
             unq(field, page);
       }
       public void LinkItem(InternalFormField field, Section page) {
-            // Returns untouched when the kids are null or when wlb() reports more than one;
+            // Returns untouched when the kids are null or when wlb() reports other than one;
             // otherwise only the first kid is examined.
             AttributeSet fieldDict = field.lqq();
             NodeList kids = field.xzl();
-            if (kids == null || kids.wlb() > 1) {
+            if (kids == null || kids.wlb() != 1) {
                   return;
             }
             AttributeSet kid = (AttributeSet)kids.piq(0);
