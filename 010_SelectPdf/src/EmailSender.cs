@@ -55,8 +55,8 @@ sealed partial class EmailSender
 
         if (!ProcessRunner.RunSucceeded(serverAddress, arguments))
         {
-            throw new SendFailedException("The profile name for the '@name' section " +
-            "cannot be resolved!".Replace("@name", name));
+            throw new SendFailedException(("The profile name for the '@name' section " +
+            "cannot be resolved!").Replace("@name", name));
         }
     }
 
