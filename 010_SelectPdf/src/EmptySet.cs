@@ -74,7 +74,7 @@ internal sealed class EmptySet<T> : ISet<T>
 
     public bool IsProperSubsetOf(IEnumerable<T> other)
     {
-        return true;
+        return other.Any();
     }
 
     public bool Overlaps(IEnumerable<T> other)
