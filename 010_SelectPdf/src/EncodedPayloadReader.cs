@@ -1,7 +1,7 @@
 /*
  * Wraps an EncryptedBlock and turns its bytes into a DecodedPayload. The factory picks a stream
  * reader from block.txe() and reads over an in-memory copy of block.txf(). The inner stream is
- * handed to ListFactory.gjp after the whole content has been read.
+ * handed to ListFactory.gjp once reading has ended, whether or not it succeeded.
  */
 using System;
 
@@ -35,8 +35,15 @@ internal sealed class EncodedPayloadReader
         {
             IPositionedStream stream = factory.hff(block.txe()).hjt((System.IO.Stream)new ReadOnlyMemoryStream(block.txf()));
             System.IO.Stream inner = stream.pgi();
-            byte[] data = StreamReader.fnk(stream.pgi());
-            ListFactory.gjp((IDisposable)inner);
+            byte[] data;
+            try
+            {
+                data = StreamReader.fnk(stream.pgi());
+            }
+            finally
+            {
+                ListFactory.gjp((IDisposable)inner);
+            }
             return DecodedPayload.qkd((object)data);
         }
         catch (Exception e)
