@@ -45,7 +45,7 @@ internal sealed class EventNotifier : su {
 			if (lockTaken) Monitor.Exit(memguard);
 		}
 
-		eventBus.Add(GetLastEntry());
+		eventBus.Add(value);
 	}
 
 	protected override void OnFailure(Severity level, object message, Exception e) {
