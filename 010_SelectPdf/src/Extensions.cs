@@ -523,7 +523,7 @@ return o;
 
 public static void WriteFrom(this IByteBuffer converter, byte[] buffer, int offset, int length)
 {
-converter.ewf(buffer, offset);
+converter.ewf(buffer, offset, length);
 }
 
 #endregion
