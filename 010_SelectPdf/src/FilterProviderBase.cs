@@ -251,7 +251,7 @@ internal abstract partial class FilterProviderBase : IRenderer
         {
             return this.ConvertPatternOperands(operands,fillSpace);
         }
-        if(StringTable.Get(-1702974493).Equals(op) && typeof(ElementBase.FallbackHandler).Equals(fillSpace.GetType()))
+        if(StringTable.Get(-1702974493).Equals(op) && typeof(ElementBase.FallbackHandler).Equals(strokeSpace.GetType()))
         {
             return this.ConvertPatternOperands(operands,strokeSpace);
         }
