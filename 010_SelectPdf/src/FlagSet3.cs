@@ -33,7 +33,7 @@ internal sealed class FlagSet3
 
 	internal bool HasDifference(FlagSet3 other)
 	{
-		return (value | (other.ToBitSet().GetValue() ^ value)) != 0;
+		return (other.ToBitSet().GetValue() ^ value) != 0;
 	}
 
 	public BitSet ToBitSet()
