@@ -248,8 +248,8 @@ internal sealed class GaloisCounterMode : IHashSource, IStringStream2
     }
 
     /// <summary>
-    /// Counts only whole blocks after the tag bytes are removed: encrypting 20 bytes with nothing
-    /// buffered gives 16.
+    /// Counts every buffered plus new byte, adding the tag when encrypting and removing it when
+    /// decrypting: encrypting 20 bytes with nothing buffered gives 20 + macSize.
     /// </summary>
     public int GetOutputSize(int length)
     {
@@ -262,7 +262,7 @@ internal sealed class GaloisCounterMode : IHashSource, IStringStream2
             }
             totalData -= macSize;
         }
-        return totalData - totalData % 16;
+        return forEncryption ? totalData + macSize : totalData;
     }
 
     public void ProcessByte(byte input)
