@@ -170,7 +170,7 @@ internal sealed class GeometryTextCodec
 	{
 		if (A_0.Length == 3)
 		{
-			return "rgb(" + ToHexByte(A_0[0]) + ToHexByte(A_0[1]) + ToHexByte(A_0[2]);
+			return "#" + ToHexByte(A_0[0]) + ToHexByte(A_0[1]) + ToHexByte(A_0[2]);
 		}
 		return null;
 	}
@@ -182,7 +182,7 @@ internal sealed class GeometryTextCodec
 		{
 			if (color.Length == 3)
 			{
-				return "rgb(" + ToHexByte(color[0]) + ToHexByte(color[1]) + ToHexByte(color[2]);
+				return "#" + ToHexByte(color[0]) + ToHexByte(color[1]) + ToHexByte(color[2]);
 			}
 		}
 		return null;
@@ -232,16 +232,16 @@ internal sealed class GeometryTextCodec
 	internal static String JoinValues(float[] A_0)
 	{
 		// An empty array returns null. Values are joined with ", ", the separator ParseFloatList
-		// splits on, and Append formats each float with the current culture.
+		// splits on, and each float is formatted with the invariant culture.
 		if (A_0.Length == 0)
 		{
 			return null;
 		}
 		StringBuilder sb = new StringBuilder();
-		sb.Append(A_0[0]);
+		sb.Append(A_0[0].ToString(CultureInfo.InvariantCulture));
 		for (int i = 1; i < A_0.Length; i++)
 		{
-			sb.Append(", ").Append(A_0[i]);
+			sb.Append(", ").Append(A_0[i].ToString(CultureInfo.InvariantCulture));
 		}
 		return sb.ToString();
 	}
@@ -253,10 +253,10 @@ internal sealed class GeometryTextCodec
 			return null;
 		}
 		StringBuilder sb = new StringBuilder();
-		sb.Append(A_0[0]);
+		sb.Append(A_0[0].ToString(CultureInfo.InvariantCulture));
 		for (int i = 1; i < 4; i++)
 		{
-			sb.Append(", ").Append(A_0[i]);
+			sb.Append(", ").Append(A_0[i].ToString(CultureInfo.InvariantCulture));
 		}
 		return sb.ToString();
 	}
@@ -286,7 +286,7 @@ internal sealed class GeometryTextCodec
 		// FormatTrailingPair.
 		if (A_0.Length == 4)
 		{
-			return A_0[0].ToString() + ", " + A_0[1].ToString();
+			return A_0[0].ToString(CultureInfo.InvariantCulture) + ", " + A_0[1].ToString(CultureInfo.InvariantCulture);
 		}
 		return null;
 	}
@@ -295,7 +295,7 @@ internal sealed class GeometryTextCodec
 	{
 		if (A_0.Length == 4)
 		{
-			return A_0[2].ToString() + ", " + A_0[3].ToString();
+			return A_0[2].ToString(CultureInfo.InvariantCulture) + ", " + A_0[3].ToString(CultureInfo.InvariantCulture);
 		}
 		return null;
 	}
