@@ -135,7 +135,7 @@ internal sealed class ImageFilter : IConverter
         colorSpace.piq(AttributeKey.aexb);
         colorSpace.piq(image.lqq().tja(AttributeKey.aeoq));
         Bitmap palette = BuildPalette(bitmap, colors);
-        colorSpace.piq(new NumberValue(palette.aeae()));
+        colorSpace.piq(new NumberValue(palette.aeae() - 1));
         colorSpace.piq(new AttributeNode(palette.aeaa(), 9));
         stream.aagt(AttributeKey.aeoq, colorSpace);
         stream.aagt(AttributeKey.aema, new NumberValue(indexed.adzz()));
