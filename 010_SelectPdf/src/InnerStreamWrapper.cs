@@ -29,8 +29,14 @@ public abstract class InnerStreamWrapper : Stream
         {
             // Finish runs while innerStream is still open, so its last output can still reach it.
             // A finalizer call with disposing false skips both steps.
-            Finish();
-            innerStream.Dispose();
+            try
+            {
+                Finish();
+            }
+            finally
+            {
+                innerStream.Dispose();
+            }
         }
         base.Dispose(disposing);
     }
