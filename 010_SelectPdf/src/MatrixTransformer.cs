@@ -32,8 +32,8 @@ internal sealed partial class MatrixTransformer
 	{
 		IEntryList item = null;
 		SubPath result = new SubPath();
-		// The start point is copied unchanged; only the segments pass through the transform.
-		result.Add(A_0.GetStartPoint());
+		// The start point and the segments all pass through the transform.
+		result.Add(TransformPoints(A_1, new PointValue[] { A_0.GetStartPoint() })[0]);
 		foreach (IEntryList item2 in A_0.GetSegments())
 		{
 			IEntryList tmp = Transform(item2, A_1);
