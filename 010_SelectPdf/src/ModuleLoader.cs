@@ -123,8 +123,12 @@ internal sealed class ModuleLoader {
                 throw new LoadException(ex.Message, ex);
             }
             ArchiveStream archiveStream = new ArchiveStream(basePath, index);
-            ManifestEntry entry = LoadFromArchive(archiveStream);
-            archiveStream.vij();
+            ManifestEntry entry;
+            try {
+                entry = LoadFromArchive(archiveStream);
+            } finally {
+                archiveStream.vij();
+            }
             return entry;
         }
         return null;
