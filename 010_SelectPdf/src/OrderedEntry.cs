@@ -174,7 +174,7 @@ public sealed class OrderedEntry : Value, IComparable<OrderedEntry>
     {
         // Each set flag adds its name and a comma; the slice below drops the final character,
         // which is the comma after the last name when a flag was set.
-        StringBuilder flags = new StringBuilder("BoxInfo (");
+        StringBuilder flags = new StringBuilder();
         if (idk((short)2)) {
             flags.Append("html,");
         }
@@ -199,7 +199,7 @@ public sealed class OrderedEntry : Value, IComparable<OrderedEntry>
         if (idk((short)256)) {
             flags.Append("root element,");
         }
-        return MessageFormatter.abzr("({0}, {1}) BoxInfo ({2})", new object[] { DataHelper.Int32ToString(GetPrimaryOrder()), DataHelper.Int32ToString(GetSecondaryOrder()), Extensions.SliceBuilder(flags, 0, flags.Length - 1) });
+        return MessageFormatter.abzr("({0}, {1}) BoxInfo ({2})", new object[] { DataHelper.Int32ToString(GetPrimaryOrder()), DataHelper.Int32ToString(GetSecondaryOrder()), Extensions.SliceBuilder(flags, 0, Math.Max(0, flags.Length - 1)) });
     }
 
     protected internal brx GetDomain()
