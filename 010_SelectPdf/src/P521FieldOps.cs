@@ -62,7 +62,15 @@ internal sealed class P521FieldOps
 
     public static void ModNegate(uint[] x, uint[] z)
     {
-        ModularMath2.gre(PrimeModulus, x, z);
+        // A zero input is passed on with PrimeModulus in place of x, so zero stays zero.
+        if (IsZero(x) != 0)
+        {
+            BigIntMath.sdv(17, PrimeModulus, PrimeModulus, z);
+        }
+        else
+        {
+            BigIntMath.sdv(17, PrimeModulus, x, z);
+        }
     }
 
     public static int IsZero(uint[] x)
@@ -94,7 +102,7 @@ internal sealed class P521FieldOps
         }
         else
         {
-            BigIntMath.sdv(17, PrimeModulus, x, z);
+            ModularMath2.gre(PrimeModulus, x, z);
         }
     }
 
