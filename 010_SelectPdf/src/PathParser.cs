@@ -104,7 +104,7 @@ internal sealed class PathParser
         // either a bare word ending at ']' or a name='value' selector.
         span.hss++;
         PathToken step;
-        if ('0' <= span.hso[span.hss] && span.hso[span.hss] <= '9')
+        if (span.hss < span.hso.Length && '0' <= span.hso[span.hss] && span.hso[span.hss] <= '9')
         {
             while (span.hss < span.hso.Length && ('0' <= span.hso[span.hss] && span.hso[span.hss] <= '9')) { span.hss++; }
             step = new PathToken(null, 3);
@@ -133,7 +133,7 @@ internal sealed class PathParser
                 span.hsp = span.hsr + 1;
                 span.hsq = span.hss;
                 span.hss++;
-                char delimiter = span.hso[span.hss];
+                char delimiter = span.hss < span.hso.Length ? span.hso[span.hss] : '\0';
                 if (delimiter != '\'')
                 {
                     if (delimiter != '"')
