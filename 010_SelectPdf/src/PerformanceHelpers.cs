@@ -107,7 +107,8 @@ internal sealed partial class KeyBlock
     {
         BinaryIO.ysh(Algorithm, stream);
         BinaryIO.ysi(Key.Length);
-        BinaryIO.ysh(Key.Length, stream);
+        BinaryIO.ysh((byte) (Key.Length >> 8), stream);
+        BinaryIO.ysh((byte) Key.Length, stream);
         stream.Write(Key, 0, Key.Length);
 
         // The trailer starts as zeros, and its size comes only from TrailerLength; its bytes are
