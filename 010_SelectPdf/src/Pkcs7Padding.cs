@@ -79,6 +79,9 @@ sealed class Pkcs7Padding
 				// blocks longer than 40 bytes are treated as corrupt.
 				isCorrupt |= ((40 - blockSize) >> 31);
 
+				// a zero pad value, or one longer than the block, means a corrupt pad block.
+				isCorrupt |= ((paddingLength - 1) | outLen) >> 31;
+
 				if (isCorrupt != 0)
 				{
 					throw new PipelineException(StringTable.qdu(-1703237127));
