@@ -231,7 +231,11 @@ internal abstract class PlacementSearch : NodeBase
 		// savedTarget snapshots Current only after ResolveTarget runs, so it reflects the new
 		// node; deferred items are replayed last.
 		RecordedSteps = new List<ElementContext>();
-		ResolveTarget(candidate);
+		Current = (FlaggedCloneable)ResolveTarget(candidate);
+		if (Current != null)
+		{
+			CurrentCost = Current.GetCode();
+		}
 		savedTarget = Current == null ? null : Current.Clone();
 		FlushDeferred();
 	}
