@@ -174,7 +174,7 @@ internal sealed partial class Polynomial : CurvePointExpression {
             FieldElement z1Squared = z1.fgi();
             FieldElement l1z1 = l1.fge(z1);
             FieldElement t = z1Squared.fgc(l1Squared).fgc(l1z1);
-            FieldElement a = l2.fge(z1Squared).fgc(l1Squared).fgd(t, x1Squared, z1Squared);
+            FieldElement a = l2.fgf().fge(z1Squared).fgc(l1Squared).fgd(t, x1Squared, z1Squared);
             FieldElement x2z1Squared = x2.fge(z1Squared);
             FieldElement b = x2z1Squared.fgc(t).fgi();
             if (b.fga()) {
