@@ -94,7 +94,8 @@ internal sealed class ProcessRunner
             string dir = null;
             ConfigureProcessWithDirectory(p, exe, args, dir);
             p.Start();
-            // Only the error stream is read and returned, and it is also echoed to the console.
+            // Only the error stream is returned, and it is also echoed to the console; standard
+            // output is drained and dropped.
             var errors = ReadAllError(p);
             Console.Out.WriteLine(errors.ToString());
             p.WaitForExit();
@@ -172,8 +173,9 @@ internal sealed class ProcessRunner
         StringBuilder err = new StringBuilder();
         do
         {
+            var errTask = proc.StandardError.ReadToEndAsync();
             output.Append(proc.StandardOutput.ReadToEnd());
-            err.Append(proc.StandardError.ReadToEnd());
+            err.Append(errTask.Result);
         }
         while (!proc.HasExited);
         return output.ToString() + StringTable.qdu(-1703382927) + err.ToString();
@@ -181,6 +183,7 @@ internal sealed class ProcessRunner
     internal static StringBuilder ReadAllError(Process proc)
     {
         StringBuilder err = new StringBuilder();
+        var outTask = proc.StandardOutput.ReadToEndAsync();
         do
         {
             err.Append(proc.StandardError.ReadToEnd());
