@@ -24,7 +24,7 @@ internal sealed class Resampler : IScaler {
                 // Overlap on each axis is the length of [sx, sx+1] inside the footprint, and
                 // multiplying by scaleX * scaleY divides by the footprint area; at both ratios
                 // 0.5, each of the four covered source pixels weighs 0.25.
-                double coverage = MinOf(new double[] { 1d, sx + 1 - startX, endX - sx }) * MinOf(new double[] { 1d, sy + 1 - startY, endY - sy }) * (scaleX * scaleY);
+                double coverage = MinOf(new double[] { 1d, sx + 1 - startX, endX - sx, endX - startX }) * MinOf(new double[] { 1d, sy + 1 - startY, endY - sy, endY - startY }) * (scaleX * scaleY);
                 for (int channel = 0; channel < source.aead(); channel++) {
                     result[channel] += coverage * pixel[channel];
                 }
