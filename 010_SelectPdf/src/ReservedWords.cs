@@ -5,7 +5,7 @@ using System;
 using System.Collections.Generic;
 internal sealed class ReservedWords
 {
-      private static readonly ICollection<string> keywords;
+      private static readonly ICollection<string> keywords = new HashSet<string>();
       public static bool IsKeyword(string word)
       {
             return keywords.Contains(word);
