@@ -415,12 +415,18 @@ internal sealed class SchemaReader
 			// Builds the child's path-like string from the parent's ote() value, the same
 			// separator used in ReadLayout, and the child's first attribute value. For example, a
 			// parent value A and a first attribute B give A, separator, B.
-			entry.ote(@parent.ote() + StringTable.qdu(-1703252805) + @node.Attributes.Item(0).Value);
+			if (@node.Attributes != null && @node.Attributes.Count > 0)
+			{
+				entry.ote(@parent.ote() + StringTable.qdu(-1703252805) + @node.Attributes.Item(0).Value);
+			}
 			if (@node.ChildNodes != null)
 			{
 				this.ReadOutlineEntry(entry, @node, @outline);
 			}
-			@outline.fhx(entry);
+			else
+			{
+				@outline.fhx(entry);
+			}
 		}
 	}
 	/// <summary>
