@@ -528,7 +528,7 @@ internal sealed class ElementStyle : ElementBuilder
 
 	public ElementStyle SetOffset(float[] array)
 	{
-		return SetColor(new NodeList(array));
+		return SetOffset(new NodeList(array));
 	}
 
 	public int GetWidth()
