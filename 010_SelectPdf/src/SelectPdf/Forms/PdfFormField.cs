@@ -79,7 +79,8 @@ namespace SelectPdf.Forms
                 // when there is no internal field.
                 if (internalField != null)
                 {
-                    string result = internalField.xzm().ToString();
+                    TextValue fullName = internalField.xzm();
+                    string result = fullName != null ? fullName.ToString() : string.Empty;
                     return result;
                 }
                 return string.Empty;
