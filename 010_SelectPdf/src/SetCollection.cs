@@ -6,7 +6,7 @@
 internal sealed class SetCollection : NodeBase3<NodeList>
 {
     public SetCollection(NodeList list) : base(list)
-    {AttributeKey first=list.GetKeyAt(0);if(list.GetCount()<1||!AttributeKey.ResetForm.Equals(first)&&
+    {if(list.GetCount()<1){throw new System.ArgumentException(StringTable.Get(-1702929413));}AttributeKey first=list.GetKeyAt(0);if(!AttributeKey.ResetForm.Equals(first)&&
     !AttributeKey.Hide.Equals(first)&&!AttributeKey.SubmitForm.Equals(first))
     {throw new System.ArgumentException(StringTable.Get(-1702929413));}}
     
