@@ -6,29 +6,39 @@
 internal sealed class SharedProviders
 {
     private static KeyBuilder privateSet;
+    private static readonly object privateLock = new object();
     private static KeyBuilder publicSet;
+    private static readonly object publicLock = new object();
     private static string privateName = StringTable.qdu(-1703354543);
     private static string publicName = StringTable.qdu(-1703361537);
 
     public static KeyBuilder GetPrivateSet()
     {
-        if (privateSet == null)
+        lock (privateLock)
         {
-            privateSet = new KeyBuilder();
-            privateSet.nun(Visibility.PRIVATE);
-            privateSet.nun(privateName);
+            if (privateSet == null)
+            {
+                KeyBuilder set = new KeyBuilder();
+                set.nun(Visibility.PRIVATE);
+                set.nun(privateName);
+                privateSet = set;
+            }
+            return privateSet;
         }
-        return privateSet;
     }
 
     public static KeyBuilder GetPublicSet()
     {
-        if (publicSet == null)
+        lock (publicLock)
         {
-            publicSet = new KeyBuilder();
-            publicSet.nun(Visibility.PRIVATE);
-            publicSet.nun(publicName);
+            if (publicSet == null)
+            {
+                KeyBuilder set = new KeyBuilder();
+                set.nun(Visibility.PRIVATE);
+                set.nun(publicName);
+                publicSet = set;
+            }
+            return publicSet;
         }
-        return publicSet;
     }
 }
