@@ -2,8 +2,8 @@
 /// Wraps key bytes into an envelope. State comes from LoadPackage or LoadSource, and raw data from
 /// LoadData or the byte-array constructor. BuildEnvelope gets the algorithm identifier and runs the
 /// key bytes through a cipher chosen by that identifier, initialised with the stored core and the
-/// random source. It then packages the output with either the checker's identifiers or the raw
-/// data.
+/// random source. It then packages the output with the checker's identifiers, the stored
+/// identifier or the raw data.
 /// </summary>
 internal class SignatureEngine : IBuilderFactory
 {
@@ -15,7 +15,7 @@ internal class SignatureEngine : IBuilderFactory
     internal void LoadPackage(ChainElement element)
     {
         // Sets checker, core and algorithm together. After only LoadSource the checker stays null,
-        // and BuildEnvelope then builds its holder from the data.
+        // and BuildEnvelope then builds its holder from the stored identifier, else from the data.
         checker = ArchiveFormat.abuz(element);core = element.ydz();algorithm = checker.zpk();
     }
     
@@ -52,8 +52,9 @@ internal class SignatureEngine : IBuilderFactory
     {
         // The random source must be stored before SignData runs, because the cipher initialisation
         // reads it. The holder comes from the checker's identifiers when LoadPackage has run, and
-        // otherwise from the data.
+        // otherwise from the stored identifier when one was given, else from the data.
         AlgorithmIdentifier2 signingAlgorithm = GetSigningKey();random = randomSource;byte[] signature = SignData(key);axc holder;if (checker != null) { holder = new axc(new AlgorithmId(checker.zpg(), checker.zpe().gvt()));}
+        else if (algorithmId != null) { holder = new axc(algorithmId); }
         else { holder = new axc(data); }return new CryptoStream(new chs(holder, signingAlgorithm, new ByteArrayWrapper(signature)));
     }
     
