@@ -70,7 +70,7 @@ internal sealed class SingletonSet<T> : ISet<T>, ICollection<T>, IEnumerable<T>,
 
 	public bool IsSupersetOf(IEnumerable<T> other)
 	{
-		// True when other is exactly one item equal to element, or when other is empty.
+		// True when every item in other equals element, or when other is empty.
 		if (SetEquals(other))
 		{
 			return true;
@@ -110,18 +110,16 @@ internal sealed class SingletonSet<T> : ISet<T>, ICollection<T>, IEnumerable<T>,
 
 	public bool SetEquals(IEnumerable<T> other)
 	{
-		bool flag = true;
 		bool result = false;
-		// True only when other yields exactly one item and it equals element; a second item sets
-		// result to false and breaks, so {e, e} gives false.
+		// True only when other yields at least one item and every item equals element; duplicates
+		// are ignored, so {e, e} gives true.
 		foreach (T item in other)
 		{
-			result = flag && AreEqual(element, item);
-			if (!flag)
+			result = AreEqual(element, item);
+			if (!result)
 			{
 				break;
 			}
-			flag = false;
 		}
 		return result;
 	}
