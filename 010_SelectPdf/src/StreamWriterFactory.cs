@@ -64,7 +64,7 @@ internal sealed class StreamWriterFactory
 			}
 		}
 
-		return Open(output, algorithmId, key, recipients);
+		return Open(output, algorithmId, cipherParameters, recipients);
 	}
 
 	protected Stream Open(Stream output, AlgorithmIdentifier2 algorithmId, CipherParameter cipherParameters, ItemList3 recipients)
