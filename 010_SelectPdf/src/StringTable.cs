@@ -266,8 +266,14 @@ internal sealed class ResourceLoader
                     {
                         MemoryStream converted = new MemoryStream();
                         ByteStreamReader fileReader = new ByteStreamReader(encoder.abyc(sourcePath));
-                        Serializer.oqk(fileReader, converted);
-                        fileReader.rav();
+                        try
+                        {
+                            Serializer.oqk(fileReader, converted);
+                        }
+                        finally
+                        {
+                            fileReader.rav();
+                        }
                         return new ByteStreamReader(encoder.abyc(converted.ToArray()));
                     }
                     // Any other path ending is rejected with a LoadException naming the path.
