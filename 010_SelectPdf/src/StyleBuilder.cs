@@ -40,7 +40,7 @@ internal sealed class StyleBuilder : NodeRef
 
     public static StyleBuilder CreateWithPadding(AttributeList source, float left)
     {
-        return Build(source, AttributeKey.aetr, left, float.NaN, float.NaN, float.NaN, float.NaN);
+        return Build(source, AttributeKey.aets, left, float.NaN, float.NaN, float.NaN, float.NaN);
     }
 
     private static StyleBuilder Build(AttributeList source, AttributeKey kind, float left, float bottom, float right, float top, float zoom)
