@@ -366,10 +366,9 @@ public sealed partial class TextSpanList
 	public override int GetHashCode()
 	{
 		int hashCode = 0;
-		// Start and End go into the hash first, followed by each unit in range and, when Styles
+		// The range length goes into the hash first, followed by each unit in range and, when Styles
 		// exists, each style, with a null style adding nothing.
-		hashCode = 31 * hashCode + Start;
-		hashCode = 31 * hashCode + End;
+		hashCode = 31 * hashCode + (End - Start);
 
 		for(int i = this.Start; i < this.End; i++)
 		{
