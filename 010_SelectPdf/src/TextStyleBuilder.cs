@@ -1,7 +1,7 @@
 /*
  * Builds a text-state operator string through fluent setters that each return the same builder.
  * The constructor passes Helvetica to jyb and sets a size of 12. BuildDescriptor then formats the
- * current font name and size into a TextValue.
+ * current font name, size and color operators into a TextValue.
  */
 using System;
 using System.Collections.Generic;
@@ -15,9 +15,9 @@ internal sealed partial class TextStyleBuilder
 
     private float fontSize;
 
-    private string colorOperators = "Helvetica";
+    private string colorOperators = "0 g";
 
-    private string fontName = "0 g";
+    private string fontName = "Helvetica";
 
     public TextStyleBuilder()
     {
@@ -55,8 +55,8 @@ internal sealed partial class TextStyleBuilder
 
     public TextValue BuildDescriptor()
     {
-        // fontName fills {0} and fontSize fills {1}.
-        string format = "/F{0} {1} Tf";
+        // fontName fills {0}, fontSize fills {1} and colorOperators fills {2}.
+        string format = "/F{0} {1} Tf {2}";
         object[] args = new object[3];
         args[0] = this.fontName;
         args[1] = this.fontSize;
