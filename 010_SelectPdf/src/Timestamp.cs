@@ -3,8 +3,8 @@
  * plus a time zone, clamping most fields in its setters and rebuilding a ZonedDateTime from them
  * in Kind. Kind is the one path from the fields back to a date value, and CompareTo depends on it.
  * Three change flags record whether the date part, the time part or the zone has been set; both
- * constructors set all three, and no member of this class ever clears them. The constructors store
- * month one higher than DateTime's month, and Kind subtracts one again.
+ * constructors set all three, and no member of this class ever clears them. Month is stored as
+ * DateTime numbers it, 1 to 12.
  */
 using System;
 using System.Xml.Serialization;
@@ -67,12 +67,12 @@ internal sealed class Timestamp : IDateValue, IComparable
     /// </param>
     public Timestamp(ZonedDateTime value)
     {
-        // Copies each DateTime field, storing month one higher (March, 3, becomes 4) and scaling
-        // milliseconds to nanoseconds; Kind reverses both steps.
+        // Copies each DateTime field, scaling milliseconds to nanoseconds; Kind reverses that
+        // step.
         DateTime dt = value.GetDateTime(); // the original value
         TimeZoneInfo tz = value.GetTimeZone(); // original timezone of value
         year = dt.Year;
-        month = dt.Month + 1;
+        month = dt.Month;
         day = dt.Day;
         hour = dt.Hour;
         minute = dt.Minute;
@@ -100,7 +100,7 @@ internal sealed class Timestamp : IDateValue, IComparable
         // Uses the same field mapping as the ZonedDateTime constructor, with the zone given
         // separately; the Kind property of the DateTime plays no part.
         year = value.Year;
-        month = value.Month + 1;
+        month = value.Month;
         day = value.Day;
         hour = value.Hour;
         minute = value.Minute;
@@ -128,8 +128,8 @@ internal sealed class Timestamp : IDateValue, IComparable
     /// </summary>
     public void Year(int value)
     {
-        // Example: -2024 becomes 2024, 12000 becomes 9999, and 0 stays 0.
-        this.year = Math.Min(Math.Abs(value), 9999); ;
+        // Example: -2024 becomes 2024, 12000 becomes 9999, and 0 becomes 1.
+        this.year = Math.Max(1, Math.Min(Math.Abs(value), 9999)); ;
         this.dateChanged = true;
     }
 
@@ -148,8 +148,8 @@ internal sealed class Timestamp : IDateValue, IComparable
     /// <param name="value"></param>
     public void Month(int value)
     {
-        // Stores the clamped value directly, so 0 becomes 1 and 15 becomes 12; Kind subtracts one
-        // from whatever is stored here.
+        // Stores the clamped value directly, so 0 becomes 1 and 15 becomes 12; Kind uses it as
+        // stored.
         if (value < 1)
             month = 1;
         else if (value > 12)
@@ -253,8 +253,8 @@ internal sealed class Timestamp : IDateValue, IComparable
     /// </summary>
     public void Millisecond(int value)
     {
-        // Any int is stored without a range check, and Kind later divides it by 1,000,000.
-        this.fraction = value;
+        // The value is kept within 0 to 999,999,999, and Kind later divides it by 1,000,000.
+        this.fraction = Math.Max(0, Math.Min(value, 999999999));
         this.timeChanged = true;
     }
     #endregion
@@ -351,12 +351,12 @@ internal sealed class Timestamp : IDateValue, IComparable
     /// </summary>
     public ZonedDateTime Kind()
     {
-        // Example: a stored month of 4 and a fraction of 250,000,000 give a DateTime in March with
+        // Example: a stored month of 3 and a fraction of 250,000,000 give a DateTime in March with
         // 250 ms. The DateTime constructor throws ArgumentOutOfRangeException when the fields form
         // no real date, such as day 31 in a 30-day month.
         return new ZonedDateTime(new DateTime(
             this.year,
-            this.month - 1,
+            this.month,
             this.day,
             this.hour,
             this.minute,
