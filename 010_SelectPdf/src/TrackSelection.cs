@@ -134,8 +134,11 @@ internal sealed class TrackSelection : FileSource, IMatrixSource
 			{
 				float top = Math.Max(bounds[3], target.GetMetrics().GetAscent());
 				float bottom = Math.Min(bounds[1], target.GetMetrics().GetDescent());
-				target.SetAscent((int)(top * 1000f / (top - bottom)));
-				target.SetDescent((int)(bottom * 1000f / (top - bottom)));
+				if (top != bottom)
+				{
+					target.SetAscent((int)(top * 1000f / (top - bottom)));
+					target.SetDescent((int)(bottom * 1000f / (top - bottom)));
+				}
 			}
 		}
 
