@@ -90,19 +90,18 @@ internal sealed class TypeResolver : ILoggerFactory
     {
         ILogWriter apsi;
         /**
-         * We use here a quick double-checking approach often called 
-         * 'double-check' idiom.
+         * The lookup and the insertion are made while holding the
+         * dictionary's SyncRoot lock.
          */
-        if (!this.loggers.TryGetValue(resourceName, out apsi))
-            lock (((System.Collections.ICollection)this.loggers).SyncRoot)
-                if (!this.loggers.TryGetValue(resourceName, out apsi))
-                {
-                    // Reached only when the second lookup, made under SyncRoot, still misses, so a
-                    // writer created by another thread in between is reused and each name maps to
-                    // one instance in any letter case.
-                    apsi = new EventNotifier(this, resourceName);
-                    this.loggers[resourceName] = apsi;
-                }
+        lock (((System.Collections.ICollection)this.loggers).SyncRoot)
+            if (!this.loggers.TryGetValue(resourceName, out apsi))
+            {
+                // Reached only when the lookup, made under SyncRoot, misses, so a writer created
+                // by another thread is reused and each name maps to one instance in any letter
+                // case.
+                apsi = new EventNotifier(this, resourceName);
+                this.loggers[resourceName] = apsi;
+            }
         return apsi;
     }
 }
