@@ -55,9 +55,9 @@ internal sealed class ValueCodec {
             ranges = store.GetChunks();
         }
         catch (global::System.IO.IOException) {
-            // Only IOException is caught; after it, byteMap and ranges stay unset and simple stays
-            // false.
+            // Only IOException is caught; it is logged and then passed on to the caller.
             LogFactory.GetLogger(GetType()).Warn(StringTable.Get(-1703010185));
+            throw;
         }
     }
 
