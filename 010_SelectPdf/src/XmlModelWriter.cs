@@ -147,7 +147,7 @@ internal sealed class XmlModelWriter
 
 	/// <summary>
 	/// Matches children by parent name, not by reference, so all nodes whose parent has a given
-	/// name are treated as children of every node with that name.
+	/// name are treated as children of every node with that name that sits higher in the tree.
 	/// </summary>
 	private static System.Collections.Generic.IList<Node> GetChildren(Node node, System.Collections.Generic.IList<Node> allNodes)
 	{
@@ -156,7 +156,9 @@ internal sealed class XmlModelWriter
 		foreach (Node item in allNodes)
 		{
 			candidate = item;
-			if (candidate.GetParent() == null)
+			// Only deeper nodes qualify, so the node itself, its ancestors and same-named siblings
+			// are never its children and the recursion in WriteItem ends.
+			if (candidate.GetParent() == null || GetDepth(candidate) <= GetDepth(node))
 			{
 				continue;
 			}
@@ -168,6 +170,17 @@ internal sealed class XmlModelWriter
 		}
 
 		return children;
+	}
+
+	private static int GetDepth(Node node)
+	{
+		int depth = 0;
+		for (Node ancestor = node.GetParent(); ancestor != null; ancestor = ancestor.GetParent())
+		{
+			depth++;
+		}
+
+		return depth;
 	}
 
 	/// <summary>
