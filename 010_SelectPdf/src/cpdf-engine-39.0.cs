@@ -348,7 +348,7 @@ internal sealed class BufferStream2 : System.IO.Stream {
     /// </summary>
     public override int Read(byte[] buffer, int offset, int count) {
         int bytesToRead = System.Math.Min(queue.xwf(), count);
-        queue.xwf(buffer, offset, bytesToRead, 0);
+        queue.xwg(buffer, offset, bytesToRead, 0);
         return bytesToRead;
     }
 
