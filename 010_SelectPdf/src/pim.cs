@@ -506,7 +506,7 @@ internal sealed class TextListFormatter : TextFormatterBase {
         FlagSet2 rType = origNodeNode.mda();
         FlagSet2 qType = targetNode.mda();
 
-        if (rType.Equals(qType))
+        if (!rType.Equals(qType))
             return false;
 
 
