@@ -130,11 +130,18 @@ namespace JalneTo
 
                 try
                 {
-                    MyInfo.cert = (X509Certificate2)((KeyInfoX509Data)signedXml.KeyInfo.Cast<object>().ElementAtOrDefault(2)).Certificates[0];
-                    MyInfo.data = "Issuer: " + ((X509Certificate)((KeyInfoX509Data)signedXml.KeyInfo.Cast<object>().ElementAtOrDefault(2)).Certificates[0]).Issuer + "\r\n";
-                    MyInfo.data += "Sign info: " + ((X509Certificate)((KeyInfoX509Data)signedXml.KeyInfo.Cast<object>().ElementAtOrDefault(2)).Certificates[0]).Subject;
+                    MyInfo.cert = (X509Certificate2)signedXml.KeyInfo.OfType<KeyInfoX509Data>().First().Certificates[0];
+                    MyInfo.data = "Issuer: " + MyInfo.cert.Issuer + "\r\n";
+                    MyInfo.data += "Sign info: " + MyInfo.cert.Subject;
                     //to chuc
-                    var strSignlInfo = ((X509Certificate)((KeyInfoX509Data)signedXml.KeyInfo.Cast<object>().ElementAtOrDefault(2)).Certificates[0]).Subject;
+                    var strSignlInfo = MyInfo.cert.Subject;
+
+                    if (MyInfo.isValidSign && !new X509Chain().Build(MyInfo.cert))
+                    {
+                        MyInfo.isValidSign = false;
+                        MyInfo.signErr = MySignInfo.ErrType.INVALIDSIGN;
+                        MyInfo.message = "Chứng thư số không được tin cậy";
+                    }
 
                     var arrInfo = strSignlInfo.Split(',');
 
@@ -280,11 +287,18 @@ namespace JalneTo
 
                 try
                 {
-                    MyInfo.cert = (X509Certificate2)((KeyInfoX509Data)signedXml.KeyInfo.Cast<object>().ElementAtOrDefault(2)).Certificates[0];
-                    MyInfo.data = "Issuer: " + ((X509Certificate)((KeyInfoX509Data)signedXml.KeyInfo.Cast<object>().ElementAtOrDefault(2)).Certificates[0]).Issuer + "\r\n";
-                    MyInfo.data += "Sign info: " + ((X509Certificate)((KeyInfoX509Data)signedXml.KeyInfo.Cast<object>().ElementAtOrDefault(2)).Certificates[0]).Subject;
+                    MyInfo.cert = (X509Certificate2)signedXml.KeyInfo.OfType<KeyInfoX509Data>().First().Certificates[0];
+                    MyInfo.data = "Issuer: " + MyInfo.cert.Issuer + "\r\n";
+                    MyInfo.data += "Sign info: " + MyInfo.cert.Subject;
                     //to chuc
-                    var strSignlInfo = ((X509Certificate)((KeyInfoX509Data)signedXml.KeyInfo.Cast<object>().ElementAtOrDefault(2)).Certificates[0]).Subject;
+                    var strSignlInfo = MyInfo.cert.Subject;
+
+                    if (MyInfo.isValidSign && !new X509Chain().Build(MyInfo.cert))
+                    {
+                        MyInfo.isValidSign = false;
+                        MyInfo.signErr = MySignInfo.ErrType.INVALIDSIGN;
+                        MyInfo.message = "Chứng thư số không được tin cậy";
+                    }
 
                     var arrInfo = strSignlInfo.Split(',');
 

@@ -1,3 +1,4 @@
+using System;
 using System.Diagnostics;
 using System.IO;
 using System.Security.Cryptography;
@@ -10,8 +11,23 @@ using ErrType = JalneTo.CertFinder.MySignInfo.ErrType;
 
 namespace Security.Tests.JalneTo
 {
-    public class CertFinderTests
+    public class CertFinderTests : IClassFixture<CertFinderTests.TrustedCert>
     {
+        /// <summary>Puts Cert in the user's trusted roots for these tests, and takes it out after them.</summary>
+        public class TrustedCert : IDisposable
+        {
+            public TrustedCert() { Change(s => s.Add(Cert)); }
+            public void Dispose() { Change(s => s.Remove(Cert)); }
+            static void Change(Action<X509Store> change)
+            {
+                using (var store = new X509Store(StoreName.Root, StoreLocation.CurrentUser))
+                {
+                    store.Open(OpenFlags.ReadWrite);
+                    change(store);
+                }
+            }
+        }
+
         const string Invoice = "<HDon><DLHDon><MST>0101234567</MST><TgTTTBSo>1000000</TgTTTBSo></DLHDon></HDon>";
 
         static readonly X509Certificate2 Cert = MakeCert("/C=VN/UID=MST:0101234567/CN=Cong ty A");
@@ -33,27 +49,31 @@ namespace Security.Tests.JalneTo
             return new X509Certificate2(Path.Combine(dir, "c.pfx"), "x", X509KeyStorageFlags.Exportable);
         }
 
-        /// <summary>Appends an enveloped signature with that Id; the certificate is the third KeyInfo clause, as CertFinder reads it.</summary>
-        static XmlDocument Sign(XmlDocument doc, string id)
+        /// <summary>Appends an enveloped signature with that Id; the certificate is the third KeyInfo clause, or the only one.</summary>
+        static XmlDocument Sign(XmlDocument doc, string id, X509Certificate2 cert = null, bool certOnly = false)
         {
-            var signedXml = new SignedXml(doc) { SigningKey = Cert.PrivateKey };
+            cert = cert ?? Cert;
+            var signedXml = new SignedXml(doc) { SigningKey = cert.PrivateKey };
             var reference = new Reference("");
             reference.AddTransform(new XmlDsigEnvelopedSignatureTransform());
             signedXml.AddReference(reference);
-            signedXml.KeyInfo.AddClause(new RSAKeyValue((RSA)Cert.PublicKey.Key));
-            signedXml.KeyInfo.AddClause(new KeyInfoName(id));
-            signedXml.KeyInfo.AddClause(new KeyInfoX509Data(Cert));
+            if (!certOnly)
+            {
+                signedXml.KeyInfo.AddClause(new RSAKeyValue((RSA)cert.PublicKey.Key));
+                signedXml.KeyInfo.AddClause(new KeyInfoName(id));
+            }
+            signedXml.KeyInfo.AddClause(new KeyInfoX509Data(cert));
             signedXml.Signature.Id = id;
             signedXml.ComputeSignature();
             doc.DocumentElement.AppendChild(doc.ImportNode(signedXml.GetXml(), true));
             return doc;
         }
 
-        static XmlDocument Signed(string id = "seller")
+        static XmlDocument Signed(string id = "seller", X509Certificate2 cert = null, bool certOnly = false)
         {
             var doc = new XmlDocument();
             doc.LoadXml(Invoice);
-            return Sign(doc, id);
+            return Sign(doc, id, cert, certOnly);
         }
 
         [Fact]
@@ -77,6 +97,19 @@ namespace Security.Tests.JalneTo
 
             Assert.True(info.isValidSign, info.message);
             Assert.Equal(ErrType.NONE, info.signErr);
+        }
+
+        [Fact]
+        public void SignerIsReadFromAnyKeyInfoClauseAndMustBeTrusted()
+        {
+            var finder = new CertFinder("");
+            var info = finder.CheckSignInfo_ByXlmStr(Signed(certOnly: true).OuterXml, "seller");
+            Assert.True(info.isValidSign, info.message);
+            Assert.Equal("0101234567", info.signTaxNumber);
+
+            var forged = finder.CheckSignInfo_ByXlmStr(Signed(cert: MakeCert("/C=VN/UID=MST:0101234567/CN=Cong ty A")).OuterXml, "seller", checkTaxCode: "0101234567");
+            Assert.False(forged.isValidSign);
+            Assert.Equal(ErrType.INVALIDSIGN, forged.signErr);
         }
 
         [Fact]
