@@ -5,7 +5,7 @@
  * sizes a pen and an inset rectangle and then paints either an effect outline or a plain pattern
  * fill, with opacity applied inside a pushed state. The page it builds is then drawn straight onto
  * the owner canvas, or added to Children and stored as a reference in the bag. dashPatternCopied
- * is cleared at the end of every Draw, so the next cycle captures the dash array again.
+ * stays set once the dash array is captured, so later cycles keep the original pattern.
  */
 using System;
 using System.Drawing;
@@ -101,7 +101,7 @@ internal sealed class ShapeBorderPainter : Annotation3
                 ObjectArray2 dashes = borderEntries.GetValue(StringResolver.Decode(-75684883)) as ObjectArray2;
                 // GetFillStyle runs several times per draw, so a later read would only see the
                 // already-rewritten pair; the flag ensures CopyFor runs once, on the first read of
-                // a cycle.
+                // the dash array.
                 if (!dashPatternCopied)
                 {
                     dashPattern = dashes.CopyFor(GetResolver()) as ObjectArray2;
@@ -172,8 +172,8 @@ internal sealed class ShapeBorderPainter : Annotation3
         {
             DrawContent();
         }
-        // Lets the next cycle's first ReadBorder capture the dash array again.
-        dashPatternCopied = false;
+        // Keeps the captured dash array, since the stored one has been rewritten by now.
+        dashPatternCopied = dashPattern != null;
     }
 
     /// <summary>
