@@ -131,6 +131,7 @@ internal sealed class Transform2D
 	{
 		Matrix matrix = new Matrix(1f, 0f, 0f, 1f, x, y);
 		this.matrix.Multiply(matrix);
+		matrix.Dispose();
 		this.translateX += x;
 		this.translateY += y;
 	}
@@ -144,6 +145,7 @@ internal sealed class Transform2D
 	{
 		Matrix matrix = new Matrix(width, 0f, 0f, height, 0f, 0f);
 		this.matrix.Multiply(matrix);
+		matrix.Dispose();
 		this.scaleX += width;
 		this.scaleY += height;
 	}
@@ -162,6 +164,7 @@ internal sealed class Transform2D
 		float sin = (float)Math.Sin(angle);
 		Matrix matrix = new Matrix(cos, sin, -sin, cos, 0f, 0f);
 		this.matrix.Multiply(matrix);
+		matrix.Dispose();
 		this.rotation += value;
 	}
 
