@@ -349,7 +349,7 @@ internal sealed class XamlCanvasRenderer : IDisposable
                         bool clusterClosed = false;
                         bool hasComma = false;
                         bool hasColon = false;
-                        if (indices[index].Contains(";") && indices[index].Contains(")"))
+                        if (indices[index].Contains(")"))
                         {
                             if (indices[index].Contains(":"))
                             {
@@ -591,6 +591,18 @@ internal sealed class XamlCanvasRenderer : IDisposable
                     else
                     {
                         draw2D.DrawString(glyphs.UnicodeString, font, brush, origin, format);
+                        if (italicState != null)
+                        {
+                            draw2D.RestoreState(italicState);
+                        }
+                        if (glyphState != null)
+                        {
+                            draw2D.RestoreState(glyphState);
+                        }
+                        if (savedState != null)
+                        {
+                            draw2D.RestoreState(savedState);
+                        }
                     }
                     return;
                 }
@@ -1024,8 +1036,8 @@ internal sealed class XamlCanvasRenderer : IDisposable
         PointF endVector = new PointF((float)(x1 - centerX), (float)(y1 - centerY));
         // The unit-space centre is scaled by the radii, turned back by the rotation and added to
         // the chord midpoint. When the radii were scaled, the centre is the midpoint itself.
-        double offsetX = !radiiScaled ? cos * radiusX * centerX + sin * radiusX * centerY : 0.0;
-        double offsetY = !radiiScaled ? -sin * radiusY * centerX + cos * radiusY * centerY : 0.0;
+        double offsetX = !radiiScaled ? cos * radiusX * centerX + sin * radiusY * centerY : 0.0;
+        double offsetY = !radiiScaled ? -sin * radiusX * centerX + cos * radiusY * centerY : 0.0;
         // The matrix maps unit-circle points into page space: scaled by radiusX and radiusY,
         // turned by the rotation and moved to the arc centre.
         Matrix transform = new Matrix((float)cos * radiusX, (float)(-sin) * radiusX, (float)sin * radiusY, (float)cos * radiusY, (float)offsetX + (end.X + start.X) / 2f, (float)offsetY + (end.Y + start.Y) / 2f);
@@ -1382,7 +1394,7 @@ internal sealed class XamlCanvasRenderer : IDisposable
                 // five comma-separated values, it pushes a state on the page record, switches it
                 // to CMYK and builds the color from values 1 to 4; value 0 is not used. Any other
                 // count leaves brush null, so nothing is filled. Convert.ToSingle parses with the
-                // current culture.
+                // invariant culture.
                 string[] colorParts = Regex.Split(Regex.Split(data.Fill, "ContextColor ")[1], ",");
                 float[] colorValues = new float[colorParts.Length];
                 if (colorValues.Length == 5)
@@ -1391,7 +1403,7 @@ internal sealed class XamlCanvasRenderer : IDisposable
                     this.page.GetCurrentRecord().SetColorMode(ColorSpace3.CMYK);
                     for (int index = 0; index < colorParts.Length; index++)
                     {
-                        colorValues[index] = Convert.ToSingle(colorParts[index]);
+                        colorValues[index] = Convert.ToSingle(colorParts[index], CultureInfo.InvariantCulture);
                     }
                     brush = new ColorStyle(new DeviceColor(colorValues[1], colorValues[2], colorValues[3], colorValues[4]));
                 }
@@ -1598,8 +1610,9 @@ internal sealed class XamlCanvasRenderer : IDisposable
             else if (data.PathFill.Item is VisualBrush)
             {
                 VisualBrush fillVisual = data.PathFill.Item as VisualBrush;
-                // visualState is kept in a field. A later degenerate path pops it and draws along
-                // visualViewport, and the tiled branch pops it only when it was pushed on draw2D.
+                // visualState is kept in a field. A later degenerate path pops it, if it is still
+                // pushed, and draws along visualViewport, and the tiled branch pops it only when
+                // it was pushed on draw2D.
                 this.visualState = draw2D.PushState();
                 RectangleF viewport = RectangleF.Empty;
                 RectangleF viewbox = RectangleF.Empty;
@@ -1623,7 +1636,11 @@ internal sealed class XamlCanvasRenderer : IDisposable
                     viewport.Y -= viewbox.Y;
                     draw2D.MoveTo(viewport.X, viewport.Y);
                     this.RenderVisualBrush(fillVisual, draw2D);
-                    draw2D.RestoreState(this.visualState);
+                    if (this.visualState != null)
+                    {
+                        draw2D.RestoreState(this.visualState);
+                        this.visualState = null;
+                    }
                 }
                 else
                 {
@@ -1639,11 +1656,12 @@ internal sealed class XamlCanvasRenderer : IDisposable
                         tile.SetLayout(this.ParseTransform(fillVisual.Transform));
                     }
                     // A nested RenderPath inside the visual may have replaced visualState with a
-                    // state pushed on the tile's builder. The stored state is popped only when it
-                    // belongs to draw2D.
-                    if (object.ReferenceEquals(draw2D, this.visualState.Canvas()))
+                    // state pushed on the tile's builder, or cleared it. The stored state is
+                    // popped only when it belongs to draw2D.
+                    if (this.visualState != null && object.ReferenceEquals(draw2D, this.visualState.Canvas()))
                     {
                         draw2D.RestoreState(this.visualState);
+                        this.visualState = null;
                     }
                     draw2D.FillPath(tile, path);
                 }
@@ -1766,9 +1784,12 @@ internal sealed class XamlCanvasRenderer : IDisposable
                 {
                     Bitmap tinted = new Bitmap(image);
                     Color maskColor = this.ParseColor(data.Fill);
+                    Bitmap untinted = tinted;
                     tinted = this.TintBitmap(tinted, maskColor);
+                    untinted.Dispose();
                     MemoryStream memoryStream = new MemoryStream();
                     tinted.Save(memoryStream, ImageFormat.Png);
+                    tinted.Dispose();
                     FrameImage maskImage = ImageSource2.Create(Image.FromStream(memoryStream) as Bitmap) as FrameImage;
                     draw2D.DrawImageRect(maskImage, viewport);
                     memoryStream.Dispose();
@@ -1801,6 +1822,7 @@ internal sealed class XamlCanvasRenderer : IDisposable
             if (isDegenerate && this.visualState != null)
             {
                 draw2D.RestoreState(this.visualState);
+                this.visualState = null;
                 draw2D.DrawLineSegment(pen, this.visualViewport.X, this.visualViewport.Height, this.visualViewport.Width, this.visualViewport.Height);
             }
             else if (data.PathFill == null || !(data.PathFill.Item is VisualBrush))
@@ -1924,12 +1946,12 @@ internal sealed class XamlCanvasRenderer : IDisposable
         List<DeviceColor> colors;
         this.CollectGradientStops(gradient.LinearGradientBrushGradientStops, out offsets, out colors);
         // The offsets are boxed floats. They are turned back into numbers through ToString and
-        // ParseFloat, so they pass through the current culture's number text.
+        // ParseFloat, both using the invariant culture's number text.
         float[] weights = new float[offsets.Count];
         int index = 0;
         foreach (object offset in offsets)
         {
-            weights[index] = XamlCanvasRenderer.ParseFloat(offset.ToString());
+            weights[index] = XamlCanvasRenderer.ParseFloat(((float)offset).ToString(CultureInfo.InvariantCulture));
             index++;
         }
         // The brush is created with the first and last stop colors as its end colors, and the full
@@ -1978,7 +2000,7 @@ internal sealed class XamlCanvasRenderer : IDisposable
         int index = 0;
         foreach (object offset in offsets)
         {
-            weights[index] = XamlCanvasRenderer.ParseFloat(offset.ToString());
+            weights[index] = XamlCanvasRenderer.ParseFloat(((float)offset).ToString(CultureInfo.InvariantCulture));
             index++;
         }
         PathShape result = new PathShape(center, radiusX, gradientOrigin, radiusY, colors[0], colors[colors.Count - 1]);
@@ -2412,6 +2434,7 @@ internal sealed class XamlCanvasRenderer : IDisposable
                 // fetch DTDs or external entities named in the part.
                 settings.DtdProcessing = DtdProcessing.Ignore;
                 settings.XmlResolver = null;
+                settings.CloseInput = true;
                 using (XmlReader xmlReader = XmlReader.Create(textReader, settings))
                 {
                     dictionary = (ResourceDictionary)xmlSerializer.Deserialize(xmlReader);
@@ -2886,7 +2909,7 @@ internal sealed class XamlCanvasRenderer : IDisposable
                 this.page.GetCurrentRecord().SetColorMode(ColorSpace3.CMYK);
                 for (int index = 0; index < colorParts.Length; index++)
                 {
-                    colorValues[index] = Convert.ToSingle(colorParts[index]);
+                    colorValues[index] = Convert.ToSingle(colorParts[index], CultureInfo.InvariantCulture);
                 }
                 brush = new ColorStyle(new DeviceColor(colorValues[1], colorValues[2], colorValues[3], colorValues[4]));
             }
