@@ -333,6 +333,11 @@ internal sealed class XmlTextElement : TextElement6
     private void WriteSize(XmlDocumentWriter writer)
     {
         SizeF size;
+        if (this.Frame == null)
+        {
+            return;
+        }
+
         // A positive frame thickness is used as a square size; otherwise the size comes from the
         // frame's measured text.
         if (this.Frame.Thickness > 0f)
