@@ -310,7 +310,7 @@ internal sealed class BorderedShape2 : Annotation3 {
             }
         }
         // With numbers l, t, r, b, width 2 and a 100 by 50 box, the result is X=l, Y=1+t,
-        // Width=100-2r, Height=50-2-2b; all 5 gives 5, 6, 90, 38. The array needs at least four
+        // Width=100-l-r, Height=50-2-t-b; all 5 gives 5, 6, 90, 38. The array needs at least four
         // numeric entries.
         if (!alna && GetProperties().GetValue(StringResolver.Decode(-75575528)) != null) {
             ObjectArray2 differences = DocumentWriter2.UnwrapIndirect(GetProperties().GetValue(StringResolver.Decode(-75575528))) as ObjectArray2;
@@ -321,9 +321,9 @@ internal sealed class BorderedShape2 : Annotation3 {
                 NumericValue bottom = differences.GetChildren()[3] as NumericValue;
                 bounds.X = bounds.X + left.FloatValue();
                 bounds.Y = bounds.Y + halfWidth + top.FloatValue();
-                bounds.Width = bounds.Width - 2f * right.FloatValue();
+                bounds.Width = bounds.Width - (left.FloatValue() + right.FloatValue());
                 bounds.Height = bounds.Height - GetLineStyle().GetWidth();
-                bounds.Height = bounds.Height - 2f * bottom.FloatValue();
+                bounds.Height = bounds.Height - (top.FloatValue() + bottom.FloatValue());
             }
         } else {
             // When alna is set or the key is absent, only the half-width top inset applies, and
