@@ -394,24 +394,24 @@ sealed class CellBorderElement : Annotation3
         }
 
         // With insets honoured and present, left shifts X, top plus halfWidth shifts Y, width
-        // loses twice the right inset, and height loses the border width plus twice the bottom
-        // inset.
+        // loses the left and right insets, and height loses the border width plus the top and
+        // bottom insets.
         if (!ignoreInsets && GetProperties().GetValue(StringResolver.Decode(-75575528)) != null)
         {
             ObjectArray2 insets = GetProperties().GetValue(StringResolver.Decode(-75575528)) as ObjectArray2;
             if (insets != null)
             {
                 // Example: a 100 by 50 rectangle with border width 2 and insets 1, 2, 3, 4 gives X
-                // 1, Y 3, width 94 and height 40.
+                // 1, Y 3, width 96 and height 42.
                 NumericValue left = insets.GetChildren()[0] as NumericValue;
                 NumericValue top = insets.GetChildren()[1] as NumericValue;
                 NumericValue right = insets.GetChildren()[2] as NumericValue;
                 NumericValue bottom = insets.GetChildren()[3] as NumericValue;
                 rect.X = rect.X + left.FloatValue();
                 rect.Y = rect.Y + halfWidth + top.FloatValue();
-                rect.Width = rect.Width - 2f * right.FloatValue();
+                rect.Width = rect.Width - (left.FloatValue() + right.FloatValue());
                 rect.Height = rect.Height - GetBorderStyle().GetWidth();
-                rect.Height = rect.Height - 2f * bottom.FloatValue();
+                rect.Height = rect.Height - (top.FloatValue() + bottom.FloatValue());
             }
         }
         else
