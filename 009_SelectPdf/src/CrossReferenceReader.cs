@@ -187,7 +187,8 @@ internal sealed partial class CrossReferenceReader
                 hasTrailer = true;
             }
         }
-        string line = reader.ReadLine();
+        // ReadLine gives null at the end of the stream; an offset past the end reads as an empty line.
+        string line = reader.ReadLine() ?? string.Empty;
 
         // Sometimes XRef is malformed, so try to read through entire stream to find trailer
         if (!line.Contains("trailer") && !line.Contains("xref") && !hasTrailer)
