@@ -19,44 +19,29 @@ internal sealed class ItalicStyle : FontBase
         }
     }
 
-    public override int[] GetCharWidths
+    public override int[] GetCharWidths()
     {
-        get
-        {
-            return LookupTables3.atdl;
-        }
+        return LookupTables3.atdl;
     }
 
-    public override string GetDefaultName
+    public override string GetDefaultName()
     {
-        get
-        {
-            return StringResolver.Decode(-75598717);
-        }
+        return StringResolver.Decode(-75598717);
     }
 
-    protected internal override float Ascent
+    protected internal override float Ascent()
     {
-        get
-        {
-            return 0.805f * FontSize;
-        }
+        return 0.805f * FontSize;
     }
 
-    protected internal override float Descent
+    protected internal override float Descent()
     {
-        get
-        {
-            return -0.25f * FontSize;
-        }
+        return -0.25f * FontSize;
     }
 
-    protected internal override float Spacing
+    protected internal override float Spacing()
     {
-        get
-        {
-            return 0.0f;
-        }
+        return 0.0f;
     }
 
     public override Font __n25aaf22575e1fedbb82e114f()
