@@ -12,11 +12,11 @@ internal sealed class ScaledTextStyle : FontBase
 
         public override string GetDefaultName() => "Arial";
 
-        protected internal override float Ascent => 0.805f * FontSize;
+        protected internal override float Ascent() => 0.805f * FontSize;
 
-        protected internal override float Descent => -0.25f * FontSize;
+        protected internal override float Descent() => -0.25f * FontSize;
 
-        protected internal override float Spacing => 0f;
+        protected internal override float Spacing() => 0f;
 
         public override Font CreateFont()
         {
