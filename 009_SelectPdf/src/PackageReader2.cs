@@ -18,7 +18,7 @@ internal sealed class PackageReader2
 			{
 				return null;
 			}
-			ContentSet[] items = new WrappedSequence().Wrap(value).ConvertItems();
+			ContentSet[] items = WrappedSequence.Wrap(value).ConvertItems();
 			for (int i = 0; i < items.Length; i++)
 			{
 				TaggedValue2 tagged = items[i].Tree();
