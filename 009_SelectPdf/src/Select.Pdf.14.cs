@@ -34,8 +34,7 @@ internal sealed class FilterChain3 : DerEncodableBase
 
         if (objects.GetCount() == 2)
         {
-            SequencePair pair = new SequencePair();
-            this.extra = pair.FromTemplate((ResourceKey) (object) objects[1], true);
+            this.extra = SequencePair.FromTemplate((ResourceKey) (object) objects[1], true);
         }
     }
 
