@@ -671,15 +671,16 @@ namespace SelectPdf {
             engineArgs.TimeoutMs = BlinkEngineLaunchTimeout;
             engineArgs.MaxRetries = BlinkEngineLaunchMaxTries;
             engineArgs.RetryDelayMs = BlinkMaxThreadPoolWorkers;
-            // LoginOptions is read without a null check here, unlike in CreateCefRenderer.
-            engineArgs.Prefix = this.LoginOptions.LoginPage;
-            engineArgs.Suffix = this.LoginOptions.UsernameFieldSelector;
-            engineArgs.Separator = this.LoginOptions.PasswordFieldSelector;
-            engineArgs.Culture = this.LoginOptions.SubmitButtonSelector;
-            engineArgs.TimeZone = this.LoginOptions.Username;
-            engineArgs.Encoding = this.LoginOptions.Password;
-            engineArgs.Retries = this.LoginOptions.DelayBefore;
-            engineArgs.Offset = this.LoginOptions.DelayAfter;
+            if (this.LoginOptions != null) {
+                engineArgs.Prefix = this.LoginOptions.LoginPage;
+                engineArgs.Suffix = this.LoginOptions.UsernameFieldSelector;
+                engineArgs.Separator = this.LoginOptions.PasswordFieldSelector;
+                engineArgs.Culture = this.LoginOptions.SubmitButtonSelector;
+                engineArgs.TimeZone = this.LoginOptions.Username;
+                engineArgs.Encoding = this.LoginOptions.Password;
+                engineArgs.Retries = this.LoginOptions.DelayBefore;
+                engineArgs.Offset = this.LoginOptions.DelayAfter;
+            }
             // Created with a fresh renderer and the current loggerFactory, so a factory swapped in
             // by attc(ILoggerFactory) applies to later renders.
             WebPageRenderer engine = new WebPageRenderer(loggerFactory, false);
