@@ -208,6 +208,7 @@ namespace SelectPdf
             {
                 MemoryStream ms = new MemoryStream();
                 document.Save(ms);
+                ms.Position = 0;
                 PdfDocument3 doc = new PdfDocument3(ms, password);
 
                 mergeDocument.Append(doc);
