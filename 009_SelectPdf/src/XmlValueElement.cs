@@ -53,7 +53,7 @@ internal sealed class XmlValueElement : XmlNodeBase
 	/// </summary>
 	public void WriteValue(DateTime a)
 	{
-		string text = a.ToString("yyyy'-'MM'-'dd'T'HH':'mm':'ss");
+		string text = a.ToString("yyyy'-'MM'-'dd'T'HH':'mm':'ss", System.Globalization.CultureInfo.InvariantCulture);
 		WriteValue(text);
 	}
 
