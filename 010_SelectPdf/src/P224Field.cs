@@ -76,7 +76,14 @@ internal sealed class P224Field
 
     public static void Negate(uint[] x, uint[] z)
     {
-        ModularMath2.gre(Prime, x, z);
+        if (FromBytes(x) != 0)
+        {
+            adc.krn(Prime, Prime, z);
+        }
+        else
+        {
+            adc.krn(Prime, x, z);
+        }
     }
 
     /// <summary>
@@ -121,7 +128,7 @@ internal sealed class P224Field
         }
         else
         {
-            adc.krn(Prime, x, z);
+            ModularMath2.gre(Prime, x, z);
         }
     }
 
