@@ -14,7 +14,6 @@ public sealed class SettingsProvider : ISource
 {
     private PropertyBag3 properties;
     Dictionary<string, string> values = new Dictionary<string, string>();
-    SettingsMap snapshot = new SettingsMap();
 
     public SettingsProvider() { CreateProperties(); }
 
@@ -42,7 +41,7 @@ public sealed class SettingsProvider : ISource
     internal SettingsMap BuildSnapshot()
     {
         // Each call builds a new map object from the current pairs.
-        snapshot = new SettingsMap();
+        SettingsMap snapshot = new SettingsMap();
         foreach (KeyValuePair<string, string> kp in values)
             snapshot.Add(kp.Key, kp.Value);
         return snapshot;

@@ -172,8 +172,6 @@ internal sealed class ShapeBorderPainter : Annotation3
         {
             DrawContent();
         }
-        // Keeps the captured dash array, since the stored one has been rewritten by now.
-        dashPatternCopied = dashPattern != null;
     }
 
     /// <summary>

@@ -135,7 +135,6 @@ internal sealed class SourceFile : ISource
 
     protected void LoadData()
     {
-        bool fromFile = false;
         if (this.fileData == null)
         {
             using (
@@ -150,7 +149,6 @@ internal sealed class SourceFile : ISource
                 FlateCodec codec = new FlateCodec(CompressionLevel2.Best);
                 this.fileData = codec.Encode(reader.ReadBytes((int)file.Length));
                 reader.Close();
-                fromFile = true;
                 this.dataEncoded = true;
             }
         }
@@ -166,7 +164,7 @@ internal sealed class SourceFile : ISource
         if (this.fileData != null)
         {
             this.stream.GetStream().Write(this.fileData, 0, this.fileData.Length);
-            if (fromFile || this.dataEncoded)
+            if (this.dataEncoded)
             {
                 this.stream.SetFilterName(StringResolver.Decode(-75501101));
             }

@@ -644,8 +644,9 @@ public sealed class StructureTreeBuilder : PropertyBag3
 
     /// <summary>
     /// Chains whose key contains either of the two tested names take the table path through
-    /// ResolveChain. All other chains are built once per key and cached, with their top node and
-    /// kids array. A new root node is made on every call, but it is used only on a cache miss.
+    /// ResolveChain. All other chains are built once per key and cached, with their top node, kids
+    /// array and deepest node. A new root node is made on every call, but it is used only on a
+    /// cache miss.
     /// </summary>
     private bool BuildParentChain(StyleSettings style, List<StyleSettings> chain, out bool isTableChain)
     {
@@ -674,8 +675,8 @@ public sealed class StructureTreeBuilder : PropertyBag3
         }
         else
         {
-            // On a miss the key is recorded before building, and both dictionaries are filled once
-            // the chain is linked.
+            // On a miss the key is recorded before building, and the three dictionaries are filled
+            // once the chain is linked.
             cachedChainKeys.Add(GetChainKey(chain));
             currentKids = new ObjectArray2();
             AddChildren(chain, root, startIndex);

@@ -374,13 +374,15 @@ internal static class TextPayloadCodec
                     i++;
                     int num5 = TextPayloadCodec.ReadFirstCodePoint(text3);
                     bool flag2 = text3.Length > 4 && TextPayloadCodec.EncodeCodePoint(num5).Length != text3.Length;
+                    string prefix = flag2 ? text3.Substring(0, text3.Length - 4) : null;
+                    long lastUnit = flag2 ? TextPayloadCodec.ParseHex(text3.Substring(text3.Length - 4)) : 0L;
                     for (long num6 = 0L; num6 < num3; num6++)
                     {
                         bool flag3;
                         string text4;
                         if (flag2)
                         {
-                            string text5 = text3.Substring(0, text3.Length - 4) + TextPayloadCodec.FormatHex(TextPayloadCodec.ParseHex(text3.Substring(text3.Length - 4)) + num6, 4);
+                            string text5 = prefix + TextPayloadCodec.FormatHex(lastUnit + num6, 4);
                             flag3 = TextPayloadCodec.ContainsPrivateUse(text5);
                             text4 = (flag3 ? StringResolver.Decode(-75898322) : text5);
                         }

@@ -1,8 +1,6 @@
 internal sealed class TextShaper
 {
     private static object syncRoot = new object();
-    [System.Runtime.InteropServices.DllImport("usp10.dll")]
-    private static extern uint ScriptFreeCache(ref System.IntPtr psc);
     private static System.Drawing.Bitmap measureBitmap = new System.Drawing.Bitmap(1, 1);
     public static string[] WrapLines(string text, Font2 font, RenderContext2 context)
     {
@@ -317,7 +315,7 @@ internal sealed class TextShaper
             GdiNative.DeleteObject(hfont);
             if (cache != System.IntPtr.Zero)
             {
-                ScriptFreeCache(ref cache);
+                UniscribeNative2.ScriptFreeCache(ref cache);
             }
         }
         glyphs = (ushort[])allGlyphs.ToArray(typeof(ushort));

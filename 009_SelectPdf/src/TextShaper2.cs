@@ -13,7 +13,6 @@ using System;
 using System.Collections;
 using System.Drawing;
 using System.Collections.Generic;
-using System.Runtime.InteropServices;
 
 /// <summary>
 /// Text layout shaper.
@@ -27,9 +26,6 @@ internal sealed class TextShaper2 {
     /// Associates a pointer to HFONT with each Gdi+ Font.
     /// </summary>
     private static Dictionary<Font, IntPtr> fontHandles = new Dictionary<Font, IntPtr>();
-
-    [DllImport("usp10.dll")]
-    private static extern int ScriptFreeCache(ref IntPtr psc);
 
     #region Public methods
 
@@ -504,10 +500,7 @@ internal sealed class TextShaper2 {
                     hFont = new Font(StringResolver.Decode(-75598577), font.Size, font.Style).ToHfont();
                 }
 
-                if (!fontHandles.ContainsKey(font))
-                {
-                    fontHandles.Add(font, hFont);
-                }
+                fontHandles.Add(font, hFont);
             }
         }
 
@@ -577,7 +570,7 @@ internal sealed class TextShaper2 {
                     }
                 }
             } finally {
-                ScriptFreeCache(ref scriptCache);
+                UniscribeNative2.ScriptFreeCache(ref scriptCache);
                 graphics.ReleaseHdc(hDC);
                 graphics.Dispose();
             }

@@ -254,7 +254,6 @@ internal sealed class Type1FontReader
 		{
 			cmp = HexToBytes(cmp, startin, iii);
 			startin = 0;
-			index = cmp.Length;
 			iii = cmp.Length;
 		}
 

@@ -126,6 +126,11 @@ internal sealed class UniscribeNative2 {
         ref int pxWidth,
         ref GlyphOffset glyphOffsetAddr,
         ref FontProperties goABC);
+    /// <summary>
+    /// Frees the script cache that ScriptShape and ScriptPlace filled.
+    /// </summary>
+    [DllImport("Usp10.dll")]
+    internal static extern uint ScriptFreeCache(ref IntPtr scriptCache);
     #region Helper functions
 
     /// <summary>

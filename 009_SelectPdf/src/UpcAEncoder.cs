@@ -39,8 +39,8 @@ internal sealed partial class UpcAEncoder : GlyphTextRenderer
     protected internal override char[] GetCheckCharacters()
     {
         // Text that does not parse as a number, or is not 11 or 12 characters long, yields null.
-        if ((ulong.TryParse(GetText(), NumberStyles.None, CultureInfo.InvariantCulture, out _) && GetText().Length == 11) ||
-            (ulong.TryParse(GetText(), NumberStyles.None, CultureInfo.InvariantCulture, out _) && GetText().Length == 12))
+        if ((GetText().Length == 11 || GetText().Length == 12) &&
+            ulong.TryParse(GetText(), NumberStyles.None, CultureInfo.InvariantCulture, out _))
         {
             var temp = ((GetCaption().Equals(string.Empty)) ? GetText() : GetCaption());
 

@@ -261,7 +261,7 @@ internal sealed class ContainerElement : ListSelectionBase
                         if (ra_DefaultAp == null)
                             continue;
 
-                        if (ra_DefaultAp != null && ra_DefaultAp.ContainsKey2(StringResolver.Decode(-75519733)) == false)
+                        if (ra_DefaultAp.ContainsKey2(StringResolver.Decode(-75519733)) == false)
                         {
                             result = true;
                         }

@@ -280,9 +280,6 @@ internal sealed class WidgetBorder : Annotation3
 
 	private void DrawNoZoomBorder(RectangleF drawboxRect, float borderOffset, PageCanvas app, RenderState2 cst)
 	{
-		System.Drawing.Drawing2D.GraphicsPath graphicsPath = new System.Drawing.Drawing2D.GraphicsPath();
-		graphicsPath.AddEllipse(new RectangleF(drawboxRect.X + borderOffset, -drawboxRect.Y - drawboxRect.Height, drawboxRect.Width - (float)GetBorder().GetWidth(), drawboxRect.Height));
-		graphicsPath.Dispose();
 		var num = 0f;
 		// Only the first RD entry is read here. A positive value selects the rounded outline, and
 		// anything else draws a plain rectangle with Y and height negated.

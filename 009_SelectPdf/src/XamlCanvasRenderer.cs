@@ -573,36 +573,22 @@ internal sealed class XamlCanvasRenderer : IDisposable
                             characterList.Insert(index, characters[index].ToString());
                         }
                         this.DrawGlyphRun(glyphs, origin, advanceEntries, characterList, font, brush, boldPen, format, boldSimulation, null, descent);
-                        if (italicState != null)
-                        {
-                            draw2D.RestoreState(italicState);
-                            italicState = null;
-                        }
-                        if (glyphState != null)
-                        {
-                            draw2D.RestoreState(glyphState);
-                        }
-                        if (savedState != null)
-                        {
-                            draw2D.RestoreState(savedState);
-                            return;
-                        }
                     }
                     else
                     {
                         draw2D.DrawString(glyphs.UnicodeString, font, brush, origin, format);
-                        if (italicState != null)
-                        {
-                            draw2D.RestoreState(italicState);
-                        }
-                        if (glyphState != null)
-                        {
-                            draw2D.RestoreState(glyphState);
-                        }
-                        if (savedState != null)
-                        {
-                            draw2D.RestoreState(savedState);
-                        }
+                    }
+                    if (italicState != null)
+                    {
+                        draw2D.RestoreState(italicState);
+                    }
+                    if (glyphState != null)
+                    {
+                        draw2D.RestoreState(glyphState);
+                    }
+                    if (savedState != null)
+                    {
+                        draw2D.RestoreState(savedState);
                     }
                     return;
                 }

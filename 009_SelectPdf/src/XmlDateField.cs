@@ -220,7 +220,7 @@ internal sealed class XmlDateField : AnnotationBase2 {
 		}
 
 		// The value text is used as the format source only when no picture was found.
-		if (this.FormatSource == string.Empty && this.FormatSource == string.Empty && node["value"]?["dateTime"]?["text"] != null) {
+		if (this.FormatSource == string.Empty && node["value"]?["dateTime"]?["text"] != null) {
 			this.FormatSource = node["value"]["dateTime"]["text"].InnerText;
 		}
 

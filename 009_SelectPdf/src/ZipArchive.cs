@@ -856,8 +856,6 @@ internal sealed class ZipArchive : IDisposable
 
 		_entries.Clear();
 		_entriesDict.Clear();
-		// After this the dictionary is a new empty one with the same comparer.
-		_entriesDict = new Dictionary<string, ArchiveEntry>(StringComparer.OrdinalIgnoreCase);
 	}
 
 

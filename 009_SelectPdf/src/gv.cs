@@ -169,13 +169,6 @@ ControlNode node;
 int topLevel = 6;
 lastLevel = 0;
 
-index = 0;
-// The first element is read before the loop only when the list holds at least one entry.
-if (headings.Count > 0)
-{
-heading = headings[index];
-}
-
         for (index = 0; index  < headings.Count; index++) 
         {
 heading = headings[index];
@@ -556,7 +549,7 @@ public PdfaMetadataWriter GetContent()
 {
 if (metadataWriter == null)
 {
-if (documentObject.GetMetadata() == null)
+if (documentObject.GetMetadata() == null || (dictionary.Dirty() == true && documentObject.Dirty() == false))
 {
 if (documentObject.GetDocument() != null)
 {
@@ -568,25 +561,6 @@ metadataWriter = new PdfaMetadataWriter(documentObject.GetAppearance().GetOwner(
 }
 
 documentObject.SetEntry("gmi", new ValueReference(metadataWriter));
-}
-else
-{
-if (dictionary.Dirty() == true && documentObject.Dirty() == false)
-{
-if (documentObject.GetDocument() != null)
-{
-metadataWriter = new PdfaMetadataWriter(documentObject.GetDocument().GetRoot());
-}
-else
-{
-metadataWriter = new PdfaMetadataWriter(documentObject.GetAppearance().GetOwner().GetRoot());
-}
-documentObject.SetEntry("gmi", new ValueReference(metadataWriter));
-
-if (metadata != null)
-{
-metadata.SetSink(metadataWriter);
-}
 }
 else
 {
@@ -594,8 +568,6 @@ else
 metadataWriter = documentObject.GetMetadata();
 documentObject.SetEntry("gmi", new ValueReference(metadataWriter));
 
-
-}
 
 }
 }

@@ -254,15 +254,11 @@ internal sealed class GaloisCounterMode : IHashSource, IStringStream2
     public int GetOutputSize(int length)
     {
         int totalData = length + dataOff;
-        if (!forEncryption)
+        if (forEncryption)
         {
-            if (totalData < macSize)
-            {
-                return 0;
-            }
-            totalData -= macSize;
+            return totalData + macSize;
         }
-        return forEncryption ? totalData + macSize : totalData;
+        return totalData < macSize ? 0 : totalData - macSize;
     }
 
     public void ProcessByte(byte input)

@@ -423,10 +423,6 @@ internal sealed class SchemaReader
 			{
 				this.ReadOutlineEntry(entry, @node, @outline);
 			}
-			else
-			{
-				@outline.fhx(entry);
-			}
 		}
 	}
 	/// <summary>

@@ -153,12 +153,13 @@ internal sealed class XmlModelWriter
 	{
 		Node candidate = null;
 		System.Collections.Generic.IList<Node> children = new System.Collections.Generic.List<Node>();
+		int depth = GetDepth(node);
 		foreach (Node item in allNodes)
 		{
 			candidate = item;
 			// Only deeper nodes qualify, so the node itself, its ancestors and same-named siblings
 			// are never its children and the recursion in WriteItem ends.
-			if (candidate.GetParent() == null || GetDepth(candidate) <= GetDepth(node))
+			if (candidate.GetParent() == null || GetDepth(candidate) <= depth)
 			{
 				continue;
 			}

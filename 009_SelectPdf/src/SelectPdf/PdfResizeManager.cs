@@ -384,17 +384,7 @@ namespace SelectPdf
 					rect.Insert(3, new NumericValue(top));
 				}
 			}
-			// Each destination is transformed with the scale and offsets of the page it points at.
-			foreach (ObjectArray2 destination in destinations)
-			{
-				float[] transform = null;
-				PropertyBag3 target = (destination != null && destination[0] is ValueReference) ? ((destination[0] as ValueReference).GetValue() as PropertyBag3) : null;
-				if (target == null || !pageTransforms.TryGetValue(target, out transform))
-				{
-					transform = new float[] { offsetX, offsetY, scaleX, scaleY };
-				}
-				RelocateDestinations(pageMap, new List<ObjectArray2> { destination }, transform[0], transform[1], transform[2], transform[3]);
-			}
+			RelocateDestinations(pageMap, pageTransforms, destinations, offsetX, offsetY, scaleX, scaleY);
 			if (hasOutlines)
 			{
 				// Outline relocation runs after all pages exist, so every outline target is
@@ -429,11 +419,13 @@ namespace SelectPdf
 
 		/// <summary>
 		/// Points each collected destination at the page that replaced its source page, then scales
-		/// and shifts its coordinates.
+		/// and shifts its coordinates with the offsets and scales of the page it points at, or with
+		/// the given ones when that page has none in pageTransforms.
 		/// </summary>
-		private void RelocateDestinations(Dictionary<PdfObject2, object> pageMap, List<ObjectArray2> destinations, float offsetX, float offsetY, float scaleX, float scaleY)
+		private void RelocateDestinations(Dictionary<PdfObject2, object> pageMap, Dictionary<PdfObject2, float[]> pageTransforms, List<ObjectArray2> destinations, float offsetX, float offsetY, float scaleX, float scaleY)
 		{
 			ParameterSlot emptySlot = new ParameterSlot();
+			float[] fallback = new float[] { offsetX, offsetY, scaleX, scaleY };
 			for (int i = 0; i < destinations.Count; i++)
 			{
 				ObjectArray2 destination = destinations[i];
@@ -444,9 +436,14 @@ namespace SelectPdf
 				// A mapped source page is swapped for a reference to its new page. If the mapped
 				// value is null or not a PageBase, an empty slot is put in its place. Unmapped
 				// targets are left unchanged.
+				float[] transform = null;
 				if (destination[0] is ValueReference)
 				{
 					PropertyBag3 target = (destination[0] as ValueReference).GetValue() as PropertyBag3;
+					if (target != null)
+					{
+						pageTransforms.TryGetValue(target, out transform);
+					}
 					if (target != null && pageMap.ContainsKey(target) && pageMap[target] != null)
 					{
 						PageBase page = pageMap[target] as PageBase;
@@ -467,6 +464,7 @@ namespace SelectPdf
 						destination.Insert(0, emptySlot);
 					}
 				}
+				transform = transform ?? fallback;
 				// Coordinates are changed only for the one fit type named by the decoded string,
 				// compared in upper case; other fit types keep their numbers.
 				PdfName fitName = (destination[1] as PdfName);
@@ -478,13 +476,13 @@ namespace SelectPdf
 				// non-numeric entry stays as it is.
 				if (destination[2] is NumericValue)
 				{
-					float value = (destination[2] as NumericValue).FloatValue() * scaleX + offsetX;
+					float value = (destination[2] as NumericValue).FloatValue() * transform[2] + transform[0];
 					destination.RemoveAt(2);
 					destination.Insert(2, new NumericValue(value));
 				}
 				if (destination[3] is NumericValue)
 				{
-					float value2 = (destination[3] as NumericValue).FloatValue() * scaleY + offsetY;
+					float value2 = (destination[3] as NumericValue).FloatValue() * transform[3] + transform[1];
 					destination.RemoveAt(3);
 					destination.Insert(3, new NumericValue(value2));
 				}
