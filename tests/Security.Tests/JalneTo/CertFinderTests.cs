@@ -30,7 +30,9 @@ namespace Security.Tests.JalneTo
 
         const string Invoice = "<HDon><DLHDon><MST>0101234567</MST><TgTTTBSo>1000000</TgTTTBSo></DLHDon></HDon>";
 
-        static readonly X509Certificate2 Cert = MakeCert("/C=VN/UID=MST:0101234567/CN=Cong ty A");
+        const string Seller = "/C=VN/UID=MST:0101234567/CN=Cong ty A";
+
+        static readonly X509Certificate2 Cert = MakeCert(Seller);
 
         /// <summary>A self-signed certificate with its key, made by openssl.</summary>
         static X509Certificate2 MakeCert(string subject)
@@ -107,7 +109,7 @@ namespace Security.Tests.JalneTo
             Assert.True(info.isValidSign, info.message);
             Assert.Equal("0101234567", info.signTaxNumber);
 
-            var forged = finder.CheckSignInfo_ByXlmStr(Signed(cert: MakeCert("/C=VN/UID=MST:0101234567/CN=Cong ty A")).OuterXml, "seller", checkTaxCode: "0101234567");
+            var forged = finder.CheckSignInfo_ByXlmStr(Signed(cert: MakeCert(Seller)).OuterXml, "seller", checkTaxCode: "0101234567");
             Assert.False(forged.isValidSign);
             Assert.Equal(ErrType.INVALIDSIGN, forged.signErr);
         }
