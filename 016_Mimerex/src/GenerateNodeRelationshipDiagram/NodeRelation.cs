@@ -95,7 +95,8 @@ RelationsEnd (begId, EndId, LineStyle, LineColor, Directional, Level) AS
 		join NodeRelationType nrt ON nrt.id = NR.NodeRelationTypeId
 	WHERE NR.RemovedDate IS NULL
 		and ((@mode=0 and NR.NodeRelationTypeId=2) or
-			(@mode=1 and NR.NodeRelationTypeId!=1 and @maxLevel=0 or R.Level<@maxLevel))
+			(@mode=1 and NR.NodeRelationTypeId!=1))
+		and (@maxLevel=0 or R.Level<@maxLevel)
 ),
 RelationsBeg (begId, EndId, LineStyle, LineColor, Directional, Level) AS
 (
@@ -114,7 +115,8 @@ RelationsBeg (begId, EndId, LineStyle, LineColor, Directional, Level) AS
 		join NodeRelationType nrt ON nrt.id = NR.NodeRelationTypeId
 	WHERE NR.NodeRelationTypeId != 1 AND NR.RemovedDate IS NULL
 		and ((@mode=0 and NR.NodeRelationTypeId=2) or
-			(@mode=1 and NR.NodeRelationTypeId!=1 and @maxLevel=0 or R.Level<@maxLevel))
+			(@mode=1 and NR.NodeRelationTypeId!=1))
+		and (@maxLevel=0 or R.Level<@maxLevel)
 )
 
 insert #rel

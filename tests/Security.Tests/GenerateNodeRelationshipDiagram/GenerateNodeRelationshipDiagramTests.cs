@@ -35,6 +35,27 @@ insert into NodeRelation (BeginNodeId, EndNodeId, NodeRelationTypeId) values (4,
         }
 
         [Fact]
+        public void ImpactDiagramStopsAtTheNeighboursOfAChainWithACycle()
+        {
+            // PC-01 (3) depends on PC-02 (4); PC-02 and SRV-01 (5) depend on each other.
+            using (var db = new MimerexDatabase("112", @"
+select spCreateNodeFromTemplate(5, 'PC-01', 1, null, 0, null);
+select spCreateNodeFromTemplate(5, 'PC-02', 1, null, 0, null);
+select spCreateNodeFromTemplate(5, 'SRV-01', 1, null, 0, null);
+insert into NodeRelation (BeginNodeId, EndNodeId, NodeRelationTypeId) values (3, 4, 2), (4, 5, 2), (5, 4, 2);"))
+            {
+                var dir = TestEnv.NewTempDir();
+                var run = TestEnv.Run("GenerateNodeRelationshipDiagram.exe", "/Conn \"" + db.ConnectionString + "\" /NodeId 3 /Mode ImpactDiagram", workDir: dir);
+                Assert.True(run.ExitCode == 0, run.Output);
+
+                var svg = XDocument.Load(Path.Combine(dir, "Drawing1.svg")).Root;
+                XNamespace ns = svg.Name.Namespace;
+                Assert.Equal(new[] { "PC-01", "PC-02" }, svg.Elements(ns + "g").Select(g => g.Elements(ns + "text").First().Value).OrderBy(n => n));
+                Assert.Single(svg.Elements(ns + "line"));
+            }
+        }
+
+        [Fact]
         public void RefusesAnotherDatabaseVersionAndAMissingParameter()
         {
             using (var db = new MimerexDatabase("111sp1", ""))
