@@ -162,8 +162,8 @@ namespace Mimerex.GenerateNodeRelationshipDiagram
             asset.get_CellsU("Prop.Name.Prompt").Formula = "\"" + Resources.NameToolTip + "\"";
             asset.get_CellsU("Prop.Class.Prompt").Formula = "\"" + Resources.ClassToolTip + "\"";
             asset.get_CellsU("Prop.Path.Prompt").Formula = "\"" + Resources.PathToolTip + "\"";
-            asset.get_CellsU("Prop.Name").Formula = "\"" + name + "\"";
-            asset.get_CellsU("Prop.Class").Formula = "\"" + nodeClass + "\"";
+            asset.get_CellsU("Prop.Name").Formula = "\"" + name?.Replace("\"", "\"\"") + "\"";
+            asset.get_CellsU("Prop.Class").Formula = "\"" + nodeClass?.Replace("\"", "\"\"") + "\"";
             string dir;
             // Long paths are shown as their last 30 characters, cut to begin at a slash if one is
             // found. For a 50-character path, the last 30 characters are taken; if a slash sits at
@@ -176,9 +176,9 @@ namespace Mimerex.GenerateNodeRelationshipDiagram
             }
             else
                 dir = path;
-            asset.get_CellsU("Prop.Path").Formula = "\"" + dir + "/\"";
+            asset.get_CellsU("Prop.Path").Formula = "\"" + dir.Replace("\"", "\"\"") + "/\"";
             // The hyperlink keeps the full path even when the shown label is shortened.
-            asset.CellsSRC[(short)VisSectionIndices.visSectionObject, (short)VisRowIndices.visRowHyperlink, (short)VisCellIndices.visHLinkAddress].Formula = "\"" + path + "/\"";
+            asset.CellsSRC[(short)VisSectionIndices.visSectionObject, (short)VisRowIndices.visRowHyperlink, (short)VisCellIndices.visHLinkAddress].Formula = "\"" + path.Replace("\"", "\"\"") + "/\"";
 
             return asset;
         }
