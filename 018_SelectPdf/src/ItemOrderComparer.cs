@@ -16,9 +16,9 @@ internal sealed class ItemOrderComparer : IComparer {
         if (first.Depth() > second.Depth())
             return 1;
         if (first.Bounds().Y != second.Bounds().Y)
-            return (int)(first.Bounds().Y - second.Bounds().Y);
+            return first.Bounds().Y.CompareTo(second.Bounds().Y);
         if (first.Bounds().X != second.Bounds().X)
-            return (int)(first.Bounds().X - second.Bounds().X);
+            return first.Bounds().X.CompareTo(second.Bounds().X);
         return -1;
     }
 }
