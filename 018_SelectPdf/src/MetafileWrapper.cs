@@ -98,14 +98,14 @@ internal sealed class MetafileWrapper : IDisposable
 	{
 		if (graphicsContext == null)
 			throw new Exception(ResourceStrings.msu(-1997771409));
-		// When a renderer is present, the context goes only to the renderer through imz, so the
-		// sink field is written only while no renderer exists.
+		// The sink field is always written, and when a renderer is present the context also goes
+		// to the renderer through imz.
+		this.sink = graphicsContext;
 		if (this.GetRenderer() != null)
 		{
 			this.GetRenderer().imz(graphicsContext);
 			return;
 		}
-		this.sink = graphicsContext;
 	}
 
 	/// <summary>
@@ -167,6 +167,9 @@ internal sealed class MetafileWrapper : IDisposable
 		if (this.currentMetafile != metafile)
 		{
 			MetafileHeader metafileHeader = metafile.GetMetafileHeader();
+			if (this.ownsMetafile && this.currentMetafile != null)
+				this.currentMetafile.Dispose();
+			this.ownsMetafile = false;
 			if (!metafileHeader.IsEmfOrEmfPlus())
 			{
 				this.currentMetafile = this.ConvertToEmf(metafile);
@@ -190,6 +193,7 @@ internal sealed class MetafileWrapper : IDisposable
 			throw new Exception(ResourceStrings.msu(-1997771425));
 		// EMF+ types get EmfPlusRenderer, while EMF and WMF get EmfRenderer with the render
 		// properties. WmfPlaceable builds nothing and leaves the renderer field as it was.
+		MetafileRenderer previousRenderer = this.renderer;
 		switch (metafileHeader.Type)
 		{
 			case MetafileType.EmfPlusOnly:
@@ -205,6 +209,8 @@ internal sealed class MetafileWrapper : IDisposable
 			case MetafileType.WmfPlaceable:
 				break;
 		}
+		if (previousRenderer != null && previousRenderer != this.renderer)
+			previousRenderer.Dispose();
 		// This runs after the renderer is replaced, so GetSink consults the new renderer first and
 		// then the sink field.
 		if (this.GetSink() != null)
