@@ -86,7 +86,7 @@ internal sealed class PdfFileContent : IDisposable
 			text = this.fileName;
 		}
 		string text2 = ResourceStrings.msu(-1997744724) + text + ResourceStrings.msu(-1997744687);
-		using (FileStream fileStream = File.OpenWrite(Path.Combine(directory, text2)))
+		using (FileStream fileStream = File.Create(Path.Combine(directory, text2)))
 		{
 			this.contentStream.Position = 0L;
 			byte[] array = new byte[this.contentStream.Length];
@@ -101,7 +101,7 @@ internal sealed class PdfFileContent : IDisposable
 	public void SaveAs(string path)
 	{
 		byte[] array;
-		using (FileStream fileStream = File.OpenWrite(path))
+		using (FileStream fileStream = File.Create(path))
 		{
 			this.contentStream.Position = 0L;
 			array = new byte[this.contentStream.Length];
