@@ -24,9 +24,9 @@ internal sealed class RectangleOrderComparer : IComparer {
             rect = first.GetBounds();
             var top = rect.Y;
             rect = second.GetBounds();
-            // Sorts top-down: a region at Y 20 against one at Y 50 returns -30, so it comes first;
-            // the float difference is cast to int.
-            return (int)(top - rect.Y);
+            // Sorts top-down: a region at Y 20 against one at Y 50 returns a negative value, so it
+            // comes first; the sign of the float difference is returned.
+            return Math.Sign(top - rect.Y);
         }
         rect = first.GetBounds();
         var firstLeft = rect.X;
@@ -35,18 +35,18 @@ internal sealed class RectangleOrderComparer : IComparer {
             rect = first.GetBounds();
             var left = rect.X;
             rect = second.GetBounds();
-            return (int)(left - rect.X);
+            return Math.Sign(left - rect.X);
         }
         rect = first.GetBounds();
         var firstHeight = rect.Height;
         rect = second.GetBounds();
         if (firstHeight != rect.Height) {
             rect = first.GetBounds();
-            // Negating the first height puts taller regions first: heights 100 and 40 give -100 +
-            // 40 = -60.
+            // Negating the first height puts taller regions first: heights 100 and 40 give the sign
+            // of -100 + 40 = -60.
             var negativeHeight = -rect.Height;
             rect = second.GetBounds();
-            return (int)(negativeHeight + rect.Height);
+            return Math.Sign(negativeHeight + rect.Height);
         }
         rect = first.GetBounds();
         var firstWidth = rect.Width;
@@ -55,7 +55,7 @@ internal sealed class RectangleOrderComparer : IComparer {
             rect = first.GetBounds();
             var negativeWidth = -rect.Width;
             rect = second.GetBounds();
-            return (int)(negativeWidth + rect.Width);
+            return Math.Sign(negativeWidth + rect.Width);
         }
         return -1;
     }
