@@ -532,7 +532,7 @@ namespace SelectPdf
             imgConverter.GetRenderOptions().AdjustPageHeight = Options.AllowContentHeightResize;
             imgConverter.GetRenderOptions().RenderOnTimeout = Options.RenderPageOnTimeout;
             imgConverter.GetRenderOptions().ScaleImages = Options.ScaleImages;
-            imgConverter.GetRenderOptions().DenyLocalFileAccess = Options.DenyLocalFileAccess;
+            imgConverter.GetRenderOptions().DenyLocalFileAccess = GlobalProperties.ForceDenyLocalFileAccess || Options.DenyLocalFileAccess;
             // MediaPrint is true only for the Print media type. The Blink and Chromium paths
             // instead treat every value other than Screen as print.
             imgConverter.GetRenderOptions().MediaPrint = Options.CssMediaType == HtmlToPdfCssMediaType.Print;
@@ -1274,7 +1274,7 @@ namespace SelectPdf
             imgConverter.GetRenderOptions().AdjustPageHeight = Options.AllowContentHeightResize;
             imgConverter.GetRenderOptions().RenderOnTimeout = Options.RenderPageOnTimeout;
             imgConverter.GetRenderOptions().ScaleImages = Options.ScaleImages;
-            imgConverter.GetRenderOptions().DenyLocalFileAccess = Options.DenyLocalFileAccess;
+            imgConverter.GetRenderOptions().DenyLocalFileAccess = GlobalProperties.ForceDenyLocalFileAccess || Options.DenyLocalFileAccess;
             imgConverter.GetRenderOptions().MediaPrint = Options.CssMediaType == HtmlToPdfCssMediaType.Print;
             imgConverter.GetRenderOptions().ZoomLevel = nReduceRendering;
             imgConverter.GetRenderOptions().PageSplitFactor = pageSplitFactor;
@@ -1781,7 +1781,7 @@ namespace SelectPdf
                                 double areaLeft = pageRect.X;
                                 double areaWidth = pageRect.Width;
 
-                                if ((top >= areaTop && top <= areaTop + areaHeight || top + height >= areaTop && top + height <= areaTop + areaHeight || top < areaTop && top + height > areaTop + areaHeight) && (left >= areaLeft && left <= areaLeft + areaWidth || left + width >= areaLeft && left + width <= areaLeft + areaWidth) || left < areaLeft && left + width > areaLeft + areaWidth)
+                                if ((top >= areaTop && top <= areaTop + areaHeight || top + height >= areaTop && top + height <= areaTop + areaHeight || top < areaTop && top + height > areaTop + areaHeight) && (left >= areaLeft && left <= areaLeft + areaWidth || left + width >= areaLeft && left + width <= areaLeft + areaWidth || left < areaLeft && left + width > areaLeft + areaWidth))
                                 {
                                     double clippedTop = top;
                                     double clippedHeight = height;
@@ -2121,7 +2121,7 @@ namespace SelectPdf
                                 double areaWidth = pageRect.Width;
                                 int bookmarkPageIndex = bookmark.GetPageNumber() - 1;
 
-                                if ((top >= areaTop && top <= areaTop + areaHeight || top + height >= areaTop && top + height <= areaTop + areaHeight || top < areaTop && top + height > areaTop + areaHeight) && (left >= areaLeft && left <= areaLeft + areaWidth || left + width >= areaLeft && left + width <= areaLeft + areaWidth) || left < areaLeft && left + width > areaLeft + areaWidth)
+                                if ((top >= areaTop && top <= areaTop + areaHeight || top + height >= areaTop && top + height <= areaTop + areaHeight || top < areaTop && top + height > areaTop + areaHeight) && (left >= areaLeft && left <= areaLeft + areaWidth || left + width >= areaLeft && left + width <= areaLeft + areaWidth || left < areaLeft && left + width > areaLeft + areaWidth))
                                 {
                                     double clippedTop = top;
                                     double clippedHeight = height;
@@ -2194,8 +2194,8 @@ namespace SelectPdf
 
             // The content size comes from the report rather than from images, and it is then
             // converted to points at the page resolution for the result.
-            webPageWidth = report.GetContentWidth();
-            webPageHeight = report.GetContentHeight();
+            webPageWidth = report != null ? (float)report.GetContentWidth() : 0f;
+            webPageHeight = report != null ? (float)report.GetContentHeight() : 0f;
             hPoints = document.GetPageSettings().GetMetrics().Convert(webPageHeight, MeasureUnit.Pixel, document.GetPageSettings().GetMetrics().GetResolution());
             wPoints = document.GetPageSettings().GetMetrics().Convert(webPageWidth, MeasureUnit.Pixel, document.GetPageSettings().GetMetrics().GetResolution());
 
