@@ -160,7 +160,7 @@ namespace SelectPdf
 				try
 				{
 					// Returns null when the native element reports no parent.
-					result = ((nativeBookmark.Parent() != null) ? FromNativeBookmark(document, nativeBookmark) : null);
+					result = ((nativeBookmark.Parent() != null) ? FromNativeBookmark(document, nativeBookmark.Parent()) : null);
 				}
 				catch (Exception ex)
 				{
