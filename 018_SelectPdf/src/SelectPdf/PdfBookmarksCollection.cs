@@ -120,7 +120,7 @@ namespace SelectPdf
 			{
 				// The native destination is read inside the try, so a null destination also ends
 				// up as PdfDocumentException instead of escaping as a NullReferenceException.
-				internalBookmark = nativeBookmarks.FindElementIn(text, destination.nativeDestination);
+				internalBookmark = nativeBookmarks.InsertNamedElement(nativeBookmarks.Count, text, destination.nativeDestination);
 			}
 			catch (Exception ex)
 			{
