@@ -95,7 +95,7 @@ namespace SelectPdf
 		private string logFolderName;
 
 		/// <summary>
-		/// Factory behind logger. Every non-empty LFN assignment adds a FileLoggerProvider to it.
+		/// Factory behind logger. Every LFN assignment of a new non-empty folder adds a FileLoggerProvider to it.
 		/// SetLoggerFactory can replace it.
 		/// </summary>
 		[System.Diagnostics.DebuggerBrowsable(System.Diagnostics.DebuggerBrowsableState.Never)]
@@ -545,8 +545,14 @@ namespace SelectPdf
 			}
 			set
 			{
-				// Null or empty values are only stored. Each non-empty value adds another
-				// FileLoggerProvider, and providers added earlier stay registered.
+				// Null or empty values are only stored. Assigning the current value again does
+				// nothing. Each new non-empty value adds another FileLoggerProvider, and providers
+				// added earlier stay registered.
+				if (String.Equals(this.logFolderName, value))
+				{
+					return;
+				}
+
 				this.logFolderName = value;
 				if (!String.IsNullOrEmpty(this.logFolderName))
 				{
