@@ -48,7 +48,7 @@ namespace SelectPdf
         {
             get
             {
-                return this.nativeFont.GetAscent();
+                return this.nativeFont.GetFont().Size;
             }
             set
             {
