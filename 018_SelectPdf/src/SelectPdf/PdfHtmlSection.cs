@@ -630,8 +630,8 @@ namespace SelectPdf
 		/// </summary>
 		public LoginOptions LoginOptions
 		{
-			// The setter accepts any value; the CEF path copies the login fields only when this is
-			// not null.
+			// The setter accepts any value; the Blink and CEF paths copy the login fields only when
+			// this is not null.
 			get { return this.loginOptions; }
 			set { this.loginOptions = value; }
 		}
@@ -1454,14 +1454,17 @@ namespace SelectPdf
 			options.izn = this.BlinkEngineLaunchMaxTries;
 			options.izo = this.BlinkMaxThreadPoolWorkers;
 			options.izp = this.ExternalBrowserEndpoint;
-			options.jat = this.LoginOptions.LoginPage;
-			options.jau = this.LoginOptions.UsernameFieldSelector;
-			options.jav = this.LoginOptions.PasswordFieldSelector;
-			options.jaw = this.LoginOptions.SubmitButtonSelector;
-			options.jax = this.LoginOptions.Username;
-			options.jay = this.LoginOptions.Password;
-			options.jaz = this.LoginOptions.DelayBefore;
-			options.jba = this.LoginOptions.DelayAfter;
+			if (this.LoginOptions != null)
+			{
+				options.jat = this.LoginOptions.LoginPage;
+				options.jau = this.LoginOptions.UsernameFieldSelector;
+				options.jav = this.LoginOptions.PasswordFieldSelector;
+				options.jaw = this.LoginOptions.SubmitButtonSelector;
+				options.jax = this.LoginOptions.Username;
+				options.jay = this.LoginOptions.Password;
+				options.jaz = this.LoginOptions.DelayBefore;
+				options.jba = this.LoginOptions.DelayAfter;
+			}
 
 			BlinkRenderer bE = new BlinkRenderer(this.loggerFactory,
 				false);
