@@ -104,6 +104,20 @@ internal sealed partial class SettingsLoader
 
             state.Source = b.Uri.ToString();
         }
+        else if (mDisallowLocalFiles && !string.IsNullOrEmpty(state.BaseUrl))
+        {
+            try
+            {
+                UriBuilder baseBuilder = new UriBuilder(state.BaseUrl);
+                if (baseBuilder.Uri.IsFile)
+                {
+                    throw new System.Exception("Local file conversion is disabled in this instance of Html to Pdf for.NET. Please contact your system administrator if you are seeing this message in error.");
+                }
+            }
+            catch (UriFormatException)
+            {
+            }
+        }
 
 
         convertedDocInitialText = "";
