@@ -27,7 +27,7 @@ namespace Mimerex.HtmlToPdf
         public PageSettings(string settings)
         {
             // matches one line of 'page settings'
-            var matchRx = new Regex(@"(?<attr>[^=]*)=(?<value>[^;]*);", RegexOptions.IgnoreCase);
+            var matchRx = new Regex(@"(?<attr>[^=]*)=(?<value>[^;]*)(?:;|$)", RegexOptions.IgnoreCase);
 
             var mc = matchRx.Matches(settings);
 
