@@ -145,21 +145,25 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
             {
                 Bitmap bmp = GetPseudoTransparentBitmap(bmpSaveAsPdf);
                 menuSaveToPdfAdvanced_Ptr = bmp.GetHbitmap();
+                bmp.Dispose();
             }
             if (!string.IsNullOrEmpty(bmpCombineToOnePdf))
             {
                 Bitmap bmp = GetPseudoTransparentBitmap(bmpCombineToOnePdf);
                 menuCombineToOnePdf_Ptr = bmp.GetHbitmap();
+                bmp.Dispose();
             }
             if (!string.IsNullOrEmpty(bmpPdfOutputSettings))
             {
                 Bitmap bmp = GetPseudoTransparentBitmap(bmpPdfOutputSettings);
                 menuPdfOutputSettings_Ptr = bmp.GetHbitmap();
+                bmp.Dispose();
             }
             if (!string.IsNullOrEmpty(bmpPdfToDocx))
             {
                 Bitmap bmp = GetPseudoTransparentBitmap(bmpPdfToDocx);
                 menuPdfToDocx_Ptr = bmp.GetHbitmap();
+                bmp.Dispose();
             }
 
             // Icons for append, email and quick are only created when their menu items are
@@ -168,18 +172,21 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
             {
                 Bitmap bmp = GetPseudoTransparentBitmap(bmpAppendToPdf);
                 menuAppendToPdf_Ptr = bmp.GetHbitmap();
+                bmp.Dispose();
             }
 
             if (intShowContextMenuEmailPDF != 0 && !string.IsNullOrEmpty(bmpEmailAsPdf))
             {
                 Bitmap bmp = GetPseudoTransparentBitmap(bmpEmailAsPdf);
                 menuEmailAsPdf_Ptr = bmp.GetHbitmap();
+                bmp.Dispose();
             }
 
             if (intShowContextMenuQuickPDF != 0 && !string.IsNullOrEmpty(bmpQuickPdf))
             {
                 Bitmap bmp = GetPseudoTransparentBitmap(bmpQuickPdf);
                 menuQuickPdf_Ptr = bmp.GetHbitmap();
+                bmp.Dispose();
             }
         }
 
@@ -218,6 +225,15 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
             return bmp;
         }
 
+
+        ~FileToPDFMenu()
+        {
+            foreach (IntPtr h in new[] { menuQuickPdf_Ptr, menuSaveToPdfAdvanced_Ptr, menuCombineToOnePdf_Ptr, menuAppendToPdf_Ptr, menuEmailAsPdf_Ptr, menuPdfOutputSettings_Ptr, menuPdfToDocx_Ptr })
+            {
+                if (h != IntPtr.Zero)
+                    NativeMethods.DeleteObject(h);
+            }
+        }
 
         private void OnExecuteMenuCommand(enActionType intActionType, IntPtr hWnd)
           {
@@ -307,7 +323,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
 
         /// <summary>
         /// Existing registrations are removed first. After that, only requested extensions that are
-        /// also listed in MyExts are registered, compared in lower case.
+        /// also listed in MyExts are registered, compared without regard to case.
         /// </summary>
         public static void RegisterExtensions(Type T, string[] exts)
         {
@@ -322,9 +338,9 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
 
                 foreach (string ext in exts)
                 {
-                    e = ext.ToLower();
+                    e = MyExts.FirstOrDefault(x => string.Equals(x, ext, StringComparison.OrdinalIgnoreCase));
 
-                    if (MyExts.Contains(e))
+                    if (e != null)
                         ShellExtReg.RegisterShellExtContextMenuHandler(T.GUID, e, AsmHandlerName);
                 }
             }
@@ -764,7 +780,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
             // lpVerb carries either a pointer to a verb string or a command offset in its low
             // word. A nonzero high word means it is a string. The Unicode verb is only read when
             // cbSize matches the EX structure and CMIC_MASK_UNICODE is set.
-            if (!InvokeIsUnicode && NativeMethods.HighWord(((IntPtr)iciBase.verb).ToInt32()) != 0)
+            if (!InvokeIsUnicode && (((IntPtr)iciBase.verb).ToInt64() >> 16) != 0)
             {
                 // Only the canonical verb "openfiletopdf" is recognised by name, and it maps to
                 // the advanced save. Any other string verb fails with E_FAIL so the shell can try
@@ -778,7 +794,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
                 Marshal.ThrowExceptionForHR(WinError.E_FAIL);
             }
             else
-            if (InvokeIsUnicode && NativeMethods.HighWord(((IntPtr)iciEx.verbW).ToInt32()) != 0)
+            if (InvokeIsUnicode && (((IntPtr)iciEx.verbW).ToInt64() >> 16) != 0)
             {
                 bool flag1 = Operators.CompareString(Marshal.PtrToStringUni(iciEx.verbW), verbConvertToPDF, false) == 0;
                 if (flag1)

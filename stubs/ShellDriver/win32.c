@@ -1,7 +1,9 @@
 /* Stands in for the Windows functions that the shell interop (Win32.dll, NativeMethods) and the
-   shell driver call, which user32, shell32 and ole32 hold on Windows: a popup menu kept in memory,
-   the CF_HDROP file list (a DROPFILES block) and the release of an HGLOBAL storage medium. Built
-   as bin/libShellWin32.so; Win32.dll.config and ShellDriver.exe.config map the DLLs to it. */
+   shell driver call, which user32, shell32, ole32 and gdi32 hold on Windows: a popup menu kept in
+   memory, the CF_HDROP file list (a DROPFILES block), the release of an HGLOBAL storage medium and
+   the deletion of a menu bitmap. Built as bin/libShellWin32.so; Win32.dll.config and
+   ShellDriver.exe.config map the DLLs to it. */
+#include <dlfcn.h>
 #include <stdint.h>
 #include <stdlib.h>
 
@@ -90,4 +92,13 @@ void ReleaseStgMedium(STGMEDIUM *medium)
 {
     if (medium->tymed == TYMED_HGLOBAL && medium->pUnkForRelease == NULL) free(medium->hGlobal);
     medium->hGlobal = NULL;
+}
+
+/* Under Mono, Bitmap.GetHbitmap hands out a copy of the image made by libgdiplus: deleting the
+   bitmap disposes that copy. */
+int DeleteObject(void *object)
+{
+    static int (*dispose)(void *);
+    if (!dispose) dispose = (int (*)(void *))dlsym(dlopen("libgdiplus.so.0", RTLD_LAZY), "GdipDisposeImage");
+    return dispose(object) == 0;
 }
