@@ -41,9 +41,9 @@ namespace SYTAREX.Extensions
 
         public static DateTime FirstDayOfWeek(this DateTime date)
         {
-            // Offsets by DayOfWeek - 1, where Monday is 1, so a weekday date moves back to its
-            // Monday.
-            return date.AddDays(-1 * ((int)date.DayOfWeek - 1));
+            // Offsets by the days since Monday, where Sunday counts as 6, so any date moves back
+            // to its Monday.
+            return date.AddDays(-1 * (((int)date.DayOfWeek + 6) % 7));
         }
 
         public static DateTime Highest(this DateTime date, DateTime thatDate)
@@ -124,7 +124,7 @@ namespace SYTAREX.Extensions
             try
             {
                 int hour = (int)(Math.Truncate(time));
-                int minute = (int)((time - hour) * 60);
+                int minute = (int)Math.Round((time - hour) * 60);
                 if (hour > 23) { hour = 23; }
                 if (minute > 59) { minute = 59; }
                 if (hour < 0) { hour = 0; }
