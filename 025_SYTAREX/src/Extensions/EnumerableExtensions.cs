@@ -115,7 +115,7 @@ namespace SYTAREX.Extensions
 
         public static IEnumerable<T> DistinctSequentially<T>(this IEnumerable<T> values, IEqualityComparer<T> comparer)
         {
-            var en = values.GetEnumerator();
+            using var en = values.GetEnumerator();
             
             if (!en.MoveNext()) {
                 yield break;
@@ -143,7 +143,7 @@ namespace SYTAREX.Extensions
         {
             comparer ??= EqualityComparer<T>.Default;
             
-            var en = elements.GetEnumerator();
+            using var en = elements.GetEnumerator();
             if (!en.MoveNext()) {
                 yield break;
             }
@@ -178,7 +178,7 @@ namespace SYTAREX.Extensions
         /// defaultValue is returned only when the sequence is empty.
         /// </summary>
         public static TSource FirstOrDefault<TSource>(this IEnumerable<TSource> source, TSource defaultValue) {
-            var e = source.GetEnumerator();
+            using var e = source.GetEnumerator();
             return e.MoveNext() ? e.Current : defaultValue;
         }
 
@@ -186,7 +186,7 @@ namespace SYTAREX.Extensions
         /// defaultValue is returned when no element matches, including when the sequence is empty.
         /// </summary>
         public static TSource FirstOrDefault<TSource>(this IEnumerable<TSource> source, Func<TSource, bool> predicate, TSource defaultValue) {
-            var e = source.GetEnumerator();
+            using var e = source.GetEnumerator();
             while (e.MoveNext())
                 if (predicate(e.Current))
                     return e.Current;
@@ -548,7 +548,7 @@ namespace SYTAREX.Extensions
         /// <returns></returns>
         public static IEnumerable<T> SkipLast<T>(this IEnumerable<T> a) 
         {
-            var en = a.GetEnumerator();
+            using var en = a.GetEnumerator();
             if (!en.MoveNext()) {
                 yield break;
             }
