@@ -28,13 +28,12 @@ namespace SYTAREX.Extensions
 
     public static XmlElement FindNode(this XmlNode Parent, string Name)
     {
-      // Every child is cast to XmlElement, so a text, comment or whitespace child throws an
-      // InvalidCastException rather than being skipped.
+      // Children that are not elements, such as text, comment or whitespace nodes, are skipped.
       foreach (var Child in Parent.ChildNodes)
       {
-        XmlElement Element = (XmlElement)Child;
+        XmlElement Element = Child as XmlElement;
         // Case-insensitive match: "Row" finds "row". The first match in document order wins.
-        if (string.Compare(Name, Element.Name, true) == 0)
+        if (Element != null && string.Compare(Name, Element.Name, true) == 0)
           return Element;
       }
       return null;
@@ -186,12 +185,15 @@ namespace SYTAREX.Extensions
 			if (Parent == null)
         return Default;
       DateTime Val;
-      // Parsed with the current culture, unlike the numeric readers. A value that does not parse
-      // returns null, not Default.
-      if (DateTime.TryParse(GetAttributeString(Parent, Name, ""), out Val) == true)
+      // The compact form written by AddAttribute is tried first, then the current culture. A value
+      // that does not parse returns Default.
+      string Tmp = GetAttributeString(Parent, Name, "");
+      if (DateTime.TryParseExact(Tmp, "yyyyMMdd", CultureInfo.InvariantCulture, DateTimeStyles.None, out Val) == true)
+        return Val;
+      if (DateTime.TryParse(Tmp, out Val) == true)
         return Val;
       else
-        return null;
+        return Default;
 		}
 
     public static string GetAttribute(this XmlNode Parent, string Name, string Default = "")
@@ -309,9 +311,8 @@ namespace SYTAREX.Extensions
         return Default;
 
       float Val;
-      // Uses the current culture, so a "." decimal written by AddAttribute may fail or misread on
-      // a "," culture machine.
-      if (!float.TryParse(TmpValue, out Val))
+      // Parsed with DoubleNumberFormat to match what AddAttribute(float) writes.
+      if (!float.TryParse(TmpValue, NumberStyles.Float | NumberStyles.AllowThousands, DoubleNumberFormat, out Val))
         return Default;
       return Val;
     }
@@ -343,7 +344,11 @@ namespace SYTAREX.Extensions
 			if (Parent == null)
 				return Default;
 
-			return ((XmlElement)Parent).GetAttribute(Name).ToDecimal(Default);
+			decimal Val;
+			// Parsed with DoubleNumberFormat to match what AddAttribute(decimal) writes.
+			if (!decimal.TryParse(((XmlElement)Parent).GetAttribute(Name), NumberStyles.Number, DoubleNumberFormat, out Val))
+				return Default;
+			return Val;
 		}
 
 		public static Color GetAttributeColor(this XmlNode Parent, string Name)
@@ -583,9 +588,10 @@ namespace SYTAREX.Extensions
                 NameValue = XMLName.Name;
 
 							object PropValue = thisProp.GetValue(sourceObject);
-              // Null values are skipped, leaving any existing attribute as it was.
+              // Null values are skipped, leaving any existing attribute as it was. Numbers are
+              // written with DoubleNumberFormat, as the readers parse them.
               if (PropValue != null)
-                node.SetAttribute(NameValue, PropValue.ToString(""));
+                node.SetAttribute(NameValue, PropValue is IFormattable Formattable ? Formattable.ToString("", DoubleNumberFormat) : PropValue.ToString());
             }
           }
         }

@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.Globalization;
+using System.Threading;
 using System.Xml;
 using SYTAREX.Extensions;
 using SYTAREX.Services;
@@ -72,6 +74,35 @@ namespace Security.Tests.Sytarex
             Assert.Equal(0L, back.Big);
             Assert.False(back.Active);
             Assert.Equal("", back.Name);
+        }
+
+        [Fact]
+        public void XmlFilesReadBackTheirNodesDatesAndNumbers()
+        {
+            var doc = new XmlDocument();
+            doc.LoadXml("<?xml version=\"1.0\"?><Variables Name=\"Variables\" Type=\"Storage Object\"><!-- saved --><String Name=\"Weld\" Style=\"1\"><V>W7</V><V>W8</V></String></Variables>");
+            var node = doc.DocumentElement;
+            Assert.Equal("String", node.FindNode("string").Name);
+            node.AddAttribute("Inspected", new DateTime(2024, 3, 5));
+            Assert.Equal(new DateTime(2024, 3, 5), node.GetAttributeDate("Inspected"));
+
+            // Read on a machine whose culture has "," as the decimal separator.
+            var culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                node.AddAttribute("Ratio", 0.5f);
+                Assert.Equal(0.5f, node.GetAttributeFloat("Ratio"));
+                node.SerializeObject(new Sample { Depth = 2.25, Price = 19.99m });
+                var back = new Sample();
+                node.DeSerializeObject(back);
+                Assert.Equal(2.25, back.Depth);
+                Assert.Equal(19.99m, back.Price);
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = culture;
+            }
         }
 
         [Fact]
