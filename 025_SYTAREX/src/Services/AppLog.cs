@@ -107,11 +107,10 @@ namespace SYTAREX.Services
 			{
 				// Creating a source needs administrative rights, so the first run on a machine may
 				// throw here.
-				Log = new EventLog();
 				// New sources are registered in the "Application" log.
 				if (!EventLog.SourceExists(appName))
 					EventLog.CreateEventSource(appName, "Application");
-				Log.Source = appName;
+				Log = new EventLog { Source = appName };
 			}
 		}
 
