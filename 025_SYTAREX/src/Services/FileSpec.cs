@@ -157,9 +157,9 @@ namespace SYTAREX.Services {
     /// </returns>
     static public string ExtractFullName(string FileSpec) {
       FileSpec file = new FileSpec(FileSpec);
-      // A dot is always added, so a file with no extension comes back as "name." rather than
-      // "name".
-      return file.Name + "." + file.Extn;
+      // The dot is only added when there is an extension, so a file with no extension comes back
+      // as "name".
+      return file.FullName;
     }
 
 
@@ -220,10 +220,7 @@ namespace SYTAREX.Services {
     }
 
     static public string ScrubFileName(string FileName) {
-      FileSpec fs = new FileSpec(FileName);
-      // Each part is trimmed on its own and a dot is always placed before the extension, even when
-      // the extension is empty.
-      return fs.Path.Trim() + fs.Name.Trim() + "." + fs.Extn.Trim();
+      return new FileSpec(FileName).ToString();
     }
 
     /// <summary>
@@ -246,9 +243,11 @@ namespace SYTAREX.Services {
     /// Filename
     /// </returns>
     public override string ToString() {
-      // Path is empty when none was given, so "bob.txt" round-trips to "bob.txt"; a spec with no
-      // extension gains a trailing dot.
-      return Path.Trim() + Name.Trim() + "." + Extn.Trim();
+      // Path is empty when none was given, so "bob.txt" round-trips to "bob.txt". Each part is
+      // trimmed on its own and a dot is placed before the extension only when the extension is
+      // not empty.
+      string Extn = this.Extn.Trim();
+      return Path.Trim() + Name.Trim() + (Extn.Length > 0 ? "." + Extn : String.Empty);
     }
 
     /// <summary>
@@ -277,13 +276,15 @@ namespace SYTAREX.Services {
       int Counter = 2;
 
       FileSpec Fs = new FileSpec(FileSpec);
-      string NewName = string.Format("{0}{1} {2}.{3}", Fs.Path, Fs.Name, Counter, Fs.Extn);
+      // A name without an extension gets no dot, so "c:\temp\doc" gives "c:\temp\doc 2".
+      string Extn = Fs.Extn.Length > 0 ? "." + Fs.Extn : String.Empty;
+      string NewName = string.Format("{0}{1} {2}{3}", Fs.Path, Fs.Name, Counter, Extn);
 
       // The file system is checked once per counter value; another process can still take the
       // returned name before it is used.
       while (File.Exists(NewName)) {
         Counter++;
-        NewName = string.Format("{0}{1} {2}.{3}", Fs.Path, Fs.Name, Counter, Fs.Extn);
+        NewName = string.Format("{0}{1} {2}{3}", Fs.Path, Fs.Name, Counter, Extn);
       }
 
       return NewName;
