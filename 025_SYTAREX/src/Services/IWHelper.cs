@@ -31,7 +31,7 @@ namespace SYTAREX.Services {
       // Dictionary contains the column name and an array of the variable contents
       Dictionary<string, List<string>> dc = new Dictionary<string, List<string>>();
 
-      XmlElement el = doc.FirstChild as XmlElement;
+      XmlElement el = doc.DocumentElement;
       // Only a first element with Name "Variables" and Type "Storage Object" is parsed; any other
       // document yields an empty table.
       if (el.GetAttribute("Name") == "Variables" &&
@@ -89,7 +89,7 @@ namespace SYTAREX.Services {
         }
 
         // Finally we can create the rows with value
-        int rowCount = dc.First().Value.Count;
+        int rowCount = dc.Count > 0 ? dc.First().Value.Count : 0;
 
         for (int ctr = 0; ctr < rowCount; ctr++) {
           DataRow row = Table.NewRow();

@@ -81,6 +81,7 @@ namespace Security.Tests.Sytarex
         {
             var doc = new XmlDocument();
             doc.LoadXml("<?xml version=\"1.0\"?><Variables Name=\"Variables\" Type=\"Storage Object\"><!-- saved --><String Name=\"Weld\" Style=\"1\"><V>W7</V><V>W8</V></String></Variables>");
+            Assert.Equal("W8", IWHelper.FPObjectStorageObjectToDataTable(doc).Rows[1]["Weld"]);
             var node = doc.DocumentElement;
             Assert.Equal("String", node.FindNode("string").Name);
             node.AddAttribute("Inspected", new DateTime(2024, 3, 5));
