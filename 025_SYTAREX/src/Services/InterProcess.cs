@@ -51,9 +51,10 @@ namespace SYTAREX.Services {
 
 
     public static bool SendNetPipeMessage(string query, string host = "localhost") {
+      ChannelFactory<INetPipeMessage> Channel = null;
       try {
         string Address = NetPipeUri(host);
-        ChannelFactory<INetPipeMessage> Channel = new ChannelFactory<INetPipeMessage>(
+        Channel = new ChannelFactory<INetPipeMessage>(
           new NetNamedPipeBinding(),
           new EndpointAddress(Address));
 
@@ -61,9 +62,12 @@ namespace SYTAREX.Services {
         // Any failure to reach the pipe ends up in the catch, which is read as "no instance
         // running".
         IPC.SendMessage(query);
+        Channel.Close();
       } catch (Exception)
       // *** Not running - NetName Pipe not available
       {
+        if (Channel != null)
+          Channel.Abort();
         return false;
       }
 
