@@ -178,10 +178,10 @@ namespace SYTAREX.Services {
         return;
       }
 
-      // TotalMinutes includes hours, so 1h 5m prints as "65", but the fraction is rounded by the
-      // format, so 1m 40s prints "02" minutes.
+      // TotalMinutes includes hours, so 1h 5m prints as "65"; the fraction is truncated, so 1m 40s
+      // prints "01" minutes.
       string s = string.Format("{0} - Execution Time: {1:00}:{2:00}:{3:0000}\r\n",
-        operation, time.TotalMinutes, time.Seconds, time.Milliseconds);
+        operation, (long)time.TotalMinutes, time.Seconds, time.Milliseconds);
 
       DiagLog(DiagLogLevel.Debugging, s);
     }
