@@ -60,6 +60,9 @@ namespace SYTAREX.Services {
     public void InitRecentFilesMenu() {
       // The menu is rebuilt from the registry each time, so it always reflects the last saved
       // list.
+      if (mobjRecentFilesMenuItem == null)
+        return;
+
       mobjRecentFilesMenuItem.DropDownItems.Clear();
 
       List<string> Files = LoadRecentFileList();
@@ -159,8 +162,7 @@ namespace SYTAREX.Services {
         lnCount++;
       }
 
-      // Saving always refreshes the menu, so the list constructor without a menu item must never
-      // reach this call.
+      // Saving always refreshes the menu when one is attached.
       InitRecentFilesMenu();
     }
 

@@ -128,6 +128,16 @@ namespace Security.Tests.Sytarex
         }
 
         [Fact]
+        public void RecentFilesAreKeptWithoutAMenu()
+        {
+            var list = new RecentFileList();
+            list.AddRecentFile("/tmp/weld.csv");
+            Assert.Equal("/tmp/weld.csv", sytarexRegistry.LoadSetting("RecentFile1", "", "RecentFiles"));
+            list.RemoveRecentFile("/tmp/weld.csv");
+            Assert.Equal("", sytarexRegistry.LoadSetting("RecentFile1", "", "RecentFiles"));
+        }
+
+        [Fact]
         public void DiagnosticsPassAtOrBelowTheGlobalLevel()
         {
             var broker = new MessageBroker();
