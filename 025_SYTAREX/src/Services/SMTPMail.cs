@@ -198,20 +198,21 @@ namespace SYTAREX.Services
         }
 
         /// <summary>
-        /// One message is reused, and To is cleared before each add, so every address gets its own
-        /// mail listing only itself. Returns true whatever the individual sends do.
+        /// A new message is built for each address, so every address gets its own
+        /// mail listing only itself. Returns false when any of the individual sends fails.
         /// </summary>
         public bool Send(string[] MailTo)
         {
-            var message = InitMailMessage();
+            bool blnReturn = true;
             foreach (string s in MailTo)
             {
+                var message = InitMailMessage();
                 message.To.Clear();
                 message.To.Add(s);
-                Send(message);
+                blnReturn &= Send(message);
             }
 
-            return true;
+            return blnReturn;
         }
         /// <summary>
         /// With a debugger attached, mail goes to the Windows user name at a fixed domain instead
@@ -251,18 +252,20 @@ namespace SYTAREX.Services
 
         /// <summary>
         /// The first column of each row is taken as the address, and each row gets a separate mail.
+        /// Returns false when any of the sends fails.
         /// </summary>
         public bool Send(DataTable Table)
         {
-            var message = InitMailMessage();
+            bool blnReturn = true;
             foreach (DataRow row in Table.Rows)
             {
+                var message = InitMailMessage();
                 message.To.Clear();
                 message.To.Add(row[0].ToString());
-                Send(message);
+                blnReturn &= Send(message);
             }
 
-            return true;
+            return blnReturn;
         }
 
         #endregion
@@ -306,13 +309,14 @@ namespace SYTAREX.Services
         }
 
         /// <summary>
-        /// blnReturn stays true on every path, and exceptions from Send are caught here. With
+        /// blnReturn becomes false when Send throws, and exceptions from Send are caught here. With
         /// SendAsync, completion and errors are reported later through the SendCompleted event
         /// rather than in this try block.
         /// </summary>
         private bool Send(SmtpClient Client,MailMessage Message)
         {
             bool blnReturn = true;
+            bool blnPending = false;
 
             if (Debugger.IsAttached && DebugOn)
             {
@@ -327,12 +331,23 @@ namespace SYTAREX.Services
                 // arguments.
                 string userToken = String.Empty;
                 if (_blnSendAsync)
+                {
+                    Client.SendCompleted += (sender, e) => { Message.Dispose(); Client.Dispose(); };
                     Client.SendAsync(Message, userToken);
+                    blnPending = true;
+                }
                 else
                     Client.Send(Message);
             }
             catch (Exception)
             {
+                blnReturn = false;
+            }
+
+            if (!blnPending)
+            {
+                Message.Dispose();
+                Client.Dispose();
             }
 
             return blnReturn;

@@ -2,6 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Globalization;
+using System.Net;
+using System.Net.Sockets;
 using System.Threading;
 using System.Xml;
 using SYTAREX.Extensions;
@@ -125,6 +127,18 @@ namespace Security.Tests.Sytarex
             GlobalUnits.System = UnitsSystems.Imperial;
             Assert.Equal("I", sytarexRegistry.LoadSetting("GlobalUnitsSystem", ""));
             GlobalUnits.System = units;
+        }
+
+        [Fact]
+        public void MailThatCannotReachTheServerIsReportedUnsent()
+        {
+            var listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            var port = ((IPEndPoint)listener.LocalEndpoint).Port;
+            listener.Stop();
+            var mail = new SMTPMail { SMTPServer = "127.0.0.1", SMTPPort = port, SendAsync = false, MailTo = "inspector@company.example" };
+            Assert.False(mail.Send());
+            Assert.False(mail.Send(new[] { "a@company.example", "b@company.example" }));
         }
 
         [Fact]
