@@ -22,7 +22,7 @@ namespace SYTAREX.Services
                 // Owner at 100,100 sized 800x600 with a 400x300 form gives 100+400-200=300 and
                 // 100+300-150=250.
                 form.Location = new Point(centerOn.Left + centerOn.Width / 2 - form.Width / 2, centerOn.Top + centerOn.Height / 2 - form.Height / 2);
-                FitFormToScreen(GetFormScreen(form), form);
+                VerifyScreenBounds(form);
             }
             else
             {
@@ -36,7 +36,7 @@ namespace SYTAREX.Services
                     location = centerOn.PointToScreen(centerOn.Location);
                 }
                 form.Location = new Point(location.X + centerOn.Width / 2 - form.Width / 2, location.Y + centerOn.Height / 2 - form.Height / 2);
-                FitFormToScreen(GetFormScreen(form), form);
+                VerifyScreenBounds(form);
             }
         }
         public static void CenterFormOnScreen(Form form, Screen screen)
@@ -63,6 +63,7 @@ namespace SYTAREX.Services
                     }
                 }
             }
+            if (screen == null) screen = Screen.PrimaryScreen;
             form.Left = screen.WorkingArea.Left;
             form.Top = screen.WorkingArea.Top;
             form.Height = screen.WorkingArea.Height;
@@ -80,6 +81,7 @@ namespace SYTAREX.Services
                     }
                 }
             }
+            if (screen == null) screen = Screen.PrimaryScreen;
             // Aligns the right edge: area right 1920 with width 500 gives Left 1420.
             form.Left = screen.WorkingArea.Right - form.Width;
             form.Top = screen.WorkingArea.Top;
