@@ -112,21 +112,26 @@ namespace SYTAREX.Services
         {
             if (!_socket.Connected)
             {
+                _socket.Close();
+                _socket = new Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp);
                 return true;
             }
 
             try
             {
                 _socket.Shutdown(SocketShutdown.Both);
-                _socket.Close();
-                // A socket that has been closed cannot be connected again, so a new one is made
-                // ready for the next Connect.
-                _socket = new Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp);
             }
             catch (Exception e) 
             {
                 MessageBox.Show("Disconnect Error: " + e.Message, "Error");
                 return false;
+            }
+            finally
+            {
+                _socket.Close();
+                // A socket that has been closed cannot be connected again, so a new one is made
+                // ready for the next Connect.
+                _socket = new Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp);
             }
 
             return true;
