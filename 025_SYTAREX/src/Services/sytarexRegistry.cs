@@ -260,7 +260,7 @@ namespace SYTAREX.Services
                 // these writes add the per-user copy alongside the entries written through the
                 // merged view.
                 SetRegistryValue(Registry.CurrentUser, @"Software\Classes\" + Extension, null, extensionName);
-                SetRegistryValue(Registry.CurrentUser, @"Software\Classes\" + extensionName, null, string.Empty);
+                SetRegistryValue(Registry.CurrentUser, @"Software\Classes\" + extensionName, null, Description);
                 SetRegistryValue(Registry.CurrentUser, @"Software\Classes\" + extensionName + @"\shell\open\command", null, command);
                 // OpenWithList lists programs under single-letter value names, and MRUList gives
                 // their order; here "a" is the only entry, so any existing entries under "a" and
@@ -285,7 +285,8 @@ namespace SYTAREX.Services
             // whether a value was written.
             try
             {
-                root.CreateSubKey(Path).SetValue(Name, Value);
+                using (RegistryKey key = root.CreateSubKey(Path))
+                    key.SetValue(Name, Value);
             }
             catch (Exception ex)
             {
