@@ -34,6 +34,10 @@ namespace SYTAREX.UI.Components
         [DllImport("shell32.dll", CharSet=CharSet.Auto)]
         private static extern IntPtr ShellExecute(int hwnd, string lpOperation, string lpFile, string lpParameters, string lpDirectory, int nShowCmd);
 
+        [DllImport("user32.dll")]
+        [return: MarshalAs(UnmanagedType.Bool)]
+        private static extern bool DestroyIcon(IntPtr hIcon);
+
         [DllImport("shell32.dll", CharSet = CharSet.Auto)]
         private static extern IntPtr SHGetFileInfo(string pszPath, int dwFileAttributes, out SHFILEINFO psfi, int cbFileInfo, int uFlags);
 
@@ -83,8 +87,8 @@ namespace SYTAREX.UI.Components
         }
 
         /// <summary>
-        /// Returns null when the shell finds no icon. The Icon wraps the shell's handle as is, so
-        /// disposing the Icon does not free that handle.
+        /// Returns null when the shell finds no icon. The Icon owns a copy of the shell's handle,
+        /// which is freed here, so disposing the Icon frees its own handle.
         /// </summary>
         public static Icon GetFileIcon(string path, bool isSmallImage, bool useFileType)
         {
@@ -124,7 +128,9 @@ namespace SYTAREX.UI.Components
                     return null;
                 }
 
-                return Icon.FromHandle(shfi.hIcon);
+                Icon icon = (Icon)Icon.FromHandle(shfi.hIcon).Clone();
+                DestroyIcon(shfi.hIcon);
+                return icon;
             }
             catch
             {
@@ -174,16 +180,19 @@ namespace SYTAREX.UI.Components
 
         public static string TempURLIconSmall(string fileName)
         {
-            // This skips the cache, so each call gets a new icon. A null icon throws here.
-            Bitmap bitmap = InternalGetSmallIcon(fileName).ToBitmap();
-            // The full file name goes into the temp file name, so one PNG is kept per name, not
-            // per type.
-            string tempFile = Path.GetTempPath() + "SystemImageList." + fileName + ".png";
+            // The file name without its directory goes into the temp file name, so one PNG is kept
+            // per name, not per type.
+            string tempFile = Path.GetTempPath() + "SystemImageList." + Path.GetFileName(fileName) + ".png";
             // An existing file is reused unchanged, so a later change of the type's icon is not
             // picked up.
             if (!File.Exists(tempFile))
             {
-                bitmap.Save(tempFile, ImageFormat.Png);
+                // This skips the cache, so each write gets a new icon. A null icon throws here.
+                using (Icon icon = InternalGetSmallIcon(fileName))
+                using (Bitmap bitmap = icon.ToBitmap())
+                {
+                    bitmap.Save(tempFile, ImageFormat.Png);
+                }
             }
 
             return "<img src=\"" + tempFile + "\"/>";
@@ -251,6 +260,10 @@ namespace SYTAREX.UI.Components
         [DllImport("shell32.dll", CharSet = CharSet.Auto)]
         private static extern IntPtr ShellExecute(int hwnd, string lpOperation, string lpFile, string lpParameters, string lpDirectory, int nShowCmd);
 
+        [DllImport("user32.dll")]
+        [return: MarshalAs(UnmanagedType.Bool)]
+        private static extern bool DestroyIcon(IntPtr hIcon);
+
         [DllImport("shell32.dll", CharSet = CharSet.Auto)]
         private static extern IntPtr SHGetFileInfo(string pszPath, int dwFileAttributes, out SHFILEINFO psfi, int cbFileInfo, int uFlags);
 
@@ -312,7 +325,9 @@ namespace SYTAREX.UI.Components
             }
 
 
-            return Icon.FromHandle(shfi.hIcon);
+            Icon icon = (Icon)Icon.FromHandle(shfi.hIcon).Clone();
+            DestroyIcon(shfi.hIcon);
+            return icon;
         }
         public static Icon GetLargeIcon(string fileName)
         {
