@@ -40,7 +40,7 @@ namespace SYTAREX.UI.Containers
 				{
 					_borderWidth = value;
 					_borderDoubleWidth = _borderWidth + _borderWidth;
-					Size = Size;
+					OnResize(EventArgs.Empty);
 				}
 			}
 		}
