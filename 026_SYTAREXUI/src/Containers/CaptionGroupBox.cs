@@ -53,16 +53,19 @@ namespace SYTAREX.UI.Containers
 
                     // eastern section
                     g.DrawImage ( bmpSource, new Rectangle ( this.Width - 6, 0, 6, 20 ), new Rectangle ( 7, 0, 6, 20 ), GraphicsUnit.Pixel );
+                    bmpSource.Dispose();
 
                     // Paint the background
-                    Brush bBackground = new SolidBrush ( mclrBackground );
-                    g.FillRectangle ( bBackground, 0, 20, Width, Height );
+                    using ( Brush bBackground = new SolidBrush ( mclrBackground ) )
+                        g.FillRectangle ( bBackground, 0, 20, Width, Height );
                     // The body outline starts below the 20 px header. Height - 21 puts its bottom
                     // edge on row Height - 1.
-                    g.DrawRectangle ( new Pen ( Color.FromArgb ( 148, 148, 148 ) ), 0, 20, Width - 1, Height - 21 );
+                    using ( Pen penBorder = new Pen ( Color.FromArgb ( 148, 148, 148 ) ) )
+                        g.DrawRectangle ( penBorder, 0, 20, Width - 1, Height - 21 );
 
                     // Display the text
-                    g.DrawString ( mstrCaption, Font, new SolidBrush ( ForeColor ), 5, 4, StringFormat.GenericTypographic );
+                    using ( SolidBrush brText = new SolidBrush ( ForeColor ) )
+                        g.DrawString ( mstrCaption, Font, brText, 5, 4, StringFormat.GenericTypographic );
                 }
                 else if ( _Style == GroupBoxStyles.UnderlineCaption )
                 {
@@ -132,7 +135,11 @@ namespace SYTAREX.UI.Containers
                     using (StringFormat stringFormat = new StringFormat())
                     {
                         stringFormat.LineAlignment = StringAlignment.Center;
-                        e.Graphics.DrawString(mstrCaption, new Font(Font, FontStyle.Bold), new SolidBrush(ForeColor), rect, stringFormat);
+                        using (Font fntBold = new Font(Font, FontStyle.Bold))
+                        using (SolidBrush brText = new SolidBrush(ForeColor))
+                        {
+                            e.Graphics.DrawString(mstrCaption, fntBold, brText, rect, stringFormat);
+                        }
                     }
                 }
                 else if (_Style == GroupBoxStyles.ToolbarNoBorder)
@@ -148,6 +155,7 @@ namespace SYTAREX.UI.Containers
                         // below the gradient band.
                         e.Graphics.DrawLine(Pens.DimGray, toolbar.Left, toolbar.Bottom, toolbar.Right, toolbar.Bottom);
                     }
+                    bgBrush.Dispose();
                     if ((_flagsDraw & DrawFlags.DrawTopBorder) == DrawFlags.DrawTopBorder)
                     {
                         e.Graphics.DrawLine(Pens.DimGray, toolbar.Left, toolbar.Top, toolbar.Right, toolbar.Top);
@@ -169,7 +177,8 @@ namespace SYTAREX.UI.Containers
                     using (StringFormat stringFormat = new StringFormat())
                     {
                         stringFormat.LineAlignment = StringAlignment.Center;
-                        e.Graphics.DrawString(mstrCaption, Font, new SolidBrush(ForeColor), toolbar, stringFormat);
+                        using (SolidBrush brText = new SolidBrush(ForeColor))
+                            e.Graphics.DrawString(mstrCaption, Font, brText, toolbar, stringFormat);
                     }
                 }
                 else if ( _Style == GroupBoxStyles.FormPageGroup )
@@ -177,21 +186,21 @@ namespace SYTAREX.UI.Containers
                     // The band starts 3 px down and is 10 px shorter than BarHeight: the default
                     // 29 gives a 19 px band ending at y 22.
                     Rectangle toolbar = new Rectangle(0, 3, Width, BarHeight - 10);
-                    Brush bgBrush = new System.Drawing.Drawing2D.LinearGradientBrush(toolbar, Color.FromArgb(239, 239, 239), Color.Gainsboro, System.Drawing.Drawing2D.LinearGradientMode.Vertical);
 
-                    e.Graphics.FillRectangle(new SolidBrush(Color.FromArgb(245, 245, 245)), toolbar);
+                    using (SolidBrush brBand = new SolidBrush(Color.FromArgb(245, 245, 245)))
+                        e.Graphics.FillRectangle(brBand, toolbar);
 
                     if ((_flagsDraw & DrawFlags.DrawToolbarBottom) == DrawFlags.DrawToolbarBottom)
                     {
-                        e.Graphics.DrawLine(new Pen(Color.FromArgb(193, 199, 222)), toolbar.Left, toolbar.Bottom, toolbar.Right, toolbar.Bottom);
+                        using (Pen penLine = new Pen(Color.FromArgb(193, 199, 222))) e.Graphics.DrawLine(penLine, toolbar.Left, toolbar.Bottom, toolbar.Right, toolbar.Bottom);
                     }
                     if ((_flagsDraw & DrawFlags.DrawTopBorder) == DrawFlags.DrawTopBorder)
                     {
-                        e.Graphics.DrawLine(new Pen(Color.FromArgb(193, 199, 222)), toolbar.Left, toolbar.Top, toolbar.Right, toolbar.Top);
+                        using (Pen penLine = new Pen(Color.FromArgb(193, 199, 222))) e.Graphics.DrawLine(penLine, toolbar.Left, toolbar.Top, toolbar.Right, toolbar.Top);
                     }
                     if ((_flagsDraw & DrawFlags.DrawBottomBorder) == DrawFlags.DrawBottomBorder)
                     {
-                        e.Graphics.DrawLine(new Pen(Color.FromArgb(193, 199, 222)), 0, Height - 1, Width, Height - 1);
+                        using (Pen penLine = new Pen(Color.FromArgb(193, 199, 222))) e.Graphics.DrawLine(penLine, 0, Height - 1, Width, Height - 1);
                     }
 
                     if (_bmpGlyph != null)
@@ -206,8 +215,9 @@ namespace SYTAREX.UI.Containers
                         // This style always uses the fixed field font instead of the control's
                         // Font.
                         using (Font fntLabelFont = new Font(FIELD_FONT_NAME, FIELD_FONT_SIZE, FontStyle.Bold))
+                        using (SolidBrush brText = new SolidBrush(ForeColor))
                         {
-                            e.Graphics.DrawString(" " + mstrCaption, fntLabelFont, new SolidBrush(ForeColor), toolbar, stringFormat);
+                            e.Graphics.DrawString(" " + mstrCaption, fntLabelFont, brText, toolbar, stringFormat);
                         }
                     }
                 }
@@ -222,7 +232,11 @@ namespace SYTAREX.UI.Containers
                     borderRect.Height -= 1;
                     System.Drawing.Drawing2D.GraphicsPath path = SYTAREX.UI.GraphicsHelper.GetRoundedRect(borderRect, 3);
 
-                    g.FillPath(new SolidBrush(mclrBackground), path);
+                    using (SolidBrush brBackground = new SolidBrush(mclrBackground))
+                    {
+                        g.FillPath(brBackground, path);
+                    }
+                    path.Dispose();
 
                     // The rounded border is drawn only when there is a caption. With an empty
                     // caption only the background fill is painted.
@@ -238,6 +252,7 @@ namespace SYTAREX.UI.Containers
                             g.DrawImage(bmpSource, new Rectangle(1, 1, 1, 20), new Rectangle(0, 0, 1, 20), GraphicsUnit.Pixel);
                             g.DrawImage(bmpSource, new Rectangle(2, 1, Width - 3, 20), new Rectangle(1, 0, 1, 20), GraphicsUnit.Pixel);
                             g.DrawImage(bmpSource, new Rectangle(Width - 2, 1, 1, 20), new Rectangle(3, 0, 1, 20), GraphicsUnit.Pixel);
+                            bmpSource.Dispose();
 
                             if (_bmpGlyph != null)
                             {
@@ -246,7 +261,10 @@ namespace SYTAREX.UI.Containers
                             }
 
                             // Display the text
-                            g.DrawString(mstrCaption, Font, new SolidBrush(ForeColor), intX, 3, StringFormat.GenericTypographic);
+                            using (SolidBrush brText = new SolidBrush(ForeColor))
+                            {
+                                g.DrawString(mstrCaption, Font, brText, intX, 3, StringFormat.GenericTypographic);
+                            }
                         }
                         else
                         {
@@ -256,6 +274,7 @@ namespace SYTAREX.UI.Containers
                             Brush bgBrush = new System.Drawing.Drawing2D.LinearGradientBrush(toolbar, Color.FromArgb(239, 239, 239), Color.Gainsboro, System.Drawing.Drawing2D.LinearGradientMode.Vertical);
 
                             e.Graphics.FillRectangle(bgBrush, toolbar);
+                            bgBrush.Dispose();
 
                             if (_bmpGlyph != null)
                             {
@@ -266,7 +285,10 @@ namespace SYTAREX.UI.Containers
                             using (StringFormat stringFormat = new StringFormat())
                             {
                                 stringFormat.LineAlignment = StringAlignment.Center;
-                                e.Graphics.DrawString(mstrCaption, Font, new SolidBrush(ForeColor), toolbar, stringFormat);
+                                using (SolidBrush brText = new SolidBrush(ForeColor))
+                                {
+                                    e.Graphics.DrawString(mstrCaption, Font, brText, toolbar, stringFormat);
+                                }
                             }
                         }
 
@@ -274,13 +296,18 @@ namespace SYTAREX.UI.Containers
                         // so the outline stays crisp on top of it.
                         borderRect.Inflate(-1, -1);
                         path = SYTAREX.UI.GraphicsHelper.GetRoundedRect(borderRect, 3);
-                        g.DrawPath(new Pen(Color.LightGray, 3), path);
+                        using (Pen penBand = new Pen(Color.LightGray, 3))
+                        {
+                            g.DrawPath(penBand, path);
+                        }
+                        path.Dispose();
 
                         borderRect = ClientRectangle;
                         borderRect.Width -= 1;
                         borderRect.Height -= 1;
                         path = SYTAREX.UI.GraphicsHelper.GetRoundedRect(borderRect, 3);
                         g.DrawPath(Pens.Gray, path);
+                        path.Dispose();
                     }
                 }
                 else if (_Style == GroupBoxStyles.Aperature)
