@@ -64,8 +64,8 @@ namespace SYTAREX.UI.Containers
                 {
                     var outter = new Rectangle(0, 0, Width, Height);
                     // When ColorFrom equals ColorTo, as with both defaults of 241, 241, 241, this
-                    // fills a flat color. Neither this brush nor the text brushes are disposed.
-                    var BG = new LinearGradientBrush(outter, _colorFrom, _colorTo, LinearGradientMode.Vertical);
+                    // fills a flat color. This brush and the text brushes are disposed after drawing.
+                    using var BG = new LinearGradientBrush(outter, _colorFrom, _colorTo, LinearGradientMode.Vertical);
                     e.Graphics.FillRectangle(BG, outter);
                     if (_blnShowSeperator)
                     {
@@ -98,15 +98,17 @@ namespace SYTAREX.UI.Containers
                     // The title is one point larger than Font and bold. The body text moves down
                     // by the title's measured height.
                     using (var fnt = new Font(Font.Name, Font.Size + 1, FontStyle.Bold))
+                    using (var br = new SolidBrush(ForeColor))
                     {
-                        g.DrawString(_title, fnt, new SolidBrush(ForeColor), inner);
+                        g.DrawString(_title, fnt, br, inner);
                         var sz = g.MeasureString(_title, fnt);
                         inner = inner.NudgeTopDown((int)sz.Height);
                     }
                 }
 
                 if (!string.IsNullOrEmpty(Text))
-                    g.DrawString(Text, Font, new SolidBrush(ForeColor), inner);
+                    using (var br = new SolidBrush(ForeColor))
+                        g.DrawString(Text, Font, br, inner);
             }
             catch
             {
