@@ -76,7 +76,7 @@ namespace SYTAREX.UI.Containers
                         case DockStyle.Bottom:
                             nextBottomControlLoc.Y -= control.Height;
                             control.Location = nextBottomControlLoc.Location;
-                            control.Size = nextBottomControlLoc.Size;
+                            control.Width = nextBottomControlLoc.Width;
                             break;
                         // Handle our layout - no docking.
                         case DockStyle.None:

@@ -8,6 +8,7 @@ using System.Windows.Forms;
 using Microsoft.Win32;
 using SYTAREX.Services;
 using SYTAREX.UI;
+using SYTAREX.UI.Containers;
 using SYTAREX.UI.Dialogs;
 using SYTAREX.UI.Graphite;
 using SYTAREX.UI.HTML;
@@ -51,6 +52,24 @@ namespace Security.Tests.Sytarex
             item.Operator = "Starts With";
             item.Value = "Cr";
             Assert.StartsWith("Name LIKE 'Cr%' AND (Inspected >=", filter.Where);
+        }
+
+        [Fact]
+        public void StackLayoutKeepsBottomDockedControls()
+        {
+            using (var form = new Form())
+            {
+                var panel = new StackLayoutPanel { Size = new System.Drawing.Size(200, 150) };
+                var bottom = new Panel { Height = 30, Dock = DockStyle.Bottom };
+                panel.Controls.Add(new Panel { Height = 40 });
+                panel.Controls.Add(bottom);
+                form.Controls.Add(panel);
+                form.Show();
+                panel.AutoSizeHeightToFitContents(true);
+                panel.AutoSizeHeightToFitContents(true);
+                Assert.Equal(new System.Drawing.Rectangle(0, 40, 200, 30), bottom.Bounds);
+                Assert.Equal(70, panel.Height);
+            }
         }
 
         [Fact]
