@@ -75,7 +75,7 @@ namespace SYTAREX.UI.Containers
             // shrinks to its border plus Padding.Bottom.
             foreach (Control c in Controls)
             {
-                if (c.Visible && c.Bottom > lowestControl)
+                if (c.Visible && c.Dock != DockStyle.Bottom && c.Bottom > lowestControl)
                     lowestControl = c.Bottom;
             }
 
