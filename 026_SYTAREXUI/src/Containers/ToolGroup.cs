@@ -103,15 +103,17 @@ namespace SYTAREX.UI.Containers
                 ControlStyles.OptimizedDoubleBuffer, true);
 
             InitializeComponent();
-
-            // Raised from the constructor, before any caller could subscribe, so no handler
-            // attached afterwards runs here.
-            Load?.Invoke(this, null);
         }
 
         private void InitializeComponent()
         {
             this.Font = StandardUI.GetStandardFont(FontStyle.Bold, 8.0f);
+        }
+
+        protected override void OnLoad(EventArgs e)
+        {
+            base.OnLoad(e);
+            Load?.Invoke(this, e);
         }
 
         protected override void OnPaint(PaintEventArgs e)
@@ -123,12 +125,12 @@ namespace SYTAREX.UI.Containers
 
             if (_Style == ToolGroupStyles.Office2016)
             {
-                e.Graphics.FillRectangle(new SolidBrush(Color.FromArgb(247, 248, 250)), this.ClientRectangle);
+                using (SolidBrush brush = new SolidBrush(Color.FromArgb(247, 248, 250))) e.Graphics.FillRectangle(brush, this.ClientRectangle);
                 Rectangle rect = this.ClientRectangle;
                 // Moving the rectangle one pixel left pushes its left edge out of view, so
                 // Office2016 groups show no border on that side.
                 rect.X--;
-                e.Graphics.DrawRectangle(new Pen(Color.FromArgb(210, 210, 210)), rect);
+                using (Pen pen = new Pen(Color.FromArgb(210, 210, 210))) e.Graphics.DrawRectangle(pen, rect);
 
             }
             else if (_Style == ToolGroupStyles.Office2010)
@@ -178,10 +180,10 @@ namespace SYTAREX.UI.Containers
                     if (_blnTextShadow == true)
                     {
                         RectangleF rectShadow = new RectangleF(rectCaption.X + 1, rectCaption.Y + 1, rectCaption.Width, rectCaption.Height);
-                        e.Graphics.DrawString(_strText, this.Font, new SolidBrush(Color.White), rectShadow, format);
+                        e.Graphics.DrawString(_strText, this.Font, Brushes.White, rectShadow, format);
                     }
 
-                    e.Graphics.DrawString(_strText, this.Font, new SolidBrush(Color.FromArgb(64, 64, 64)), rectCaption, format);
+                    using (SolidBrush brush = new SolidBrush(Color.FromArgb(64, 64, 64))) e.Graphics.DrawString(_strText, this.Font, brush, rectCaption, format);
                 }
 
                 if (_blnShowOptionButton)
@@ -189,7 +191,7 @@ namespace SYTAREX.UI.Containers
                     Rectangle rectBtn = RectOptionButton();
                     // The button image holds three 15x14 frames stacked vertically, picked by the
                     // state: 0 normal at y 0, 1 hover at y 14, 2 pressed at y 28.
-                    e.Graphics.DrawImage(Properties.Resources.ToolGroupMoreButton, rectBtn, 0, _intOptionButtonState * 14, 15, 14, GraphicsUnit.Pixel);
+                    using (Bitmap bmp = Properties.Resources.ToolGroupMoreButton) e.Graphics.DrawImage(bmp, rectBtn, 0, _intOptionButtonState * 14, 15, 14, GraphicsUnit.Pixel);
                 }
             }
 
@@ -200,18 +202,20 @@ namespace SYTAREX.UI.Containers
             if (_Style == ToolGroupStyles.Office2010)
             {
                 e.Graphics.DrawLine(Pens.White, 0, 0, 0, this.Height);
-                e.Graphics.DrawLine(new Pen(Color.FromArgb(182, 186, 191)), 0, 0, this.Width, 0);
-                e.Graphics.DrawLine(new Pen(Color.FromArgb(139, 144, 151)), 0, this.Height - 1, this.Width, this.Height - 1);
+                using (Pen pen = new Pen(Color.FromArgb(182, 186, 191))) e.Graphics.DrawLine(pen, 0, 0, this.Width, 0);
+                using (Pen pen = new Pen(Color.FromArgb(139, 144, 151))) e.Graphics.DrawLine(pen, 0, this.Height - 1, this.Width, this.Height - 1);
 
                 using (LinearGradientBrush brursh = new LinearGradientBrush(this.ClientRectangle, Color.FromArgb(182, 186, 191), Color.FromArgb(139, 144, 151), 90.0f))
                 {
-                    e.Graphics.DrawLine(new Pen(brursh), this.Width - 1, 0, this.Width - 1, this.Height);
+                    using (Pen pen = new Pen(brursh)) e.Graphics.DrawLine(pen, this.Width - 1, 0, this.Width - 1, this.Height);
                 }
             }
             else if (_Style != ToolGroupStyles.Office2016)
             {
-                e.Graphics.DrawPath(new Pen(_ColorBorder), path);
+                using (Pen pen = new Pen(_ColorBorder)) e.Graphics.DrawPath(pen, path);
             }
+
+            path?.Dispose();
 
 
         }
@@ -262,8 +266,15 @@ namespace SYTAREX.UI.Containers
             UpdateOptionButtonState(0);
         }
 
+        protected override void OnMouseLeave(EventArgs e)
+        {
+            base.OnMouseLeave(e);
+            UpdateOptionButtonState(0);
+        }
+
         protected override void OnMouseDown(MouseEventArgs e)
         {
+            base.OnMouseDown(e);
             int state = 0;
 
             if (RectOptionButton().Contains(e.Location))
