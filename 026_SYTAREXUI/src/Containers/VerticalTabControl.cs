@@ -72,9 +72,9 @@ namespace SYTAREX.UI.Containers
             {
                 if (Alignment == TabAlignment.Top)
                     r.Height += 1;
-                // This brush is not disposed.
-                Brush b = new LinearGradientBrush(r, Color.WhiteSmoke, Color.Gainsboro, LinearGradientMode.Vertical);
-                g.FillRectangle(b, r);
+                // Unselected tabs are filled with a light vertical gradient.
+                using (Brush b = new LinearGradientBrush(r, Color.WhiteSmoke, Color.Gainsboro, LinearGradientMode.Vertical))
+                    g.FillRectangle(b, r);
                 if (TabPageIndex == 0 | Alignment == TabAlignment.Top)
                     g.DrawTop(HeaderPen, r);
                 if (Alignment == TabAlignment.Left)
@@ -134,9 +134,9 @@ namespace SYTAREX.UI.Containers
                 }
                 else
                 {
-                    // This font is not disposed.
-                    var treeFont = new Font("Segoe UI", 9, FontStyle.Regular);
-                    g.DrawString(page.Text, treeFont, Brushes.Black, tr, stringFormat);
+                    // Unselected captions are drawn in the regular weight.
+                    using (var treeFont = new Font("Segoe UI", 9, FontStyle.Regular))
+                        g.DrawString(page.Text, treeFont, Brushes.Black, tr, stringFormat);
                 }
             }
         }
