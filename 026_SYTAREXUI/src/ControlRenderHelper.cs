@@ -198,7 +198,7 @@ namespace SYTAREX.UI
                 rect.Height--;
 
                 if (font == null)
-                    font = new Font("Thaoma", 9f, FontStyle.Regular);
+                    font = StandardUI.StandardUIFont;
 
                 using (var sf = new StringFormat())
                 {
@@ -278,7 +278,7 @@ namespace SYTAREX.UI
                 rect.Height--;
 
                 if (font == null)
-                    font = new Font("Thaoma", 9f, FontStyle.Regular);
+                    font = StandardUI.StandardUIFont;
 
                 using (var sf = new StringFormat())
                 {
@@ -742,7 +742,7 @@ namespace SYTAREX.UI
                     // With both image and text, the text starts 2 px past the glyph and is centred
                     // only vertically.
                     var r = Region.NudgeLeftSide(glyph.Width + 2);
-                    g.DrawString(Text, Font, Brushes.Black, r, sf);
+                    g.DrawString(Text, Font ?? StandardUI.StandardUIFont, Brushes.Black, r, sf);
                     return;
                 }
                 if (!string.IsNullOrEmpty(Text))
@@ -750,7 +750,7 @@ namespace SYTAREX.UI
                     // Text with no image is centred both ways within the region.
                     sf.Alignment = StringAlignment.Center;
                     g.DrawString(Text,
-                      Font,
+                      Font ?? StandardUI.StandardUIFont,
                       Brushes.Black, Region, sf);
 
                     return;
