@@ -264,7 +264,8 @@ namespace SYTAREX.UI.DataGridView
             
             RectangleF rect = new RectangleF(cellBounds.Location, cellBounds.Size);
 
-            g.FillRectangle(new SolidBrush(cellStyle.BackColor), cellBounds);
+            using (SolidBrush backBrush = new SolidBrush(cellStyle.BackColor))
+                g.FillRectangle(backBrush, cellBounds);
             base.PaintBorder(g, clipBounds, cellBounds, cellStyle, advancedBorderStyle);
             using (StringFormat fmt = new StringFormat())
             {
@@ -274,7 +275,8 @@ namespace SYTAREX.UI.DataGridView
                 fmt.Alignment = StringAlignment.Far;
                 if (Column != null)
                 {
-                    g.DrawString(cellValue.ToString(Column.Unit, 15) + " ", cellStyle.Font, new SolidBrush(cellStyle.ForeColor), rect, fmt);
+                    using (SolidBrush foreBrush = new SolidBrush(cellStyle.ForeColor))
+                        g.DrawString(cellValue.ToString(Column.Unit, 15) + " ", cellStyle.Font, foreBrush, rect, fmt);
                 }
                 //Paint string with right alignment to accomodate unit string.
             }
@@ -295,7 +297,17 @@ namespace SYTAREX.UI.DataGridView
                 // committed text comes from the editor and not from the grid's parsed value.
                 value = gridViewEditingControl.Value.ToString();
             }
-            return base.SetValue(rowIndex, value.ToString());
+            return base.SetValue(rowIndex, value?.ToString());
+        }
+
+        public override void DetachEditingControl()
+        {
+            if (gridViewEditingControl != null)
+            {
+                gridViewEditingControl.UnitChanged -= GridViewEditingControlUnitChanged;
+                gridViewEditingControl = null;
+            }
+            base.DetachEditingControl();
         }
 
         public override void InitializeEditingControl(int rowIndex, object initialFormattedValue, DataGridViewCellStyle dataGridViewCellStyle)
