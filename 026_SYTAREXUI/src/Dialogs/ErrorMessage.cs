@@ -124,7 +124,8 @@ namespace SYTAREX.UI.Dialogs
 			try
 			{
 				html.P("<font size=\"3\" color=\"#000080\"><b>Source Info:</b></font>");
-				ManagementClass osClass = new ManagementClass("Win32_OperatingSystem");
+				using (ManagementClass osClass = new ManagementClass("Win32_OperatingSystem"))
+				{
 				html.Table();
 				// Only these Win32_OperatingSystem properties are written to the report.
 				List<string> NamesToOutput = new List<string>(new string[] { "Caption", "Name", "OSArchitecture", "OSLanguage", "Version" });
@@ -134,8 +135,10 @@ namespace SYTAREX.UI.Dialogs
 					html.TableCell("align=\"right\" ", "<font size=\"2\" color=\"#505050\">UserName : </font>");
 					html.TableCell(string.Empty, "<font size=\"2\" color=\"#505050\"><b>{0}</b></font>", Environment.UserName);
 					html.TableRow_();
-					foreach (ManagementObject obj in osClass.GetInstances())
+					using (ManagementObjectCollection instances = osClass.GetInstances())
+					foreach (ManagementObject obj in instances)
 					{
+						using (obj)
 						foreach (PropertyData data in obj.Properties)
 						{
 							if (NamesToOutput.Contains(data.Name))
@@ -155,6 +158,7 @@ namespace SYTAREX.UI.Dialogs
 					html.TableRow_();
 				}
 				html.Table_();
+				}
 			}
 			catch
 			{
@@ -196,7 +200,7 @@ namespace SYTAREX.UI.Dialogs
 		private PangeaWebApi.ErrorReport CreateErrorReport(string Steps, string UserName, string UserEMail, string UserPhone)
 		{
 			var errorReport = PangeaWebApi.ErrorReport.CreateErrorReport(DateTimeOffset.Now, DateTimeOffset.Now, DateTimeOffset.Now, SYTAREX.Services.Utility.NewUUID());
-			errorReport.Steps = Steps.Replace("\n", Environment.NewLine);
+			errorReport.Steps = Steps.Replace("\r\n", "\n").Replace("\n", Environment.NewLine);
 			errorReport.UserFullName = UserName;
 			errorReport.UserEmail = UserEMail;
 			errorReport.UserPhoneNumber = UserPhone;
