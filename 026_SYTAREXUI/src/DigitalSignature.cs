@@ -26,6 +26,7 @@ namespace SYTAREX.UI
         {
             SetStyle(ControlStyles.ResizeRedraw | ControlStyles.AllPaintingInWmPaint | ControlStyles.OptimizedDoubleBuffer, true);
             InitializeComponent();
+            Disposed += (s, e) => _bmpSignature.Dispose();
         }
 
         #region Button Events
@@ -41,7 +42,7 @@ namespace SYTAREX.UI
                 if (_frmSign.ShowDialog(this) == DialogResult.OK)
                 {
                     // alguns calculos para redimencionamento da imagem.
-                    _bmpSignature = new Bitmap(250, 50);
+                    SetBitmap(new Bitmap(250, 50));
 
                     using (Graphics gfx = Graphics.FromImage(_bmpSignature))
                     {
@@ -69,7 +70,16 @@ namespace SYTAREX.UI
                 _Dialog.Title = "Import Signature";
                 _Dialog.Filter = "Image Files(*.BMP;*.JPG;*.GIF;*.PNG)|*.BMP;*.JPG;*.GIF;*.PNG";
                 if (_Dialog.ShowDialog() == DialogResult.OK)
-                    SaveSignatureByFilename(_Dialog.FileName);
+                {
+                    try
+                    {
+                        SaveSignatureByFilename(_Dialog.FileName);
+                    }
+                    catch (Exception)
+                    {
+                        MessageBox.Show("Unable to import the specified image.", "Import Image", MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                    }
+                }
             }
         }
 
@@ -133,14 +143,14 @@ namespace SYTAREX.UI
                     {
                         // Unreadable bytes are ignored here: _stream keeps them and the earlier
                         // bitmap stays on screen.
-                        _bmpSignature = new Bitmap(_stream);
+                        SetBitmap(new Bitmap(_stream));
                     }
                     catch { }
                 }
                 else
                 {
                     _stream = null;
-                    _bmpSignature = new Bitmap(250, 50);
+                    SetBitmap(new Bitmap(250, 50));
                 }
                 Invalidate();
             }
@@ -155,8 +165,16 @@ namespace SYTAREX.UI
         /// </summary>
         public void Clear()
         {
-            _bmpSignature = new Bitmap(250, 50);
+            SetBitmap(new Bitmap(250, 50));
             _stream = null;
+        }
+
+        private void SetBitmap(Bitmap bmp)
+        {
+            Bitmap old = _bmpSignature;
+            _bmpSignature = bmp;
+            if (old != null)
+                old.Dispose();
         }
 
         public void Save(string FileName = "")
@@ -183,7 +201,7 @@ namespace SYTAREX.UI
             using (Bitmap BMP = new Bitmap(filename))
             {
                 //alguns calculos para redimencionamento da imagem.
-                _bmpSignature = new Bitmap(250, 50);
+                SetBitmap(new Bitmap(250, 50));
 
                 using (Graphics gfx = Graphics.FromImage(_bmpSignature))
                 {
