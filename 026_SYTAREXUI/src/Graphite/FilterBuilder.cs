@@ -7,6 +7,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Data;
 using System.Drawing;
+using System.Linq;
 using System.Text;
 using System.Windows.Forms;
 using System.Windows.Forms.Layout;
@@ -91,7 +92,7 @@ namespace SYTAREX.UI.Graphite
             {
                 _type = FieldTypes.Bool;
             }
-            else if (Column.DataType == typeof(int) || Column.DataType == typeof(short) || Column.DataType == typeof(int) || Column.DataType == typeof(long) || Column.DataType == typeof(float) || Column.DataType == typeof(double))
+            else if (Column.DataType == typeof(int) || Column.DataType == typeof(short) || Column.DataType == typeof(decimal) || Column.DataType == typeof(byte) || Column.DataType == typeof(long) || Column.DataType == typeof(float) || Column.DataType == typeof(double))
             {
                 _type = FieldTypes.Number;
             }
@@ -245,8 +246,8 @@ namespace SYTAREX.UI.Graphite
             }
 
             FilterBuilderField _field = _colFields[fieldName];
-            FilterBuilderItem item = AddCriteria(_field);
-            // Using AddCriteria(Field) means repeated calls for the same field add duplicate rows.
+            FilterBuilderItem item = FilterBuilderItems().FirstOrDefault(existingFBI => Object.ReferenceEquals(existingFBI.Field, _field)) ?? AddCriteria(_field);
+            // An existing row for the field is reused, so repeated calls do not add duplicate rows.
             item.Value = fieldValue;
             return true;
         }
@@ -254,6 +255,7 @@ namespace SYTAREX.UI.Graphite
         public void RemoveCriteria(FilterBuilderItem filterBuilderItem)
         {
             Controls.Remove(filterBuilderItem);
+            filterBuilderItem.Dispose();
             UpdateListState();
             RaiseChanged();
         }
@@ -261,9 +263,8 @@ namespace SYTAREX.UI.Graphite
         public void UpdateListState()
         {
             _itemAddNew.SendToBack();
-            // Controls.Count - 1 excludes the add-new row, so it hides once every field has a row.
-            // Extender controls are counted too.
-            _itemAddNew.Visible = Controls.Count - 1 < _colFields.Count;
+            // The row count less one excludes the add-new row, so it hides once every field has a row.
+            _itemAddNew.Visible = FilterBuilderItems().Count() - 1 < _colFields.Count;
             RaiseFilterHightChanged();
         }
 
@@ -301,7 +302,9 @@ namespace SYTAREX.UI.Graphite
                 {
                     if (Controls[i] is FilterBuilderItem)
                     {
+                        Control removed = Controls[i];
                         Controls.RemoveAt(i);
+                        removed.Dispose();
                     }
                 }
                 ResumeLayout();
@@ -382,8 +385,8 @@ namespace SYTAREX.UI.Graphite
 
 
         /// <summary>
-        /// The height is the sum of every child, counting rows, the add-new row and extenders, to
-        /// size the host.
+        /// The height is the sum of every child, counting rows, the add-new row while shown, and
+        /// extenders, to size the host.
         /// </summary>
         [Browsable(false)]
         public int FilterHeight
@@ -393,6 +396,8 @@ namespace SYTAREX.UI.Graphite
                 var _Height = 0;
                 foreach (Control c in Controls)
                 {
+                    if (c == _itemAddNew && FilterBuilderItems().Count() - 1 >= _colFields.Count)
+                        continue;
                     _Height += c.Height;
                 }
                 return _Height;

@@ -38,6 +38,7 @@ namespace Security.Tests.Sytarex
             var filter = NewFilter();
             Assert.Equal("", filter.Where);
             filter.SetCriteria("Name", "O'Brien;Pit");
+            filter.SetCriteria("Depth", "1");
             filter.SetCriteria("Depth", "2.5");
             filter.SetCriteria("Inspected", "2024-03-05");
             filter.SetCriteria("InspectedOn", "2024-03-05");
