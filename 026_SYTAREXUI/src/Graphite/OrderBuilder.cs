@@ -46,9 +46,13 @@ namespace SYTAREX.UI.Graphite
         {
             base.OnPaint(e);
 
-            // The brush and pen created here are not disposed.
-            e.Graphics.FillRectangle(new SolidBrush(Color.FromArgb(232, 232, 232)), ClientRectangle);
-            e.Graphics.DrawRectangle(new Pen(Color.FromArgb(168, 168, 168)), 0, 0, Width - 1, Height - 1);
+            // The brush and pen created here are disposed once the frame is drawn.
+            using (SolidBrush b = new SolidBrush(Color.FromArgb(232, 232, 232)))
+            using (Pen p = new Pen(Color.FromArgb(168, 168, 168)))
+            {
+                e.Graphics.FillRectangle(b, ClientRectangle);
+                e.Graphics.DrawRectangle(p, 0, 0, Width - 1, Height - 1);
+            }
 
             int X = 3;
             if (Text.Length > 0)
@@ -76,7 +80,8 @@ namespace SYTAREX.UI.Graphite
             if (_colFields.Count > _colItems.Count || _colFields.Count == 0)
             {
                 _rectAdd = new Rectangle(X, 3, 17, 17);
-                e.Graphics.DrawImage(Resources.OrderBuilderAdd, _rectAdd, new Rectangle(0, 0, 17, 17), GraphicsUnit.Pixel);
+                using (Bitmap bmpAdd = Resources.OrderBuilderAdd)
+                    e.Graphics.DrawImage(bmpAdd, _rectAdd, new Rectangle(0, 0, 17, 17), GraphicsUnit.Pixel);
             }
             else
             {
@@ -88,10 +93,11 @@ namespace SYTAREX.UI.Graphite
             if (_blnShowStartupHelp)
             {
                 using (Font f = new Font("Tahoma", 8))
+                using (Font fm = new Font("Marlett", 10))
                 {
                     // The Marlett glyph draws a small arrow pointing from the add button toward
                     // the hint text.
-                    e.Graphics.DrawString("3", new Font("Marlett", 10), Brushes.DimGray, _rectAdd.Right, _rectAdd.Top + 2);
+                    e.Graphics.DrawString("3", fm, Brushes.DimGray, _rectAdd.Right, _rectAdd.Top + 2);
                     e.Graphics.DrawString("Click the add to add a field to sort", f, Brushes.DimGray, _rectAdd.Right + 9, _rectAdd.Top + 2);
                 }
             }
@@ -346,14 +352,15 @@ namespace SYTAREX.UI.Graphite
                     g.DrawImage(orderBuilderCombo, new Rectangle(X + 7, rect.Top, rect.Width - 7 - 12, 17), new Rectangle(6, 0, 1, 17), GraphicsUnit.Pixel);
                     g.DrawImage(orderBuilderCombo, rect.Left, rect.Top, new Rectangle(0, 0, 7, 17), GraphicsUnit.Pixel);
                     g.DrawImage(orderBuilderCombo, new Rectangle(rect.Right - 12, rect.Top, 12, 17), new Rectangle(8, 0, 12, 17), GraphicsUnit.Pixel);
+                    orderBuilderCombo.Dispose();
 
                     if (DESC)
                     {
-                        g.DrawImage(Resources.SortArrowDESC, rect.Left + 6, rect.Top + 5);
+                        using (Bitmap bmpArrow = Resources.SortArrowDESC) g.DrawImage(bmpArrow, rect.Left + 6, rect.Top + 5);
                     }
                     else
                     {
-                        g.DrawImage(Resources.SortArrowAsc, rect.Left + 6, rect.Top + 4);
+                        using (Bitmap bmpArrow = Resources.SortArrowAsc) g.DrawImage(bmpArrow, rect.Left + 6, rect.Top + 4);
                     }
                     g.DrawString(Field.Caption, f, Brushes.Black, rect.Left + 16, rect.Top + 1);
                 }
