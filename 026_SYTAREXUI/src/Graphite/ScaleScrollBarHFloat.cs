@@ -36,9 +36,8 @@ namespace SYTAREX.UI.Graphite
         public void ResetBar()
         {
             _Start = _Min;
-            // Length is set to Max, not Max - Min, so the bar covers the whole span only when Min
-            // is 0.
-            _Length = _Max;
+            // Length is set to Max - Min, so the bar covers the whole span.
+            _Length = _Max - _Min;
             CalcLayout(true, false);
         }
 
@@ -56,7 +55,7 @@ namespace SYTAREX.UI.Graphite
                 _ScrollEditMode = ScrollEditModes.SizeLeft;
                 // The offset keeps the grab point fixed under the cursor while dragging, so the
                 // handle does not jump.
-                _offsetMouse = _rectHandleLeft.X - e.Location.X;
+                _offsetMouse = _rectBar.Left - e.Location.X;
                 return;
             }
 
