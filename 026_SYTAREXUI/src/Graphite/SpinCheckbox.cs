@@ -286,6 +286,12 @@ namespace SYTAREX.UI.Graphite
             SetMouseOver(false);
         }
 
+        protected override void OnMouseLeave(EventArgs e)
+        {
+            base.OnMouseLeave(e);
+            SetMouseOver(false);
+        }
+
         protected override void OnMouseDown(MouseEventArgs e)
         {
             // A press is recorded only when it starts on the glyph. Releasing anywhere then
