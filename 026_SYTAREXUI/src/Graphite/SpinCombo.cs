@@ -155,7 +155,7 @@ namespace SYTAREX.UI.Graphite
                     }
                     else
                     {
-                        return new Rectangle(this.Width - _captionWidth - 2, 0, _captionWidth, 15);
+                        return new Rectangle(this.Width - _comboWidth - 2, 0, _comboWidth, 15);
                     }
                 }
                 else
