@@ -50,6 +50,15 @@ namespace SYTAREX.UI.Graphite
             this.menu.ShowItemToolTips = false;
         }
 
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                menu?.Dispose();
+            }
+            base.Dispose(disposing);
+        }
+
         public event EventHandler Changed;
 
         private void MenuItemClicked(object sender, EventArgs e)
@@ -96,17 +105,16 @@ namespace SYTAREX.UI.Graphite
                 foreach(ToolStripMenuItem m in this.MenuItems)
                 {
                     // Ticks are refreshed from the current values just before showing the menu,
-                    // because Values may have been set in code since the last open. A null Tag
-                    // makes ToString throw here.
-                    m.Checked = _values.Contains(m.Text) || _valueTags.Contains(m.Tag.ToString());
+                    // because Values may have been set in code since the last open.
+                    m.Checked = _values.Contains(m.Text) || (m.Tag != null && _valueTags.Contains(m.Tag.ToString()));
                 }
                 menu.Show(this.PointToScreen(new Point(r.X, r.Bottom)));
             }
         }
 
         /// <summary>
-        /// Tag defaults to null here, unlike in SpinCombo. The tag-based setters call
-        /// Tag.ToString(), so items used with ValueTags need a non-null Tag.
+        /// Tag defaults to null here, unlike in SpinCombo. An item with a null Tag is found by its
+        /// text, never by a tag.
         /// </summary>
         public ToolStripMenuItem AddMenuItem(string Name, object Tag = null)
         {
@@ -185,7 +193,7 @@ namespace SYTAREX.UI.Graphite
                     }
                     else
                     {
-                        return new Rectangle(this.Width - _captionWidth - 2, 0, _captionWidth, 15);
+                        return new Rectangle(this.Width - _comboWidth - 2, 0, _comboWidth, 15);
                     }
                 }
                 else
@@ -292,7 +300,7 @@ namespace SYTAREX.UI.Graphite
                 foreach (object s in value)
                 {
                     valtags.Add(s);
-                    valtes.Add(s.ToString());
+                    valtes.Add(s?.ToString());
                     if (!_valueTags.Contains(s))
                         bNewValue = true;
                 }
@@ -302,7 +310,7 @@ namespace SYTAREX.UI.Graphite
                 this._valueTags = valtags;
                 foreach (ToolStripMenuItem m in this.MenuItems)
                 {
-                    if (valtes.Contains(m.Tag.ToString()))
+                    if (m.Tag == null ? _values.Contains(m.Text) : valtes.Contains(m.Tag.ToString()))
                     {
                         val.Add(m.Text);
                     }
@@ -336,7 +344,7 @@ namespace SYTAREX.UI.Graphite
 
                 foreach (ToolStripMenuItem m in this.MenuItems)
                 {
-                    if (_values.Contains(m.Tag.ToString()))
+                    if (m.Tag != null && _values.Contains(m.Tag.ToString()))
                     {
                         newVals.Add(m.Tag);
                     }
