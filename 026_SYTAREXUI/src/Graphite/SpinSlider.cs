@@ -87,13 +87,15 @@ namespace SYTAREX.UI.Graphite
 				// are left alone, so both ends stay reachable even when the range is not a
 				// multiple of the tic spacing.
 				_fltValue = (float) (System.Math.Round((_fltValue - _fltMin) / _fltTicSpace) * _fltTicSpace) + _fltMin;
+				if (_fltValue > _fltMax)
+					_fltValue = _fltMax;
 			}
 
 			// A Validate handler may cancel the change, which restores the value held before this
 			// call. Refresh and Changed still run after a cancel.
 			if (Validate!=null)
 			{
-				ValidationEventArgs CancelArgs = new ValidationEventArgs(_fltValue, NewValue);
+				ValidationEventArgs CancelArgs = new ValidationEventArgs(OldValue, _fltValue);
 				Validate(this,CancelArgs);
 				if (CancelArgs.Cancel)
 					_fltValue = OldValue;
@@ -723,7 +725,7 @@ namespace SYTAREX.UI.Graphite
             {
                 if (UnitSystem == UnitsSystems.English)
                 {
-                    this._fltScaleFactor = 25.4f;
+                    this._fltScaleFactor = 5f / 9f;
                     this.Format = GetDecimalFormat(1);
                     this._fltIncrement = (float)0.1;
                     this._strUnits = "°F";
@@ -1313,11 +1315,14 @@ namespace SYTAREX.UI.Graphite
 		}
 		private void txtEditBox_KeyDown(object sender, KeyEventArgs e)
 		{
-			// Return commits the text; Escape only hides the box.
+			// Return commits the text; Escape discards it and hides the box.
 			if (e.KeyCode == Keys.Return)
 				txtEditBox_Leave(sender, null);
 			else if (e.KeyCode == Keys.Escape) 
+			{
+				IsTextValueProcessed = true;
 				_txtEditBox.Visible = false;
+			}
 		}
 		private void txtEditBox_Enter(object sender, EventArgs e)
 		{
