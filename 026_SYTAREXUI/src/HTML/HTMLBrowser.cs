@@ -165,6 +165,7 @@ namespace SYTAREX.UI.HTML
 
         private void cmdOpenInBrowser_Click(object sender, EventArgs e)
         {
+            if (browser.Url == null) return;
             Utility.OpenURL(FileSpec);
         }
 
@@ -196,7 +197,14 @@ namespace SYTAREX.UI.HTML
             converter.Options.JpegCompressionEnabled = false;
 
             PdfDocument doc = converter.ConvertHtmlString(this.browser.DocumentText);
-            doc.Save(ASaveAs);
+            try
+            {
+                doc.Save(ASaveAs);
+            }
+            finally
+            {
+                doc.Close();
+            }
         }
 
         private void cmdRefresh_Click(object sender, EventArgs e)
@@ -1195,6 +1203,8 @@ namespace SYTAREX.UI.HTML
 
         public void AddTable(System.Data.DataView source, string LinkFields = "", string UniqueFields = "", bool ShowHeader = true, bool HideUUIDFields = true)
         {
+            int startLength = strHTML.Length;
+            int startIndent = mintIndent;
             try
             {
                 Dictionary<string, List<string>> UniqueColumns = new Dictionary<string, List<string>>();
@@ -1286,6 +1296,7 @@ namespace SYTAREX.UI.HTML
                         {
                             string val = SafeToString(row[col.ColumnName]);
 
+                            Bgcolor = Bgcolor.Replace(" align=\"right\"", "");
                             if (IsNumeric(val))
                             {
                                 Bgcolor += " align=\"right\"";
@@ -1351,10 +1362,11 @@ namespace SYTAREX.UI.HTML
                 }
                 this.Table_();
             }
-            catch (Exception)
+            catch (Exception ex)
             {
-
-
+                strHTML.Length = startLength;
+                mintIndent = startIndent;
+                MessageBox.Show(ex.Message);
             }
         }
 
@@ -1446,9 +1458,10 @@ namespace SYTAREX.UI.HTML
                     sw.Close();
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
-
+                MessageBox.Show(ex.Message);
+                return;
             }
 
             try
