@@ -318,11 +318,11 @@ namespace SYTAREX.UI.HTML
         }
         public void HD3(string Format, params object[] args)
         {
-            WriteLine(TextTag("span class='HD2'", string.Format(Format, args)));
+            WriteLine(TextTag("span class='HD3'", string.Format(Format, args)));
         }
         public void HD3()
         {
-            WriteLine("<span class='HD2'>", 1);
+            WriteLine("<span class='HD3'>", 1);
         }
         public void HD3_()
         {
@@ -586,7 +586,12 @@ namespace SYTAREX.UI.HTML
                int iCode = (int)chrToCompare;
                
                //Unicode characters greater than 127 MUST be converted to standard HTML entities.
-               if (iCode > 127)
+               if (char.IsHighSurrogate(chrToCompare) && i + 1 < chrArray.Length && char.IsLowSurrogate(chrArray[i + 1]))
+               {
+                   sbBuilder.Append("&#" + char.ConvertToUtf32(chrToCompare, chrArray[i + 1]).ToString() + ";");
+                   i++;
+               }
+               else if (iCode > 127)
                {
                    sbBuilder.Append("&#" + iCode.ToString() + ";");
                }
@@ -783,7 +788,7 @@ namespace SYTAREX.UI.HTML
                                     TableCell(bgcolor + f1, string.Format(FindURIFormat, CellText(SafeToString(d1["UUID"])), t1));
                                 else if (IsNumeric(s1))
                                 {
-                                    TableCell(bgcolor + " align=\"right\"" + f1, string.Format("{0:###,###,###,##0.##}", double.Parse(s1)));
+                                    TableCell(bgcolor + " align=\"right\"" + f1, string.Format("{0:###,###,###,##0.##}", double.Parse(s1, NumberStyles.Any, CultureInfo.CurrentCulture)));
                                 }
                                 else
                                     TableCell(bgcolor + f1, t1);

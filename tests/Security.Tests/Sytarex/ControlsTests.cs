@@ -95,10 +95,12 @@ namespace Security.Tests.Sytarex
             table.Columns.Add("Depth", typeof(double));
             table.Columns.Add("InspectionDate", typeof(int));
             table.Rows.Add("id-1", "Weld <7>", 1234.5, 20240305);
+            table.Rows.Add("id-2", "(12)", 2.0, 20240306);
 
             var html = new HTMLBuilder();
             html.HTMLStart("Inspections");
             html.P(string.Empty, "<b>{0}</b>", "Tested");
+            html.P("Pit \U0001F600");
             html.AddTable(table);
             html.SQL("SELECT Name FROM Welds WHERE Depth > 2");
             html.HTMLEnd();
@@ -112,6 +114,10 @@ namespace Security.Tests.Sytarex
             Assert.Contains(" align=\"right\"", text);
             Assert.Contains(">1,234.5</TD>", text);
             Assert.Contains(">2024.03.05</TD>", text);
+            // A text cell that reads as a number in any style is written as one, and the table goes on.
+            Assert.Contains(">-12</TD>", text);
+            Assert.Contains(">2024.03.06</TD>", text);
+            Assert.Contains("<P>Pit &#128512;</P>", text);
             Assert.Contains("<span style=\"color:Blue\">SELECT</span> Name", text);
             Assert.EndsWith("</BODY>" + Environment.NewLine + "</HTML>" + Environment.NewLine, text);
         }
