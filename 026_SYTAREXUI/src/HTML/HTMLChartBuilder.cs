@@ -61,7 +61,7 @@ namespace SYTAREX.UI.HTML
 
             _HTML.Script();
 
-            _HTML.WriteLine("var config = { type: 'bar', ");
+            _HTML.WriteLine("(function() { var config = { type: 'bar', ");
             _HTML.WriteLine("data: {");
 
             AddRowLabels(source);
@@ -79,12 +79,13 @@ namespace SYTAREX.UI.HTML
             _HTML.WriteLine("}");
             _HTML.WriteLine("};");
 
-            // Every chart assigns window.onload and the global config. On a page with several
-            // charts, only the last assignment takes effect.
-            _HTML.WriteLine("window.onload = function() {");
+            // Each chart keeps its config in its own scope and adds its own load listener, so
+            // several charts can share one page.
+            _HTML.WriteLine("window.addEventListener('load', function() {");
             _HTML.WriteLine("    var ctx = document.getElementById('" + JsString(chartId) + "').getContext('2d');");
             _HTML.WriteLine("    window.myPie = new Chart(ctx, config);");
-            _HTML.WriteLine("};");
+            _HTML.WriteLine("});");
+            _HTML.WriteLine("})();");
             _HTML.WriteLine("");
 
             _HTML.Script_();
@@ -100,7 +101,7 @@ namespace SYTAREX.UI.HTML
 
             _HTML.Script();
 
-            _HTML.WriteLine("var config = { type: 'line', ");
+            _HTML.WriteLine("(function() { var config = { type: 'line', ");
             _HTML.WriteLine("data: {");
 
             AddRowLabels(source);
@@ -114,10 +115,11 @@ namespace SYTAREX.UI.HTML
             _HTML.WriteLine("}");
             _HTML.WriteLine("};");
 
-            _HTML.WriteLine("window.onload = function() {");
+            _HTML.WriteLine("window.addEventListener('load', function() {");
             _HTML.WriteLine("    var ctx = document.getElementById('" + JsString(chartId) + "').getContext('2d');");
             _HTML.WriteLine("    window.myPie = new Chart(ctx, config);");
-            _HTML.WriteLine("};");
+            _HTML.WriteLine("});");
+            _HTML.WriteLine("})();");
             _HTML.WriteLine("");
 
             _HTML.Script_();
@@ -187,7 +189,7 @@ namespace SYTAREX.UI.HTML
 
             _HTML.Script();
 
-            _HTML.WriteLine("var config = { type: '" + JsString(style) + "', ");
+            _HTML.WriteLine("(function() { var config = { type: '" + JsString(style) + "', ");
             _HTML.WriteLine("data: {");
 
             AddRowLabels(source);
@@ -201,10 +203,11 @@ namespace SYTAREX.UI.HTML
             _HTML.WriteLine("}");
             _HTML.WriteLine("};");
 
-            _HTML.WriteLine("window.onload = function() {");
+            _HTML.WriteLine("window.addEventListener('load', function() {");
             _HTML.WriteLine("    var ctx = document.getElementById('" + JsString(chartId) + "').getContext('2d');");
             _HTML.WriteLine("    window.myPie = new Chart(ctx, config);");
-            _HTML.WriteLine("};");
+            _HTML.WriteLine("});");
+            _HTML.WriteLine("})();");
             _HTML.WriteLine("");
 
             _HTML.Script_();
