@@ -227,7 +227,7 @@ namespace SYTAREX.UI.Lists
                                     if (tn.TreeView is Tree.GraphiteTree)
                                         img = (tn.TreeView as Tree.GraphiteTree).GetNodeImage(tn) as Bitmap;
                                     else
-                                        img = tn.TreeView.ImageList.Images[tn.ImageKey] as Bitmap;
+                                        img = tn.TreeView.ImageList?.Images[tn.ImageKey] as Bitmap;
 
                                     // The rectangle grows to hold the glyph while rect2 shifts the
                                     // text right past it, keeping text and hit area aligned.
@@ -286,13 +286,13 @@ namespace SYTAREX.UI.Lists
         public bool ShowGlyph
         {
             get { return _blnShowGlyph; }
-            set { _blnShowGlyph = value; }
+            set { _blnShowGlyph = value; CalculateRenderOffset(); this.Invalidate(); }
         }
 
         public bool ShowHome
         {
             get { return _blnShowHome; }
-            set { _blnShowHome = value; }
+            set { _blnShowHome = value; CalculateRenderOffset(); this.Invalidate(); }
         }
 
         /// <summary>
@@ -320,7 +320,7 @@ namespace SYTAREX.UI.Lists
         public ToolStripItemAlignment Alignment
         {
             get { return _alignment; }
-            set { _alignment = value; }
+            set { _alignment = value; CalculateRenderOffset(); this.Invalidate(); }
         }
 
         public BreadCrumbBarStyles RenderStyle
@@ -437,7 +437,10 @@ namespace SYTAREX.UI.Lists
                             TreeNode tn = crumb.Tag as TreeNode;
                             if (tn?.TreeView != null)
                             {
-                                img = tn.TreeView.ImageList.Images[tn.ImageKey] as Bitmap;
+                                if (tn.TreeView is Tree.GraphiteTree)
+                                    img = (tn.TreeView as Tree.GraphiteTree).GetNodeImage(tn) as Bitmap;
+                                else
+                                    img = tn.TreeView.ImageList?.Images[tn.ImageKey] as Bitmap;
 
                                 rect.Width += GLYPH_SIZE;
                                 rect2.X += GLYPH_SIZE;
@@ -503,6 +506,8 @@ namespace SYTAREX.UI.Lists
                 iWidth, 0,
                 new Rectangle(45, 0, 5, 18),
                 GraphicsUnit.Pixel);
+
+            bmpTextureBack.Dispose();
         }
 
         /// <summary>
