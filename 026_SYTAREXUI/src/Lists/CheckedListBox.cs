@@ -180,7 +180,7 @@ namespace SYTAREX.UI.Lists
                         r.Y = 3;
                         r.X += (int)colWidth + 10;
                         i++;
-                        totalWidth += (int)colWidth;
+                        totalWidth += (int)colWidth + 10;
                         colWidth = 0;
                     }
                 }
@@ -192,11 +192,11 @@ namespace SYTAREX.UI.Lists
                     w++;
                 }
 
-                totalWidth += (int)colWidth;
+                totalWidth += (int)colWidth + 2;
 
                 if (totalWidth > ClientSize.Width)
                 {
-                    scroll.Maximum = w;
+                    scroll.Maximum = System.Math.Min(w, colOffset.Count - 1);
                     scroll.Minimum = 0;
                     scroll.SmallChange = 1;
                     scroll.LargeChange = 1;
@@ -204,6 +204,8 @@ namespace SYTAREX.UI.Lists
                 }
                 else
                 {
+                    scroll.Value = 0;
+                    _xOffset = 0;
                     scroll.Enabled = false;
                 }
             }
@@ -299,24 +301,28 @@ namespace SYTAREX.UI.Lists
 
         protected override void OnMouseLeave(System.EventArgs e)
         {
+            base.OnMouseLeave(e);
             _ptMouse = Point.Empty;
             Invalidate();
         }
 
         protected override void OnMouseMove(MouseEventArgs e)
         {
+            base.OnMouseMove(e);
             _ptMouse = e.Location;
             Invalidate();
         }
 
         protected override void OnMouseDown(MouseEventArgs e)
         {
+            base.OnMouseDown(e);
             _isMouseDown = true;
             Invalidate();
         }
 
         protected override void OnMouseUp(MouseEventArgs e)
         {
+            base.OnMouseUp(e);
             _isMouseDown = false;
 
             var item = IsMouseOverItem(e.Location);
