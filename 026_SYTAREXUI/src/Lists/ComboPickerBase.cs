@@ -114,6 +114,15 @@ namespace SYTAREX.UI.Lists
 			try
 			{
 				if (disposing && components != null) components.Dispose();
+				if (disposing)
+				{
+					if (_popup != null)
+					{
+						_popup.Closed -= _popup_Closed;
+						_popup.Dispose();
+					}
+					_dropdownContent?.Dispose();
+				}
 				base.Dispose(disposing);
 			}
 			catch
@@ -152,12 +161,12 @@ namespace SYTAREX.UI.Lists
 
 		protected virtual void ShowDropDown()
 		{
-			// Runs before the read-only check, so the parent popup is told to stay open even when
-			// no drop-down appears.
-			this.KeepParentPopupOpen();
-
 			if (_isReadOnly)
 				return;
+
+			// Runs after the read-only check, so the parent popup is only told to stay open when
+			// a drop-down appears.
+			this.KeepParentPopupOpen();
 
 			BeforeDropDown?.Invoke(this);
 
