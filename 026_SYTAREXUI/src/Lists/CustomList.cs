@@ -47,8 +47,8 @@ namespace SYTAREX.UI.Lists
 				int proposed = scrollBar.Value + scale;
 				if (proposed < scrollBar.Minimum)
 					scrollBar.Value = scrollBar.Minimum;
-				else if (proposed > scrollBar.Maximum)
-					scrollBar.Value = scrollBar.Maximum;
+				else if (proposed > Math.Max(scrollBar.Minimum, scrollBar.Maximum - scrollBar.LargeChange + 1))
+					scrollBar.Value = Math.Max(scrollBar.Minimum, scrollBar.Maximum - scrollBar.LargeChange + 1);
 				else
 					scrollBar.Value = proposed;
 				Invalidate();
@@ -112,6 +112,7 @@ namespace SYTAREX.UI.Lists
 			if (_selectionMode == SelectionModes.None)
 				return;
 			// In Single mode the old selection is cleared even if the click hits no item.
+			CustomListItem previous = SelectedItem;
 			if (_selectionMode == SelectionModes.Single)
 				ClearSelection();
 			CustomListItem item = GetItemAtLocation(pt);
@@ -125,6 +126,8 @@ namespace SYTAREX.UI.Lists
 					SelectionChanged(this);
 				Invalidate();
 			}
+			else if (previous != null && _selectionMode == SelectionModes.Single && SelectionChanged != null)
+				SelectionChanged(this);
 		}
 
 		#region Public Properties
