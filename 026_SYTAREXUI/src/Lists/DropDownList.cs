@@ -120,6 +120,16 @@ namespace SYTAREX.UI.Lists
 			_items.Clear();
 		}
 
+		protected override void Dispose(bool disposing)
+		{
+			if (disposing)
+			{
+				if (_popup != null) _popup.Dispose();
+				if (_dropdownList != null) _dropdownList.Dispose();
+			}
+			base.Dispose(disposing);
+		}
+
 		#endregion
 
 		#region OnPaint
