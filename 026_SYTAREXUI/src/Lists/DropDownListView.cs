@@ -56,6 +56,14 @@ namespace SYTAREX.UI.Lists
             base.Dispose(disposing);
 
             _listView.ItemChecked -= ListItemChecked;
+            if (disposing)
+            {
+                if (_dropDown != null)
+                {
+                    _dropDown.Dispose();
+                }
+                _listView.Dispose();
+            }
         }
 
         private void InitializeComponent()
@@ -200,6 +208,10 @@ namespace SYTAREX.UI.Lists
             if (_dropDown != null && _dropDown.Visible)
             {
                 _dropDown.Close();
+                return;
+            }
+            if (ReadOnly)
+            {
                 return;
             }
             ShowDropDown();
