@@ -53,9 +53,8 @@ namespace SYTAREX.UI.Lists
         {
             g.SmoothingMode = SmoothingMode.AntiAlias;
 
-            // Uses the clip bounds as the box, so when only part of the control is invalidated the
-            // box is drawn to that part.
-            RectangleF rc = g.ClipBounds;
+            // Uses the control's own bounds as the box, so partial repaints draw the same box.
+            RectangleF rc = new RectangleF(0, 0, Width, Height);
 
             rc.Width--;
 
@@ -84,7 +83,7 @@ namespace SYTAREX.UI.Lists
         /// </summary>
         public Cursor GetCursor()
         {
-            Bitmap bmp = new Bitmap(Width, Height);
+            using (Bitmap bmp = new Bitmap(Width, Height))
             using (var graphics = System.Drawing.Graphics.FromImage(bmp))
             {
                 Render(graphics);
@@ -144,10 +143,10 @@ namespace SYTAREX.UI.Lists
                 if (_dropFieldsQuoted)
                     tag = string.Format(@"""{0}""", tag);
 
-                // DoDragDrop blocks until the drop ends, so Feedback is set only after the drag.
-                field.DoDragDrop(tag, DragDropEffects.Copy);
-
+                // DoDragDrop blocks until the drop ends, so Feedback is set before the drag starts.
                 Feedback = field.GetCursor();
+
+                field.DoDragDrop(tag, DragDropEffects.Copy);
             }
         }
 
@@ -223,8 +222,15 @@ namespace SYTAREX.UI.Lists
         public void Clear()
         {
             this.SuspendLayout();
+            DisposeItems();
             this.Controls.Clear();
             this.ResumeLayout();
+        }
+
+        private void DisposeItems()
+        {
+            for (int i = Controls.Count - 1; i >= 0; i--)
+                Controls[i].Dispose();
         }
 
         public void AddSpecialFields(params string[] Fields)
@@ -241,6 +247,7 @@ namespace SYTAREX.UI.Lists
         {
             this.SuspendLayout();
 
+            DisposeItems();
             Controls.Clear();
 
             List<string> fields;
@@ -249,6 +256,7 @@ namespace SYTAREX.UI.Lists
             foreach (object o in SourceObjects)
             {
                 fields = new List<string>();
+                tmp = null;
 
                 Type T = o.GetType();
 
@@ -271,14 +279,14 @@ namespace SYTAREX.UI.Lists
                 fields.Sort();
 
                 if (ShowPreview)
-                    AddField("Preview");
+                    tmp = AddField("Preview");
 
                 foreach (string strFld in fields)
                     tmp = AddField(strFld);
 
-                // tmp is the last field added so far, so a type with no members breaks after an
-                // earlier group's field, or passes null before any field exists.
-                SetFlowBreak(tmp, true);
+                // tmp is the last item of this group; a group with no items relies on its label's break.
+                if (tmp != null)
+                    SetFlowBreak(tmp, true);
             }
 
             // A Global label always ends the list, even when no objects are given.

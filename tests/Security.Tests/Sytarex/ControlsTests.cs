@@ -12,6 +12,7 @@ using SYTAREX.UI.Containers;
 using SYTAREX.UI.Dialogs;
 using SYTAREX.UI.Graphite;
 using SYTAREX.UI.HTML;
+using SYTAREX.UI.Lists;
 using SYTAREX.UI.WebUpdate;
 using Xunit;
 
@@ -120,6 +121,16 @@ namespace Security.Tests.Sytarex
             Assert.Contains("<P>Pit &#128512;</P>", text);
             Assert.Contains("<span style=\"color:Blue\">SELECT</span> Name", text);
             Assert.EndsWith("</BODY>" + Environment.NewLine + "</HTML>" + Environment.NewLine, text);
+        }
+
+        [Fact]
+        public void FieldListShowsAGroupPerObjectEvenWithoutMembers()
+        {
+            using (var list = new FieldList())
+            {
+                list.LoadObjectFields(false, new object(), new System.Drawing.Point());
+                Assert.Equal(new[] { "Object:", "Point:", "Empty", "IsEmpty", "X", "Y", "Global:" }, list.Controls.Cast<Control>().Select(c => c.Text));
+            }
         }
 
         [Fact]
