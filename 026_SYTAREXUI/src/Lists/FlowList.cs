@@ -69,7 +69,8 @@ namespace SYTAREX.UI.Lists
 		{
 			var g = e.Graphics;
 			if (!this.Enabled)
-				g.FillRectangle(new SolidBrush(StandardColors.ComboFillDisabled), this.ClientRectangle);
+				using (var disabledBrush = new SolidBrush(StandardColors.ComboFillDisabled))
+					g.FillRectangle(disabledBrush, this.ClientRectangle);
 			else
 				g.FillRectangle(Brushes.White, this.ClientRectangle);
 			g.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.AntiAlias;
@@ -95,9 +96,9 @@ namespace SYTAREX.UI.Lists
 							{
 								g.DrawBox(item.region, Color.WhiteSmoke, Color.Gray, 3, 1);
 								if (IsMouseDown)
-									g.DrawBox(item.removeBotton.Region, StandardColors.ToolFillMouseOver, Color.Gray, 3, 1);
-								else
 									g.DrawBox(item.removeBotton.Region, StandardColors.ToolFillPressed, Color.Gray, 3, 1);
+								else
+									g.DrawBox(item.removeBotton.Region, StandardColors.ToolFillMouseOver, Color.Gray, 3, 1);
 
 								g.DrawImageCentered(Resources.SmallDeleteGrey, item.removeBotton.Region);
 								item.DrawItem(g);
@@ -123,7 +124,8 @@ namespace SYTAREX.UI.Lists
 				}
 			}
 			if (!_insertPoint.IsEmpty)
-				g.DrawLine(new Pen(Brushes.Orange, 3), _insertPoint.X, _insertPoint.Y - PAD, _insertPoint.X, _insertPoint.Y + BUTTON_HEIGHT + PAD);
+				using (var markerPen = new Pen(Brushes.Orange, 3))
+					g.DrawLine(markerPen, _insertPoint.X, _insertPoint.Y - PAD, _insertPoint.X, _insertPoint.Y + BUTTON_HEIGHT + PAD);
 		}
 		/// <summary>
 		/// Assigns each item its region and sets PreferedHeight. Needs a window handle to measure
@@ -174,9 +176,9 @@ namespace SYTAREX.UI.Lists
 					}
 				}
 			}
-			// Example: one line gives r.Bottom = 5 + 24 = 29, so 29 - 24 = 5, then clamped up to
-			// BUTTON_HEIGHT.
-			PreferedHeight = r.Bottom - BUTTON_HEIGHT;
+			// Example: one line gives r.Bottom = 5 + 24 = 29, so 29 + 4 = 33; the result is never
+			// below BUTTON_HEIGHT.
+			PreferedHeight = r.Bottom + PAD;
 			if (PreferedHeight < BUTTON_HEIGHT) PreferedHeight = BUTTON_HEIGHT;
 			this.Invalidate();
 		}
@@ -213,8 +215,11 @@ namespace SYTAREX.UI.Lists
 					if (dragData.Source == this)
 					{
 						// The item is removed before the index is used, so when it moves forward
-						// within one row the index is one past where the cursor shows.
+						// within one row the index is shifted down by one to match the marker.
+						int oldIndex = insertRow.Items.IndexOf(dragData.Item);
 						RemoveItem(dragData.Item);
+						if (oldIndex >= 0 && oldIndex < index)
+							index--;
 						// An index past the end is appended, because Insert would throw.
 						if (index > insertRow.Items.Count())
 							insertRow.Items.Add(dragData.Item);
