@@ -140,8 +140,10 @@ namespace SYTAREX.UI.Lists
 
         public void ClearList()
         {
-            // Only the dictionary is emptied. Items already in the popup list stay.
+            // Empties the dictionary and the popup list.
             _items.Clear();
+            _popupListView.Items.Clear();
+            Invalidate();
         }
 
         /// <summary>
@@ -247,9 +249,10 @@ namespace SYTAREX.UI.Lists
         {
             set
             {
-                // New entries are appended to the popup list; earlier entries are not removed. A
+                // New entries replace the earlier entries in the popup list. A
                 // null value stores null and adds nothing.
                 _items = value;
+                _popupListView.Items.Clear();
                 if (value == null)
                     return;
                 foreach (KeyValuePair<string, string> attribute in value)
@@ -275,6 +278,18 @@ namespace SYTAREX.UI.Lists
         public void Clear()
         {
             _items = new Dictionary<string, string>();
+            _popupListView.Items.Clear();
+            Invalidate();
+        }
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                _popupAttributes.Dispose();
+                _popupListView.Dispose();
+            }
+            base.Dispose(disposing);
         }
     }
 
