@@ -130,7 +130,7 @@ namespace SYTAREX.UI.Lists
                 foreach (RecordStatusBarItem item in Items.Values)
                 {
                     // calculate the buttom width
-                    SizeF MeasuredSize = e.Graphics.MeasureString(item._Text, Font);
+                    SizeF MeasuredSize = e.Graphics.MeasureString(item._Text, (object.ReferenceEquals(item, _itemSelected)) ? ActiveFont : this.Font);
                     intWidth = (int)(8 + MeasuredSize.Width);
                     if (item._Image != null) intWidth += item._Image.Width + 4;
 
