@@ -175,7 +175,7 @@ namespace SYTAREX.UI.Lists
 
 		/// <summary>
 		/// Hit-testing uses the last MouseMove position, not e.Location. With AllowEmptySelection
-		/// the selection is cleared first, so a click outside every item leaves nothing selected.
+		/// (single selection only) the selection is cleared first, so a click outside every item leaves nothing selected.
 		/// </summary>
 		protected override void OnMouseClick(MouseEventArgs e)
 		{
@@ -183,7 +183,7 @@ namespace SYTAREX.UI.Lists
 			if (ReadOnly)
 				return;
 
-			if (AllowEmptySelection)
+			if (AllowEmptySelection && !MultiSelect)
 				SelectedItem = null;
 
 			var item = ItemAtPoint(_ptMouse);
@@ -256,7 +256,7 @@ namespace SYTAREX.UI.Lists
 		{
 			int x = 0;
 			int y = 0;
-			Graphics g = Graphics.FromHwnd(Handle);
+			using Graphics g = Graphics.FromHwnd(Handle);
 			Lines = 1;
 			// The selected item is placed first, and the loop then skips it. Hidden inactive
 			// options get a 6 px left inset.
@@ -266,6 +266,7 @@ namespace SYTAREX.UI.Lists
 					if (_hideInactiveOptions)
 						x += 6;
 					SelectedItem.X = x;
+					SelectedItem.Y = y;
 					x += SelectedItem.Width + ButtonPadding;
 				}
 
@@ -286,7 +287,7 @@ namespace SYTAREX.UI.Lists
 
 					// The Region's Right is tested before X is reset. An item wider than the
 					// control still goes on a line of its own.
-					if (item.Region.Right > Width)
+					if (item.Region.Right > Width && x > 0)
 					{
 						Lines++;
 						y += ButtonHeight + LinePadding;
@@ -298,9 +299,9 @@ namespace SYTAREX.UI.Lists
 					x += item.Region.Width + ButtonPadding;
 				}
 
-				// Runs for skipped items as well, so the value comes from the last item in the
-				// collection, not the lowest one.
-				_preferedHeight = item.Region.Bottom;
+				// Runs for skipped items as well; y only grows, so the value is the bottom of the
+				// lowest line.
+				_preferedHeight = y + ButtonHeight;
 			}
 
 			if (Alignment == CaptionAlignments.Center)
