@@ -18,7 +18,7 @@ namespace SYTAREX.UI.Misc
         void CheckImageCompression()
         {
             int rawSize = RAWImageSize();
-            if (_stream.Length > (rawSize * 0.4f))
+            if (rawSize > 0 && _stream.Length > (rawSize * 0.4f))
             {
                 // Reading Image decodes the stream and caches the result in _decompressed, so the
                 // later ResetSize call reuses that bitmap.
@@ -154,7 +154,7 @@ namespace SYTAREX.UI.Misc
         {
             _decompressed.RotateFlip(y);
             _stream = new MemoryStream();
-            _decompressed.Save(_stream, ImageFormat.Jpeg);
+            _decompressed.Save(_stream, format);
         }
 
         public Rectangle ImageRectangle
