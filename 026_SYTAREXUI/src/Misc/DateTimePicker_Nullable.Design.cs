@@ -105,7 +105,7 @@ namespace SYTAREX.UI.Misc
 			base.Format = DateTimePickerFormat.Custom;
 			this._Format = DateTimePickerFormat.Long;
 
-			if (this.DesignMode) // Needed so you can offer new NullText in base.Format
+			// Needed so you can offer new NullText in base.Format
 			{
 				setFormat();
 			}
@@ -241,6 +241,8 @@ namespace SYTAREX.UI.Misc
 						_isNull = true;
 					}
 				}
+				setFormat();
+				_textBox.Text = base.Value.ToString(base.CustomFormat);
 				// Invalidate
 				this.Invalidate();
 				Changed?.Invoke(this);
@@ -319,7 +321,7 @@ namespace SYTAREX.UI.Misc
 				}
 
 				setFormat();
-				_textBox.Text = base.Value.ToString(this.CustomFormat);
+				_textBox.Text = base.Value.ToString(base.CustomFormat);
 			}
 		}
 
