@@ -31,7 +31,7 @@ namespace SYTAREX.UI.Misc
 
             if (BorderStyle == BorderStyle.FixedSingle)
                 e.Graphics.DrawBox(rc, BackColor, _backColor2, _borderColor, 0, 90, 1);
-            else if (BorderStyle == BorderStyle.None)
+            else
                 e.Graphics.DrawBox(this.ClientRectangle, this.BackColor, _backColor2, Color.Empty, 0, 90, 1);
         }
 
