@@ -122,8 +122,11 @@ namespace SYTAREX.UI.Misc
             //Total
             rcDay = GetRect(shifts.Length - 1);
             rcDay.Y += UNIT_HEIGHT;
-            // The Font made here is never disposed, so one is left per paint.
-            g.DrawString(SumShifts.ToString(), new Font(font, FontStyle.Regular), Brushes.Gray, rcDay, format);
+            // The Font made here is disposed once the total is drawn.
+            using (var totalFont = new Font(font, FontStyle.Regular))
+            {
+                g.DrawString(SumShifts.ToString(), totalFont, Brushes.Gray, rcDay, format);
+            }
         }
 
         internal void SetValue(TimeTypes timeType, float value)
