@@ -53,6 +53,7 @@ namespace SYTAREX.UI.Misc.NullableCalendar
 			set
 			{
 				this._showClear = value;
+				this.cmdClear.Visible = value;
 			}
 		}
 
@@ -177,7 +178,7 @@ namespace SYTAREX.UI.Misc.NullableCalendar
 			{
 				num2 = DateTime.DaysInMonth(dateTime.Year, dateTime.Month);
 			}
-			this.Value = new DateTime(dateTime.Year, dateTime.Month, num2);
+			this.Value = new DateTime(dateTime.Year, dateTime.Month, num2, this.Value.Hour, this.Value.Minute, 0);
 		}
 
 		protected override void OnLoad(EventArgs e)
@@ -199,7 +200,7 @@ namespace SYTAREX.UI.Misc.NullableCalendar
 			{
 				num = DateTime.DaysInMonth(value.Year, value.Month);
 			}
-			this.Value = new DateTime(value.Year, value.Month, num);
+			this.Value = new DateTime(value.Year, value.Month, num, this.Value.Hour, this.Value.Minute, 0);
 		}
 
 		private void ShowYearMenu()
@@ -430,6 +431,11 @@ namespace SYTAREX.UI.Misc.NullableCalendar
                 if (disposing && (components != null))
                 {
                     components.Dispose();
+                }
+                if (disposing && (this._yearMenu != null))
+                {
+                    this._yearMenu.Dispose();
+                    this._yearMenu = null;
                 }
                 base.Dispose(disposing);
             }
