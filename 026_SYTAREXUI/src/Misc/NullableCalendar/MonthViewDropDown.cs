@@ -28,7 +28,7 @@ namespace SYTAREX.UI.Misc.NullableCalendar
 
         public event SimpleEventHandler DateChanged;
 
-        public bool ShowClear { set { this._showClear = value; } get { return this._showClear; } }
+        public bool ShowClear { set { this._showClear = value; cmdClear.Visible = value; } get { return this._showClear; } }
 
         private bool _showClear = true;
 
