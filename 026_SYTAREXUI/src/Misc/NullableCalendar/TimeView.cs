@@ -302,8 +302,10 @@ namespace SYTAREX.UI.Misc.NullableCalendar
             g.SmoothingMode = SmoothingMode.AntiAlias;
             RectangleF rect;
             Pen outlinePen = new Pen(Color.DimGray, 2);
-            g.FillEllipse(new SolidBrush(_colorMinBackground), _circOutter);
-            g.FillEllipse(new SolidBrush(_colorHourBackground), _circHours);
+            using (SolidBrush minBrush = new SolidBrush(_colorMinBackground))
+                g.FillEllipse(minBrush, _circOutter);
+            using (SolidBrush hourBrush = new SolidBrush(_colorHourBackground))
+                g.FillEllipse(hourBrush, _circHours);
             g.FillEllipse(Brushes.White, _circInner);
             
             if (!_24HourMode)
@@ -378,7 +380,8 @@ namespace SYTAREX.UI.Misc.NullableCalendar
             rect.Inflate(padding, padding);
             rect.Width--;
             rect.Height--;
-            g.FillRectangle(new SolidBrush(color), rect);
+            using (SolidBrush brush = new SolidBrush(color))
+                g.FillRectangle(brush, rect);
         }
 
         /// <summary>
@@ -529,7 +532,7 @@ namespace SYTAREX.UI.Misc.NullableCalendar
                 }
                 else
                 {
-                    if (_time.Hour > 12)
+                    if (_time.Hour > 11)
                     {
                         InternalHour = InternalHour - 12;
                     }
@@ -588,7 +591,7 @@ namespace SYTAREX.UI.Misc.NullableCalendar
             if (_24HourMode)
                 return (int)((angle / 360f) * 24f);
             else
-                return (int)((angle / 360f) * 12f);
+                return (int)((angle / 360f) * 12f) + (PM ? 12 : 0);
         }
 
         int MinAtAngle(float angle)
@@ -716,16 +719,17 @@ namespace SYTAREX.UI.Misc.NullableCalendar
             base.OnMouseUp(e);
             _mouseDownMin = false;
             _mouseDownHour = false;
-            _mouseDownCenter = false;
             _mouseLocation = Point.Empty;
             if (!_24HourMode)
             {
-                if (_circInner.Contains(e.Location))
+                if (_mouseDownCenter && _circInner.Contains(e.Location))
                 {
                     PM = !this.PM;
                     RaiseChanged();
+                    _oldHour = InternalHour;
                 }
             }
+            _mouseDownCenter = false;
             this.Invalidate();
             if (_oldMin != InternalMinute || _oldHour != InternalHour)
                 RaiseChanged();
