@@ -218,11 +218,12 @@ namespace SYTAREX.UI.Misc
         protected override void OnMouseDown(MouseEventArgs e)
         {
             base.OnMouseDown(e);
-            _isMouseDown = true;
+            _isMouseDown = !ReadOnly;
             // Remembered so that OnMouseUp raises Changed only when the drag ended on a different
             // value.
             _oldValue = _value;
-            SnapValue(PointToTime(e.Location));
+            if (!ReadOnly)
+                SnapValue(PointToTime(e.Location));
             Invalidate();
         }
 
