@@ -113,7 +113,8 @@ namespace SYTAREX.UI.Misc
             using ( Graphics g = Graphics.FromImage( _image ) )
             {
                 g.SmoothingMode = SmoothingMode.AntiAlias;
-                g.DrawLine( new Pen( penColor.Color, penWeight.LineWeight ), _ptMouseLast, e.Location );
+                using ( Pen pen = new Pen( penColor.Color, penWeight.LineWeight ) )
+                    g.DrawLine( pen, _ptMouseLast, e.Location );
             }
             // Each move draws from the previous point, so the stroke is a chain of short segments.
             _ptMouseLast = e.Location;
@@ -130,7 +131,7 @@ namespace SYTAREX.UI.Misc
         {
             // The background goes first so marks always sit on top.
             if ( _backgroundImage != null )
-                e.Graphics.DrawImage( _backgroundImage, 0, 0 );
+                e.Graphics.DrawImage( _backgroundImage, 0, 0, _backgroundImage.Width, _backgroundImage.Height );
             if ( _image != null )
                 e.Graphics.DrawImage( _image, 0, 0 );
         }
@@ -154,13 +155,13 @@ namespace SYTAREX.UI.Misc
             }
             else if ( _image != null )
             {
-                bmp = new Bitmap( _image );
+                bmp = new Bitmap( _image.Width, _image.Height );
             }
             else return null;
             using ( Graphics g = Graphics.FromImage( bmp ) )
             {
                 if ( _backgroundImage != null )
-                    g.DrawImage( _backgroundImage, 0, 0 );
+                    g.DrawImage( _backgroundImage, 0, 0, _backgroundImage.Width, _backgroundImage.Height );
                 if ( _image != null )
                     g.DrawImage( _image, 0, 0 );
             }
