@@ -1,3 +1,4 @@
+using System;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
@@ -47,15 +48,36 @@ namespace SYTAREX.UI.Misc
             Invalidate();
         }
 
+        protected override void OnHandleCreated(EventArgs e)
+        {
+            base.OnHandleCreated(e);
+            UpdateMaxCharSize();
+        }
+
+        protected override void OnFontChanged(EventArgs e)
+        {
+            base.OnFontChanged(e);
+            if (IsHandleCreated)
+            {
+                UpdateMaxCharSize();
+            }
+        }
+
         protected override void OnMouseDown(MouseEventArgs e)
         {
+            base.OnMouseDown(e);
             // A click sets the value through the same path as a drag.
-            OnMouseMove(e);
+            SetValueAt(e);
         }
 
         protected override void OnMouseMove(MouseEventArgs e)
         {
             base.OnMouseMove(e);
+            SetValueAt(e);
+        }
+
+        private void SetValueAt(MouseEventArgs e)
+        {
             if (e.Button == MouseButtons.Left)
             {
                 // A cell counts once the pointer passes its first quarter. With a width of 20:
@@ -72,6 +94,7 @@ namespace SYTAREX.UI.Misc
             string strElement;
 
             using (StringFormat fmt = new StringFormat())
+            using (SolidBrush brush = new SolidBrush(ForeColor))
             {
                 fmt.Alignment = StringAlignment.Center;
                 for (int i = 1; i < 6; i++)
@@ -89,7 +112,7 @@ namespace SYTAREX.UI.Misc
                     // 3 is drawn at 2*20+10=50.
                     gfx.DrawString(strElement,
                         Font,
-                        new SolidBrush(ForeColor),
+                        brush,
                         (i - 1) * _sizeMax.Width + _sizeMax.Width / 2,
                         0,
                         fmt);
