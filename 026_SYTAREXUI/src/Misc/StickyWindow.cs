@@ -12,6 +12,7 @@ namespace SYTAREX.UI.Misc
         Point _parentLoc;
         bool _visible;
         bool _firstShow = true;
+        EventHandler _parentShown;
 
         /// <summary>
         /// Instances come only from TransparentMove.
@@ -36,17 +37,19 @@ namespace SYTAREX.UI.Misc
             _parent.Move += new EventHandler(parentChanged);
             _parent.Resize += new EventHandler(parentChanged);
             _parent.FormClosed += new FormClosedEventHandler(parentChanged);
+            _parent.Disposed += new EventHandler(parentDisposed);
             _parent.ClientSizeChanged += new EventHandler(parentChanged);
             _parent.LocationChanged += new EventHandler(parentChanged);
             _parent.SizeChanged += new EventHandler(parentChanged);
             _parent.VisibleChanged += new EventHandler(parentChanged);
             // Every Shown re-arms the first-show path, so the child is docked again each time the
             // parent appears.
-            _parent.Shown += new EventHandler((o, e) =>
+            _parentShown = new EventHandler((o, e) =>
             {
                 _firstShow = true;
                 parentChanged(o, e);
             });
+            _parent.Shown += _parentShown;
 
             _child.Move += new EventHandler(childChanged);
             _child.Resize += new EventHandler(childChanged);
@@ -85,6 +88,22 @@ namespace SYTAREX.UI.Misc
                 _parentLoc = _parent.Location;
                 _childLoc = _child.Location;
             }
+        }
+
+        // A dialog parent may be shown again after it closes, so the child is released only when
+        // the parent is disposed.
+        private void parentDisposed(Object sender, EventArgs e)
+        {
+            _parent.Move -= parentChanged;
+            _parent.Resize -= parentChanged;
+            _parent.FormClosed -= parentChanged;
+            _parent.Disposed -= parentDisposed;
+            _parent.ClientSizeChanged -= parentChanged;
+            _parent.LocationChanged -= parentChanged;
+            _parent.SizeChanged -= parentChanged;
+            _parent.VisibleChanged -= parentChanged;
+            _parent.Shown -= _parentShown;
+            _child.Dispose();
         }
 
         void parentChanged(Object sender, EventArgs e)
