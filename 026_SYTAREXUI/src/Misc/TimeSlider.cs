@@ -250,6 +250,8 @@ namespace SYTAREX.UI.Misc
         protected override void OnMouseDown(MouseEventArgs e)
         {
             base.OnMouseDown(e);
+            if (ReadOnly)
+                return;
             _isMouseDown = true;
             // Kept so that Changed fires on release only if the hour differs.
             _oldValue = _value;
@@ -260,9 +262,9 @@ namespace SYTAREX.UI.Misc
         protected override void OnMouseUp(MouseEventArgs e)
         {
             base.OnMouseUp(e);
-            _isMouseDown = false;
-            if (_oldValue != _value)
+            if (_isMouseDown && _oldValue != _value)
                 Changed?.Invoke(this);
+            _isMouseDown = false;
             Invalidate();
         }
 
