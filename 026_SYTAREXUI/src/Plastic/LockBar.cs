@@ -83,6 +83,7 @@ namespace SYTAREX.UI.Plastic
 					new Point(0, Height - 4 - _intOffset)
 				});
 				g.DrawPath(p, path);
+				path.Dispose();
 				// Row in the LockButton strip: 0 normal, 1 hover, 2 checked with hover, 3 checked.
 				// Each row is 15 px tall.
 				int y = 0;
@@ -98,7 +99,8 @@ namespace SYTAREX.UI.Plastic
 				{
 					y = 1;
 				}
-				g.DrawImage(Resources.LockButton, LockPosition(), new Rectangle(0, y * BMP_HEIGHT, BMP_WIDTH, BMP_HEIGHT), GraphicsUnit.Pixel);
+				using (var lockButton = Resources.LockButton)
+					g.DrawImage(lockButton, LockPosition(), new Rectangle(0, y * BMP_HEIGHT, BMP_WIDTH, BMP_HEIGHT), GraphicsUnit.Pixel);
 			}
 		}
 
