@@ -35,6 +35,16 @@ namespace SYTAREX.UI.Popups
             Font = StandardUI.GetStandardFont(FontStyle.Bold, 10f);
         }
 
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing && bmpCopy != null)
+            {
+                bmpCopy.Dispose();
+                bmpCopy = null;
+            }
+            base.Dispose(disposing);
+        }
+
         public void AddItem(string Caption, string Value, Bitmap Image = null)
         {
             items.Add(new InfoTipItem(Caption, Value, Image));
