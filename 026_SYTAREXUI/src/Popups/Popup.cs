@@ -88,12 +88,12 @@ namespace SYTAREX.UI.Popups
 
         protected override void Dispose(bool disposing)
         {
-            if (!_content.IsDisposed)
+            if (_content != null && !_content.IsDisposed)
             {
                 _content = null;
             }
 
-            if (!_host.IsDisposed)
+            if (_host != null && !_host.IsDisposed)
             {
                 _host = null;
             }
@@ -192,7 +192,17 @@ namespace SYTAREX.UI.Popups
         public Control Content
         {
             get { return _content; }
-            set { _content = value; }
+            set
+            {
+                if (value != null && _host != null && value != _content)
+                {
+                    Items.Remove(_host);
+                    _host = new ToolStripControlHost(value);
+                    _host.Padding = _host.Margin = Padding.Empty;
+                    Items.Add(_host);
+                }
+                _content = value;
+            }
         }
 
         public bool KeepOpen
@@ -280,22 +290,22 @@ namespace SYTAREX.UI.Popups
                 {
                     // using -6 for the y component, so as the pop-up combobox sits on top
                     // of the control
-                    Show(control, new Point(control.Width, -6), ToolStripDropDownDirection.AboveLeft);
+                    Show(control, new Point(area.Right, area.Top - 6), ToolStripDropDownDirection.AboveLeft);
                 }
                 else
                 {
-                    Show(control, new Point(control.Width, control.Height), ToolStripDropDownDirection.BelowLeft);
+                    Show(control, new Point(area.Right, area.Bottom), ToolStripDropDownDirection.BelowLeft);
                 }
             }
             else
             {
                 if (position.Y + control.Height + this.Height > Screen.FromControl(control).WorkingArea.Bottom)//Y Axis out of winBounds
                 {
-                    Show(control, new Point(0, -6), ToolStripDropDownDirection.AboveRight);
+                    Show(control, new Point(area.Left, area.Top - 6), ToolStripDropDownDirection.AboveRight);
                 }
                 else
                 {
-                    Show(control, new Point(0, control.Height), ToolStripDropDownDirection.BelowRight);
+                    Show(control, new Point(area.Left, area.Bottom), ToolStripDropDownDirection.BelowRight);
                 }
             }
         }
