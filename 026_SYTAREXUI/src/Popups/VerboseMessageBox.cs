@@ -147,10 +147,19 @@ namespace SYTAREX.UI.Popups
             }
 
             // Calculate the width of the message.
-            frmMB.lblMessage.Width = frmMB.ClientSize.Width - frmMB.lblMessage.Left - 24;
+            frmMB.lblMessage.Width = frmMB.ClientSize.Width - frmMB.lblMessage.Left - PAD;
 
             // Return to user.
-            return frmMB.ShowDialog(Form.ActiveForm);
+            try
+            {
+                return frmMB.ShowDialog(Form.ActiveForm);
+            }
+            finally
+            {
+                if (Icon != MessageBoxIcon.None && frmMB.imgIcon.Image != null)
+                    frmMB.imgIcon.Image.Dispose();
+                frmMB.Dispose();
+            }
         }
     }
 }
