@@ -164,6 +164,7 @@ namespace SYTAREX.UI.Services
             if (source == null)
                 return;
 
+            System.Exception failure = null;
             foreach (KeyValuePair<Component, ObjectFieldInfo> pair in _controls)
             {
                 string strProperty = pair.Value.PropertyName;
@@ -184,11 +185,12 @@ namespace SYTAREX.UI.Services
                     Object theValue = Munger.GetValue(source, pair.Value.PropertyName);
                     // Null source values leave the control unchanged.
                     if (theValue != null)
-                        ControlSetValue(pair.Key, theValue);
+                        failure = ControlSetValue(pair.Key, theValue) ?? failure;
                 }
 
             }
-
+            if (failure != null)
+                throw failure;
         }
         public void CopyUIToObject(Object dest = null)
         {
@@ -200,14 +202,13 @@ namespace SYTAREX.UI.Services
 
             foreach (KeyValuePair<Component, ObjectFieldInfo> pair in _controls)
             {
-                // For comma lists the per-property copy runs, and then the full list string is
-                // still passed to SetPropertySafe as one name.
+                // For comma lists the per-property copy runs; single names go to SetPropertySafe.
                 if (pair.Value.PropertyName.Contains(","))
                 {
                     CopyControlToObject(pair.Key, dest);
                 }
-
-                Munger.SetPropertySafe(dest, pair.Value.PropertyName, this.ControlGetValue(pair.Key));
+                else
+                    Munger.SetPropertySafe(dest, pair.Value.PropertyName, this.ControlGetValue(pair.Key));
             }
         }
 
@@ -255,21 +256,21 @@ namespace SYTAREX.UI.Services
             if (source == null)
                 return;
 
+            System.Exception failure = null;
             foreach (Component theControl in controls)
             {
                 string strProperty = GetProperty(theControl);
-                // The first control without a binding ends the whole loop; later controls are not
-                // filled.
+                // Controls without a binding are skipped.
                 if (string.IsNullOrEmpty(strProperty))
-                    return;
+                    continue;
 
                 Object theValue = Munger.GetValue(source, strProperty);
                 if (theValue != null)
-                    ControlSetValue(theControl, theValue);
+                    failure = ControlSetValue(theControl, theValue) ?? failure;
             }
 
-
-            return;
+            if (failure != null)
+                throw failure;
         }
 
         /// <summary>
@@ -331,7 +332,10 @@ namespace SYTAREX.UI.Services
             return returnValue;
         }
 
-        private void ControlSetValue(Component theControl, Object Value)
+        /// <summary>
+        /// A failure is returned, so that the caller fills the other controls before passing it on.
+        /// </summary>
+        private System.Exception ControlSetValue(Component theControl, Object Value)
         {
             try
             {
@@ -350,9 +354,9 @@ namespace SYTAREX.UI.Services
                         }
                         else
                         {
-                            // Non-date values are cast to int and converted; anything else, or an
-                            // out-of-range date, falls back to the current time.
-                            control.Value = SafeDataCaster.DateFromValue((int)Value);
+                            // Non-date values are converted to int and then to a date; anything else,
+                            // or an out-of-range date, falls back to the current time.
+                            control.Value = SafeDataCaster.DateFromValue(Convert.ToInt32(Value));
                         }
                     }
                     catch { control.Value = System.DateTime.Now; }
@@ -368,7 +372,7 @@ namespace SYTAREX.UI.Services
                         }
                         else
                         {
-                            control.SelectionStart = SafeDataCaster.DateFromValue((int)Value);
+                            control.SelectionStart = SafeDataCaster.DateFromValue(Convert.ToInt32(Value));
                         }
                     }
                     catch { control.SelectionStart = System.DateTime.Now; }
@@ -403,19 +407,14 @@ namespace SYTAREX.UI.Services
                 }
                 else if (theControl is Control)
                 {
-                    // Any failure while setting a value is swallowed, leaving the control as it
-                    // was.
-                    try
-                    {
-                        ((Control)theControl).Text = Value.ToString();
-                    }
-                    catch { }
+                    ((Control)theControl).Text = Value.ToString();
                 }
             }
             catch (System.Exception ex)
             {
-
+                return ex;
             }
+            return null;
         }
 
         #region Component Designer generated code

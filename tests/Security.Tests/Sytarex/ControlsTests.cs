@@ -13,6 +13,7 @@ using SYTAREX.UI.Dialogs;
 using SYTAREX.UI.Graphite;
 using SYTAREX.UI.HTML;
 using SYTAREX.UI.Lists;
+using SYTAREX.UI.Services;
 using SYTAREX.UI.WebUpdate;
 using Xunit;
 
@@ -131,6 +132,30 @@ namespace Security.Tests.Sytarex
                 list.LoadObjectFields(false, new object(), new System.Drawing.Point());
                 Assert.Equal(new[] { "Object:", "Point:", "Empty", "IsEmpty", "X", "Y", "Global:" }, list.Controls.Cast<Control>().Select(c => c.Text));
             }
+        }
+
+        class Weld
+        {
+            public string Name { get; set; } = "Weld 7";
+            public long Inspected { get; set; } = 20240305;
+        }
+
+        [Fact]
+        public void ObjectBinderFillsEveryBoundControl()
+        {
+            var name = new TextBox();
+            var inspected = new DateTimePicker();
+            var binder = new ObjectBinder();
+            binder.SetProperty(name, "Name");
+            binder.SetProperty(inspected, "Inspected");
+
+            // A yyyyMMdd date held in a long is shown as that date, not as today.
+            binder.Select(new Weld());
+            Assert.Equal(new DateTime(2024, 3, 5), inspected.Value.Date);
+
+            // A control without a binding is passed over, not the end of the list.
+            binder.CopyObjectToControl(new Weld { Name = "Weld 8" }, new TextBox(), name);
+            Assert.Equal("Weld 8", name.Text);
         }
 
         [Fact]
