@@ -149,10 +149,12 @@ namespace SYTAREX.UI.Services
         public void LoadLocale(string LocaleFile, string LocaleID)
         {
             System.IO.TextReader xmlStrm;
-            // The reader is never closed here, so the file handle stays open until collected.
-            xmlStrm = System.IO.File.OpenText(LocaleFile);
-         
-            string strTxt = xmlStrm.ReadToEnd();
+            // The reader is closed as soon as the text has been read.
+            string strTxt;
+            using (xmlStrm = System.IO.File.OpenText(LocaleFile))
+            {
+                strTxt = xmlStrm.ReadToEnd();
+            }
             LoadLocaleXML(strTxt, LocaleID);
         }
 
@@ -165,9 +167,9 @@ namespace SYTAREX.UI.Services
         {
             doc.LoadXml(LocaleXML);
 
-            // Assumes the root element is the first child of the document; an XML declaration or
-            // comment first would make this cast fail.
-            System.Xml.XmlElement Languages = (System.Xml.XmlElement)doc.FirstChild;
+            // Uses the document's root element, so an XML declaration or comment before it is
+            // skipped.
+            System.Xml.XmlElement Languages = doc.DocumentElement;
 
             //  Load Default <Locale> info
             string strDefaultLocale = Languages.GetAttribute("Default");
@@ -229,7 +231,7 @@ namespace SYTAREX.UI.Services
         //  Reporting
         public string[] AvailableLocales()
         {
-            System.Xml.XmlElement Languages = (System.Xml.XmlElement)doc.FirstChild;
+            System.Xml.XmlElement Languages = doc.DocumentElement;
 
             List<string> strLocales = new List<string>();
 
@@ -355,7 +357,7 @@ namespace SYTAREX.UI.Services
                 {
                     // Keeps the control's size and replaces only the family; an unavailable font
                     // name is ignored.
-                    theControl.Font = new System.Drawing.Font(this.mstrFont, theControl.Font.Size);
+                    theControl.Font = new System.Drawing.Font(this.mstrFont, theControl.Font.Size, theControl.Font.Style);
                 }
                 catch (System.Exception ex)
                 {
