@@ -21,8 +21,11 @@ namespace SYTAREX.UI.SuperList.Helper
             {
                 // Offsets are truncated to whole pixels; rotation and scale in the transform are
                 // not applied.
-                rc.X += (int)g.Transform.OffsetX;
-                rc.Y += (int)g.Transform.OffsetY;
+                using (var m = g.Transform)
+                {
+                    rc.X += (int)m.OffsetX;
+                    rc.Y += (int)m.OffsetY;
+                }
             }
             TextRenderer.DrawText(dc, text, font, rc, foreColor, flags);
         }
