@@ -101,6 +101,8 @@ namespace SYTAREX.UI.Toolstrip
                 //did we select the one we wanted, or did we just substitute another available font?
                 if (BestFont.Name == ToolbarFonts[i])
                     break;
+                if (i < ToolbarFonts.Length - 1)
+                    BestFont.Dispose();
             }
 
             // The result is never null, because the array is not empty. If no family matches, the
