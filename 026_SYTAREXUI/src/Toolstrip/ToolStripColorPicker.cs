@@ -68,12 +68,16 @@ namespace SYTAREX.UI.Toolstrip
 							// real translucency, then the left half is repainted opaque.
 							if (_showAlpha)
 							{
-								using (var brushTrans = new TextureBrush(Resources.TransPat))
+								using (var pattern = Resources.TransPat)
+								using (var brushTrans = new TextureBrush(pattern))
 								{
 									g.FillRectangle(brushTrans, rect);
 									var newRect = rect;
 									newRect.Width = newRect.Width / 2;
-									g.FillRectangle(new SolidBrush(_color), rect);
+									using (var brushColor = new SolidBrush(_color))
+									{
+										g.FillRectangle(brushColor, rect);
+									}
 									g.FillRectangle(brushOpaco, newRect);
 								}
 							}
@@ -86,7 +90,12 @@ namespace SYTAREX.UI.Toolstrip
 					g.DrawRectangle(Pens.SlateGray, rect);
 				}
 			}
+			var oldImage = base.Image;
 			base.Image = bmp;
+			if (oldImage != null)
+			{
+				oldImage.Dispose();
+			}
 		}
 
 		private void popup_Closed(System.Object sender, System.Windows.Forms.ToolStripDropDownClosedEventArgs e)
@@ -264,7 +273,7 @@ namespace SYTAREX.UI.Toolstrip
 					return;
 				}
 				_showAlpha = value;
-				Invalidate();
+				ConstructImage();
 			}
 		}
 
