@@ -59,24 +59,25 @@ namespace SYTAREX.UI.Toolstrip
 		/// </summary>
 		protected override void OnPaint(PaintEventArgs e)
 		{
+			using (var boldFont = new Font(Font, FontStyle.Bold))
 			if (this.Enabled)
 			{
 				if (Pressed)
 				{
-					ControlRenderHelper.DrawCombo(e.Graphics, e.ClipRectangle, Color.Orange, StandardColors.ComboBorderMouseOver, Image, Text, new Font(Font, FontStyle.Bold), true, false);
+					ControlRenderHelper.DrawCombo(e.Graphics, e.ClipRectangle, Color.Orange, StandardColors.ComboBorderMouseOver, Image, Text, boldFont, true, false);
 				}
 				else if (Selected)
 				{
-					ControlRenderHelper.DrawCombo(e.Graphics, e.ClipRectangle, StandardColors.ComboFillMouseOver, StandardColors.ComboBorderMouseOver, Image, Text, new Font(Font, FontStyle.Bold), true, false);
+					ControlRenderHelper.DrawCombo(e.Graphics, e.ClipRectangle, StandardColors.ComboFillMouseOver, StandardColors.ComboBorderMouseOver, Image, Text, boldFont, true, false);
 				}
 				else
 				{
-					ControlRenderHelper.DrawCombo(e.Graphics, e.ClipRectangle, Color.WhiteSmoke, Color.DimGray, Image, Text, new Font(Font, FontStyle.Bold), true, false);
+					ControlRenderHelper.DrawCombo(e.Graphics, e.ClipRectangle, Color.WhiteSmoke, Color.DimGray, Image, Text, boldFont, true, false);
 				}
 			}
 			else
 			{
-				ControlRenderHelper.DrawCombo(e.Graphics, e.ClipRectangle, StandardColors.ComboFillDisabled, Color.DimGray, Image, Text, new Font(Font, FontStyle.Bold), true, false);
+				ControlRenderHelper.DrawCombo(e.Graphics, e.ClipRectangle, StandardColors.ComboFillDisabled, Color.DimGray, Image, Text, boldFont, true, false);
 			}
 
 		}
@@ -93,9 +94,10 @@ namespace SYTAREX.UI.Toolstrip
 			using (var bmp = new Bitmap(1, 1))
 			{
 				using (var g = Graphics.FromImage(bmp))
+				using (var boldFont = new Font(Font, FontStyle.Bold))
 				{
 					// Measured in bold to match OnPaint.
-					var f = g.MeasureString(this.Text, new Font(Font, FontStyle.Bold));
+					var f = g.MeasureString(this.Text, boldFont);
 					width += (int)f.Width;
 				}
 			}
