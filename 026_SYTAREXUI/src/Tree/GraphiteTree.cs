@@ -220,8 +220,8 @@ namespace SYTAREX.UI.Tree
                 var NodeAtDropLocation = this.GetNodeAt(PointToClient(new Point(e.X, e.Y)));
 
                 // Refuses a drop onto the node itself and onto its current parent, which would
-                // change nothing. Dropping onto one of its own descendants is not checked here.
-                if ((DraggedNode != null) && (NodeAtDropLocation != null) && (DraggedNode.Equals(NodeAtDropLocation) == false) && (NodeAtDropLocation.Equals(DraggedNode.Parent) == false))
+                // change nothing, and a drop onto one of its own descendants.
+                if ((DraggedNode != null) && (NodeAtDropLocation != null) && (DraggedNode.Equals(NodeAtDropLocation) == false) && (NodeAtDropLocation.Equals(DraggedNode.Parent) == false) && !IsAncestorOf(DraggedNode, NodeAtDropLocation))
                 {
                     // The node has to leave its old collection before Add, because a TreeNode can
                     // belong to only one collection.
@@ -236,6 +236,13 @@ namespace SYTAREX.UI.Tree
             }
             // Runs even when the drop is ignored, so the drag image is always removed.
             DragImageHelper.EndDrag();
+        }
+
+        private static bool IsAncestorOf(TreeNode ancestor, TreeNode node)
+        {
+            for (var n = node.Parent; n != null; n = n.Parent)
+                if (n == ancestor) return true;
+            return false;
         }
 
         protected override void OnAfterLabelEdit(NodeLabelEditEventArgs e)
@@ -581,13 +588,13 @@ namespace SYTAREX.UI.Tree
         public Bitmap GlyphChecked
         {
             get { return _bmpGlyphChecked; }
-            set { _bmpGlyphChecked = value; }
+            set { if (_bmpGlyphChecked != value) _bmpGlyphChecked?.Dispose(); _bmpGlyphChecked = value; }
         }
 
         public Bitmap GlyphUnChecked
         {
             get { return _bmpGlyphUnChecked; }
-            set { _bmpGlyphUnChecked = value; }
+            set { if (_bmpGlyphUnChecked != value) _bmpGlyphUnChecked?.Dispose(); _bmpGlyphUnChecked = value; }
         }
 
         public bool AutoDragDrop
@@ -694,7 +701,8 @@ namespace SYTAREX.UI.Tree
 
             e.Graphics.SmoothingMode = SmoothingMode.AntiAlias;
             e.Graphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias;
-            e.Graphics.FillRectangle(new SolidBrush(BackColor), e.Bounds);
+            using (var backBrush = new SolidBrush(BackColor))
+                e.Graphics.FillRectangle(backBrush, e.Bounds);
 
             var nodeRect = e.Bounds;
             // The text starts after one Indent per level, plus one more when root lines take the
@@ -727,30 +735,35 @@ namespace SYTAREX.UI.Tree
             {
                 if (FullRowSelect)
                 {
-                    e.Graphics.FillRectangle(new SolidBrush(_clrHilightBackground), e.Bounds);
+                    using (var brush = new SolidBrush(_clrHilightBackground))
+                        e.Graphics.FillRectangle(brush, e.Bounds);
                     DrawTreeLines(e);
                 }
                 else
                 {
                     DrawTreeLines(e);
-                    var path = GetRoundRect(nodeRect.X, nodeRect.Y, nodeRect.Width, nodeRect.Height, 1f);
-                    e.Graphics.FillPath(new SolidBrush(_clrHilightBackground), path);
+                    using (var path = GetRoundRect(nodeRect.X, nodeRect.Y, nodeRect.Width, nodeRect.Height, 1f))
+                    using (var brush = new SolidBrush(_clrHilightBackground))
+                        e.Graphics.FillPath(brush, path);
                 }
                 DrawGlyph(e);
-                e.Graphics.DrawString(e.Node.Text, font, new SolidBrush(_clrHilightText), Rectangle.Inflate(textRect, 2, 0));
+                using (var textBrush = new SolidBrush(_clrHilightText))
+                    e.Graphics.DrawString(e.Node.Text, font, textBrush, Rectangle.Inflate(textRect, 2, 0));
             }
             else if ((e.State & TreeNodeStates.Hot) == TreeNodeStates.Hot)
             {
                 if (FullRowSelect)
                 {
-                    e.Graphics.FillRectangle(new SolidBrush(StandardColors.ComboFillMouseOver), e.Bounds);
+                    using (var brush = new SolidBrush(StandardColors.ComboFillMouseOver))
+                        e.Graphics.FillRectangle(brush, e.Bounds);
                     DrawTreeLines(e);
                 }
                 else
                 {
                     DrawTreeLines(e);
-                    var path = GetRoundRect(nodeRect.X, nodeRect.Y, nodeRect.Width, nodeRect.Height, 1f);
-                    e.Graphics.FillPath(new SolidBrush(StandardColors.ComboFillMouseOver), path);
+                    using (var path = GetRoundRect(nodeRect.X, nodeRect.Y, nodeRect.Width, nodeRect.Height, 1f))
+                    using (var brush = new SolidBrush(StandardColors.ComboFillMouseOver))
+                        e.Graphics.FillPath(brush, path);
                 }
                 DrawGlyph(e);
                 e.Graphics.DrawString(e.Node.Text, font, Brushes.Black, Rectangle.Inflate(textRect, 2, 0));
@@ -760,7 +773,8 @@ namespace SYTAREX.UI.Tree
                 DrawTreeLines(e);
                 DrawGlyph(e);
                 if (e.Node.ForeColor != Color.Empty)
-                    e.Graphics.DrawString(e.Node.Text, font, new SolidBrush(e.Node.ForeColor), Rectangle.Inflate(textRect, 2, 0));
+                    using (var textBrush = new SolidBrush(e.Node.ForeColor))
+                        e.Graphics.DrawString(e.Node.Text, font, textBrush, Rectangle.Inflate(textRect, 2, 0));
                 else
                     e.Graphics.DrawString(e.Node.Text, font, Brushes.Black, Rectangle.Inflate(textRect, 2, 0));
             }
