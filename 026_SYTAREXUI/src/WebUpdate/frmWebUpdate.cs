@@ -228,6 +228,8 @@ namespace SYTAREX.UI.WebUpdate
 			{
 				MessageBox.Show("Error downloading Web Update\n\n" + err.Message, 
 					"Web Update", MessageBoxButtons.OK, MessageBoxIcon.Error);
+				Close();
+				return;
 			}
 			if (Visible == false)
 				try { ShowDialog(Application.OpenForms[0]); } catch {}
@@ -257,6 +259,18 @@ namespace SYTAREX.UI.WebUpdate
 
 		private void DownloadUpdateURLComplete(object sender, EventArgs e)
 		{
+			AsyncCompletedEventArgs args = e as AsyncCompletedEventArgs;
+			if (args != null && (args.Error != null || args.Cancelled))
+			{
+				Invoke((MethodInvoker)delegate
+				{
+					MessageBox.Show("Error downloading Web Update\n\n" + (args.Error != null ? args.Error.Message : "The download was cancelled."),
+						"Web Update", MessageBoxButtons.OK, MessageBoxIcon.Error);
+					DialogResult = DialogResult.Cancel;
+					Close();
+				});
+				return;
+			}
 			Invoke(new DownloadCompleteDelegate(DownloadComplete));
 		}
 

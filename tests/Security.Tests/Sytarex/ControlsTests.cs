@@ -225,31 +225,45 @@ namespace Security.Tests.Sytarex
         {
             var dir = TestEnv.NewTempDir();
             var file = Path.Combine(dir, "charts.dat");
-            File.WriteAllText(file, "chart data 3");
             var target = Path.Combine(dir, "installed") + "/";
             Directory.CreateDirectory(target);
+            File.WriteAllText(Path.Combine(target, "charts.dat"), "chart data 2");
             using (var server = TestEnv.StartServer("webupdate.py", $"--port 18027 --product Charts --version 1.0.0.0 --file {file} --resource ChartPack --resource-version 3", 18027))
             {
                 try
                 {
-                    using (var owner = new Form())
-                    {
-                        var handle = owner.Handle;
-                        var update = new sytarexWebResourceUpdate(owner, "Chart pack", "Charts", "1.0.0.0", "ChartPack", 2, target,
-                            "http://127.0.0.1:18027/update.xml", "", Utility.UpdateCompareLevel.Build, true);
-                        var check = new Thread(() => update.CheckForUpdate(true));
-                        check.Start();
-                        var until = DateTime.Now.AddSeconds(60);
-                        while (check.IsAlive && DateTime.Now < until)
-                        {
-                            Application.DoEvents();
-                            Thread.Sleep(20);
-                        }
-                        Assert.False(check.IsAlive);
-                    }
+                    // The server has no file to send yet: nothing is installed, and the error message is closed once it shows.
+                    var timer = new System.Windows.Forms.Timer { Interval = 200 };
+                    timer.Tick += (s, e) => Application.OpenForms.OfType<Form>().FirstOrDefault(f => f.Modal)?.Close();
+                    timer.Start();
+                    CheckForResourceUpdate();
+                    timer.Stop();
+                    Assert.Equal("chart data 2", File.ReadAllText(Path.Combine(target, "charts.dat")));
+
+                    File.WriteAllText(file, "chart data 3");
+                    CheckForResourceUpdate();
                     Assert.Equal("chart data 3", File.ReadAllText(Path.Combine(target, "charts.dat")));
                 }
                 finally { server.Kill(); server.WaitForExit(); }
+            }
+
+            void CheckForResourceUpdate()
+            {
+                using (var owner = new Form())
+                {
+                    var handle = owner.Handle;
+                    var update = new sytarexWebResourceUpdate(owner, "Chart pack", "Charts", "1.0.0.0", "ChartPack", 2, target,
+                        "http://127.0.0.1:18027/update.xml", "", Utility.UpdateCompareLevel.Build, true);
+                    var check = new Thread(() => update.CheckForUpdate(true));
+                    check.Start();
+                    var until = DateTime.Now.AddSeconds(60);
+                    while (check.IsAlive && DateTime.Now < until)
+                    {
+                        Application.DoEvents();
+                        Thread.Sleep(20);
+                    }
+                    Assert.False(check.IsAlive);
+                }
             }
         }
     }
