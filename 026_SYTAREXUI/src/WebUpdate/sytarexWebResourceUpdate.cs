@@ -192,6 +192,14 @@ namespace SYTAREX.UI.WebUpdate
 			{
 				File.Copy(newPath, newPath.Replace(destFile.TrimEnd('\\'), destFolder.TrimEnd('\\')), true);
 			}
+
+			try
+			{
+				Directory.Delete(destFile, true);
+			}
+			catch
+			{
+			}
 		}
 	}
 }
