@@ -223,7 +223,7 @@ namespace SYTAREX.UI.WebUpdate
 					HTML.AppendLine("</ul>");
 				}
 			}
-			HTML.Append("<html>");
+			HTML.Append("</body></html>");
 			return HTML.ToString();
 		}
 
