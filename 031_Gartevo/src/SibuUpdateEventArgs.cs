@@ -6,7 +6,7 @@ namespace Gartevo
     {
         public class SibuUpdateEventArgs : EventArgs
         {
-            SibuUpdateDataType UpdateType { get; set; }
+            public SibuUpdateDataType UpdateType { get; private set; }
 
             /// <summary>
             /// The update kind is set only here, when the event payload is created.
