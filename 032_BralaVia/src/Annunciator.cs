@@ -56,7 +56,7 @@ namespace BralaVia
             string result = "";
             result = msTextLine1;
             if (!string.IsNullOrEmpty(msTextLine2))
-                result = result + " /n" +  msTextLine2;
+                result = result + " \n" +  msTextLine2;
             return result;
         }
 
