@@ -148,7 +148,7 @@ namespace STATUS.Processors {
                     var a = 1- 0.5 * dparams.alpha;
                     var b = 2 * zhat;
                     var c = 2 * (dparams.N - zhat + 1);
-                    var temp = 1 + (dparams.N - zhat + 1) / (zhat * FisherSnedecor.CDF(b, c, a));
+                    var temp = 1 + (dparams.N - zhat + 1) / (zhat * FisherSnedecor.InvCDF(b, c, a));
                     var temp2 = 1 / temp;
 
                     var temp3 = Generic.zhatmax - Generic.zhatmin;
