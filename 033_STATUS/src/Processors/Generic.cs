@@ -252,10 +252,9 @@ namespace STATUS.Processors
             var Calc_PodToZhat = calcs.Calc_PodToZhat(DParams);
             var calc_CL = calcs.BuildConfidence(DParams);
 
-            // The upper bound is taken at point 99 of the 1000-point size grid, not at its last
-            // point.
+            // The upper bound is taken at the last point of the size grid.
             zhatmin = Calc_aToZhat(intservals[0]);
-            zhatmax = Calc_aToZhat(intservals[99]);
+            zhatmax = Calc_aToZhat(intservals[intservals.Length - 1]);
 
             // For each point, the bound is either shifted in zhat by h, keeping a, or kept in zhat
             // with the bound's own a; sizes are mapped back with exp when the model works in
