@@ -117,7 +117,7 @@ namespace STATUS.Processors
 
             reportBuilder.Table();
             reportBuilder.TableRow();
-            reportBuilder.TableCell("with='1%'");
+            reportBuilder.TableCell("width='1%'");
             AddPlotDescription(reportBuilder, data, "POD Curve");
 
             // Every CL threshold key is paired with the same confidence level, Gama as a fraction,
@@ -167,7 +167,7 @@ namespace STATUS.Processors
             reportBuilder.TableCell_();
 
 
-            reportBuilder.TableCell("with='1%'");
+            reportBuilder.TableCell("width='1%'");
             AddPlotDescription(reportBuilder, data, "POD Curve - Log Scale ");
             if (data.DisplayOptions.BinaryModel)
             {
@@ -191,7 +191,7 @@ namespace STATUS.Processors
 
 
             reportBuilder.TableRow();
-            reportBuilder.TableCell("with='1%'");
+            reportBuilder.TableCell("width='1%'");
 
             var dataType = data.DataOptions.Datatype;
             AddPlotDescription(reportBuilder, data, "POD Parameters Table", dataType);
@@ -297,7 +297,7 @@ namespace STATUS.Processors
             reportBuilder.TableCell("width=`100%`", "&nbsp;");
             reportBuilder.TableCell_();
 
-            reportBuilder.TableCell("with='1%'");
+            reportBuilder.TableCell("width='1%'");
             reportBuilder.TableCell_();
 
             reportBuilder.TableRow_();
@@ -357,7 +357,7 @@ namespace STATUS.Processors
 
             reportBuilder.Table();
             reportBuilder.TableRow();
-            reportBuilder.TableCell("with='1%'");
+            reportBuilder.TableCell("width='1%'");
             AddPlotDescription(reportBuilder, data, "POD - Threshold Optimization Plot");
 
             reportBuilder.InitPODThresholdsChart(data.Result._PODCL_intervals, _list5, batchResults.Thresholds);
@@ -372,7 +372,7 @@ namespace STATUS.Processors
             reportBuilder.TableCell("width=`100%`", "&nbsp;");
             reportBuilder.TableCell_();
             // second column
-            reportBuilder.TableCell("with='1%'");
+            reportBuilder.TableCell("width='1%'");
             AddPlotDescription2(reportBuilder, data, "a50", dataModelType + "Threshold Optimization Plot", dataOptions.Datatype);
 
             // When every value is NaN, no threshold produced this size, so a notice replaces the
@@ -401,7 +401,7 @@ namespace STATUS.Processors
             reportBuilder.TableRow_();
             reportBuilder.TableRow();
 
-            reportBuilder.TableCell("with='1%'");
+            reportBuilder.TableCell("width='1%'");
             AddPlotDescription2(reportBuilder, data, "a90", dataModelType + "Threshold Optimization Plot", dataOptions.Datatype);
             if (_list3.All(d => double.IsNaN(d)))
             {
@@ -426,7 +426,7 @@ namespace STATUS.Processors
             reportBuilder.TableCell("width=`100%`", "&nbsp;");
             reportBuilder.TableCell_();
 
-            reportBuilder.TableCell("with='1%'");
+            reportBuilder.TableCell("width='1%'");
             // The label uses the raw Gama percentage, so 95 gives "a90/95". It plots the amodel
             // values collected from the ROC points.
             string aLbl = "a90/" + dataOptions.Gama.ToString();
@@ -471,7 +471,7 @@ namespace STATUS.Processors
             reportBuilder.Table();
             reportBuilder.TableRow();
 
-            reportBuilder.TableCell("with='1%'");
+            reportBuilder.TableCell("width='1%'");
 
             AddPlotDescription(reportBuilder, data, "- β<sub>0</sub> Convergence Plot");
 
@@ -492,7 +492,7 @@ namespace STATUS.Processors
             reportBuilder.TableCell("width=`100%`", "&nbsp;");
             reportBuilder.TableCell_();
 
-            reportBuilder.TableCell("with='1%'");
+            reportBuilder.TableCell("width='1%'");
 
             AddPlotDescription(reportBuilder, data, "- β<sub>1</sub> Convergence Plot");
 
@@ -511,7 +511,7 @@ namespace STATUS.Processors
             reportBuilder.TableRow_();
 
             reportBuilder.TableRow();
-            reportBuilder.TableCell("with='1%'");
+            reportBuilder.TableCell("width='1%'");
 
             // With a third parameter, δ takes this cell and a new cell is opened, so the
             // likelihood plot moves to the next column. Without it, the likelihood plot fills this
@@ -534,7 +534,7 @@ namespace STATUS.Processors
                 reportBuilder.TableCell_();
                 reportBuilder.TableCell("width=`100%`", "&nbsp;");
                 reportBuilder.TableCell_();
-                reportBuilder.TableCell("with='1%'");
+                reportBuilder.TableCell("width='1%'");
             }
             // The starting value of 1 is always overwritten by one of the two branches below.
             double AIC = 1;
@@ -617,7 +617,7 @@ namespace STATUS.Processors
             reportBuilder.TableCell("width=`100%`", "&nbsp;");
             reportBuilder.TableCell_();
 
-            reportBuilder.TableCell("with='1%'");
+            reportBuilder.TableCell("width='1%'");
             reportBuilder.TableCell_();
 
             reportBuilder.TableRow_();
