@@ -102,6 +102,7 @@ ProcErr:
             ' GetValue gives Nothing for a missing value, so a missing value comes back as
             ' Nothing, not "". Non-string data is converted to text.
             strValue = smusRegKey.GetValue(ValueName)
+            smusRegKey.Close()
         End If
         Return strValue
 
@@ -113,6 +114,7 @@ ProcErr:
         If ErrInfo = "" And strValue = "" Then
             ErrInfo = "No value found for requested registry key"
         End If
+        If smusRegKey IsNot Nothing Then smusRegKey.Close()
         subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "ReadFromRegistry")
         Resume ProcExit
     End Function
@@ -145,6 +147,7 @@ ProcErr:
         smusRegKey = smusHandle.OpenSubKey(Key)
 
         If smusRegKey Is Nothing = False Then
+            smusRegKey.Close()
             Return True
         Else
             Return False
@@ -177,9 +180,11 @@ ProcErr:
         If smusRegKey Is Nothing = False Then
             ' DeleteSubKey fails if the key has child keys. Success is confirmed by reopening the
             ' key.
+            smusRegKey.Close()
             smusHandle.DeleteSubKey(Key)
             smusRegKey = smusHandle.OpenSubKey(Key)
             If smusRegKey Is Nothing = False Then
+                smusRegKey.Close()
                 bOK = False
             Else
                 bOK = True
