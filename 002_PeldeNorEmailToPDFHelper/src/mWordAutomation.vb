@@ -331,12 +331,16 @@ ReplaceFile:
                 ' fail here and are written with SaveAs using the same format code.
                 objWordDocument.ExportAsFixedFormat(strExportFile, wdSaveFormat, False, 0, 0, , , intIncludeMarkup, True, True, 2, True, False, CBool(mGlobal.objGlobalSettings.intPDFACompliant))
                 If Err.Number <> 0 Then
+                    Dim intExportErrNumber As Integer = Err.Number
+                    Dim strExportErrDescription As String = Err.Description
                     On Error Resume Next
                     objWordDocument.SaveAs(strExportFile, wdSaveFormat)
                     Err.Clear()
+                    Err.Raise(intExportErrNumber, , strExportErrDescription)
                 End If
                 ' Success is judged by the file existing on disk, not by the error number.
                 If My.Computer.FileSystem.FileExists(strExportFile) = False Then
+                    strExportFile = ""
                     Select Case Err.Number
                         Case 4198 'PDF not available error
                             ' Only Word 12 gets the download prompt; other versions get a plain
@@ -806,6 +810,7 @@ L0:
 
         strHtmlTopTemplate = "<hr style='height:3px;border:none;color:#000000;' /><br>"
 
+        UserName = System.Net.WebUtility.HtmlEncode(UserName)
         strHtmlTitleTemplate = "<html><head><title>" & UserName & "</title></head><body><h1><b>" & UserName & "</b></h1>" & strHtmlTopTemplate
         Dim strHtmlBottomTemplate As String = "<body></html>"
         strHtmlTempFile = My.Computer.FileSystem.ReadAllText(strHtmlTempFilePath)
@@ -1268,6 +1273,7 @@ L2:
                             ' is still returned.
                             If objfrmOrderCommandline.ShowDialog = Windows.Forms.DialogResult.Cancel Then
                                 blnCancelAction = True
+                                objfrmOrderCommandline.Dispose()
                                 Return strAttachmentsFolderPath
                             End If
                         End If
@@ -1295,6 +1301,7 @@ L2:
         ReleaseCOM(objAttachmentInItem, True)
         objAttachmentInItem = Nothing
 
+        objfrmOrderCommandline.Dispose()
         objfrmOrderCommandline = Nothing
 
         ReleaseCOM(objItemInMSG, True)
