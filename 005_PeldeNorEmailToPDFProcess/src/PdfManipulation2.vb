@@ -70,7 +70,7 @@ Public Class PdfManipulation2
 240:
                 newPdf.Sign(Trim$(objGlobalSettings.strSignaturePath), Trim$(objGlobalSettings.strSignaturePassword))
 250:
-                If Err.Number = 5 Then
+                If Err.Number <> 0 Then
 260:
                     subSendMessage("Could not sign pdf document. Most likely a wrong password/private key.")
 270:
@@ -82,6 +82,7 @@ Public Class PdfManipulation2
                     ' output is written; with a password the file is still saved encrypted but
                     ' unsigned.
                     If blnApplyPassword = False Then
+                        newPdf.Close()
                         Exit Sub
                     End If
 
@@ -312,6 +313,8 @@ L0:
             mFileHandling.SafeFileRename(TempNewPdf_2Page, strPdfName)
 250:
             booSuccess = True
+        Else
+            pdf.Close()
 260:
         End If
 
@@ -325,9 +328,10 @@ L0:
 
     Public Sub CreateBlankPdf(outPdf As String, strContent As String)
         Dim intErrorLineNumber As Integer = 10
+        Dim doc As PdfDocument = Nothing
         Try
             intErrorLineNumber = 20
-            Dim doc As PdfDocument = New PdfDocument()
+            doc = New PdfDocument()
             intErrorLineNumber = 30
             Dim font As PdfFont = doc.AddFont(PdfStandardFont.TimesRoman)
             intErrorLineNumber = 40
@@ -349,9 +353,9 @@ L0:
             doc = Nothing
             intErrorLineNumber = 120
         Catch ex As Exception
+            subGlobalErrorHandler(ex.Message, Err.Number, intErrorLineNumber, "FileToPDFManipulation.CreateBlankPdf")
             intErrorLineNumber = 130
-
-
+            If doc IsNot Nothing Then doc.Close()
             intErrorLineNumber = 140
         End Try
     End Sub
@@ -409,6 +413,12 @@ L0:
         End If
 
 220:
+        If ms Is Nothing Then
+            Exit Function
+        End If
+        For Each pageImage As Image In ms
+            pageImage.Dispose()
+        Next
         ms.Clear()
 230:
         ms = Nothing
@@ -448,6 +458,7 @@ L0:
 90:
         Next
 100:
+        original.Dispose()
         Return pages
 L0:
 260:
@@ -541,11 +552,13 @@ L0:
 310:
         Dim page As PdfPage = doc.AddPage(docCustomPageSize, New PdfMargins(0), documentPageOrientation)
 320:
-        ' Scales when the image exceeds the client area minus 20 points in width or 50 in height;
+        ' Scales when the image exceeds the client area minus 70 points in width or 50 in height;
         ' the image is placed at 70, 50.
-        If (oimg.Width > page.ClientRectangle.Width - 20 Or oimg.Height > page.ClientRectangle.Height - 50) Then
+        If (oimg.Width > page.ClientRectangle.Width - 70 Or oimg.Height > page.ClientRectangle.Height - 50) Then
 330:
-            oimg = ScaleImage(oimg, page.ClientRectangle.Height, page.ClientRectangle.Width)
+            Dim loadedImage As Image = oimg
+            oimg = ScaleImage(oimg, page.ClientRectangle.Height - 50, page.ClientRectangle.Width - 70)
+            If oimg IsNot loadedImage Then loadedImage.Dispose()
 340:
         End If
 
@@ -566,6 +579,7 @@ L0:
         doc.Save(strCorrectOutputFileName)
 420:
         doc.Close()
+        oimg.Dispose()
 
 430:
         Return strCorrectOutputFileName
@@ -653,6 +667,7 @@ L0:
 L0:
 310:
         subGlobalErrorHandler(Err.Description, Err.Number, Erl, "FileModule.GetAttachments")
+        If PdfSecMngr IsNot Nothing Then PdfSecMngr.Close()
     End Function
 
 End Class
