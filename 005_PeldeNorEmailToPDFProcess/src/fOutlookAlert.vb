@@ -43,6 +43,7 @@ Public Class fOutlookAlert
 
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         BackgroundWorker1.CancelAsync()
+        If BackgroundWorker1.IsBusy Then Exit Sub
         BackgroundWorker1.Dispose()
         DeleteTempFilesFolders(WorkMode, SourceFile)
         Me.Close()
@@ -53,7 +54,7 @@ Public Class fOutlookAlert
     ''' </summary>
     Private Sub fOutlookAlert_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 10:     On Error GoTo L0
-60:     Me.SetDesktopLocation(My.Computer.Screen.WorkingArea.Width - Me.Width, My.Computer.Screen.WorkingArea.Height - Me.Height)
+60:     Me.SetDesktopLocation(My.Computer.Screen.WorkingArea.Right - Me.Width, My.Computer.Screen.WorkingArea.Bottom - Me.Height)
 70:     BackgroundWorker1.RunWorkerAsync()
 80:     Exit Sub
 L0:
@@ -94,6 +95,12 @@ L0:
 
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         cmdCancel.Visible = False
+        If e.Cancelled Then
+            BackgroundWorker1.Dispose()
+            DeleteTempFilesFolders(WorkMode, SourceFile)
+            Me.Close()
+            Exit Sub
+        End If
         BackgroundWorker1.Dispose()
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()

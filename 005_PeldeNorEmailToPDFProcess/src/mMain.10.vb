@@ -153,9 +153,9 @@ Partial Module mMain
         objXmlDoc = Nothing
         objNodes = Nothing
         On Error Resume Next
-        ' The job file is deleted after the loop ends normally or on cancel, so the same job is
-        ' not processed twice.
-        My.Computer.FileSystem.DeleteFile(strXMLPath)
+        ' The job file is deleted after the loop ends normally, so the same job is not processed
+        ' twice. After a cancel the progress window deletes it, with the files it lists.
+        If Not e.Cancel Then My.Computer.FileSystem.DeleteFile(strXMLPath)
         Err.Clear()
 
 

@@ -114,7 +114,7 @@ Partial Module mMain
                     strErrMsg = ""
 
                     ' Cancelling only leaves the loop. The merge or forward step below still runs
-                    ' with the items collected so far, and the job file is still deleted.
+                    ' with the items collected so far; the job file is left to the progress window.
                     If BackgroundWorker1.CancellationPending Then
                         e.Cancel = True
                         Exit Do
@@ -867,9 +867,9 @@ Partial Module mMain
         colNodes = Nothing
 
         On Error Resume Next
-        ' The job file is deleted after completion or cancellation. A failure to delete is
-        ' ignored.
-        My.Computer.FileSystem.DeleteFile(strXMLPath)
+        ' The job file is deleted after completion. A failure to delete is ignored. After a
+        ' cancel the progress window deletes it, with the files it lists, once this ends.
+        If Not e.Cancel Then My.Computer.FileSystem.DeleteFile(strXMLPath)
         Err.Clear()
 
         Exit Sub

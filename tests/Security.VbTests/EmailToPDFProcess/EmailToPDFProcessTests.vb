@@ -163,17 +163,10 @@ Namespace EmailToPDFProcess
             mMain.WorkMode = mMain.eBatchMode.eBatchPDF
 
             Using frm As New fOutlookAlert
-                AddHandler frm.Shown, Sub() frm.cmdCancel.PerformClick()
+                AddHandler frm.BackgroundWorker1.ProgressChanged, Sub() frm.cmdCancel.PerformClick()
                 frm.ShowDialog()
-                Dim objWorker = frm.BackgroundWorker1
-                ' The worker ends through the window's message loop, which must keep running. A file
-                ' the cancel removed under the worker ends it in its error report, closed here.
-                While objWorker.IsBusy
-                    For Each objReport As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Name = "frmErrorReport").ToList()
-                        objReport.BeginInvoke(New MethodInvoker(AddressOf objReport.Close))
-                    Next
-                    FormsDriver.Wait(200)
-                End While
+                ' The window closes, and removes the job's files, only once the worker has stopped using them.
+                Assert.False(frm.BackgroundWorker1.IsBusy)
             End Using
 
             Assert.False(File.Exists(strList))
