@@ -313,12 +313,13 @@ Partial Public Class fSettings
 2580:       objGlobalSettings.intEncryptionAlgorithm = 2
 2590:   End If
 
+2595:   On Error GoTo L2
 2600:   objGlobalSettings.WriteSettings()
 2610:   subSendMessage("UPDATE_SETTINGS")
 2620:   Me.Close()
 
 2630:   Exit Sub
-' Only errors raised before the switch to On Error Resume Next reach this point. By then, any
+' Errors raised before the switch to On Error Resume Next, or by WriteSettings, reach this point. By then, any
 ' options already assigned stay changed in objGlobalSettings but are not written. No message is
 ' sent, and the window stays open so the user can correct the input and save again. Erl is passed
 ' along with the error number and description so the report shows the last labelled statement
