@@ -80,9 +80,9 @@ Partial Public Class fSettings
 
 60:     For Each strExtension In vAllExtensions
 
-70:         If Me.lbExtensions.Items.Contains(strExtension) = False Then
+70:         If Me.lbExtensions.Items.Contains(Trim(strExtension)) = False Then
 
-80:             Me.lbExtensions.Items.Add(strExtension)
+80:             Me.lbExtensions.Items.Add(Trim(strExtension))
 
 90:             Me.txtNewExtension.Text = ""
 
@@ -144,9 +144,9 @@ ERROR_ROUTINE:
 
 60:     For Each strExtension In vAllExtensions
 
-70:         If Me.lbExtensions2.Items.Contains(strExtension) = False Then
+70:         If Me.lbExtensions2.Items.Contains(Trim(strExtension)) = False Then
 
-80:             Me.lbExtensions2.Items.Add(strExtension)
+80:             Me.lbExtensions2.Items.Add(Trim(strExtension))
 
 90:             Me.txtNewExtension2.Text = ""
 
@@ -318,6 +318,7 @@ ERROR_ROUTINE:
 20:     Dim strProfileToEdit As String = ""
 
 30:     strProfileToEdit = InputBox("Enter a name for the Profile", "New Profile", "Profile1")
+        If strProfileToEdit = "" Then Exit Sub
 
 40:     frmProfile = New frmWatermark
 
@@ -468,6 +469,7 @@ ERROR_ROUTINE:
 20:     Dim strProfileToEdit As String = ""
 
 30:     strProfileToEdit = InputBox("Enter a name for the Profile", "New Profile", "Profile1")
+        If strProfileToEdit = "" Then Exit Sub
 
 40:     frmProfile = New frmSecurity
 
@@ -615,15 +617,15 @@ ERROR_ROUTINE:
 20:     chkConvertZipToPdf.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked)
 30:     chkConvertMsgToPdf.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked)
 
-40:     optMsgSaveAsPdfPortfolio.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked)
-50:     optMsgOwnPDFs.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked)
-60:     optMsgOnePDF.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked)
-70:     optMsgIgnoreAttachments.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked)
-80:     optMsgPrompt.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked)
+40:     optMsgSaveAsPdfPortfolio.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked) And chkConvertMsgToPdf.Checked
+50:     optMsgOwnPDFs.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked) And chkConvertMsgToPdf.Checked
+60:     optMsgOnePDF.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked) And chkConvertMsgToPdf.Checked
+70:     optMsgIgnoreAttachments.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked) And chkConvertMsgToPdf.Checked
+80:     optMsgPrompt.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked) And chkConvertMsgToPdf.Checked
 
-90:     optZipOwnPDFs.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked)
-100:    optZipOnePDF.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked)
-110:    optZipPrompt.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked)
+90:     optZipOwnPDFs.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked) And chkConvertZipToPdf.Checked
+100:    optZipOnePDF.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked) And chkConvertZipToPdf.Checked
+110:    optZipPrompt.Enabled = Not (optConvertNewAttachmentToPdfNothing.Checked) And chkConvertZipToPdf.Checked
 120:    Exit Sub
 
 ERROR_ROUTINE:
@@ -727,6 +729,7 @@ ERROR_ROUTINE:
 20:     Dim strProfileToEdit As String = ""
 
 30:     strProfileToEdit = InputBox("Enter a name for the Profile", "New Profile", "Profile1")
+        If strProfileToEdit = "" Then Exit Sub
 
 40:     frmProfile = New frmBates
 
