@@ -332,12 +332,14 @@ Error_Handler:
 70:     Me.lblEncryptionAlgorithm.Enabled = chkAdvancedEncryptionSettings.Checked
 80:     Me.lblEncryptionKeyLenth.Enabled = chkAdvancedEncryptionSettings.Checked
 
-90:     optRC4_CheckedChanged(Nothing, Nothing)
-100:    optAES_CheckedChanged(Nothing, Nothing)
-
 40:     Me.opt40bits.Enabled = chkAdvancedEncryptionSettings.Checked
 50:     Me.opt128bits.Enabled = chkAdvancedEncryptionSettings.Checked
 60:     Me.opt256bits.Enabled = chkAdvancedEncryptionSettings.Checked
+
+        If chkAdvancedEncryptionSettings.Checked Then
+90:         optRC4_CheckedChanged(Nothing, Nothing)
+100:        optAES_CheckedChanged(Nothing, Nothing)
+        End If
 
 
 110:    Exit Sub
