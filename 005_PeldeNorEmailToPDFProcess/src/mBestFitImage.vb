@@ -56,7 +56,9 @@ Public Module mBestFitImage
 220:            Dim objImageSize As SelectPdf.PdfCustomPageSize = Nothing
 230:            objImageSize = GetImageSize(intPaperSize)
 
-240:            m_bmp = ScaleImage(m_bmp, objImageSize.Height, objImageSize.Width)
+240:            Dim objScaledBmp As Drawing.Bitmap = DirectCast(ScaleImage(m_bmp, objImageSize.Height, objImageSize.Width), Drawing.Bitmap)
+                m_bmp.Dispose()
+                m_bmp = objScaledBmp
 
 250:            objImageSize = Nothing
 260:        End If
@@ -65,7 +67,9 @@ Public Module mBestFitImage
 280:        bestFitHeight = CInt(m_bmp.Height)
 290:        If bestFitWidth >= 1580 Or bestFitHeight >= 1008 Then
 300:            Dim pdfRect As New RectangleF(0.0F, 0.0F, 1580, 1008)
-310:            m_bmp = ScaleImage(m_bmp, pdfRect.Height, pdfRect.Width)
+310:            Dim objCappedBmp As Drawing.Bitmap = DirectCast(ScaleImage(m_bmp, pdfRect.Height, pdfRect.Width), Drawing.Bitmap)
+                m_bmp.Dispose()
+                m_bmp = objCappedBmp
 320:            pdfRect = Nothing
 330:            bestFitWidth = CInt(m_bmp.Width)
 340:            bestFitHeight = CInt(m_bmp.Height)
@@ -105,7 +109,9 @@ Error_Handler:
 70:     m_LoadFormat = mFreeImage.getFreeImageFormat(strImagePath, flag)
 80:     m_bmp = FreeImageAPI.FreeImage.LoadBitmap(strImagePath, FreeImageAPI.FREE_IMAGE_LOAD_FLAGS.DEFAULT, m_LoadFormat)
 90:     If Not m_bmp Is Nothing Then
-100:        m_bmp = ScaleImage(m_bmp, FIXED_HEIGHT, FIXED_WIDTH)
+100:        Dim objScaledBmp As Drawing.Bitmap = DirectCast(ScaleImage(m_bmp, FIXED_HEIGHT, FIXED_WIDTH), Drawing.Bitmap)
+            m_bmp.Dispose()
+            m_bmp = objScaledBmp
 110:        bestFitWidth = CInt(m_bmp.Width)
 120:        bestFitHeight = CInt(m_bmp.Height)
 
@@ -163,8 +169,10 @@ Error_Handler:
 70:             intHgt = CInt((intWid / OldImage.Width) * OldImage.Height)
 80:         End If
 90:     Else
-100:        intWid = OldImage.Width
-110:        intHgt = OldImage.Height
+            If OldImage.Height <= TargetHeight Then
+100:            intWid = OldImage.Width
+110:            intHgt = OldImage.Height
+            End If
 120:    End If
 
         ' The new image is returned.
