@@ -80,11 +80,11 @@ Partial Module mMain
                         ' not change how many nodes are visited; lngTotalItems keeps the real
                         ' total for progress.
                         i = objNodes.Item(j).ChildNodes.Item(0).ChildNodes(0).InnerText
-                        ' From here on, errors in this and every later item are skipped and
-                        ' execution continues; only failures before this point reach EXPORT_ERROR.
-                        On Error Resume Next
+                        ' Failures while reading or converting this item reach EXPORT_ERROR; an
+                        ' empty element, such as the folder of a mail without attachments, reads "".
+                        On Error GoTo EXPORT_ERROR
 
-                        strEmailPath = objNodes.Item(j).ChildNodes.Item(1).ChildNodes(0).InnerText
+                        strEmailPath = objNodes.Item(j).ChildNodes.Item(1).InnerText
 
 
                         strRootFolder = fncClearEndSlash(GetWindowsTempEpoSubFolder()) & "\"
@@ -105,14 +105,14 @@ Partial Module mMain
                         End If
 
 
-                        On Error Resume Next
+                        On Error GoTo EXPORT_ERROR
                         ' Child positions are fixed: 1 RTF message path, 2 MAPI file name, 3 POP3
                         ' body, 4 attachment path, 5 subject.
-                        strFullPath = objNodes.Item(j).ChildNodes.Item(4).ChildNodes(0).InnerText
-                        strEmailSubjectFromAddin = objNodes.Item(j).ChildNodes.Item(5).ChildNodes(0).InnerText
+                        strFullPath = objNodes.Item(j).ChildNodes.Item(4).InnerText
+                        strEmailSubjectFromAddin = objNodes.Item(j).ChildNodes.Item(5).InnerText
 
-                        strFileNameMapiMail = objNodes.Item(j).ChildNodes.Item(2).ChildNodes(0).InnerText
-                        strBodyPop3Mail = objNodes.Item(j).ChildNodes.Item(3).ChildNodes(0).InnerText
+                        strFileNameMapiMail = objNodes.Item(j).ChildNodes.Item(2).InnerText
+                        strBodyPop3Mail = objNodes.Item(j).ChildNodes.Item(3).InnerText
 
                         'convert RTF to word "AssociatedStickyFile"
                         If intChosenPDFStickyFile = enPDFExportMode.ExportToEmbeddedWord Then
