@@ -83,13 +83,15 @@ Partial Module mMain
                 If LCase(GetExtensionNameWithoutDotFromFileName(SourceFile)) = "xml" Then
                     Dim strTask As String
 
-                    ' Resume Next stays in effect through this whole XML branch, so a missing
+                    ' Resume Next stays in effect while this XML branch reads its tokens, so a missing
                     ' trailing token skips its assignment and the field keeps its current value.
                     On Error Resume Next
                     strTask = vCommand(1)
                     If strTask = "StickyPDF" Then
                         PdfMode = ePdfMode.eEmbed
                         intChosenPDFStickyFile = vCommand(2)
+                        Err.Clear()
+                        On Error GoTo ErrorHandler
                         WorkMode = eBatchMode.eBatchPDFEmbed
 
                         frmOutlookAlert = New fOutlookAlert
@@ -175,6 +177,8 @@ Partial Module mMain
 
                         ' All mode fields are set before ShowDialog, which blocks until the form
                         ' closes; subEnd runs only after that.
+                        Err.Clear()
+                        On Error GoTo ErrorHandler
                         WorkMode = eBatchMode.eBatchPDF
 
                         frmOutlookAlert = New fOutlookAlert
@@ -201,6 +205,7 @@ Partial Module mMain
                         strEmailSubjectFromAddin = DecodeFriendlyCommandParameter(vCommand(6))
 
                         Err.Clear()
+                        On Error GoTo ErrorHandler
 
                         ' The embed runs only when both IDs are present; otherwise no form is
                         ' shown and the process goes straight to subEnd.
