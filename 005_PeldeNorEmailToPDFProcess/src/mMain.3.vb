@@ -45,12 +45,12 @@ Partial Module mMain
 100:            If My.Computer.FileSystem.FileExists(strTempFilename) Then
 110:                On Error Resume Next
 120:                SafeFileDelete(strTempFilename)
-                    ' On Error Resume Next stays in force for the rest of the function, so later
-                    ' failures are skipped instead of reaching L1.
+                    ' A failed delete is skipped; later failures reach L1 again.
                     Err.Clear()
+                    On Error GoTo L1
 130:            End If
 140:            If My.Computer.FileSystem.FileExists(strTempPath) Then
-150:                SafeFileRename(strTempPath, strTargetFileName)
+150:                My.Computer.FileSystem.RenameFile(strTempPath, strTargetFileName)
 160:                strTargetFilePath = fncGetFolderPath(strTempPath)
 170:                strRenameOutputTmpToPdfRet = mPDFMerger.fncClearEndSlash(strTargetFilePath) & "\" & strTargetFileName
 180:            End If
@@ -61,10 +61,11 @@ Partial Module mMain
 230:                On Error Resume Next
 240:                SafeFileDelete(strTempFilename)
                     Err.Clear()
+                    On Error GoTo L1
 250:            End If
 
 260:            If My.Computer.FileSystem.FileExists(strTempPath) Then
-270:                SafeFileRename(strTempPath, strTargetFileName)
+270:                My.Computer.FileSystem.RenameFile(strTempPath, strTargetFileName)
 280:                strTargetFilePath = fncGetFolderPath(strTempPath)
 290:                strRenameOutputTmpToPdfRet = mPDFMerger.fncClearEndSlash(strTargetFilePath) & "\" & strTargetFileName
 300:            End If
@@ -72,9 +73,10 @@ Partial Module mMain
 320:    End If
 330:    Return strRenameOutputTmpToPdfRet
 340:    Exit Function
-' The handler reports both paths. The function then returns Nothing, not the input path.
+' The handler reports both paths. The function then returns the input path.
 L1:
 350:    subGlobalErrorHandler(Err.Description & vbNewLine & "Outputfile=" & strTempPath & vbNewLine & "strFinalPDFName=" & strTargetFileName, Err.Number, Erl, "FileToPDFMain.RenameOutputTmpToPdf")
+        Return strTempPath
     End Function
 
     ''' <summary>
@@ -332,9 +334,11 @@ L0:
 1150:               My.Computer.FileSystem.DeleteDirectory(strAttachmentsTempFolderPath, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
 1160:           End If
 1170:           Err.Clear()
+                On Error GoTo L0
 1180:       End If
 
             'Rename Output TMP to PDF
+            Dim strOriginBeforeRename As String = OriginDestinationFile
 1190:       OriginDestinationFile = RenameOutputTmpToPdf(OriginDestinationFile)
 
 1200:       If Not blnForward Then
@@ -357,6 +361,7 @@ L0:
 1310:       End If
 
             '------- Renaming Output TMP to PDF For AttachmentsPDFlist
+            Dim strAttachmentsPDFListBeforeRename As String = strAttachmentsPDFList
 1320:       If intChosenPDFExportFile <> enPDFExportMode.FilesToPDFsWithoutAttachments Then
 1330:           If InStr(strAttachmentsPDFList, vbNewLine) > 0 Then
 1340:               Dim strAttachmentIdx As String = ""
@@ -384,6 +389,13 @@ L0:
 
             'Inform Interface for display only
 1560:       If blnWordGenerated And blnForward = False Then
+                If strFileName = strOriginBeforeRename Then
+                    strFileName = OriginDestinationFile
+                ElseIf strFileName = fncGetFileName(strOriginBeforeRename) Then
+                    strFileName = fncGetFileName(OriginDestinationFile)
+                ElseIf strFileName = strAttachmentsPDFListBeforeRename Then
+                    strFileName = strAttachmentsPDFList
+                End If
 1570:           Call subSendMessage("DOC_GENERATED|" & strWordFormat & "|" & strFileName & "|")
 
 1580:           If objGlobalSettings.intOpenOutputFolder Then
