@@ -52,9 +52,9 @@ Partial Module mMain
 
         End If
 
-        ' From here export depends only on intExportAttachmentsToPDF; any nonzero value enables
+        ' Export also requires intExportAttachmentsToPDF; any nonzero value enables
         ' it.
-        blnExportPDFs = CBool(objGlobalSettings.intExportAttachmentsToPDF)
+        blnExportPDFs = blnExportPDFs AndAlso CBool(objGlobalSettings.intExportAttachmentsToPDF)
 
         If blnExportPDFs = True Then
 
