@@ -306,7 +306,7 @@ Partial Module mMain
             'Merge Attachments
             ' here we will consolidate all attachment pdf
 
-1640:       If intConvertedPdfs <= 1 Then
+1640:       If intConvertedPdfs = 1 Then
 
 1650:           If intChosenPDFExportFile = mGlobal.enPDFExportMode.AllAvailableAttachmentsIntoOne Then
 
@@ -467,7 +467,7 @@ ErrorHandler:
 
                         ' For copied PDFs the overwrite policy is applied first and then path
                         ' truncation, so the truncated name is the one checked against the copy. A
-                        ' failed copy leaves the path empty before the tag is added.
+                        ' failed copy leaves the path empty, and no tag is added.
                         strReturnValue = mStringHandling.GetFileNamePathAfterOverwritePolicy(strReturnValue)
 
 750:                    strReturnValue = mFileHandling.GetTruncatedFullFilePath(strReturnValue)
@@ -488,7 +488,7 @@ ErrorHandler:
 
 810:                End If
 
-820:                strReturnValue = strReturnValue & ".PASSWORD"
+820:                If strReturnValue <> "" Then strReturnValue = strReturnValue & ".PASSWORD"
 
 830:            End If
 
