@@ -59,14 +59,9 @@ Partial Module mMain
 							' through ProcError.
 							On Error Resume Next
 							strFileContent = My.Computer.FileSystem.ReadAllText(objFile.FullName)
-							' Only the exact lowercase, uppercase and capitalised tags without
-							' attributes are wrapped; other forms pass through unchanged.
-							strFileContent = Replace(strFileContent, "<style>", "<!-- <style>")
-							strFileContent = Replace(strFileContent, "<STYLE>", "<!-- <STYLE>")
-							strFileContent = Replace(strFileContent, "<Style>", "<!-- <Style>")
-							strFileContent = Replace(strFileContent, "</style>", "</style> -->")
-							strFileContent = Replace(strFileContent, "</STYLE>", "</STYLE> -->")
-							strFileContent = Replace(strFileContent, "</Style>", "</Style> -->")
+							' Each style block, in any letter case and with or without attributes, is
+							' wrapped whole; comment markers inside it are dropped so the wrap stays matched.
+							strFileContent = Text.RegularExpressions.Regex.Replace(strFileContent, "(<style\b[^>]*>)([\s\S]*?)(</style\s*>)", Function(m As Text.RegularExpressions.Match) "<!-- " & m.Groups(1).Value & m.Groups(2).Value.Replace("<!--", "").Replace("-->", "") & m.Groups(3).Value & " -->", Text.RegularExpressions.RegexOptions.IgnoreCase)
 							' This rewrites the attachment file in place before it is converted.
 							My.Computer.FileSystem.WriteAllText(objFile.FullName, strFileContent, False)
 							Err.Clear()
