@@ -526,6 +526,7 @@ Partial Module mMain
                                             End If
 
                                             Err.Clear()
+                                            On Error GoTo L1
                                         End If
                                     End If
 
