@@ -552,8 +552,8 @@ PROC_ERR:
             If Not intChosenPDFExportFile = enPDFExportMode.EmbedAttachmentsInOnePDF Then
                 AddPageNumberAndFooterCaption(strFinalOutputFile, False, "")
             End If
-            ' False keeps the unprotected PDF next to the protected one.
-            strFinalOutputFile = ProcessPasswordAction(strFinalOutputFile, False, "")
+            ' True removes the unprotected PDF once the protected one is written.
+            strFinalOutputFile = ProcessPasswordAction(strFinalOutputFile, True, "")
         End If
         Return strFinalOutputFile
 PROC_EXIT:
