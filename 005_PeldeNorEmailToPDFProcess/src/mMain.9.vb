@@ -29,6 +29,7 @@ Partial Module mMain
                 Err.Clear()
                 Exit Sub
             End If
+            On Error GoTo L1
         End If
 
         ' Only this mode renders the email itself to PDF first. In other modes
@@ -310,6 +311,7 @@ L0:
             If My.Computer.FileSystem.FileExists(newTempFile) = True Then My.Computer.FileSystem.DeleteFile(newTempFile)
 
             Err.Clear()
+            On Error GoTo L2
             blOutputSingleFile = False
         ElseIf intChosenPDFStickyFile = mGlobal.enPDFExportMode.WholeEmailAndAttachmentsPDF Then
             ' The email PDF is renamed so its name carries the attachment count in brackets. That
@@ -331,14 +333,15 @@ L0:
 
         If intChosenPDFStickyFile <> mGlobal.enPDFExportMode.IndividualFilesConversionToPDF Then
             ' With 0 or 1 converted file, nothing is merged. The single file is copied to the
-            ' output name and the add-in is told directly. Copy errors are ignored and the message
-            ' is sent regardless.
+            ' output name and the add-in is told directly. With no converted file nothing is
+            ' copied or sent. Copy errors are ignored and the message is sent regardless.
             If intEmbedCounter <= 1 Then
-                If intChosenPDFStickyFile = mGlobal.enPDFExportMode.AllAttachmentsPDF Then
+                If intChosenPDFStickyFile = mGlobal.enPDFExportMode.AllAttachmentsPDF And strPDFMergedAttachmentsFilePath <> "" Then
                     On Error Resume Next
                     newTempFile = mFileHandling.GetTruncatedFullFilePath(newTempFile)
                     My.Computer.FileSystem.CopyFile(strPDFMergedAttachmentsFilePath, newTempFile, True)
                     Err.Clear()
+                    On Error GoTo L2
                     ' Clearing the list keeps the merger below from running for this case.
                     strPDFMergedAttachmentsFilePath = ""
                     strResultFilePath = newTempFile
