@@ -71,8 +71,8 @@ Public Module mPDFMerger
         ' From here on, a failing statement is skipped instead of reaching L1, so absent trailing
         ' fields keep their defaults. This stays in force through the merge call.
         On Error Resume Next
-        ' The append flag is read only when the command has at least seven fields.
-        If UBound(arrDocuments) >= 6 Then
+        ' The append flag is read only when the command has at least six fields.
+        If UBound(arrDocuments) >= 5 Then
             blnAppendMode = arrDocuments(5)
         End If
 
@@ -776,8 +776,23 @@ L4:
 
         ' The current bookmark name is added to the message to show which source failed.
         Call subGlobalErrorHandler(Err.Description & vbCrLf & strBookmarkName, Err.Number, Erl, "DocumentProcess.CombinePdfs")
+        Call CloseMergeDocuments(colExistingPdfMsgFiles, objNewPdf)
 
     End Function
+
+    Private Sub CloseMergeDocuments(colReaders As Collection, objDocument As PdfDocument)
+        On Error Resume Next
+        If Not colReaders Is Nothing Then
+            For Each objItem As Object In colReaders
+                CType(objItem, PdfDocument).Close()
+            Next
+            colReaders.Clear()
+        End If
+        If Not objDocument Is Nothing Then
+            objDocument.Close()
+        End If
+        Err.Clear()
+    End Sub
 
     ''' <summary>
     ''' Returns the trimmed text after " --- ", or the whole trimmed name when there is no
@@ -1530,7 +1545,8 @@ L0:
         On Error GoTo L1
 
         Dim objRotateFlipType As RotateFlipType = RotateFlipType.RotateNoneFlipNone
-        Dim objBitmap As System.Drawing.Bitmap = CType(System.Drawing.Image.FromStream(New MemoryStream(File.ReadAllBytes(sImageFilePath))), System.Drawing.Bitmap)
+        Dim objImageStream As New MemoryStream(File.ReadAllBytes(sImageFilePath))
+        Dim objBitmap As System.Drawing.Bitmap = CType(System.Drawing.Image.FromStream(objImageStream), System.Drawing.Bitmap)
         Dim arrProperties As System.Drawing.Imaging.PropertyItem() = objBitmap.PropertyItems
         Dim blnRotated As Boolean = False
 
@@ -1552,13 +1568,20 @@ L0:
 
         If objRotateFlipType <> RotateFlipType.RotateNoneFlipNone Then
             objBitmap.RotateFlip(objRotateFlipType)
+            Dim objOrientation As System.Drawing.Imaging.PropertyItem = objBitmap.GetPropertyItem(274)
+            objOrientation.Value = BitConverter.GetBytes(CShort(1))
+            objBitmap.SetPropertyItem(objOrientation)
             File.Delete(sImageFilePath)
             objBitmap.Save(sImageFilePath, System.Drawing.Imaging.ImageFormat.Jpeg)
             blnRotated = True
         End If
 
+        objBitmap.Dispose()
+        objImageStream.Dispose()
         Return blnRotated
 L1:
+        If Not objBitmap Is Nothing Then objBitmap.Dispose()
+        If Not objImageStream Is Nothing Then objImageStream.Dispose()
         Err.Clear()
     End Function
 
