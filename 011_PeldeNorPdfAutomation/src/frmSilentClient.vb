@@ -7,7 +7,7 @@ Public Class frmSilentClient
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call.
-        SetDesktopLocation(My.Computer.Screen.WorkingArea.Width - Me.Width, My.Computer.Screen.WorkingArea.Height - Me.Height)
+        SetDesktopLocation(My.Computer.Screen.WorkingArea.Right - Me.Width, My.Computer.Screen.WorkingArea.Bottom - Me.Height)
     End Sub
 
     Private Sub frmSilentClient_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
