@@ -19,7 +19,7 @@ Public Class fOutlookAlert
         lblMessage.Parent = ImgMsnBG
         lblMessage.BackColor = Color.Transparent
 
-        SetDesktopLocation(My.Computer.Screen.WorkingArea.Width - Width, My.Computer.Screen.WorkingArea.Height - Height)
+        SetDesktopLocation(My.Computer.Screen.WorkingArea.Width - Width, My.Computer.Screen.WorkingArea.Height)
 
 60:     Err.Clear()
     End Sub
