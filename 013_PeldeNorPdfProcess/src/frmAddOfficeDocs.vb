@@ -181,7 +181,8 @@ L0:
     ''' with a random seven-character name, and its thumbnails are then loaded. In multi-file mode,
     ''' each checked non-PDF file is converted into one shared random temp folder, with the output
     ''' named after the source file name plus ".pdf". PDF files are used as they are. Insert(0, ...)
-    ''' leaves newPdfCollection in reverse order of sourcePdfCollection.
+    ''' leaves newPdfCollection in reverse order of sourcePdfCollection. Cancel and Exit close the
+    ''' dialog at once; the controls are then left alone, as their handles are gone.
     ''' </summary>
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As DoWorkEventArgs) Handles BackgroundWorker1.DoWork
 10:     On Error GoTo L0
@@ -202,7 +203,7 @@ L0:
 140:                LoadedDoc.Close()
 150:                ReleaseCOM(LoadedDoc, True)
 160:                LoadedDoc = Nothing
-170:                lblWarning.Text = intTotalPdfPages & " pages of " & fncGetFileName(strSourceFile) & " ready for insertion." & vbNewLine & vbNewLine & "Click 'Insert' to proceed."
+170:                If IsHandleCreated Then Me.Invoke(New MethodInvoker(AddressOf ShowPagesReady))
 180:            End If
 190:        Else
 200:            PdfFileTobeAdded = strSourceFile
@@ -232,7 +233,9 @@ L0:
                         ' The folder is created only when the first non-PDF file needs it.
                         My.Computer.FileSystem.CreateDirectory(NewTemp)
                     End If
-360:                newPdfFile = fncClearEndSlash(NewTemp) & "\" & fncGetFileName(s) & ".pdf"
+360:                newPdfFile = fncClearEndSlash(NewTemp) & "\" & CStr(k)
+                    My.Computer.FileSystem.CreateDirectory(newPdfFile)
+                    newPdfFile = newPdfFile & "\" & fncGetFileName(s) & ".pdf"
 370:                newPdfFile = mMain.FileToPDF(s, newPdfFile, False, False, "")
 380:            Else
 390:                newPdfFile = s
@@ -364,7 +367,6 @@ L0:
 
 60:     Dim newitem As ListViewItem = Nothing
 70:     Dim pageList As List(Of ListViewItem) = New List(Of ListViewItem)
-80:     lvPages.LargeImageList = ilBlank
 90:     For i As Integer = 1 To intTotalPdfPages
 100:        newitem = New ListViewItem(New String() {CStr(i)})
 110:        newitem.ImageKey = "empty"
@@ -372,7 +374,7 @@ L0:
 130:        newitem.Checked = True
 140:        pageList.Add(newitem)
 150:    Next
-160:    lvPages.Items.AddRange(pageList.ToArray)
+160:    If IsHandleCreated Then Me.Invoke(New Action(Of ListViewItem())(AddressOf AddPageItems), New Object() {pageList.ToArray})
 170:    pageList.Clear()
 180:    pageList = Nothing
 
@@ -421,8 +423,7 @@ L0:
 510:
 520:        Next
 530:        blnLoading = False
-540:        lblWarning.Text = lvPages.CheckedItems.Count & " pages out of " & lvPages.Items.Count & " selected for insertion." & vbNewLine & vbNewLine & "Click 'Insert' to proceed."
-            lblWarning.ForeColor = Color.Green
+540:        If IsHandleCreated Then Me.Invoke(New MethodInvoker(AddressOf ShowCheckedPagesCount))
         End If
 560:    rasterizer = Nothing
 
@@ -474,15 +475,7 @@ L0:
 
 280:    On Error GoTo L4
 290:    If Not images2 Is Nothing Then
-300:        ilPages.Images.AddRange(images2)
-310:        If StartPage = 1 Then
-320:            lvPages.LargeImageList = ilPages
-330:        End If
-340:        For Each img As Image In images2
-350:            ilPages.Images.SetKeyName(intImageKey, CStr(intImageKey))
-360:            lvPages.Items(intImageKey).ImageKey = CStr(intImageKey)
-370:            intImageKey = intImageKey + 1
-380:        Next
+300:        If IsHandleCreated Then intImageKey = CInt(Me.Invoke(New Func(Of Drawing.Image(), Integer, Integer, Integer)(AddressOf AddPageImages), images2, StartPage, intImageKey))
 390:        If Not images2 Is Nothing Then
                 ReleaseCOM(images2, True)
                 images2 = Nothing
@@ -495,6 +488,33 @@ L4:
 490:    mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl, "frmAddOfficeDocs.LoadPagesInBatch")
         ' After a handled error the result is False, so the caller goes on with the next batch.
         Return False
+    End Function
+
+    Private Sub ShowPagesReady()
+        lblWarning.Text = intTotalPdfPages & " pages of " & fncGetFileName(strSourceFile) & " ready for insertion." & vbNewLine & vbNewLine & "Click 'Insert' to proceed."
+    End Sub
+
+    Private Sub AddPageItems(items As ListViewItem())
+        lvPages.LargeImageList = ilBlank
+        lvPages.Items.AddRange(items)
+    End Sub
+
+    Private Sub ShowCheckedPagesCount()
+        lblWarning.Text = lvPages.CheckedItems.Count & " pages out of " & lvPages.Items.Count & " selected for insertion." & vbNewLine & vbNewLine & "Click 'Insert' to proceed."
+        lblWarning.ForeColor = Color.Green
+    End Sub
+
+    Private Function AddPageImages(images As Drawing.Image(), StartPage As Integer, intImageKey As Integer) As Integer
+        ilPages.Images.AddRange(images)
+        If StartPage = 1 Then
+            lvPages.LargeImageList = ilPages
+        End If
+        For Each img As Image In images
+            ilPages.Images.SetKeyName(intImageKey, CStr(intImageKey))
+            lvPages.Items(intImageKey).ImageKey = CStr(intImageKey)
+            intImageKey = intImageKey + 1
+        Next
+        Return intImageKey
     End Function
 
     Private Sub chkAll_CheckedChanged(sender As Object, e As EventArgs) Handles chkAll.CheckedChanged

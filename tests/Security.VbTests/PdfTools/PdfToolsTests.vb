@@ -104,6 +104,23 @@ Public Class PdfToolsTests
         Assert.Contains("Text of chapter Four.", PageText(strPdf & ".pdf", 4))
     End Sub
 
+    ''' <summary>Two documents of the same name from two folders are inserted together.</summary>
+    <Fact>
+    Public Sub InsertedDocumentsOfTheSameNameEachBringTheirOwnPage()
+        Dim strPdf As String = objPdfs.CopyOf("Sample.pdf")
+        Dim strNotes As String = ""
+        For Each strNote As String In {"first", "second"}
+            Dim strFile As String = Path.Combine(NewTempDir(), "note.txt")
+            File.WriteAllText(strFile, "The " & strNote & " note")
+            strNotes &= " """ & strFile & """"
+        Next
+        RunAction("OpenOrganizePdf", strPdf, Click("cmdInsertFiles"), Type(Trim(strNotes)), Click("cmdSave"), Click("cmdSave"))
+
+        Assert.Equal(6, PageCount(strPdf))
+        Assert.Contains("The first note", PdfText(strPdf))
+        Assert.Contains("The second note", PdfText(strPdf))
+    End Sub
+
     <Fact>
     Public Sub PageNumbersAreWrittenAtTheChosenPlace()
         Dim strPdf As String = objPdfs.CopyOf("Sample.pdf")
