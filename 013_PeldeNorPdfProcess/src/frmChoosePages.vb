@@ -150,6 +150,7 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 20:     cmdCancel.Enabled = True
 30:     cmdSave.Enabled = True
 40:     pb.Visible = False
+45:     blnLoading = False
 50:     Exit Sub
 L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Erl(), "frmChoosePages.BackgroundWorker1_RunWorkerCompleted")
     End Sub
@@ -182,7 +183,7 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 170:         Me.ilPages.Images.Clear()
 180:     End If
 
-200:    Me.pb.Visible = True
+200:    Me.pb.Visible = BackgroundWorker1.IsBusy
 210:    Exit Sub
 L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Erl(), "frmChoosePages.ResetAll")
     End Sub
@@ -208,7 +209,7 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 100:    Dim pdfDoc As PdfDocument = Nothing
         Dim rasterizer As SelectPdf.PdfRasterizer
 130:    If mPDF.TryPasswordProtectedPDF(pdfDoc, LoadedPdfFile, Me.OpenPassword, False) = False Then
-140:        Me.lblWarning.Text = "Invalid Password"
+140:        Me.Invoke(New Action(Of Control, String)(AddressOf SetControlText), Me.lblWarning, "Invalid Password")
 150:    Else
 160:        If Me.OpenPassword <> "" Then
 170:            If dicPdfFiles.ContainsKey(LoadedPdfFile) = False Then
@@ -227,7 +228,7 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 290:        pdfDoc.Close()
 300:        pdfDoc = Nothing
 
-310:        Me.lvPages.LargeImageList = Me.ilBlank
+310:        Me.Invoke(New Action(Of ImageList)(AddressOf SetPagesImageList), Me.ilBlank)
 320:        Dim item As ListViewItem = Nothing
 330:        Dim pdfItems As New List(Of ListViewItem)
 340:        For i As Integer = 1 To intTotalPdfPages
@@ -239,7 +240,7 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 400:            End If
 410:            pdfItems.Add(item)
 420:        Next
-430:        Me.lvPages.Items.AddRange(pdfItems.ToArray)
+430:        Me.Invoke(New Action(Of ListViewItem())(AddressOf AddPageItems), New Object() {pdfItems.ToArray})
 440:        pdfItems.Clear()
 450:        pdfItems = Nothing
 
@@ -247,7 +248,7 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 470:        Dim strNewPassword As String = ""
 480:        If mSelectPdf.TryPasswordProtectedPDF_SelectPdf(rasterizer, LoadedPdfFile, Me.OpenPassword, strNewPassword) = False Then
 500:        Else
-510:            Me.pb.Visible = True
+510:            Me.Invoke(New Action(Of Control, Boolean)(AddressOf SetControlVisible), Me.pb, True)
 
 540:            Dim intBatchCounter1 As Decimal = intTotalPdfPages / 300
 550:            Dim counter As Integer = System.Convert.ToInt32(Decimal.Ceiling(intBatchCounter1))
@@ -279,7 +280,7 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 780:                    Exit For
 790:                End If
 820:            Next
-830:            Me.lblCaption.Text = Replace(mFileHandling.fncGetFileName(LoadedPdfFile), ".pdf.tmp", ".pdf") & " (" & intTotalPdfPages & " pages)"
+830:            Me.Invoke(New Action(Of Control, String)(AddressOf SetControlText), Me.lblCaption, Replace(mFileHandling.fncGetFileName(LoadedPdfFile), ".pdf.tmp", ".pdf") & " (" & intTotalPdfPages & " pages)")
 
 840:            blnLoading = False
 850:        End If
@@ -293,8 +294,8 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
     ''' Renders pages StartPage to EndPage and adds them to ilPages. Each image is keyed by its
     ''' running index intImageKey, which must equal the lvPages item index of that page, so batches
     ''' must arrive in page order. intImageKey is ByRef and carries across batches: after pages 1 to
-    ''' 300 it is 300, and the next batch starts at key 300. Returns True only when the reopen
-    ''' without a password fails.
+    ''' 300 it is 300, and the next batch starts at key 300. Returns True when the reopen
+    ''' without a password fails, or when a batch cannot be rendered.
     ''' </summary>
     Private Function LoadPagesInBatch(ByVal LoadedPdfFile As String, ByRef rasterizer As SelectPdf.PdfRasterizer, ByVal StartPage As Integer, ByVal EndPage As Integer, ByRef intImageKey As Integer) As Boolean
 10:     On Error GoTo L4
@@ -326,17 +327,19 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 250:        rasterizer.ColorSpace = SelectPdf.PdfRasterizerColorSpace.Default
 260:        images = rasterizer.ConvertToImages()
 
+        ElseIf Err.Number <> 0 Then
+            mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Erl(), "frmChoosePages.LoadPagesInBatch")
+            Return True
 270:    End If
 280:    If images Is Nothing = False Then
 290:        On Error GoTo L4
-300:        Me.ilPages.Images.AddRange(images)
+300:        Me.Invoke(New Action(Of Image())(AddressOf AddPageImages), New Object() {images})
 310:        If StartPage = 1 Then
-320:            Me.lvPages.LargeImageList = Me.ilPages
+320:            Me.Invoke(New Action(Of ImageList)(AddressOf SetPagesImageList), Me.ilPages)
 330:        End If
 
 340:        For Each imgNew As Image In images
-350:            Me.ilPages.Images.SetKeyName(intImageKey, intImageKey)
-360:            Me.lvPages.Items(intImageKey).ImageKey = intImageKey
+350:            Me.Invoke(New Action(Of Integer)(AddressOf SetPageImageKey), intImageKey)
 370:            intImageKey += 1
 380:        Next
 
@@ -353,6 +356,25 @@ L2:
 ' goes on with the next batch.
 L4:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Erl(), "frmChoosePages.LoadPagesInBatch")
     End Function
+    Private Sub SetControlText(ByVal ctl As Control, ByVal strText As String)
+        ctl.Text = strText
+    End Sub
+    Private Sub SetControlVisible(ByVal ctl As Control, ByVal blnVisible As Boolean)
+        ctl.Visible = blnVisible
+    End Sub
+    Private Sub SetPagesImageList(ByVal il As ImageList)
+        Me.lvPages.LargeImageList = il
+    End Sub
+    Private Sub AddPageItems(ByVal items As ListViewItem())
+        Me.lvPages.Items.AddRange(items)
+    End Sub
+    Private Sub AddPageImages(ByVal images As Image())
+        Me.ilPages.Images.AddRange(images)
+    End Sub
+    Private Sub SetPageImageKey(ByVal intImageKey As Integer)
+        Me.ilPages.Images.SetKeyName(intImageKey, intImageKey)
+        Me.lvPages.Items(intImageKey).ImageKey = intImageKey
+    End Sub
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
 10:     Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
     End Sub
