@@ -175,6 +175,16 @@ L0:
         lvExistingFiles.Items.Clear()
         ilFiles.Images.Clear()
 
+        ' ilFiles is shared with lvNewFiles, so the icons of queued files are put back.
+        On Error Resume Next
+        For Each newItem As ListViewItem In lvNewFiles.Items
+            If Not ilFiles.Images.ContainsKey(newItem.ImageKey) Then
+                ilFiles.Images.Add(newItem.ImageKey, FileAssociatedIcon.GetIconForExtension(newItem.ImageKey, ShellIconSize.SmallIcon))
+            End If
+        Next
+        Err.Clear()
+        On Error GoTo L0
+
         intFilesCount = document.EmbeddedFiles.Count
 
         ' This gives for example "report.pdf (3 files)".
@@ -201,6 +211,7 @@ L0:
                         ilFiles.Images.Add(strType, ico)
 
                         Err.Clear()
+                        On Error GoTo L0
 
                     End If
 
@@ -470,7 +481,7 @@ L0:
                     Dim strFileName As String = ""
                     Dim bolContinue As Boolean = True
 
-                    SFD.FileName = GetFileNameWithoutExtension(LvItem.Text)
+                    SFD.FileName = LvItem.Text
                     SFD.Filter = "All files (*.*)|*.*"
                     If My.Computer.FileSystem.DirectoryExists(strDefaultFolder) Then
                         SFD.InitialDirectory = strDefaultFolder
@@ -478,7 +489,7 @@ L0:
 
                     If SFD.ShowDialog = DialogResult.OK Then
                         If SFD.FileName <> "" Then
-                            strFileName = EnsurePDFExtension(SFD.FileName)
+                            strFileName = SFD.FileName
                         Else
                             bolContinue = False
                         End If

@@ -185,7 +185,8 @@ Public Class PdfToolsTests
     End Sub
 
     ''' <summary>
-    ''' The attachment is saved out, removed, and a new file is attached with a description.
+    ''' The attachment is saved out, alone under its own name and with all, removed, and a new file
+    ''' is attached with a description.
     ''' </summary>
     <Fact>
     Public Sub AttachmentsAreExtractedRemovedAddedAndDescribed()
@@ -194,9 +195,10 @@ Public Class PdfToolsTests
         objUISettings.PdfFileInsertion_LastSaveFolderUsed = strFolder
         objUISettings.SaveUIFileInsertion()
         Dim strPicture As String = Path.Combine(objPdfs.Folder, "red.png")
-        RunAction("OpenEmbedPdf", strPdf, Click("cbSaveAll"), Accept(), Pick("lvExistingFiles", 0), Click("cbDelete"), Accept(),
+        RunAction("OpenEmbedPdf", strPdf, Pick("lvExistingFiles", 0), Click("cbSave"), Accept(), Click("cbSaveAll"), Accept(), Pick("lvExistingFiles", 0), Click("cbDelete"), Accept(),
                   Click("cbChooseFiles"), Type(strPicture), Pick("lvNewFiles", 0), Click("cbAddDescription"), Type("Red picture"), Click("cmdSave"))
 
+        Assert.Equal({"note (1).txt", "note.txt"}, Directory.GetFiles(strFolder).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n, StringComparer.Ordinal))
         Assert.Equal("Note inside", File.ReadAllText(Path.Combine(strFolder, "note.txt")))
         Dim strAttachments As String = Tool("qpdf", "--list-attachments --verbose """ & strPdf & """")
         Assert.DoesNotContain("note.txt", strAttachments)
