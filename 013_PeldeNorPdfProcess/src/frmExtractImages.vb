@@ -27,6 +27,10 @@ Public Class frmExtractImages
     ''' Decides whether cmdSave is enabled once the worker completes.
     ''' </summary>
     Dim intTotalImagesFound As Integer = 0
+    ''' <summary>
+    ''' Set when the form is closed while the thumbnail worker runs; the close is repeated once it completes.
+    ''' </summary>
+    Dim blnCloseWhenDone As Boolean = False
 
 
     ''' <summary>
@@ -282,7 +286,7 @@ ErrHandler:
 290:            imageOptions.Format = GemBox.Pdf.ImageSaveFormat.Bmp
 300:            strFileExt = ".bmp"
 
-310:        Case "TIFF"
+310:        Case "TIFF", "TIFF Mutlipage"
 320:            imageOptions.Format = GemBox.Pdf.ImageSaveFormat.Tiff
 330:            strFileExt = ".tiff"
 
@@ -391,7 +395,7 @@ ErrHandler:
 320:            imageOptions.Format = GemBox.Pdf.ImageSaveFormat.Bmp
 330:            strFileExt = ".bmp"
 
-340:        Case "TIFF"
+340:        Case "TIFF", "TIFF Mutlipage"
 350:            imageOptions.Format = GemBox.Pdf.ImageSaveFormat.Tiff
 360:            strFileExt = ".tiff"
 
@@ -499,6 +503,7 @@ ErrHandler:
 90:     End If
 
 100:    tlpProgress.Visible = False
+        If blnCloseWhenDone Then Me.Close()
 
 110:    Exit Sub
 ErrHandler:
@@ -577,7 +582,7 @@ ErrHandler:
 150:    Next
 
 
-160:    lvPages.Items.AddRange(l.ToArray())
+160:    Me.Invoke(New Action(Of ListViewItem())(AddressOf lvPages.Items.AddRange), New Object() {l.ToArray()})
 170:    l.Clear()
 180:    l = Nothing
 
@@ -616,9 +621,9 @@ ErrHandler:
 
 490:    Next
 
-500:    lblWarning.Text = ""
+500:    Me.Invoke(New MethodInvoker(AddressOf lblWarning.ResetText))
 510:    rasterizer = Nothing
-520:    Call CountImagesInPdfPages()
+520:    Me.Invoke(New MethodInvoker(AddressOf CountImagesInPdfPages))
 
 530:    Exit Sub
 ErrHandler:
@@ -632,7 +637,7 @@ ErrHandler:
     ''' carries on from where this one stopped. ilPages must hold exactly one image ("empty") before
     ''' the first batch, so the n-th thumbnail added sits at position n and gets key "n". rasterizer
     ''' is ByRef so a rasterizer recreated after error 5 is used for the later batches. Returns True
-    ''' only when the file cannot be reopened after error 5, which makes the caller stop.
+    ''' when rasterizing fails with another error or the file cannot be reopened after error 5, which makes the caller stop.
     ''' </summary>
     Private Function LoadPagesInBatch(ByRef rasterizer As SelectPdf.PdfRasterizer,
                                       ByVal StartPage As Integer, ByVal EndPage As Integer,
@@ -660,7 +665,7 @@ ErrHandler:
 150:        rasterizer = New SelectPdf.PdfRasterizer()
 
             'we need to re-connect to this document as OutOfBoundException makes the object "Rasterizer" to be disposed
-160:        If mSelectPdf.TryPasswordProtectedPDF_SelectPdf(rasterizer, PdfFile, "", "") = False Then
+160:        If mSelectPdf.TryPasswordProtectedPDF_SelectPdf(rasterizer, PdfFile, correctPassword, "") = False Then
 180:            blnMemoryOutOfBoundException = True
 190:            GoTo Quit_Sub
 210:        End If
@@ -678,13 +683,19 @@ ErrHandler:
 
 290:    End If
 
+        If Err.Number <> 0 Then
+            Call mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl, "frmExtractImages.LoadPagesInBatch")
+            blnMemoryOutOfBoundException = True
+            GoTo Quit_Sub
+        End If
+
 300:    If Not arrTempImages Is Nothing Then
 310:        On Error GoTo ErrHandler
 
-460:        ilPages.Images.AddRange(arrTempImages)
+460:        Me.Invoke(New Action(Of System.Drawing.Image())(AddressOf ilPages.Images.AddRange), New Object() {arrTempImages})
 470:        For Each image In arrTempImages
-480:            ilPages.Images.SetKeyName(intImageKey + 1, intImageKey + 1)
-490:            lvPages.Items(intImageKey).ImageKey = intImageKey + 1
+480:            Me.Invoke(New Action(Of Integer, String)(AddressOf ilPages.Images.SetKeyName), intImageKey + 1, CStr(intImageKey + 1))
+490:            Me.Invoke(New Action(Of Integer, String)(AddressOf SetPageImageKey), intImageKey, CStr(intImageKey + 1))
 500:            intImageKey = intImageKey + 1
 510:        Next
 
@@ -705,6 +716,13 @@ ErrHandler:
 660:    Call mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl, "frmExtractImages.LoadPagesInBatch")
 
     End Function
+
+    ''' <summary>
+    ''' Sets the image key of the list item at the given 0-based index.
+    ''' </summary>
+    Private Sub SetPageImageKey(ByVal intIndex As Integer, ByVal strKey As String)
+        lvPages.Items(intIndex).ImageKey = strKey
+    End Sub
 
     ''' <summary>
     ''' Overrides every per-page tick, including the ticks set automatically by the image count.
@@ -758,6 +776,13 @@ ErrHandler:
     ''' </summary>
     Private Sub frmExtractImages_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 10:     On Error GoTo ErrHandler
+        If BackgroundWorker1.IsBusy Then
+            ' The worker still reads the document and the page list; the form closes when it completes.
+            blnCloseWhenDone = True
+            e.Cancel = True
+            BackgroundWorker1.CancelAsync()
+            Exit Sub
+        End If
 20:     Call SaveUISettings()
 30:     Call DisposeAllObjects()
 40:     Exit Sub
