@@ -235,73 +235,97 @@ PROC_ERR:
         If Not String.IsNullOrEmpty(bmpPdfView) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfView)
             menuPdfView_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
         If Not String.IsNullOrEmpty(bmpPdfPrint) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfPrint)
             menuPdfPrint_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
 
         If Not String.IsNullOrEmpty(bmpPdfSplit) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfSplit)
             menuPdfSplit_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
         If Not String.IsNullOrEmpty(bmpPdfOrganize) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfOrganize)
             menuPdfOrganize_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
         If Not String.IsNullOrEmpty(bmpPdfMerge) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfMerge)
             menuPdfMerge_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
 
         If Not String.IsNullOrEmpty(bmpPdfStamp) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfStamp)
             menuPdfStamp_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
         If Not String.IsNullOrEmpty(bmpPdfEmbed) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfEmbed)
             menuPdfEmbed_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
         If Not String.IsNullOrEmpty(bmpPdfBates) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfBates)
             menuPdfBates_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
         If Not String.IsNullOrEmpty(bmpPdfSign) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfSign)
             menuPdfSign_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
         If Not String.IsNullOrEmpty(bmpPdfLock) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfLock)
             menuPdfLock_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
 
         If Not String.IsNullOrEmpty(bmpPdfNumbering) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfNumbering)
             menuPdfNumbering_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
         If Not String.IsNullOrEmpty(bmpPdfToImage) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfToImage)
             menuPdfToImage_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
         If Not String.IsNullOrEmpty(bmpPdfToDocx) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfToDocx)
             menuPdfToDocx_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
         If Not String.IsNullOrEmpty(bmpPdfToText) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfToText)
             menuPdfToText_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
 
 
         If Not String.IsNullOrEmpty(bmpPdfOutputSettings) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfOutputSettings)
             menuPdfOutputSettings_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
 
         If Not String.IsNullOrEmpty(bmpOcr) Then
             Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpOcr)
             menuOcr_Ptr = convertButton.GetHbitmap()
+            convertButton.Dispose()
         End If
+    End Sub
+
+    Protected Overrides Sub Finalize()
+        For Each h As IntPtr In {menuPdfView_Ptr, menuPdfPrint_Ptr, menuPdfSplit_Ptr, menuPdfOrganize_Ptr, menuPdfMerge_Ptr, menuPdfStamp_Ptr, menuPdfEmbed_Ptr, menuPdfBates_Ptr,
+                                 menuPdfSign_Ptr, menuPdfLock_Ptr, menuPdfNumbering_Ptr, menuPdfToImage_Ptr, menuPdfToDocx_Ptr, menuPdfToText_Ptr, menuPdfOutputSettings_Ptr, menuOcr_Ptr}
+            If h <> IntPtr.Zero Then DeleteObject(h)
+        Next
+        MyBase.Finalize()
     End Sub
 
     ''' <summary>
@@ -387,13 +411,14 @@ PROC_ERR:
         Dim handlerName As String, strExt As String = ""
 
         ' Unregistering first means this call replaces the registration rather than adding to
-        ' it. An entry is registered again only if its lowercased form is found in MyExts.
+        ' it. An entry is registered again only if it is found in MyExts, compared without regard
+        ' to case.
         Unregister(T)
         Try
             handlerName = $"{ T.Assembly.GetName().Name }.{ T.Namespace }.{ T.Name } Class"
             For Each Ext As String In exts
-                strExt = Ext.ToLower
-                If MyExts.Contains(strExt) Then
+                strExt = MyExts.FirstOrDefault(Function(x) String.Equals(x, Ext, StringComparison.OrdinalIgnoreCase))
+                If strExt IsNot Nothing Then
                     ShellExtReg.RegisterShellExtContextMenuHandler(T.GUID, strExt, handlerName)
                 End If
             Next
