@@ -485,11 +485,10 @@ internal sealed class EntryComparer : IComparer
         }
         LineItem left = (LineItem)x;
         LineItem right = (LineItem)y;
-        // Items with a lower angle come first; the return value is the angle difference cast to
-        // int.
+        // Items with a lower angle come first.
         if (left.GetAngle() != right.GetAngle())
         {
-            return (int)(left.GetAngle() - right.GetAngle());
+            return left.GetAngle().CompareTo(right.GetAngle());
         }
         // When the angles match, Shape items sort ahead of items that are not Shape.
         if (x is Shape && !(y is Shape))
@@ -506,11 +505,11 @@ internal sealed class EntryComparer : IComparer
         {
             return -1;
         }
-        // Between two items that are not Shape, the heavier one comes first, because the weight
-        // difference is negated.
+        // Between two items that are not Shape, the heavier one comes first, because the weights
+        // are compared in reverse.
         if (left.GetWeight() != right.GetWeight())
         {
-            return (int)(-(left.GetWeight() - right.GetWeight()));
+            return right.GetWeight().CompareTo(left.GetWeight());
         }
         return -1;
     }
