@@ -459,10 +459,12 @@ namespace SelectPdf
 			get { return this.logFileName; }
 			set
 			{
+				// Assigning the current name again does nothing. Each new non-empty name adds another
+				// FileLoggerProvider to the current factory; null or empty only stores the name. The
+				// WebKit paths also pass the name to HtmlToImage.LogFilePath.
+				if (String.Equals(this.logFileName, value))
+					return;
 				this.logFileName = value;
-				// Each non-empty assignment adds another FileLoggerProvider to the current
-				// factory, so assigning the same name twice adds two providers; null or empty only
-				// stores the name. The WebKit paths also pass the name to HtmlToImage.LogFilePath.
 				if (!String.IsNullOrEmpty(this.logFileName))
 					this.loggerFactory.AddProvider(new FileLoggerProvider(this.logFileName));
 			}
