@@ -265,9 +265,13 @@ namespace SelectPdf
 			}
 			set
 			{
-				// Each non-empty assignment adds another FileLoggerProvider to the current
-				// factory. Assigning null or empty only clears the stored path and leaves
-				// providers already added in place.
+				// Assigning the current path again does nothing. Each new non-empty path adds
+				// another FileLoggerProvider to the current factory. Assigning null or empty only
+				// clears the stored path and leaves providers already added in place.
+				if (string.Equals(logFilePath, value))
+				{
+					return;
+				}
 				logFilePath = value;
 				if (!string.IsNullOrEmpty(logFilePath))
 				{
