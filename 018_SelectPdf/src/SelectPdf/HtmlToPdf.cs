@@ -2350,14 +2350,17 @@ namespace SelectPdf
             // Manual startup is enabled only for HtmlToPdfStartupMode.Manual; the startup script
             // is passed separately above.
             conversionOptions.ManualStartup = Options.GetStartupMode() == HtmlToPdfStartupMode.Manual;
-            conversionOptions.LoginPage = Options.LoginOptions.LoginPage;
-            conversionOptions.UsernameFieldSelector = Options.LoginOptions.UsernameFieldSelector;
-            conversionOptions.PasswordFieldSelector = Options.LoginOptions.PasswordFieldSelector;
-            conversionOptions.SubmitButtonSelector = Options.LoginOptions.SubmitButtonSelector;
-            conversionOptions.LoginUsername = Options.LoginOptions.Username;
-            conversionOptions.LoginPassword = Options.LoginOptions.Password;
-            conversionOptions.LoginDelayBefore = Options.LoginOptions.DelayBefore;
-            conversionOptions.LoginDelayAfter = Options.LoginOptions.DelayAfter;
+            if (Options.LoginOptions != null)
+            {
+                conversionOptions.LoginPage = Options.LoginOptions.LoginPage;
+                conversionOptions.UsernameFieldSelector = Options.LoginOptions.UsernameFieldSelector;
+                conversionOptions.PasswordFieldSelector = Options.LoginOptions.PasswordFieldSelector;
+                conversionOptions.SubmitButtonSelector = Options.LoginOptions.SubmitButtonSelector;
+                conversionOptions.LoginUsername = Options.LoginOptions.Username;
+                conversionOptions.LoginPassword = Options.LoginOptions.Password;
+                conversionOptions.LoginDelayBefore = Options.LoginOptions.DelayBefore;
+                conversionOptions.LoginDelayAfter = Options.LoginOptions.DelayAfter;
+            }
             conversionOptions.ExternalBrowserEndpoint = Options.ExternalBrowserEndpoint;
             conversionOptions.DrawBackground = Options.DrawBackground;
             conversionOptions.ProxyHostName = Options.ProxyOptions.HostName;
@@ -2619,8 +2622,7 @@ namespace SelectPdf
             conversionOptions.ServerAuthenticationUser = Options.Authentication.Username;
             conversionOptions.ServerAuthenticationPassword = Options.Authentication.Password;
 
-            // Login settings are copied only when LoginOptions is not null; the Blink path reads
-            // them without this check.
+            // Login settings are copied only when LoginOptions is not null, as in the Blink path.
             if (Options.LoginOptions != null)
             {
                 conversionOptions.LoginPage = Options.LoginOptions.LoginPage;
