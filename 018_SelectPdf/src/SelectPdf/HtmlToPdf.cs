@@ -116,11 +116,15 @@ namespace SelectPdf
         bool bOptimizeDisplayHeaderFooterOnBlankPages;
 
         /// <summary>
-        /// Owned by this converter. Each ConvertUrl or ConvertHtmlString call with a non-empty
-        /// Options.LFN adds another FileLoggerProvider to it. The same factory is handed to
+        /// Owned by this converter. The first ConvertUrl or ConvertHtmlString call with each
+        /// non-empty Options.LFN adds a FileLoggerProvider to it. The same factory is handed to
         /// HtmlToImage, BlinkRenderer and the resulting PdfDocument, so all of them log through it.
         /// </summary>
         private readonly ILoggerFactory loggerFactory;
+        /// <summary>
+        /// The Options.LFN values that already have a FileLoggerProvider in loggerFactory.
+        /// </summary>
+        private readonly Hashtable logFolders = new Hashtable();
         /// <summary>
         /// Created from loggerFactory in the constructor, before any file provider is added; it
         /// writes the trace and error entries around fetching, drawing and saving.
@@ -214,10 +218,9 @@ namespace SelectPdf
             // flag forces the restricted path only when neither Blink nor Chromium is chosen.
             PdfDocument doc = null;
 
-            // A new FileLoggerProvider is added on every call with a non-empty Options.LFN, so
-            // three conversions with the same path add three providers to the same factory.
-            if (!string.IsNullOrEmpty(Options.LFN))
-                loggerFactory.AddProvider(new FileLoggerProvider(Options.LFN));
+            // A FileLoggerProvider is added only on the first call with each non-empty
+            // Options.LFN, so three conversions with the same path add one provider.
+            AddFileLoggerProvider();
 
             if (Options.RenderingEngine == RenderingEngine.Blink)
             {
@@ -241,9 +244,10 @@ namespace SelectPdf
 
             // The PdfDocument takes over this converter's logger factory and LFN value, so
             // operations performed later on the document can keep writing to the same log
-            // destinations.
-            doc.SetLoggerFactory(loggerFactory);
+            // destinations. LFN is set before the factory is handed over, so the document adds
+            // no second provider for the same folder to it.
             doc.LFN = Options.LFN;
+            doc.SetLoggerFactory(loggerFactory);
 
             return doc;
         }
@@ -260,8 +264,7 @@ namespace SelectPdf
             // resources.
             PdfDocument doc = null;
 
-            if (!string.IsNullOrEmpty(Options.LFN))
-                loggerFactory.AddProvider(new FileLoggerProvider(Options.LFN));
+            AddFileLoggerProvider();
 
             if (Options.RenderingEngine == RenderingEngine.Blink)
             {
@@ -282,8 +285,8 @@ namespace SelectPdf
                 doc = PdfDocument.CreateFromEngine(ConvertUrlWebKit(null, htmlString, null, null, false));
             }
 
-            doc.SetLoggerFactory(loggerFactory);
             doc.LFN = Options.LFN;
+            doc.SetLoggerFactory(loggerFactory);
 
             return doc;
         }
@@ -301,8 +304,7 @@ namespace SelectPdf
             // only pass the first copy on to their renderers.
             PdfDocument doc = null;
 
-            if (!string.IsNullOrEmpty(Options.LFN))
-                loggerFactory.AddProvider(new FileLoggerProvider(Options.LFN));
+            AddFileLoggerProvider();
 
             if (Options.RenderingEngine == RenderingEngine.Blink)
             {
@@ -321,10 +323,18 @@ namespace SelectPdf
                 doc = PdfDocument.CreateFromEngine(ConvertUrlWebKit(null, htmlString, baseUrl, baseUrl, false));
             }
 
-            doc.SetLoggerFactory(loggerFactory);
             doc.LFN = Options.LFN;
+            doc.SetLoggerFactory(loggerFactory);
 
             return doc;
+        }
+
+        private void AddFileLoggerProvider()
+        {
+            if (string.IsNullOrEmpty(Options.LFN) || logFolders.ContainsKey(Options.LFN))
+                return;
+            logFolders.Add(Options.LFN, null);
+            loggerFactory.AddProvider(new FileLoggerProvider(Options.LFN));
         }
 
         /// <summary>
