@@ -50,8 +50,8 @@ namespace SelectPdf
         private PdfViewerPreferences viewerPreferences;
         private PdfDocumentOpenAction documentOpenAction;
         /// <summary>
-        /// Log file name. Initialize resets it to null, and each non-empty value assigned through
-        /// LFN adds one more provider to loggerFactory.
+        /// Log file name. Initialize resets it to null, and each new non-empty value assigned
+        /// through LFN adds one more provider to loggerFactory.
         /// </summary>
         private string lfn;
         /// <summary>
@@ -296,11 +296,15 @@ namespace SelectPdf
         /// </summary>
         public string LFN
         {
-            // Each non-empty assignment adds a PrefixLoggerProvider to the current factory.
-            // Assigning a name twice adds two providers, and null or empty only clears the stored
-            // name without removing providers.
+            // Each new non-empty name adds a PrefixLoggerProvider to the current factory.
+            // Assigning the current name again does nothing, and null or empty only clears the
+            // stored name without removing providers.
             set
             {
+                if (string.Equals(lfn, value))
+                {
+                    return;
+                }
                 lfn = value;
 
                 if (!string.IsNullOrEmpty(lfn))
