@@ -800,9 +800,9 @@ namespace SelectPdf
 		}
 
 		/// <summary>
-		/// Each non-empty assignment adds another PrefixLoggerProvider to the current factory, so
-		/// setting it twice adds two providers. A null or empty value adds nothing and removes
-		/// none.
+		/// Each new non-empty name adds another PrefixLoggerProvider to the current factory, and
+		/// assigning the current name again does nothing. A null or empty value adds nothing and
+		/// removes none.
 		/// </summary>
 		public string LogFileName
 		{
@@ -812,6 +812,9 @@ namespace SelectPdf
 			}
 			set
 			{
+				if (string.Equals(this.logFileName, value)) {
+					return;
+				}
 				this.logFileName = value;
 				// Set this after SetLoggerFactory; otherwise the new factory replaces the one
 				// holding the provider.
