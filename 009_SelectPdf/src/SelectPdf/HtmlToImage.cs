@@ -195,13 +195,14 @@ namespace SelectPdf {
         }
 
         /// <summary>
-        /// Every non-empty assignment adds another PrefixLoggerProvider to the current factory.
-        /// Setting a name twice therefore adds two providers, and setting null or empty afterwards
+        /// Every new non-empty name adds another PrefixLoggerProvider to the current factory.
+        /// Setting the current name again does nothing, and setting null or empty afterwards
         /// removes none of them.
         /// </summary>
         public string LogFileName {
             get { return logFileName; }
             set {
+                if (string.Equals(logFileName, value)) { return; }
                 logFileName = value;
                 if (!string.IsNullOrEmpty(logFileName)) { loggerFactory.AddProvider(new PrefixLoggerProvider(logFileName)); }
             }
