@@ -528,15 +528,17 @@ namespace SelectPdf
 		}
 		
 		/// <summary>
-		/// Each non-empty assignment adds a PrefixLoggerProvider to the factory current at that
-		/// moment, and null or empty adds nothing. Providers added earlier are not removed. If
-		/// SetLoggerFactory runs afterwards, they stay on the replaced factory.
+		/// Each new non-empty name adds a PrefixLoggerProvider to the factory current at that
+		/// moment; the current name again and null or empty add nothing. Providers added earlier
+		/// are not removed. If SetLoggerFactory runs afterwards, they stay on the replaced factory.
 		/// </summary>
 		public string LogFileName
 		{
 			get { return lfn; }
 			set
 			{
+				if (string.Equals(lfn, value))
+					return;
 				lfn = value;
 
 				if (!string.IsNullOrEmpty(lfn))
