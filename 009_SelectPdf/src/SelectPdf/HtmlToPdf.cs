@@ -199,9 +199,10 @@ namespace SelectPdf
 				pdf = PdfDocument.FromNative(ConvertWithWebKit(url, null, null, null, true));
 
             // The wrapped document gets the same logger factory and log name, so later operations
-            // on it log together with the conversion.
-            pdf.SetLoggerFactory(loggerFactory);
+            // on it log together with the conversion. The name is set before the factory is handed
+            // over, so the document adds no second provider for it to this factory.
             pdf.LFN = Options.LFN;
+            pdf.SetLoggerFactory(loggerFactory);
 
             // pagesTruncated was set by the engine method that just ran, so the watermark step
             // knows whether demo trimming dropped pages and an explanation page has to be added.
@@ -236,8 +237,8 @@ namespace SelectPdf
 			else
 				pdf = PdfDocument.FromNative(ConvertWithWebKit(null, htmlString, null, null, false));
 
-            pdf.SetLoggerFactory(loggerFactory);
             pdf.LFN = Options.LFN;
+            pdf.SetLoggerFactory(loggerFactory);
 
             if (Options.DemoMode)
 			{
@@ -271,8 +272,8 @@ namespace SelectPdf
 			else
 				pdf = PdfDocument.FromNative(ConvertWithWebKit(null, htmlString, baseUrl, baseUrl, false));
 
-            pdf.SetLoggerFactory(loggerFactory);
             pdf.LFN = Options.LFN;
+            pdf.SetLoggerFactory(loggerFactory);
 
             if (Options.DemoMode)
 			{
