@@ -74,7 +74,7 @@ namespace SYTAREX.UI.Lists
 			this._dropdownList = new DropDownListDropDown(this);
 			int w = this.Width;
 			// Example: 1040px working area and 22px control gives 520 - 22 = 498.
-			int h = this.GetControlScreen().WorkingArea.Height / 2 - this.Height;
+			int h = (this.GetControlScreen() ?? Screen.PrimaryScreen).WorkingArea.Height / 2 - this.Height;
 			this._dropdownList.Size = new Size(w, h);
 			this._popup = new Popup(this._dropdownList);
 			this._popup.ResizeContents();

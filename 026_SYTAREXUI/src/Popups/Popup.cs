@@ -244,7 +244,7 @@ namespace SYTAREX.UI.Popups
             SetOwnerItem(control);
             ResizeContents();
 
-            Screen SaScreen = ScreenHelper.GetControlScreen(control);
+            Screen SaScreen = ScreenHelper.GetControlScreen(control) ?? Screen.PrimaryScreen;
 
             // Opens above only when the drop-down would pass the bottom of the screen's full
             // bounds.
