@@ -981,9 +981,14 @@ namespace SYTAREX.UI.HTML
         public string HTMLEncodeSpecialChars(string text)
         {
             var sb = new StringBuilder();
-            foreach (var c in text)
+            for (int i = 0; i < text.Length; i++)
             {
-                if (c > 127) // special chars
+                char c = text[i];
+                if (char.IsHighSurrogate(c) && i + 1 < text.Length && char.IsLowSurrogate(text[i + 1]))
+                {
+                    sb.Append(string.Format("&#{0};", char.ConvertToUtf32(c, text[++i])));
+                }
+                else if (c > 127) // special chars
                 {
                     sb.Append(string.Format("&#{0};", (int)c));
                 }
