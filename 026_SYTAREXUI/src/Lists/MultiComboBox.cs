@@ -57,6 +57,8 @@ namespace SYTAREX.UI.Lists
         protected override void OnClick(EventArgs e)
         {
             base.OnClick(e);
+            if (_isReadOnly)
+                return;
             // Popup and list are resized to 200 px high only after Show, so both keep the same
             // height.
             _popupAttributes.Show(this);
