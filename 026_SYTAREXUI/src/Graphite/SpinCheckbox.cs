@@ -277,6 +277,7 @@ namespace SYTAREX.UI.Graphite
 
         protected override void OnMouseMove(MouseEventArgs e)
         {
+            base.OnMouseMove(e);
             // Hover counts only over the glyph, not the caption.
             SetMouseOver(this.RectCheckBox().Contains(e.Location));
         }
@@ -294,6 +295,7 @@ namespace SYTAREX.UI.Graphite
 
         protected override void OnMouseDown(MouseEventArgs e)
         {
+            base.OnMouseDown(e);
             // A press is recorded only when it starts on the glyph. Releasing anywhere then
             // toggles the state.
             _mouseDown = this.RectCheckBox().Contains(e.Location);
@@ -302,6 +304,7 @@ namespace SYTAREX.UI.Graphite
 
         protected override void OnMouseUp(MouseEventArgs e)
         {
+            base.OnMouseUp(e);
             if (_mouseDown)
             {
                 this._isChecked = !this._isChecked;
