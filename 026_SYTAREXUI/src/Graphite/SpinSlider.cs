@@ -1028,6 +1028,7 @@ namespace SYTAREX.UI.Graphite
         public event MouseEventHandler SliderMouseUp;
         protected override void OnMouseMove(MouseEventArgs e)
 		{
+			base.OnMouseMove (e);
 			_ptMouse = e.Location;
 			Invalidate();
 			if (((e.Button & MouseButtons.Left) == MouseButtons.Left && Enabled) && (_Mode != SpinSliderDisplayModes.ReadoutAlignRight && _Mode != SpinSliderDisplayModes.SmallReadout)) 
@@ -1106,6 +1107,7 @@ namespace SYTAREX.UI.Graphite
 		}
 		protected override void OnMouseUp(MouseEventArgs e)
 		{
+			base.OnMouseUp (e);
             _argsMouseDown = null;
             // Releasing the button stops the auto-repeat.
             _timerClick.Enabled = false;
