@@ -193,6 +193,7 @@ namespace SYTAREX.UI.Graphite
 
         protected override void OnMouseUp(MouseEventArgs e)
         {
+            base.OnMouseUp(e);
             // It is cleared first so that a click on the add button opens the menu in add mode,
             // not replace mode.
             _selectedItem = null;
