@@ -72,6 +72,13 @@ namespace SYTAREX.UI.Style
 
         public void ColorChanged() => _oldColor = _palette.PreviewColor;
 
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+                _popup?.Dispose();
+            base.Dispose(disposing);
+        }
+
         public void ColorPreview()
         {
             _color = _palette.PreviewColor;
