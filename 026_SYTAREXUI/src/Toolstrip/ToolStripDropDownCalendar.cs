@@ -28,6 +28,13 @@ namespace SYTAREX.UI.Toolstrip
 			UpdateDisplay();
 		}
 
+		protected override void Dispose(bool disposing)
+		{
+			if (disposing)
+				DropDown.Dispose();
+			base.Dispose(disposing);
+		}
+
 		public event SimpleEventHandler Changed;
 		/// <summary>
 		/// Order matters: store the date, close the drop-down, refresh the text, then raise Changed
