@@ -71,20 +71,20 @@ namespace SYTAREX.UI.Toolstrip
 			{
 				if (Pressed)
 				{
-					ControlRenderHelper.DrawCombo(e.Graphics, e.ClipRectangle, Color.Orange, StandardColors.ComboBorderMouseOver, Image, Text, boldFont, true, false);
+					ControlRenderHelper.DrawCombo(e.Graphics, new Rectangle(Point.Empty, Size), Color.Orange, StandardColors.ComboBorderMouseOver, Image, Text, boldFont, true, false);
 				}
 				else if (Selected)
 				{
-					ControlRenderHelper.DrawCombo(e.Graphics, e.ClipRectangle, StandardColors.ComboFillMouseOver, StandardColors.ComboBorderMouseOver, Image, Text, boldFont, true, false);
+					ControlRenderHelper.DrawCombo(e.Graphics, new Rectangle(Point.Empty, Size), StandardColors.ComboFillMouseOver, StandardColors.ComboBorderMouseOver, Image, Text, boldFont, true, false);
 				}
 				else
 				{
-					ControlRenderHelper.DrawCombo(e.Graphics, e.ClipRectangle, Color.WhiteSmoke, Color.DimGray, Image, Text, boldFont, true, false);
+					ControlRenderHelper.DrawCombo(e.Graphics, new Rectangle(Point.Empty, Size), Color.WhiteSmoke, Color.DimGray, Image, Text, boldFont, true, false);
 				}
 			}
 			else
 			{
-				ControlRenderHelper.DrawCombo(e.Graphics, e.ClipRectangle, StandardColors.ComboFillDisabled, Color.DimGray, Image, Text, boldFont, true, false);
+				ControlRenderHelper.DrawCombo(e.Graphics, new Rectangle(Point.Empty, Size), StandardColors.ComboFillDisabled, Color.DimGray, Image, Text, boldFont, true, false);
 			}
 
 		}
