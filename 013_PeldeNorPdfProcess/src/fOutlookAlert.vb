@@ -19,7 +19,7 @@ Public Class fOutlookAlert
         lblMessage.Parent = ImgMsnBG
         lblMessage.BackColor = Color.Transparent
 
-        SetDesktopLocation(My.Computer.Screen.WorkingArea.Width - Width, My.Computer.Screen.WorkingArea.Height)
+        SetDesktopLocation(My.Computer.Screen.WorkingArea.Right - Width, My.Computer.Screen.WorkingArea.Bottom)
 
 60:     Err.Clear()
     End Sub
@@ -31,7 +31,7 @@ Public Class fOutlookAlert
 
 10:     On Error Resume Next
 
-20:     If Top <= My.Computer.Screen.WorkingArea.Height - Height Then
+20:     If Top <= My.Computer.Screen.WorkingArea.Bottom - Height Then
 
 30:         TmrMove.Enabled = False
 
