@@ -17,7 +17,7 @@ Public Class frmProgress
 		Me.Refresh()
 		' Anchors the window to the bottom-right of the primary screen's working area, so it sits
 		' above the taskbar.
-		Me.SetDesktopLocation(My.Computer.Screen.WorkingArea.Width - Me.Width, My.Computer.Screen.WorkingArea.Height - Me.Height)
+		Me.SetDesktopLocation(My.Computer.Screen.WorkingArea.Right - Me.Width, My.Computer.Screen.WorkingArea.Bottom - Me.Height)
 		' Started from Load on the UI thread, so ProgressChanged and RunWorkerCompleted are raised
 		' back on that thread.
 		Call BackgroundWorker1.RunWorkerAsync()
