@@ -295,7 +295,7 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
     ''' running index intImageKey, which must equal the lvPages item index of that page, so batches
     ''' must arrive in page order. intImageKey is ByRef and carries across batches: after pages 1 to
     ''' 300 it is 300, and the next batch starts at key 300. Returns True when the reopen
-    ''' without a password fails, or when a batch cannot be rendered.
+    ''' with the file's password fails, or when a batch cannot be rendered.
     ''' </summary>
     Private Function LoadPagesInBatch(ByVal LoadedPdfFile As String, ByRef rasterizer As SelectPdf.PdfRasterizer, ByVal StartPage As Integer, ByVal EndPage As Integer, ByRef intImageKey As Integer) As Boolean
 10:     On Error GoTo L4
@@ -315,7 +315,7 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 120:        Err.Clear()
 130:        On Error GoTo L4
 140:        rasterizer = New SelectPdf.PdfRasterizer
-150:        If mSelectPdf.TryPasswordProtectedPDF_SelectPdf(rasterizer, LoadedPdfFile, "", "") = False Then
+150:        If mSelectPdf.TryPasswordProtectedPDF_SelectPdf(rasterizer, LoadedPdfFile, Me.OpenPassword, "") = False Then
 160:            IsBadPasswordError = True
 170:            GoTo L2
 190:        End If
