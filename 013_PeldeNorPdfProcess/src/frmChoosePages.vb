@@ -18,6 +18,7 @@ Public Class frmChoosePages
     Public OpenPassword As String = ""
     Dim intTotalPdfPages As Integer = 0
     Dim strLoadedPdfFile As String = ""
+    Dim blnCloseWhenDone As Boolean = False
     ''' <summary>
     ''' Key is the file path, which is also the lvFiles item Name. Nothing means the file has not
     ''' been shown yet. An empty Collection means no pages are ticked.
@@ -151,6 +152,7 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 30:     cmdSave.Enabled = True
 40:     pb.Visible = False
 45:     blnLoading = False
+        If blnCloseWhenDone Then Me.Close()
 50:     Exit Sub
 L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Erl(), "frmChoosePages.BackgroundWorker1_RunWorkerCompleted")
     End Sub
@@ -581,6 +583,13 @@ L2:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
     ''' </summary>
     Private Sub frmExtractImages_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 10:     On Error GoTo L0
+        If BackgroundWorker1.IsBusy Then
+            ' The worker still fills the page list; the form closes when it completes.
+            blnCloseWhenDone = True
+            e.Cancel = True
+            BackgroundWorker1.CancelAsync()
+            Exit Sub
+        End If
 20:     Call SaveUISettings()
 30:     Call DisposeAllObjects()
 40:     Exit Sub
