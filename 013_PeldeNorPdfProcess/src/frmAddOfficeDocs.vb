@@ -433,7 +433,7 @@ L0:
     End Sub
     ''' <summary>
     ''' Rasterizes pages StartPage to EndPage at resolution 16 and appends them to ilPages. It
-    ''' returns True only when error 5 occurs and the file cannot be reopened with an empty
+    ''' returns True only when error 5 occurs and the file cannot be reopened with its
     ''' password, and the caller then stops loading further batches. Any other conversion error
     ''' leaves the batch without thumbnails and returns False. intImageKey is ByRef and grows by one
     ''' per image, so across batches each image key matches the index of its lvPages item.
@@ -460,7 +460,7 @@ L0:
 
 140:        rasterizer = New SelectPdf.PdfRasterizer
 
-150:        If Not mSelectPdf.TryPasswordProtectedPDF_SelectPdf(rasterizer, LoadedPdfFile, "", "") Then
+150:        If Not mSelectPdf.TryPasswordProtectedPDF_SelectPdf(rasterizer, LoadedPdfFile, OpenPassword, "") Then
 160:            LoadingError = True
 170:            GoTo L2
 190:        End If
