@@ -433,9 +433,9 @@ L0:
     End Sub
     ''' <summary>
     ''' Rasterizes pages StartPage to EndPage at resolution 16 and appends them to ilPages. It
-    ''' returns True only when error 5 occurs and the file cannot be reopened with its
-    ''' password, and the caller then stops loading further batches. Any other conversion error
-    ''' leaves the batch without thumbnails and returns False. intImageKey is ByRef and grows by one
+    ''' returns True when error 5 occurs and the file cannot be reopened with its
+    ''' password, or when the batch cannot be converted, and the caller then stops loading further
+    ''' batches. intImageKey is ByRef and grows by one
     ''' per image, so across batches each image key matches the index of its lvPages item.
     ''' </summary>
     Private Function LoadPagesInBatch(LoadedPdfFile As String, ByRef rasterizer As SelectPdf.PdfRasterizer, _
@@ -471,6 +471,9 @@ L0:
 240:        rasterizer.ImagesFormat = mPDF.PDF_PAGE_FORMAT
 250:        rasterizer.ColorSpace = SelectPdf.PdfRasterizerColorSpace.Rgb
 260:        images2 = rasterizer.ConvertToImages()
+        ElseIf Err.Number <> 0 Then
+            mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl, "frmAddOfficeDocs.LoadPagesInBatch")
+            Return True
 270:    End If
 
 280:    On Error GoTo L4
