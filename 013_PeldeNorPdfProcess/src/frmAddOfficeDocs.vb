@@ -280,6 +280,7 @@ L0:
     Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
 10:     On Error GoTo L0
 20:     pb.Visible = False
+25:     blnLoading = False
 40:     cmdSave.Enabled = True
 50:     cmdCancel.Visible = False
 30:     Me.Text = "Insert Office documents"
