@@ -27,6 +27,10 @@ Public Class frmPdfToImage
     ''' </summary>
     Dim rasterizer As New PdfRasterizer
     ''' <summary>
+    ''' Set when the form is closed while the thumbnail worker runs; the close is repeated once it completes.
+    ''' </summary>
+    Dim blnCloseWhenDone As Boolean = False
+    ''' <summary>
     ''' Kept open so a double-clicked page can be viewed, and closed in DisposeAllObjects.
     ''' </summary>
     Private docOriginalPdf As GemBox.Pdf.PdfDocument = Nothing
@@ -75,7 +79,7 @@ L0:
 120:        lvi.Name = CStr(i)
 130:        allListViewItems.Add(lvi)
 140:    Next
-150:    Me.lvPages.Items.AddRange(allListViewItems.ToArray())
+150:    Me.Invoke(New Action(Of ListViewItem())(AddressOf Me.lvPages.Items.AddRange), New Object() {allListViewItems.ToArray()})
 160:    allListViewItems.Clear()
 170:    allListViewItems = Nothing
 
@@ -112,7 +116,7 @@ L0:
 450:            Exit For
 470:        End If
 480:    Next
-490:    lblWarning.Text = ""
+490:    Me.Invoke(New MethodInvoker(AddressOf lblWarning.ResetText))
 500:    Exit Sub
 
 L0:
@@ -125,9 +129,9 @@ L0:
     ''' + 1 under the key CStr(n + 1). For example, after a first batch of 300, intImageKey is 300
     ''' and page 301 gets key "301". This only lines up while ilPages holds nothing but "empty"
     ''' before the first batch. Error 5 on the first attempt triggers one retry on a new rasterizer
-    ''' with an empty password. Because rasterizer is ByRef, that new instance replaces the form's
-    ''' field. The function returns True only when that retry's password check fails, which stops
-    ''' ShowPages from loading further batches.
+    ''' with the file's password. Because rasterizer is ByRef, that new instance replaces the form's
+    ''' field. The function returns True when that retry's password check fails or the first attempt
+    ''' fails with another error, which stops ShowPages from loading further batches.
     ''' </summary>
     Private Function LoadPagesInBatch(ByRef rasterizer As PdfRasterizer, ByVal StartPage As Integer, ByVal EndPage As Integer, ByRef intImageKey As Integer) As Boolean
 10:     On Error GoTo L0
@@ -146,7 +150,7 @@ L0:
 130:        Err.Clear()
 140:        On Error GoTo L0
 150:        rasterizer = New PdfRasterizer
-160:        If Not TryPasswordProtectedPDF_SelectPdf(rasterizer, PdfFile, "", "") Then
+160:        If Not TryPasswordProtectedPDF_SelectPdf(rasterizer, PdfFile, correctPassword, "") Then
 180:            functionReturnValue = True
 190:            GoTo ExitSub1
 200:            Exit Function 'exit function
@@ -158,14 +162,17 @@ L0:
 260:        rasterizer.ImagesFormat = PDF_PAGE_FORMAT
 270:        rasterizer.ColorSpace = PdfRasterizerColorSpace.Rgb
 280:        images = rasterizer.ConvertToImages
+        ElseIf Err.Number <> 0 Then
+            subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmPdfToImage.LoadPagesInBatch")
+            Return True
 290:    End If
 
 300:    If Not images Is Nothing Then
 310:        On Error GoTo L0
-460:        ilPages.Images.AddRange(images)
+460:        Me.Invoke(New Action(Of Image())(AddressOf ilPages.Images.AddRange), New Object() {images})
 470:        For Each image In images
-480:            ilPages.Images.SetKeyName(intImageKey + 1, CStr(intImageKey + 1))
-490:            Me.lvPages.Items.Item(intImageKey).ImageKey = CStr(intImageKey + 1)
+480:            Me.Invoke(New Action(Of Integer, String)(AddressOf ilPages.Images.SetKeyName), intImageKey + 1, CStr(intImageKey + 1))
+490:            Me.Invoke(New Action(Of Integer, String)(AddressOf SetPageImageKey), intImageKey, CStr(intImageKey + 1))
 500:            intImageKey = intImageKey + 1
 510:        Next
 
@@ -188,6 +195,13 @@ ExitSub1:
 L0:
 660:    subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmPdfToImage.LoadPagesInBatch")
     End Function
+
+    ''' <summary>
+    ''' Sets the image key of the list item at the given 0-based index.
+    ''' </summary>
+    Private Sub SetPageImageKey(ByVal intIndex As Integer, ByVal strKey As String)
+        Me.lvPages.Items.Item(intIndex).ImageKey = strKey
+    End Sub
 
     ''' <summary>
     ''' The stored indices must match the item order added here. Format runs 0 JPG to 5 TIFF
@@ -351,6 +365,7 @@ L0:
 30:     Me.cmdSave.Enabled = True
 40:     Me.tlpProgress.Visible = False
 50:     Me.lblTitle.Text = "Convert PDF Pages to Images - " & fncGetFileName(PdfFile) & " (" & CStr(intTotalPages) & " Pages)"
+        If blnCloseWhenDone Then Me.Close()
 60:     Exit Sub
 L0:
 70:     subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmPdfToImage.BackgroundWorker1_RunWorkerCompleted")
@@ -636,6 +651,13 @@ L0:
     ''' </summary>
     Private Sub frmExtractImages_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 10:     On Error GoTo L0
+        If BackgroundWorker1.IsBusy Then
+            ' The worker still uses the rasterizer and the page list; the form closes when it completes.
+            blnCloseWhenDone = True
+            e.Cancel = True
+            BackgroundWorker1.CancelAsync()
+            Exit Sub
+        End If
 20:     SaveUISettings()
 30:     DisposeAllObjects()
 
