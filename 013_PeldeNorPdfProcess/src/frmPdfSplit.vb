@@ -23,6 +23,10 @@ Public Class frmPdfSplit
     ''' False also takes in direct child bookmarks. It changes only through the bookmarks dialog.
     ''' </summary>
     Private blnSplitByBookmarksFirstLevelOnly As Boolean = False
+    ''' <summary>
+    ''' Set when the form is closed while the thumbnail worker runs; the close is repeated once it completes.
+    ''' </summary>
+    Private blnCloseWhenDone As Boolean = False
 
     ''' <summary>
     ''' A 1-based, inclusive page range for one output file. For example, 4 to 7 holds four pages.
@@ -153,8 +157,7 @@ errHand:
 350:    Next
 
 360:    If dicBookmarks.Count = 0 Then
-370:        optPageRanges.Checked = True
-380:        optPageBookmarks.Enabled = False
+370:        Me.Invoke(New MethodInvoker(AddressOf UsePageRangesOnly))
 390:    End If
 
 400:    If optPageRanges.Checked Then
@@ -174,7 +177,7 @@ errHand:
 540:        End If
 550:    End If
 
-560:    lvPages.Items.AddRange(lviList.ToArray)
+560:    Me.Invoke(New Action(Of ListViewItem())(AddressOf lvPages.Items.AddRange), New Object() {lviList.ToArray})
 
 570:    lviList.Clear()
 580:    lviList = Nothing
@@ -212,7 +215,7 @@ errHand:
 900:        End If
 910:    Next
 
-920:    lblWarning.Text = ""
+920:    Me.Invoke(New MethodInvoker(AddressOf lblWarning.ResetText))
 930:    blnLoaded = True
 
 940:    objRasterizerOrig = Nothing
@@ -223,13 +226,13 @@ errHand:
     End Sub
 
     ''' <summary>
-    ''' Returns True only when the retry could not reopen the file, which makes ShowPages stop all
-    ''' further batches. Error 5 from the first conversion gets exactly one retry with a new
-    ''' rasterizer. Because the parameter is ByRef, later batches keep using that replacement. Any
-    ''' other error from the first conversion is passed over, imgOutputs stays Nothing, and the
-    ''' batch adds no thumbnails. Image index 0 is the designer's "empty" entry, so the row at
-    ''' 0-based index n takes image key n + 1. For example, the second batch of 300 starts with
-    ''' intImageKey 300 and gives page 301 the key "301".
+    ''' Returns True when the retry could not reopen the file or the first conversion fails with
+    ''' another error, which makes ShowPages stop all further batches. Error 5 from the first
+    ''' conversion gets exactly one retry with a new rasterizer, opened with the file's password.
+    ''' Because the parameter is ByRef, later batches keep using that replacement. Image index 0 is
+    ''' the designer's "empty" entry, so the row at 0-based index n takes image key n + 1. For
+    ''' example, the second batch of 300 starts with intImageKey 300 and gives page 301 the key
+    ''' "301".
     ''' </summary>
     Private Function LoadPagesInBatch(ByRef rasterizer As SelectPdf.PdfRasterizer, ByVal StartPage As Integer, ByVal EndPage As Integer, ByRef intImageKey As Integer) As Boolean
 10:     On Error GoTo errHand
@@ -254,7 +257,7 @@ errHand:
 130:        Err.Clear()
 140:        On Error GoTo errHand
 150:        rasterizer = New SelectPdf.PdfRasterizer()
-160:        If Not mSelectPdf.TryPasswordProtectedPDF_SelectPdf(rasterizer, PdfFile, "", "") Then
+160:        If Not mSelectPdf.TryPasswordProtectedPDF_SelectPdf(rasterizer, PdfFile, CorrectPassword, "") Then
 180:            blnConversionFailure = True
 190:            Return blnConversionFailure
 210:        End If
@@ -269,14 +272,17 @@ errHand:
 260:        rasterizer.ImagesFormat = mPDF.PDF_PAGE_FORMAT
 270:        rasterizer.ColorSpace = SelectPdf.PdfRasterizerColorSpace.PdfRasterizerRGB
 280:        imgOutputs = rasterizer.ConvertToImages()
+        ElseIf Err.Number <> 0 Then
+            subGlobalErrorHandler(Err.Description, Err.Number, Erl, "frmPdfSplit.LoadPagesInBatch")
+            Return True
 290:    End If
 
 300:    If imgOutputs IsNot Nothing Then
 310:        On Error GoTo errHand
-460:        ilPages.Images.AddRange(imgOutputs)
+460:        Me.Invoke(New Action(Of Image())(AddressOf ilPages.Images.AddRange), New Object() {imgOutputs})
 470:        For Each imgOutput In imgOutputs
-480:            ilPages.Images.SetKeyName(intImageKey + 1, intImageKey + 1)
-490:            lvPages.Items.Item(intImageKey).ImageKey = intImageKey + 1
+480:            Me.Invoke(New Action(Of Integer, String)(AddressOf ilPages.Images.SetKeyName), intImageKey + 1, CStr(intImageKey + 1))
+490:            Me.Invoke(New Action(Of Integer, String)(AddressOf SetPageImageKey), intImageKey, CStr(intImageKey + 1))
 500:            intImageKey += 1
 510:        Next
 
@@ -301,6 +307,21 @@ errHand:
 errHand:
 660:    subGlobalErrorHandler(Err.Description, Err.Number, Erl, "frmPdfSplit.LoadPagesInBatch")
     End Function
+
+    ''' <summary>
+    ''' Sets the image key of the list item at the given 0-based index.
+    ''' </summary>
+    Private Sub SetPageImageKey(ByVal intIndex As Integer, ByVal strKey As String)
+        lvPages.Items.Item(intIndex).ImageKey = strKey
+    End Sub
+
+    ''' <summary>
+    ''' A file without bookmarks can only be split by page ranges.
+    ''' </summary>
+    Private Sub UsePageRangesOnly()
+        optPageRanges.Checked = True
+        optPageBookmarks.Enabled = False
+    End Sub
 
     ''' <summary>
     ''' Does nothing until thumbnails finish loading and during bulk re-marking, since those paths
@@ -832,6 +853,7 @@ errHand:
 30:     tlpProgress.Visible = False
 40:     lblWarning.Visible = False
         updateSplitButtonCaption()
+        If blnCloseWhenDone Then Me.Close()
 50:     Exit Sub
 
 errHand:
@@ -891,6 +913,13 @@ errHand:
 
     Private Sub frmPdfSplit_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
 10:     On Error GoTo errHand
+        If BackgroundWorker1.IsBusy Then
+            ' The worker still fills the page list; the form closes when it completes.
+            blnCloseWhenDone = True
+            e.Cancel = True
+            BackgroundWorker1.CancelAsync()
+            Exit Sub
+        End If
 20:     SaveUiSettings()
 30:     DisposeAllObjects()
 40:     Exit Sub
