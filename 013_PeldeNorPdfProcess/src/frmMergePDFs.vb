@@ -223,7 +223,9 @@ L0: Call subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmMergePDFs
             'Check to see if this is a pdf file or convert the file type to pdf file using MSO/Gembox library
             If Not mFileExtension.IsPdfFile(strFile) Then
                 If Not My.Computer.FileSystem.DirectoryExists(strTempFolder) Then My.Computer.FileSystem.CreateDirectory(strTempFolder)
-                strNewFile = fncClearEndSlash(strTempFolder) & "\" & mFileHandling.fncGetFileName(strFile) & ".pdf"
+                strNewFile = fncClearEndSlash(strTempFolder) & "\" & CStr(iCount)
+                My.Computer.FileSystem.CreateDirectory(strNewFile)
+                strNewFile = strNewFile & "\" & mFileHandling.fncGetFileName(strFile) & ".pdf"
                 strNewFile = mMain.FileToPDF(strFile, strNewFile, False, False, "")
             Else
                 ' Source PDFs are not converted. The value stored for them is the original path
