@@ -48,6 +48,15 @@ namespace SYTAREX.UI.Graphite
             this.menu.ShowItemToolTips = false;
         }
 
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                menu?.Dispose();
+            }
+            base.Dispose(disposing);
+        }
+
         public event SimpleEventHandler BoundPropertyChanged;
         public event EventHandler Changed;
 
