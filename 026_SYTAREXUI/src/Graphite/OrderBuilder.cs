@@ -40,6 +40,15 @@ namespace SYTAREX.UI.Graphite
             Height = 24;
         }
 
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                _menuFields?.Dispose();
+            }
+            base.Dispose(disposing);
+        }
+
         public event SimpleEventHandler Changed;
 
         protected override void OnPaint(PaintEventArgs e)
