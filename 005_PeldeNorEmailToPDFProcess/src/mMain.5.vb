@@ -431,13 +431,7 @@ ErrorHandler:
 
 410:                        strHTMLCurrentContent = My.Computer.FileSystem.ReadAllText(objFile.FullName)
 
-420:                        strHTMLCurrentContent = Replace(strHTMLCurrentContent, "<style>", "<!-- <style>")
-430:                        strHTMLCurrentContent = Replace(strHTMLCurrentContent, "<STYLE>", "<!-- <STYLE>")
-440:                        strHTMLCurrentContent = Replace(strHTMLCurrentContent, "<Style>", "<!-- <Style>")
-
-450:                        strHTMLCurrentContent = Replace(strHTMLCurrentContent, "</style>", "</style> -->")
-460:                        strHTMLCurrentContent = Replace(strHTMLCurrentContent, "</STYLE>", "</STYLE> -->")
-470:                        strHTMLCurrentContent = Replace(strHTMLCurrentContent, "</Style>", "</Style> -->")
+420:                        strHTMLCurrentContent = Text.RegularExpressions.Regex.Replace(strHTMLCurrentContent, "(<style\b[^>]*>)([\s\S]*?)(</style\s*>)", Function(m As Text.RegularExpressions.Match) "<!-- " & m.Groups(1).Value & m.Groups(2).Value.Replace("<!--", "").Replace("-->", "") & m.Groups(3).Value & " -->", Text.RegularExpressions.RegexOptions.IgnoreCase)
 
 480:                        My.Computer.FileSystem.WriteAllText(objFile.FullName, strHTMLCurrentContent, False)
 

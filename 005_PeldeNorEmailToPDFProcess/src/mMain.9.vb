@@ -185,20 +185,15 @@ L0:
                                 ElseIf IsImageDocs(attachmentFile.Name) = True Then
                                     strSourceFilePathCopy = fncConvertImageToPDF(attachmentFile.Name, attachmentFile.FullName, strSourceFilePathCopy, False)
                                 Else
-                                    ' Wraps style blocks in HTML comments so the converter ignores
-                                    ' them. Only the three casings below are matched, so a tag
-                                    ' such as "<style type=...>" stays active. The attachment file
-                                    ' is overwritten in place.
+                                    ' Wraps each style block, in any letter case and with or without
+                                    ' attributes, in an HTML comment so the converter ignores it;
+                                    ' comment markers inside it are dropped so the wrap stays matched.
+                                    ' The attachment file is overwritten in place.
                                     If objGlobalSettings.intIgnoreStylesInHTMLAttachment <> 0 Then
                                         If IsHTMLDocs(attachmentFile.Name) = True Then
 
                                             Dim textFile As String = My.Computer.FileSystem.ReadAllText(attachmentFile.FullName)
-                                            textFile = Replace(textFile, "<style>", "<!-- <style>")
-                                            textFile = Replace(textFile, "<STYLE>", "<!-- <STYLE>")
-                                            textFile = Replace(textFile, "<Style>", "<!-- <Style>")
-                                            textFile = Replace(textFile, "</style>", "</style> -->")
-                                            textFile = Replace(textFile, "</STYLE>", "</STYLE> -->")
-                                            textFile = Replace(textFile, "</Style>", "</Style> -->")
+                                            textFile = Text.RegularExpressions.Regex.Replace(textFile, "(<style\b[^>]*>)([\s\S]*?)(</style\s*>)", Function(m As Text.RegularExpressions.Match) "<!-- " & m.Groups(1).Value & m.Groups(2).Value.Replace("<!--", "").Replace("-->", "") & m.Groups(3).Value & " -->", Text.RegularExpressions.RegexOptions.IgnoreCase)
 
                                             My.Computer.FileSystem.WriteAllText(attachmentFile.FullName, textFile, False)
                                         End If
