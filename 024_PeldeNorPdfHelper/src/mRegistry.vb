@@ -113,6 +113,7 @@ ErrorLabel:
 		'If OpenSubKey returns Nothing, then the key doesn't exist
 190:		If Not objSubKey Is Nothing Then
 200:			sRetVal = CStr(objSubKey.GetValue(ValueName))
+			objSubKey.Close()
 210:		End If
 
 220:		Return sRetVal
@@ -128,6 +129,7 @@ Done:
 			'depending on the specific user needs, this section can be customized accordingly
 250:		ErrInfo = "No value found for requested registry key"
 260:	End If
+		If Not objSubKey Is Nothing Then objSubKey.Close()
 
 270:	Call subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "ReadFromRegistry")
 	End Function
@@ -171,6 +173,7 @@ Done:
 
 200:		If Not TestKey Is Nothing Then
 210:			bRetVal = True
+			TestKey.Close()
 220:		Else
 230:			bRetVal = False
 240:		End If
@@ -210,12 +213,14 @@ Done:
 
 		If Not (SubKey Is Nothing) Then
 
+			SubKey.Close()
 			' DeleteSubKey throws when the key still has subkeys, and nothing here catches it.
 			ParentKey.DeleteSubKey(Key)
 
 			' Opening the key again confirms the deletion instead of trusting the call.
 			SubKey = ParentKey.OpenSubKey(Key)
 			If Not SubKey Is Nothing Then
+				SubKey.Close()
 				Return False  'didn't get deleted
 			Else
 				Return True  'successive attempt to find the key should turn up empty
