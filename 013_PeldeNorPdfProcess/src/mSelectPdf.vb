@@ -821,7 +821,7 @@ err_Renamed:
 230:                On Error Resume Next
 
 240:                doc.Sign(Trim(objGlobalSettings.strSignaturePath), Trim(objGlobalSettings.strSignaturePassword))
-250:                If Err.Number = 5 Then
+250:                If Err.Number <> 0 Then
 260:                    sendMessage = "Could not sign pdf document. Most likely a wrong password/private key."
 270:                    Thread.Sleep(2000)
 280:                    Err.Clear()
@@ -829,6 +829,7 @@ err_Renamed:
 290:                    If blnApplyPassword = False Then
                             ' Signing failed and there is no password to apply, so no output file
                             ' is written. With a password, the file is still saved, unsigned.
+                            doc.Close()
                             Exit Sub
                         End If
 300:                End If
