@@ -164,10 +164,8 @@ internal sealed class SourceFile : ISource
         if (this.fileData != null)
         {
             this.stream.GetStream().Write(this.fileData, 0, this.fileData.Length);
-            if (this.dataEncoded)
-            {
-                this.stream.SetFilterName(StringResolver.Decode(-75501101));
-            }
+            // Both branches above leave the data encoded, so the decode filter is always named.
+            this.stream.SetFilterName(StringResolver.Decode(-75501101));
 
             this.record.SetVersion(this.fileData.Length);
         }

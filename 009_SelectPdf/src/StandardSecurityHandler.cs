@@ -356,15 +356,15 @@ public sealed class StandardSecurityHandler
         copy.SetOwnerPassword(GetOwnerPassword());
         copy.SetUserPassword(GetUserPassword());
         copy.SetPermissions(GetPermissions());
-        copy.documentId = ((documentId != null) ? (documentId.Clone() as byte[]) : null);
+        copy.documentId = ValueConversion.CopyBytes(documentId);
         copy.rc4Box = (rc4Box.Clone() as byte[]);
         copy.revisionOverride = revisionOverride;
         if ((encryptionKey != null)) {
             copy.encryptionKey = (encryptionKey.Clone() as byte[]);
         }
         copy.rc4Box = (rc4Box.Clone() as byte[]);
-        copy.ownerEntry = ((ownerEntry != null) ? (ownerEntry.Clone() as byte[]) : null);
-        copy.userEntry = ((userEntry != null) ? (userEntry.Clone() as byte[]) : null);
+        copy.ownerEntry = ValueConversion.CopyBytes(ownerEntry);
+        copy.userEntry = ValueConversion.CopyBytes(userEntry);
         copy.entriesComputed = entriesComputed;
         copy.needsRebuild = needsRebuild;
         copy.permissionsSet = permissionsSet;

@@ -866,16 +866,12 @@ internal sealed class GraphicsResourceCache {
 	public void ClearAll() {			
 		// Releases the main slots, the disposable occupants of altSlots, the Graphics object and
 		// the bitmap.
-		ReleaseSlots();
-		if (altSlots != null) {
-			for (int i = 0, n = altSlots.Length; i < n; i++) {
-				System.IDisposable disposable = altSlots[i] as System.IDisposable;
-				if (disposable != null) {
-					disposable.Dispose();
-					altSlots[i] = null;
-				}
-			}
-		}
+		ReleaseSlots(slots);
+		// After this the main table is gone, so any later GetSlot, SetSlot, GetFont, GetBrush or
+		// GetPen call dereferences a null array; ClearAll must be the last call that touches the
+		// main slots.
+		slots = null;
+		ReleaseSlots(altSlots);
 		if (graphics != null) {
 			graphics.Dispose();
 			graphics = null;
@@ -1017,20 +1013,16 @@ internal sealed class GraphicsResourceCache {
 	/// Disposes each disposable occupant and clears its entry; entries that are not disposable are
 	/// left in place until the array itself is dropped.
 	/// </summary>
-	private void ReleaseSlots() {
+	private static void ReleaseSlots(object[] table) {
 		System.IDisposable disposable;
-		if (slots != null) {
-			for (int i = 0, n = slots.Length; i < n; i++) {
-				disposable = slots[i] as System.IDisposable;
+		if (table != null) {
+			for (int i = 0, n = table.Length; i < n; i++) {
+				disposable = table[i] as System.IDisposable;
 				if (disposable != null) {
 					disposable.Dispose();
-					slots[i] = null;
+					table[i] = null;
 				}
 			}
-			// After this the main table is gone, so any later GetSlot, SetSlot, GetFont, GetBrush
-			// or GetPen call dereferences a null array; ClearAll must be the last call that
-			// touches the main slots.
-			slots = null;
 		}
 	}
 }
