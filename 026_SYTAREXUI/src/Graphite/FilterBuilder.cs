@@ -263,10 +263,12 @@ namespace SYTAREX.UI.Graphite
         public void UpdateListState()
         {
             _itemAddNew.SendToBack();
-            // The row count less one excludes the add-new row, so it hides once every field has a row.
-            _itemAddNew.Visible = FilterBuilderItems().Count() - 1 < _colFields.Count;
+            _itemAddNew.Visible = AddNewShown;
             RaiseFilterHightChanged();
         }
+
+        // The row count less one excludes the add-new row, so it hides once every field has a row.
+        private bool AddNewShown => FilterBuilderItems().Count() - 1 < _colFields.Count;
 
         internal void FilterItemChanged(object sender)
         {
@@ -396,7 +398,7 @@ namespace SYTAREX.UI.Graphite
                 var _Height = 0;
                 foreach (Control c in Controls)
                 {
-                    if (c == _itemAddNew && FilterBuilderItems().Count() - 1 >= _colFields.Count)
+                    if (c == _itemAddNew && !AddNewShown)
                         continue;
                     _Height += c.Height;
                 }

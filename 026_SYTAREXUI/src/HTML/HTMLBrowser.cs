@@ -1301,13 +1301,8 @@ namespace SYTAREX.UI.HTML
                         {
                             string val = SafeToString(row[col.ColumnName]);
 
-                            Bgcolor = Bgcolor.Replace(" align=\"right\"", "");
-                            if (IsNumeric(val))
-                            {
-                                Bgcolor += " align=\"right\"";
-                            }
-
-                            clr = " style=\"";
+                            // The alignment is this cell's own, so it leads the cell's attributes.
+                            clr = IsNumeric(val) ? " align=\"right\" style=\"" : " style=\"";
 
                             if (COUNT > 0)
                             {

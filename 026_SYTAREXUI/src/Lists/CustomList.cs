@@ -45,10 +45,11 @@ namespace SYTAREX.UI.Lists
 				if (e.Delta > 1)
 					scale = scale * -1;
 				int proposed = scrollBar.Value + scale;
+				int last = Math.Max(scrollBar.Minimum, scrollBar.Maximum - scrollBar.LargeChange + 1);
 				if (proposed < scrollBar.Minimum)
 					scrollBar.Value = scrollBar.Minimum;
-				else if (proposed > Math.Max(scrollBar.Minimum, scrollBar.Maximum - scrollBar.LargeChange + 1))
-					scrollBar.Value = Math.Max(scrollBar.Minimum, scrollBar.Maximum - scrollBar.LargeChange + 1);
+				else if (proposed > last)
+					scrollBar.Value = last;
 				else
 					scrollBar.Value = proposed;
 				Invalidate();

@@ -202,13 +202,9 @@ namespace SYTAREX.UI.Services
 
             foreach (KeyValuePair<Component, ObjectFieldInfo> pair in _controls)
             {
-                // For comma lists the per-property copy runs; single names go to SetPropertySafe.
-                if (pair.Value.PropertyName.Contains(","))
-                {
-                    CopyControlToObject(pair.Key, dest);
-                }
-                else
-                    Munger.SetPropertySafe(dest, pair.Value.PropertyName, this.ControlGetValue(pair.Key));
+                // Each control is copied as on its own change: comma lists per property, single
+                // names through SetPropertySafe.
+                CopyControlToObject(pair.Key, dest);
             }
         }
 

@@ -257,14 +257,13 @@ namespace SYTAREX.UI.WebUpdate
 			}
 		}
 
-		private void DownloadUpdateURLComplete(object sender, EventArgs e)
+		private void DownloadUpdateURLComplete(object sender, AsyncCompletedEventArgs e)
 		{
-			AsyncCompletedEventArgs args = e as AsyncCompletedEventArgs;
-			if (args != null && (args.Error != null || args.Cancelled))
+			if (e.Error != null || e.Cancelled)
 			{
 				Invoke((MethodInvoker)delegate
 				{
-					MessageBox.Show("Error downloading Web Update\n\n" + (args.Error != null ? args.Error.Message : "The download was cancelled."),
+					MessageBox.Show("Error downloading Web Update\n\n" + (e.Error != null ? e.Error.Message : "The download was cancelled."),
 						"Web Update", MessageBoxButtons.OK, MessageBoxIcon.Error);
 					DialogResult = DialogResult.Cancel;
 					Close();
