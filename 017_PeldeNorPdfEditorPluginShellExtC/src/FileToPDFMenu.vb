@@ -188,10 +188,10 @@ PROC_ERR:
     ''' <summary>
     ''' This loads the named bitmap resource and repaints every pixel exactly equal to
     ''' oldBackColor with the default ContextMenuStrip back color, so the icon blends into the
-    ''' menu. The name must exist as a Bitmap resource. A missing name yields Nothing, and the
-    ''' pixel loop then throws.
+    ''' menu, and returns it as a GDI bitmap handle; the Bitmap itself is disposed. The name must
+    ''' exist as a Bitmap resource. A missing name yields Nothing, and the pixel loop then throws.
     ''' </summary>
-    Private Function GetPseudoTransparentBitmap(ByVal strIcon As String) As Bitmap
+    Private Function GetPseudoTransparentBitmap(ByVal strIcon As String) As IntPtr
         Dim pseudoTransparentButton As Bitmap = DirectCast(My.Resources.ResourceManager.GetObject(strIcon), Bitmap)
         Dim h%
 
@@ -217,7 +217,9 @@ PROC_ERR:
 
         Next
 
-        Return pseudoTransparentButton
+        Dim hBitmap As IntPtr = pseudoTransparentButton.GetHbitmap()
+        pseudoTransparentButton.Dispose()
+        Return hBitmap
     End Function
 
     ''' <summary>
@@ -233,90 +235,58 @@ PROC_ERR:
         selectedFiles = New Generic.List(Of String)
 
         If Not String.IsNullOrEmpty(bmpPdfView) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfView)
-            menuPdfView_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfView_Ptr = GetPseudoTransparentBitmap(bmpPdfView)
         End If
         If Not String.IsNullOrEmpty(bmpPdfPrint) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfPrint)
-            menuPdfPrint_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfPrint_Ptr = GetPseudoTransparentBitmap(bmpPdfPrint)
         End If
 
         If Not String.IsNullOrEmpty(bmpPdfSplit) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfSplit)
-            menuPdfSplit_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfSplit_Ptr = GetPseudoTransparentBitmap(bmpPdfSplit)
         End If
         If Not String.IsNullOrEmpty(bmpPdfOrganize) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfOrganize)
-            menuPdfOrganize_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfOrganize_Ptr = GetPseudoTransparentBitmap(bmpPdfOrganize)
         End If
         If Not String.IsNullOrEmpty(bmpPdfMerge) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfMerge)
-            menuPdfMerge_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfMerge_Ptr = GetPseudoTransparentBitmap(bmpPdfMerge)
         End If
 
         If Not String.IsNullOrEmpty(bmpPdfStamp) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfStamp)
-            menuPdfStamp_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfStamp_Ptr = GetPseudoTransparentBitmap(bmpPdfStamp)
         End If
         If Not String.IsNullOrEmpty(bmpPdfEmbed) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfEmbed)
-            menuPdfEmbed_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfEmbed_Ptr = GetPseudoTransparentBitmap(bmpPdfEmbed)
         End If
         If Not String.IsNullOrEmpty(bmpPdfBates) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfBates)
-            menuPdfBates_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfBates_Ptr = GetPseudoTransparentBitmap(bmpPdfBates)
         End If
         If Not String.IsNullOrEmpty(bmpPdfSign) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfSign)
-            menuPdfSign_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfSign_Ptr = GetPseudoTransparentBitmap(bmpPdfSign)
         End If
         If Not String.IsNullOrEmpty(bmpPdfLock) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfLock)
-            menuPdfLock_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfLock_Ptr = GetPseudoTransparentBitmap(bmpPdfLock)
         End If
 
         If Not String.IsNullOrEmpty(bmpPdfNumbering) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfNumbering)
-            menuPdfNumbering_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfNumbering_Ptr = GetPseudoTransparentBitmap(bmpPdfNumbering)
         End If
         If Not String.IsNullOrEmpty(bmpPdfToImage) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfToImage)
-            menuPdfToImage_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfToImage_Ptr = GetPseudoTransparentBitmap(bmpPdfToImage)
         End If
         If Not String.IsNullOrEmpty(bmpPdfToDocx) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfToDocx)
-            menuPdfToDocx_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfToDocx_Ptr = GetPseudoTransparentBitmap(bmpPdfToDocx)
         End If
         If Not String.IsNullOrEmpty(bmpPdfToText) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfToText)
-            menuPdfToText_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfToText_Ptr = GetPseudoTransparentBitmap(bmpPdfToText)
         End If
 
 
         If Not String.IsNullOrEmpty(bmpPdfOutputSettings) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpPdfOutputSettings)
-            menuPdfOutputSettings_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuPdfOutputSettings_Ptr = GetPseudoTransparentBitmap(bmpPdfOutputSettings)
         End If
 
         If Not String.IsNullOrEmpty(bmpOcr) Then
-            Dim convertButton As Bitmap = GetPseudoTransparentBitmap(bmpOcr)
-            menuOcr_Ptr = convertButton.GetHbitmap()
-            convertButton.Dispose()
+            menuOcr_Ptr = GetPseudoTransparentBitmap(bmpOcr)
         End If
     End Sub
 

@@ -143,58 +143,45 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
             // prepare context menu files ONCE
             if (!string.IsNullOrEmpty(bmpSaveAsPdf))
             {
-                Bitmap bmp = GetPseudoTransparentBitmap(bmpSaveAsPdf);
-                menuSaveToPdfAdvanced_Ptr = bmp.GetHbitmap();
-                bmp.Dispose();
+                menuSaveToPdfAdvanced_Ptr = GetPseudoTransparentBitmap(bmpSaveAsPdf);
             }
             if (!string.IsNullOrEmpty(bmpCombineToOnePdf))
             {
-                Bitmap bmp = GetPseudoTransparentBitmap(bmpCombineToOnePdf);
-                menuCombineToOnePdf_Ptr = bmp.GetHbitmap();
-                bmp.Dispose();
+                menuCombineToOnePdf_Ptr = GetPseudoTransparentBitmap(bmpCombineToOnePdf);
             }
             if (!string.IsNullOrEmpty(bmpPdfOutputSettings))
             {
-                Bitmap bmp = GetPseudoTransparentBitmap(bmpPdfOutputSettings);
-                menuPdfOutputSettings_Ptr = bmp.GetHbitmap();
-                bmp.Dispose();
+                menuPdfOutputSettings_Ptr = GetPseudoTransparentBitmap(bmpPdfOutputSettings);
             }
             if (!string.IsNullOrEmpty(bmpPdfToDocx))
             {
-                Bitmap bmp = GetPseudoTransparentBitmap(bmpPdfToDocx);
-                menuPdfToDocx_Ptr = bmp.GetHbitmap();
-                bmp.Dispose();
+                menuPdfToDocx_Ptr = GetPseudoTransparentBitmap(bmpPdfToDocx);
             }
 
             // Icons for append, email and quick are only created when their menu items are
             // enabled. Otherwise the handle stays IntPtr.Zero and the item shows no bitmap.
             if (intShowContextMenuAppendPDF != 0 && !string.IsNullOrEmpty(bmpAppendToPdf))
             {
-                Bitmap bmp = GetPseudoTransparentBitmap(bmpAppendToPdf);
-                menuAppendToPdf_Ptr = bmp.GetHbitmap();
-                bmp.Dispose();
+                menuAppendToPdf_Ptr = GetPseudoTransparentBitmap(bmpAppendToPdf);
             }
 
             if (intShowContextMenuEmailPDF != 0 && !string.IsNullOrEmpty(bmpEmailAsPdf))
             {
-                Bitmap bmp = GetPseudoTransparentBitmap(bmpEmailAsPdf);
-                menuEmailAsPdf_Ptr = bmp.GetHbitmap();
-                bmp.Dispose();
+                menuEmailAsPdf_Ptr = GetPseudoTransparentBitmap(bmpEmailAsPdf);
             }
 
             if (intShowContextMenuQuickPDF != 0 && !string.IsNullOrEmpty(bmpQuickPdf))
             {
-                Bitmap bmp = GetPseudoTransparentBitmap(bmpQuickPdf);
-                menuQuickPdf_Ptr = bmp.GetHbitmap();
-                bmp.Dispose();
+                menuQuickPdf_Ptr = GetPseudoTransparentBitmap(bmpQuickPdf);
             }
         }
 
         /// <summary>
         /// This loads the named bitmap resource and recolours every pixel that exactly matches
-        /// oldBackColor to the context menu's back colour, so the icon blends into the menu.
+        /// oldBackColor to the context menu's back colour, so the icon blends into the menu, and
+        /// returns it as a GDI bitmap handle; the Bitmap itself is disposed.
         /// </summary>
-        private Bitmap GetPseudoTransparentBitmap(string strIcon)
+        private IntPtr GetPseudoTransparentBitmap(string strIcon)
         {
 
 
@@ -222,7 +209,9 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
                 }
             }
 
-            return bmp;
+            IntPtr hBitmap = bmp.GetHbitmap();
+            bmp.Dispose();
+            return hBitmap;
         }
 
 

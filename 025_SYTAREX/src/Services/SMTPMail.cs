@@ -207,7 +207,6 @@ namespace SYTAREX.Services
             foreach (string s in MailTo)
             {
                 var message = InitMailMessage();
-                message.To.Clear();
                 message.To.Add(s);
                 blnReturn &= Send(message);
             }
@@ -260,7 +259,6 @@ namespace SYTAREX.Services
             foreach (DataRow row in Table.Rows)
             {
                 var message = InitMailMessage();
-                message.To.Clear();
                 message.To.Add(row[0].ToString());
                 blnReturn &= Send(message);
             }

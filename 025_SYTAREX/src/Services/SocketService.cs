@@ -110,16 +110,10 @@ namespace SYTAREX.Services
         //Disconnect the socket
         public bool Disconnect()
         {
-            if (!_socket.Connected)
-            {
-                _socket.Close();
-                _socket = new Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp);
-                return true;
-            }
-
             try
             {
-                _socket.Shutdown(SocketShutdown.Both);
+                if (_socket.Connected)
+                    _socket.Shutdown(SocketShutdown.Both);
             }
             catch (Exception e) 
             {

@@ -2,8 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Globalization;
-using System.Net;
-using System.Net.Sockets;
 using System.Threading;
 using System.Xml;
 using SYTAREX.Extensions;
@@ -132,11 +130,7 @@ namespace Security.Tests.Sytarex
         [Fact]
         public void MailThatCannotReachTheServerIsReportedUnsent()
         {
-            var listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            var port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-            var mail = new SMTPMail { SMTPServer = "127.0.0.1", SMTPPort = port, SendAsync = false, MailTo = "inspector@company.example" };
+            var mail = new SMTPMail { SMTPServer = "127.0.0.1", SMTPPort = TestEnv.FreePort(), SendAsync = false, MailTo = "inspector@company.example" };
             Assert.False(mail.Send());
             Assert.False(mail.Send(new[] { "a@company.example", "b@company.example" }));
         }
