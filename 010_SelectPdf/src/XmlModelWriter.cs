@@ -157,14 +157,14 @@ internal sealed class XmlModelWriter
 		foreach (Node item in allNodes)
 		{
 			candidate = item;
-			// Only deeper nodes qualify, so the node itself, its ancestors and same-named siblings
-			// are never its children and the recursion in WriteItem ends.
-			if (candidate.GetParent() == null || GetDepth(candidate) <= depth)
+			if (candidate.GetParent() == null)
 			{
 				continue;
 			}
 
-			if (EnumerableExtensions.AreEqual(candidate.GetParent().GetName(), node.GetName()))
+			// Only deeper nodes qualify, so the node itself, its ancestors and same-named siblings
+			// are never its children and the recursion in WriteItem ends.
+			if (EnumerableExtensions.AreEqual(candidate.GetParent().GetName(), node.GetName()) && GetDepth(candidate) > depth)
 			{
 				children.Add(candidate);
 			}

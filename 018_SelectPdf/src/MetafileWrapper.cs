@@ -104,7 +104,6 @@ internal sealed class MetafileWrapper : IDisposable
 		if (this.GetRenderer() != null)
 		{
 			this.GetRenderer().imz(graphicsContext);
-			return;
 		}
 	}
 
