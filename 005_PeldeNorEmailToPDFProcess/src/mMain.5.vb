@@ -431,7 +431,7 @@ ErrorHandler:
 
 410:                        strHTMLCurrentContent = My.Computer.FileSystem.ReadAllText(objFile.FullName)
 
-420:                        strHTMLCurrentContent = Text.RegularExpressions.Regex.Replace(strHTMLCurrentContent, "(<style\b[^>]*>)([\s\S]*?)(</style\s*>)", Function(m As Text.RegularExpressions.Match) "<!-- " & m.Groups(1).Value & m.Groups(2).Value.Replace("<!--", "").Replace("-->", "") & m.Groups(3).Value & " -->", Text.RegularExpressions.RegexOptions.IgnoreCase)
+420:                        strHTMLCurrentContent = HideStyleBlocks(strHTMLCurrentContent)
 
 480:                        My.Computer.FileSystem.WriteAllText(objFile.FullName, strHTMLCurrentContent, False)
 

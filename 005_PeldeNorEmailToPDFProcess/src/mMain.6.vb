@@ -59,9 +59,7 @@ Partial Module mMain
 							' through ProcError.
 							On Error Resume Next
 							strFileContent = My.Computer.FileSystem.ReadAllText(objFile.FullName)
-							' Each style block, in any letter case and with or without attributes, is
-							' wrapped whole; comment markers inside it are dropped so the wrap stays matched.
-							strFileContent = Text.RegularExpressions.Regex.Replace(strFileContent, "(<style\b[^>]*>)([\s\S]*?)(</style\s*>)", Function(m As Text.RegularExpressions.Match) "<!-- " & m.Groups(1).Value & m.Groups(2).Value.Replace("<!--", "").Replace("-->", "") & m.Groups(3).Value & " -->", Text.RegularExpressions.RegexOptions.IgnoreCase)
+							strFileContent = HideStyleBlocks(strFileContent)
 							' This rewrites the attachment file in place before it is converted.
 							My.Computer.FileSystem.WriteAllText(objFile.FullName, strFileContent, False)
 							Err.Clear()
@@ -89,6 +87,15 @@ ProcError:
 		' The error is logged and Nothing is returned.
 		subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "DocumentProcess.ConvertToPdf")
 		Exit Function
+	End Function
+
+	''' <summary>
+	''' Wraps each style block of the HTML, in any letter case and with or without attributes, in an
+	''' HTML comment so the converter ignores it; comment markers inside it are dropped so the wrap
+	''' stays matched.
+	''' </summary>
+	Private Function HideStyleBlocks(ByVal strHtml As String) As String
+		Return Text.RegularExpressions.Regex.Replace(strHtml, "(<style\b[^>]*>)([\s\S]*?)(</style\s*>)", Function(m As Text.RegularExpressions.Match) "<!-- " & m.Groups(1).Value & m.Groups(2).Value.Replace("<!--", "").Replace("-->", "") & m.Groups(3).Value & " -->", Text.RegularExpressions.RegexOptions.IgnoreCase)
 	End Function
 
 	Public Function fncConvertImageToPDF(ByVal imageName As String, ByVal strImagePath As String, ByVal strOutputFile As String, ByVal blnAdvancedMode As Boolean) As String

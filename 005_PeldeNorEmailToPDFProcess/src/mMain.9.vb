@@ -193,7 +193,7 @@ L0:
                                         If IsHTMLDocs(attachmentFile.Name) = True Then
 
                                             Dim textFile As String = My.Computer.FileSystem.ReadAllText(attachmentFile.FullName)
-                                            textFile = Text.RegularExpressions.Regex.Replace(textFile, "(<style\b[^>]*>)([\s\S]*?)(</style\s*>)", Function(m As Text.RegularExpressions.Match) "<!-- " & m.Groups(1).Value & m.Groups(2).Value.Replace("<!--", "").Replace("-->", "") & m.Groups(3).Value & " -->", Text.RegularExpressions.RegexOptions.IgnoreCase)
+                                            textFile = HideStyleBlocks(textFile)
 
                                             My.Computer.FileSystem.WriteAllText(attachmentFile.FullName, textFile, False)
                                         End If

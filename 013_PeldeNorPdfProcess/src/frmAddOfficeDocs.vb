@@ -479,7 +479,7 @@ L0:
 
 280:    On Error GoTo L4
 290:    If Not images2 Is Nothing Then
-300:        If IsHandleCreated Then intImageKey = CInt(Me.Invoke(New Func(Of Drawing.Image(), Integer, Integer, Integer)(AddressOf AddPageImages), images2, StartPage, intImageKey))
+300:        If IsHandleCreated Then intImageKey = CInt(Me.Invoke(New Func(Of ListView, ImageList, Drawing.Image(), Integer, Integer, Integer)(AddressOf AddPageImages), lvPages, ilPages, images2, StartPage, intImageKey))
 390:        If Not images2 Is Nothing Then
                 ReleaseCOM(images2, True)
                 images2 = Nothing
@@ -507,19 +507,6 @@ L4:
         lblWarning.Text = lvPages.CheckedItems.Count & " pages out of " & lvPages.Items.Count & " selected for insertion." & vbNewLine & vbNewLine & "Click 'Insert' to proceed."
         lblWarning.ForeColor = Color.Green
     End Sub
-
-    Private Function AddPageImages(images As Drawing.Image(), StartPage As Integer, intImageKey As Integer) As Integer
-        ilPages.Images.AddRange(images)
-        If StartPage = 1 Then
-            lvPages.LargeImageList = ilPages
-        End If
-        For Each img As Image In images
-            ilPages.Images.SetKeyName(intImageKey, CStr(intImageKey))
-            lvPages.Items(intImageKey).ImageKey = CStr(intImageKey)
-            intImageKey = intImageKey + 1
-        Next
-        Return intImageKey
-    End Function
 
     Private Sub chkAll_CheckedChanged(sender As Object, e As EventArgs) Handles chkAll.CheckedChanged
 

@@ -242,7 +242,7 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 400:            End If
 410:            pdfItems.Add(item)
 420:        Next
-430:        Me.Invoke(New Action(Of ListViewItem())(AddressOf AddPageItems), New Object() {pdfItems.ToArray})
+430:        Me.Invoke(New Action(Of ListViewItem())(AddressOf Me.lvPages.Items.AddRange), New Object() {pdfItems.ToArray})
 440:        pdfItems.Clear()
 450:        pdfItems = Nothing
 
@@ -335,15 +335,7 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 270:    End If
 280:    If images Is Nothing = False Then
 290:        On Error GoTo L4
-300:        Me.Invoke(New Action(Of Image())(AddressOf AddPageImages), New Object() {images})
-310:        If StartPage = 1 Then
-320:            Me.Invoke(New Action(Of ImageList)(AddressOf SetPagesImageList), Me.ilPages)
-330:        End If
-
-340:        For Each imgNew As Image In images
-350:            Me.Invoke(New Action(Of Integer)(AddressOf SetPageImageKey), intImageKey)
-370:            intImageKey += 1
-380:        Next
+300:        intImageKey = CInt(Me.Invoke(New Func(Of ListView, ImageList, Image(), Integer, Integer, Integer)(AddressOf AddPageImages), Me.lvPages, Me.ilPages, images, StartPage, intImageKey))
 
 390:        If images Is Nothing = False Then
 450:            mOutlookCode.ReleaseCOM(images, True)
@@ -366,16 +358,6 @@ L4:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
     End Sub
     Private Sub SetPagesImageList(ByVal il As ImageList)
         Me.lvPages.LargeImageList = il
-    End Sub
-    Private Sub AddPageItems(ByVal items As ListViewItem())
-        Me.lvPages.Items.AddRange(items)
-    End Sub
-    Private Sub AddPageImages(ByVal images As Image())
-        Me.ilPages.Images.AddRange(images)
-    End Sub
-    Private Sub SetPageImageKey(ByVal intImageKey As Integer)
-        Me.ilPages.Images.SetKeyName(intImageKey, intImageKey)
-        Me.lvPages.Items(intImageKey).ImageKey = intImageKey
     End Sub
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
 10:     Me.DialogResult = System.Windows.Forms.DialogResult.Cancel

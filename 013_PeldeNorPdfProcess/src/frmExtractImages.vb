@@ -692,12 +692,7 @@ ErrHandler:
 300:    If Not arrTempImages Is Nothing Then
 310:        On Error GoTo ErrHandler
 
-460:        Me.Invoke(New Action(Of System.Drawing.Image())(AddressOf ilPages.Images.AddRange), New Object() {arrTempImages})
-470:        For Each image In arrTempImages
-480:            Me.Invoke(New Action(Of Integer, String)(AddressOf ilPages.Images.SetKeyName), intImageKey + 1, CStr(intImageKey + 1))
-490:            Me.Invoke(New Action(Of Integer, String)(AddressOf SetPageImageKey), intImageKey, CStr(intImageKey + 1))
-500:            intImageKey = intImageKey + 1
-510:        Next
+460:        intImageKey = CInt(Me.Invoke(New Func(Of ListView, ImageList, System.Drawing.Image(), Integer, Integer)(AddressOf AddPageImagesAfterEmpty), lvPages, ilPages, arrTempImages, intImageKey))
 
             'clear old thumbnails for each batch of 300 pages
 520:        If Not arrTempImages Is Nothing Then
@@ -716,13 +711,6 @@ ErrHandler:
 660:    Call mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl, "frmExtractImages.LoadPagesInBatch")
 
     End Function
-
-    ''' <summary>
-    ''' Sets the image key of the list item at the given 0-based index.
-    ''' </summary>
-    Private Sub SetPageImageKey(ByVal intIndex As Integer, ByVal strKey As String)
-        lvPages.Items(intIndex).ImageKey = strKey
-    End Sub
 
     ''' <summary>
     ''' Overrides every per-page tick, including the ticks set automatically by the image count.

@@ -279,12 +279,7 @@ errHand:
 
 300:    If imgOutputs IsNot Nothing Then
 310:        On Error GoTo errHand
-460:        Me.Invoke(New Action(Of Image())(AddressOf ilPages.Images.AddRange), New Object() {imgOutputs})
-470:        For Each imgOutput In imgOutputs
-480:            Me.Invoke(New Action(Of Integer, String)(AddressOf ilPages.Images.SetKeyName), intImageKey + 1, CStr(intImageKey + 1))
-490:            Me.Invoke(New Action(Of Integer, String)(AddressOf SetPageImageKey), intImageKey, CStr(intImageKey + 1))
-500:            intImageKey += 1
-510:        Next
+460:        intImageKey = CInt(Me.Invoke(New Func(Of ListView, ImageList, Image(), Integer, Integer)(AddressOf AddPageImagesAfterEmpty), lvPages, ilPages, imgOutputs, intImageKey))
 
 
 520:        If imgOutputs IsNot Nothing Then
@@ -307,13 +302,6 @@ errHand:
 errHand:
 660:    subGlobalErrorHandler(Err.Description, Err.Number, Erl, "frmPdfSplit.LoadPagesInBatch")
     End Function
-
-    ''' <summary>
-    ''' Sets the image key of the list item at the given 0-based index.
-    ''' </summary>
-    Private Sub SetPageImageKey(ByVal intIndex As Integer, ByVal strKey As String)
-        lvPages.Items.Item(intIndex).ImageKey = strKey
-    End Sub
 
     ''' <summary>
     ''' A file without bookmarks can only be split by page ranges.

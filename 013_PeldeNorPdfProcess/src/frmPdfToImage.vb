@@ -169,12 +169,7 @@ L0:
 
 300:    If Not images Is Nothing Then
 310:        On Error GoTo L0
-460:        Me.Invoke(New Action(Of Image())(AddressOf ilPages.Images.AddRange), New Object() {images})
-470:        For Each image In images
-480:            Me.Invoke(New Action(Of Integer, String)(AddressOf ilPages.Images.SetKeyName), intImageKey + 1, CStr(intImageKey + 1))
-490:            Me.Invoke(New Action(Of Integer, String)(AddressOf SetPageImageKey), intImageKey, CStr(intImageKey + 1))
-500:            intImageKey = intImageKey + 1
-510:        Next
+460:        intImageKey = CInt(Me.Invoke(New Func(Of ListView, ImageList, Image(), Integer, Integer)(AddressOf AddPageImagesAfterEmpty), lvPages, ilPages, images, intImageKey))
 
 520:        If Not images Is Nothing Then
 530:            If images.Length > 0 Then
@@ -195,13 +190,6 @@ ExitSub1:
 L0:
 660:    subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmPdfToImage.LoadPagesInBatch")
     End Function
-
-    ''' <summary>
-    ''' Sets the image key of the list item at the given 0-based index.
-    ''' </summary>
-    Private Sub SetPageImageKey(ByVal intIndex As Integer, ByVal strKey As String)
-        Me.lvPages.Items.Item(intIndex).ImageKey = strKey
-    End Sub
 
     ''' <summary>
     ''' The stored indices must match the item order added here. Format runs 0 JPG to 5 TIFF

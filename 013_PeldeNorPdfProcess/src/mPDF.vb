@@ -1168,6 +1168,41 @@ L0:
 210:    subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "mPDF.ViewPdfPage")
     End Sub
 
+    ''' <summary>
+    ''' Runs on the UI thread, called through Invoke by a thumbnail worker. Adds a batch of page
+    ''' thumbnails to ilPages, whose index 0 is the designer's "empty" image, and gives the list item
+    ''' at 0-based index n, from intImageKey on, image n + 1 under the key CStr(n + 1). Returns the
+    ''' index after the batch.
+    ''' </summary>
+    Public Function AddPageImagesAfterEmpty(ByVal lvPages As ListView, ByVal ilPages As ImageList, ByVal images As Image(), ByVal intImageKey As Integer) As Integer
+        ilPages.Images.AddRange(images)
+        For Each img As Image In images
+            ilPages.Images.SetKeyName(intImageKey + 1, CStr(intImageKey + 1))
+            lvPages.Items.Item(intImageKey).ImageKey = CStr(intImageKey + 1)
+            intImageKey += 1
+        Next
+        Return intImageKey
+    End Function
+
+    ''' <summary>
+    ''' Runs on the UI thread, called through Invoke by a thumbnail worker. Adds a batch of page
+    ''' thumbnails to ilPages and gives the list item at 0-based index n, from intImageKey on, the
+    ''' image key CStr(n). The first batch also shows ilPages in place of the blank image list.
+    ''' Returns the index after the batch.
+    ''' </summary>
+    Public Function AddPageImages(ByVal lvPages As ListView, ByVal ilPages As ImageList, ByVal images As Image(), ByVal StartPage As Integer, ByVal intImageKey As Integer) As Integer
+        ilPages.Images.AddRange(images)
+        If StartPage = 1 Then
+            lvPages.LargeImageList = ilPages
+        End If
+        For Each img As Image In images
+            ilPages.Images.SetKeyName(intImageKey, CStr(intImageKey))
+            lvPages.Items(intImageKey).ImageKey = CStr(intImageKey)
+            intImageKey = intImageKey + 1
+        Next
+        Return intImageKey
+    End Function
+
     Public Class FileContent
         Public Property Name As String
         Public Property Content As Byte()
