@@ -111,8 +111,15 @@ L1:
 
 50:     Dim pdf As PdfDocument = Nothing
 60:     pdf = converter.ConvertUrl(Me.strUrl)
+        If BackgroundWorker1.CancellationPending Then
+            pdf.Close()
+            e.Cancel = True
+            GoTo L1
+        End If
 70:     Me.pdfTempFile = fncClearEndSlash(GetWindowsTempEpoSubFolder) & "\" & GenerateRandomString(7) & ".pdf"
 80:     pdf.Save(Me.pdfTempFile)
+        pdf.Close()
+        e.Result = True
 
 90:     converter = Nothing
 
@@ -149,7 +156,11 @@ L1:
         'End Task 
 20:     Me.cmdCancel.Visible = False
 30:     Me.BackgroundWorker1.Dispose()
-40:     Me.DialogResult = Windows.Forms.DialogResult.OK
+40:     If e.Cancelled OrElse e.Error IsNot Nothing OrElse Not True.Equals(e.Result) Then
+            Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        Else
+            Me.DialogResult = Windows.Forms.DialogResult.OK
+        End If
 
 90:     GoTo L1
 L0:

@@ -121,6 +121,20 @@ Public Class PdfToolsTests
         Assert.Contains("The second note", PdfText(strPdf))
     End Sub
 
+    ''' <summary>Cancel while the web page is converted: the conversion leaves no PDF in the temp folder.</summary>
+    <Fact>
+    Public Sub CancelOfInsertFromUrlLeavesNoPdfBehind()
+        Dim strPage As String = Path.Combine(NewTempDir(), "page.html")
+        File.WriteAllText(strPage, "<html><body><h1>Web page</h1></body></html>")
+        Dim strTemp As String = GetWindowsTempEpoFolder()
+        Dim intBefore As Integer = Directory.GetFiles(strTemp, "*.pdf", SearchOption.AllDirectories).Length
+        RunAction("OpenOrganizePdf", objPdfs.CopyOf("Sample.pdf"), Click("cmdInsertUrl"), SetText("tbURL", New Uri(strPage).AbsoluteUri), Click("cmdSave"), Click("cmdCancel"), Click("cmdExit"))
+
+        ' The worker goes on after the dialog has closed.
+        Wait(8000)
+        Assert.Equal(intBefore, Directory.GetFiles(strTemp, "*.pdf", SearchOption.AllDirectories).Length)
+    End Sub
+
     <Fact>
     Public Sub PageNumbersAreWrittenAtTheChosenPlace()
         Dim strPdf As String = objPdfs.CopyOf("Sample.pdf")
