@@ -100,6 +100,7 @@ Public Class frmOCR
 
                     End If
                 Else
+                    Me.strTempTiffPdf = ""
                     GoTo ShowImage
                 End If
             Else
@@ -177,8 +178,10 @@ ErrHandler:
         rasterizer_view_Page.ImagesFormat = PDF_PAGE_FORMAT
         rasterizer_view_Page.ColorSpace = SelectPdf.PdfRasterizerColorSpace.Rgb
         images = rasterizer_view_Page.ConvertToImages()
+        Dim oldImage As System.Drawing.Image = Me.picPage.Image
         ' Only one page is requested, so the first image is that page.
         Me.picPage.Image = images(0)
+        If oldImage IsNot Nothing Then oldImage.Dispose()
         images = Nothing
         Me.picPage.Focus()
 
@@ -740,7 +743,7 @@ ErrHandler:
 
 
         Dim opt As New OcrReadOptions
-        opt.TesseractDataPath = "ocr_data"
+        opt.TesseractDataPath = fncClearEndSlash(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType).Location)) & "\ocr_data"
 
         Dim strSelectedLangCode As String = ""
 
@@ -780,6 +783,7 @@ ErrHandler:
 
         Exit Sub
 ErrHandler:
+        Call OCR_in_Process(False)
         subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmOCR.OcrToWord")
     End Sub
 
@@ -823,7 +827,7 @@ ErrHandler:
         Call OCR_in_Process(True)
 
         Dim opt As New GemBox.Pdf.Ocr.OcrReadOptions
-        opt.TesseractDataPath = "ocr_data"
+        opt.TesseractDataPath = fncClearEndSlash(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType).Location)) & "\ocr_data"
 
         Dim strSelectedLangCode As String = ""
 
@@ -854,6 +858,7 @@ ErrHandler:
 
         Exit Sub
 ErrHandler:
+        Call OCR_in_Process(False)
         subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmOCR.OcrToPdf")
     End Sub
 
@@ -887,7 +892,7 @@ ErrHandler:
         Call OCR_in_Process(True)
 
         Dim opt As New OcrReadOptions
-        opt.TesseractDataPath = "ocr_data"
+        opt.TesseractDataPath = fncClearEndSlash(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType).Location)) & "\ocr_data"
 
         Dim strSelectedLangCode As String = ""
 
@@ -924,6 +929,7 @@ ErrHandler:
 
         Exit Sub
 ErrHandler:
+        Call OCR_in_Process(False)
         subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmOCR.OcrToPdf")
     End Sub
 
