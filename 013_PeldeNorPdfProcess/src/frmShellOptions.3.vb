@@ -40,12 +40,15 @@ Partial Public Class frmShellOptions
 130:            If ilFiles.Images.ContainsKey(strExtension) = False Then
 
 140:                On Error Resume Next
+145:                icoTemp = Nothing
 150:                icoTemp = FileAssociatedIcon.GetIconForExtension(strExtension, ShellIconSize.SmallIcon)
-160:                ilFiles.Images.Add(strExtension, icoTemp)
+160:                ilFiles.Images.Add(strExtension, icoTemp.ToBitmap())
 170:                If Err.Number Then
 180:                    ilFiles.Images.Add(strExtension, My.Resources.blank)
 190:                End If
+195:                If icoTemp IsNot Nothing Then icoTemp.Dispose()
 200:                Err.Clear()
+205:                On Error GoTo EH
 
 210:            End If
 
