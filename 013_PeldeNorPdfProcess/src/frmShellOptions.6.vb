@@ -271,6 +271,10 @@ Partial Public Class frmShellOptions
 ErrorHandler:
         ' Runtime errors go to the global handler with Erl() and this routine's name.
         mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmShellOptions.InitializeSingleTIFFConversionProcess")
+        If My.Computer.FileSystem.DirectoryExists(strWorkingFolder) Then
+            mFileHandling.DeleteFolderRobust(strWorkingFolder)
+        End If
+        Return False
     End Function
 
     Private Sub optMultipleOnePDFSameFolder_CheckedChanged(sender As Object, e As EventArgs) Handles optMultipleOnePDFSameFolder.CheckedChanged
@@ -402,6 +406,7 @@ ErrorHandler:
         ' never reach the global handler. Exit Sub keeps normal flow out of ErrorHandler.
         On Error Resume Next
         objfrmSecurity.Close()
+        objfrmSecurity.Dispose()
         objfrmSecurity = Nothing
         Err.Clear()
         Exit Sub
