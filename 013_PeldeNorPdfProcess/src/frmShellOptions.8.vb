@@ -174,7 +174,7 @@ l0:
         'SA-060522-2 In multiple mode, set a minimum size for the main interface when user resizes the application
 20:     If blnSingleFileMode = False Then
 30:         If Me.Width < 800 Then
-40:             Me.Width = 600
+40:             Me.Width = 800
 50:         End If
 60:         If Me.Height < 500 Then
 70:             Me.Height = 500
