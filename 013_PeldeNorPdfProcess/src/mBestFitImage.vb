@@ -16,15 +16,18 @@ Public Module mBestFitImage
 
 
 60:     If mFileExtension.IsFreeImageRAW(strImagePath) Then
+            On Error Resume Next
 70:         m_bmpImageStream = FreeImageAPI.FreeImage.LoadBitmap(strImagePath, FreeImageAPI.FREE_IMAGE_LOAD_FLAGS.RAW_DISPLAY, FreeImageAPI.FREE_IMAGE_FORMAT.FIF_RAW)
 
 
-80:         If Err.Number <> 0 Then
+80:         If m_bmpImageStream Is Nothing Then
                 ' From here to the end of the function errors are skipped rather than reported.
                 ' RAW_PREVIEW loads the embedded preview instead of decoding the sensor data.
                 On Error Resume Next
 110:            m_bmpImageStream = FreeImageAPI.FreeImage.LoadBitmap(strImagePath, FreeImageAPI.FREE_IMAGE_LOAD_FLAGS.RAW_PREVIEW, FreeImageAPI.FREE_IMAGE_FORMAT.FIF_RAW)
 
+            Else
+                On Error GoTo ErrorHandler
 120:        End If
 
 130:    Else
