@@ -145,7 +145,7 @@ errHandler:
 270:                    strFileFirst60Characters = entry.Name
 280:            End Select
                 ' Example: entry "docs/b.docx" in "Report.zip" becomes "Report.zip---b.docx".
-                strOutputFileName = strBaseZipName & "---" & strFileFirst60Characters
+                strOutputFileName = If(entry.Name <> "", strBaseZipName & "---" & strFileFirst60Characters, "")
 
 290:            If strOutputFileName <> "" Then
 300:                strOutputFilePath = Path.GetFullPath(Path.Combine(strOutputFolder, strOutputFileName))
@@ -202,7 +202,8 @@ errHandler:
 
 740:                            End If
 750:                        Else
-760:                            ExtractFilesFromMsgEmlZipAttachment(strOutputFileName, strOutputFilePath, strOutputFolder, intPDFType, True)
+760:                            ExtractFilesFromMsgEmlZipAttachment(strOutputFileName, strOutputFilePath, strOutputFolder, intPDFType, blnInnerChildFile)
+                                If Not My.Computer.FileSystem.FileExists(strOutputFilePath) Then mSettings.PDFParameters.dicFiles.Remove(strOutputFilePath)
 770:                        End If
 780:                    End If
 
@@ -222,10 +223,10 @@ errHandler:
 870:    End If
 
 880:    Exit Sub
-' Error 5 returns silently. Any error skips the remaining entries and leaves the parent zip in
-' place.
+' A permission error returns silently. Any error skips the remaining entries and leaves the
+' parent zip in place.
 errHandler:
-890:    If Err.Number = 5 Then 'Permission error caught when access denied for files
+890:    If TypeOf Err.GetException() Is System.UnauthorizedAccessException Then 'Permission error caught when access denied for files
 900:        Err.Clear()
 910:        Exit Sub
 920:    Else
@@ -272,7 +273,7 @@ errHandler:
 210:            End Select
                 ' Example: prefix "P_" and entry "b.docx" in "Report.zip" give
                 ' "P_Report.zip---b.docx".
-                strOutputFileName = strBaseZipName & "---" & strFileFirst60Characters
+                strOutputFileName = If(entry.Name <> "", strBaseZipName & "---" & strFileFirst60Characters, "")
 
 220:            If strOutputFileName <> "" Then
 230:                strOutputFilePath = Path.Combine(strOutputFolder, strOutputFileName)

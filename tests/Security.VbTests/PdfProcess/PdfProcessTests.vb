@@ -300,6 +300,25 @@ Public Class PdfProcessTests
         Assert.Equal(2, PageImages(Path.Combine(strDir, "MergedDocuments.pdf")).Count)
     End Sub
 
+    ''' <summary>Action 2 on a zip of two folders, Combine All to One PDF in Source Folder: a page for each file, once.</summary>
+    <Fact>
+    Public Sub ShellOptionsWithAZipOfFoldersCombineEachFileOnce()
+        Dim strZip As String = Path.Combine(strDir, "pack.zip")
+        Using objZip As IO.Compression.ZipArchive = IO.Compression.ZipFile.Open(strZip, IO.Compression.ZipArchiveMode.Create)
+            objZip.CreateEntry("docs/")
+            IO.Compression.ZipFileExtensions.CreateEntryFromFile(objZip, TextFile("memo.txt", "Quarterly report"), "docs/memo.txt")
+            objZip.CreateEntry("pictures/")
+            IO.Compression.ZipFileExtensions.CreateEntryFromFile(objZip, ImageFile("blue.png", Color.LightBlue), "pictures/blue.png")
+        End Using
+
+        Dim p As Process = Start("""" & strZip & """ 2")
+        Click("PeldeNor PDF Converter", 40, 188)
+        Click("PeldeNor PDF Converter", 276, 330)
+        Finish(p)
+
+        Assert.Equal(2, PageImages(Path.Combine(strDir, "MergedDocuments.pdf")).Count)
+    End Sub
+
     ''' <summary>Action 2 on one multi-page TIFF, Combine All to One PDF in Source Folder: the pages in their order.</summary>
     <Fact>
     Public Sub ShellOptionsWithOneTiffCombineThePagesInOrder()
