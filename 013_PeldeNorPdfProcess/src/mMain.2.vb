@@ -55,6 +55,7 @@ Partial Public Module mMain
         Exit Sub
 PROC_ERR:
         Call mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "FileToPDFMain.OpenSignPdf")
+        If Not objPdfDoc Is Nothing Then objPdfDoc.Close()
     End Sub
 
     ''' <summary>
@@ -223,25 +224,32 @@ PROC_ERR:
 
                     If attachmentFolder <> "" Then
                         mPDFMerger.EmbedAttachmentsFromFolderToPdf(attachmentFolder, pdfParentFile, strResPdfPassword, True)
-                        ' From here to the end of the procedure, errors no longer jump to
+                        ' While this folder is deleted, errors no longer jump to
                         ' PROC_ERR, so cleanup failures do not stop the rest.
                         On Error Resume Next
                         mFileHandling.DeleteFolderRobust(attachmentFolder)
                         Err.Clear()
+                        On Error GoTo PROC_ERR
                     End If
 
                     ' When tempAttachmentFolder is "", DirectoryExists is False and this step is
                     ' skipped.
                     If My.Computer.FileSystem.DirectoryExists(tempAttachmentFolder) Then 'delete at the end after all changes
-                        mPDFMerger.EmbedAttachmentsFromFolderToPdf(tempAttachmentFolder, pdfParentFile, "", False)
+                        If mPDFMerger.EmbedAttachmentsFromFolderToPdf(tempAttachmentFolder, pdfParentFile, "", False) = "" Then Exit Sub
                         On Error Resume Next
                         mFileHandling.DeleteFolderRobust(tempAttachmentFolder)
                         Err.Clear()
                     End If
 
                     Dim intTotalCustomDocuments As Integer = 0
-                    intTotalCustomDocuments = strAddPdfFiles.Count
+                    For Each strFile In strAddPdfFiles
+                        If strFile <> "" Then intTotalCustomDocuments = intTotalCustomDocuments + 1
+                    Next
                     mMain.DisplayMessageInfo(intTotalCustomDocuments & " documents combined and saved to " & mFileHandling.fncGetFileName(pdfParentFile))
+                Else
+                    If My.Computer.FileSystem.DirectoryExists(tempAttachmentFolder) Then
+                        mFileHandling.DeleteFolderRobust(tempAttachmentFolder)
+                    End If
                 End If
             End If
         End If
@@ -354,6 +362,7 @@ PROC_ERR:
         Exit Sub
 PROC_ERR:
         Call mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "FileToPDFMain.OpenWatermarkPdf")
+        If Not objPdfDoc Is Nothing Then objPdfDoc.Close()
     End Sub
 
     Private Sub OpenProtectPdf(ByVal strPdfFile As String)
@@ -365,6 +374,7 @@ PROC_ERR:
         End If
 
         'Get a copy of the data we can send back if changed  
+        Dim objPdfDoc As GemBox.Pdf.PdfDocument = Nothing
         Dim oFrmSecurity As New PeldeNor.PdfHelper.frmSecurity
         oFrmSecurity.TemplateNameToEdit = ""
         oFrmSecurity.blnSettingsMode = False               'Specify false for the settings mode when you want to show the Browse Button.
@@ -385,7 +395,7 @@ PROC_ERR:
             Dim strError As String = ""
 
             Dim strPdfPassword As String = ""
-            Dim objPdfDoc As GemBox.Pdf.PdfDocument = Nothing
+            objPdfDoc = Nothing
             ' The PDF is opened only after the user confirms the security dialog.
             If mPDF.TryPasswordProtectedPDF(objPdfDoc, strPdfFile, strPdfPassword, False) = False Then
                 If strError <> "" Then
@@ -409,6 +419,7 @@ PROC_ERR:
         Exit Sub
 PROC_ERR:
         Call mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "FileToPDFMain.OpenSignAndProtectPdf")
+        If Not objPdfDoc Is Nothing Then objPdfDoc.Close()
     End Sub
 
     Public Sub DisplayMessageInfo(ByVal strMsg As String)
@@ -443,6 +454,7 @@ PROC_ERR:
             Exit Sub
         End If
 
+        Dim objPdfDoc As GemBox.Pdf.PdfDocument = Nothing
         Dim oFrmBates As New PeldeNor.PdfHelper.frmBates
         oFrmBates.TemplateNameToEdit = ""
         oFrmBates.blnSettingsMode = False               'Specify false for the settings mode when you want to show the Browse Button.
@@ -461,7 +473,7 @@ PROC_ERR:
             Dim strError As String = ""
 
             Dim strPdfPassword As String = ""
-            Dim objPdfDoc As GemBox.Pdf.PdfDocument = Nothing
+            objPdfDoc = Nothing
             ' The PDF is opened only after the Bates dialog returns OK. The stamp is saved only
             ' when AddBatesToPdf reports success.
             If mPDF.TryPasswordProtectedPDF(objPdfDoc, strPdfFile, strPdfPassword, False) = False Then
@@ -487,6 +499,7 @@ PROC_EXIT:
         Exit Sub
 PROC_ERR:
         Call mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "FileToPDFMain.OpenInsertBatesToPdf")
+        If Not objPdfDoc Is Nothing Then objPdfDoc.Close()
     End Sub
 
     Private Sub OpenInsertPageNumberToPdf(ByVal strPdfFile As String)
@@ -498,6 +511,7 @@ PROC_ERR:
         End If
 
         'Get a copy of the data we can send back if changed  
+        Dim objPdfDoc As GemBox.Pdf.PdfDocument = Nothing
         Dim oFrmPageNumber As New frmPageNumber
 
 
@@ -516,7 +530,7 @@ PROC_ERR:
             Dim strError As String = ""
 
             Dim strPdfPassword As String = ""
-            Dim objPdfDoc As GemBox.Pdf.PdfDocument = Nothing
+            objPdfDoc = Nothing
             If mPDF.TryPasswordProtectedPDF(objPdfDoc, strPdfFile, strPdfPassword, False) = False Then
                 If strError <> "" Then
                     mInterProcess.subSendMessage(strError)
@@ -542,5 +556,6 @@ PROC_ERR:
         Exit Sub
 PROC_ERR:
         Call mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "FileToPDFMain.OpenInsertPageNumberToPdf")
+        If Not objPdfDoc Is Nothing Then objPdfDoc.Close()
     End Sub
 End Module
