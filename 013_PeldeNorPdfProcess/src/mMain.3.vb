@@ -45,11 +45,8 @@ Partial Public Module mMain
                        "Click 'Cancel' to cancel this action",
                        vbOKCancel + vbAbortRetryIgnore + MsgBoxStyle.Information, mGlobal.TOOLBARNAME)
 210:                For i As Integer = 0 To signatureFields.Count - 1
-220:                    If i Mod 2 = 0 Then
-230:                        signatureFields(i).Value = Nothing
-240:                    Else
-250:                        objPdfDocument.Form.Fields.Remove(signatureFields(i))
-260:                    End If
+230:                    signatureFields(i).Value = Nothing
+250:                    objPdfDocument.Form.Fields.Remove(signatureFields(i))
 270:                Next i
 
 280:            End If
@@ -88,6 +85,8 @@ Partial Public Module mMain
 ' line numbers.
 L0:
 450:    Call mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "FileToPDFMain.OpenUnlockPdf")
+        If Not objPdfDocument Is Nothing Then objPdfDocument.Close()
+        objPdfDocument = Nothing
     End Sub
 
     ''' <summary>
