@@ -45,11 +45,12 @@ Partial Public Module mMain
                     On Error Resume Next
                     SafeFileDelete(strFinalDestinationFileName)
                     Err.Clear()
+                    On Error GoTo L1
                 End If
                 If My.Computer.FileSystem.FileExists(strTempPath) Then
                     ' The rename is given only a file name, so the returned path is rebuilt from
                     ' the temp file's folder.
-                    SafeFileRename(strTempPath, strBaseFileName)
+                    My.Computer.FileSystem.RenameFile(strTempPath, strBaseFileName)
                     strOutputFolder = fncGetFolderPath(strTempPath)
                     strDestination = fncClearEndSlash(strOutputFolder) & "\" & strBaseFileName
                 End If
@@ -64,9 +65,10 @@ Partial Public Module mMain
                     On Error Resume Next
                     SafeFileDelete(strFinalDestinationFileName)
                     Err.Clear()
+                    On Error GoTo L1
                 End If
                 If My.Computer.FileSystem.FileExists(strTempPath) Then
-                    SafeFileRename(strTempPath, strBaseFileName)
+                    My.Computer.FileSystem.RenameFile(strTempPath, strBaseFileName)
                     strOutputFolder = fncGetFolderPath(strTempPath)
                     strDestination = fncClearEndSlash(strOutputFolder) & "\" & strBaseFileName
                 End If
@@ -490,11 +492,10 @@ L0:
                     ' The progress form stops being topmost so the page dialog is not hidden
                     ' behind it. Cancelling the dialog exits without merging and without opening
                     ' the output folder.
-                    fProgress.TopMost = False
                     Dim frm As New frmChoosePages
                     frm.strPDFFiles = strZipFolderPath
                     frm.strSourceFiles = strZIPMergeFileName
-                    Dim result As DialogResult = frm.ShowDialog()
+                    Dim result As DialogResult = CType(fProgress.Invoke(New Func(Of frmChoosePages, DialogResult)(AddressOf ShowChoosePagesDialog), frm), DialogResult)
 
                     If result = DialogResult.OK Then
 
@@ -553,6 +554,11 @@ L0:
 L0:
         subGlobalErrorHandler(Err.Description, Err.Number, Erl, "FileToPDFMain.ToPDF")
     End Sub
+
+    Private Function ShowChoosePagesDialog(frm As frmChoosePages) As DialogResult
+        fProgress.TopMost = False
+        Return frm.ShowDialog()
+    End Function
 
 #End Region
 
