@@ -234,7 +234,7 @@ ErrorHandler:
 
 420:                    Else
                         'Convert Other Filetypes if supported
-430:                        strTempPDFFile = mWordAutomation.WordAppToPdf(strShortTempPDFFile, strTempPDFFile, False, 0.0F, 0.0F)
+430:                        strTempPDFFile = mWordAutomation.WordAppToPdf(strSourceFile, strTempPDFFile, False, 0.0F, 0.0F)
 
 440:                    End If
 450:                Else
@@ -244,10 +244,16 @@ ErrorHandler:
                         Else
 480:                            strTempPDFFile = ""
 490:                        End If
-500:                        strTempPDFFile = strTempPDFFile & ".PASSWORD"
+500:                        If strTempPDFFile <> "" Then strTempPDFFile = strTempPDFFile & ".PASSWORD"
+                    Else
+                        strTempPDFFile = ""
 510:                    End If
 520:                End If
+            Else
+                strTempPDFFile = ""
 530:            End If
+        Else
+            strTempPDFFile = ""
 540:        End If
 
 550:        Return strTempPDFFile
