@@ -154,9 +154,8 @@ L0:
         '//---------------------------------------------------------------------------
 390:    blnPasswordRequired = blnPasswordRequired And blnApplyPassword
 400:    If blnPasswordRequired Then
-        ' Both stored passwords are assigned as they are, whatever the blnOpenPassword and
-        ' blnPermissionsPassword flags say. Those flags only decide whether encryption happens at
-        ' all.
+        ' The stored open password is assigned only when blnOpenPassword is set. The stored
+        ' permissions password is assigned as it is, whatever the blnPermissionsPassword flag says.
         Dim objSecuritySettings As PdfPasswordEncryption
         '//---------------------------------------------------------------------------
         '// Set the encryption details for the document
@@ -193,7 +192,7 @@ L0:
 680:                .Options = GemBoxEncryptionOption()
 690:            End If
 
-700:            .DocumentOpenPassword = PDFSecurity.strOpenPassword
+700:            .DocumentOpenPassword = If(PDFSecurity.blnOpenPassword, PDFSecurity.strOpenPassword, "")
 710:            .PermissionsPassword = PDFSecurity.strPermissionsPassword
 720:            If Not PDFSecurity.strPermissionsPassword = "" Then
 730:                .Permissions = GemBoxPermission(PDFSecurity)
@@ -256,9 +255,11 @@ L0:
 80:         tiffImage.Save(frame, Drawing.Imaging.ImageFormat.Tiff)
 90:         reval.Add(Drawing.Image.FromStream(frame))
 100:    Next
+110:    tiffImage.Dispose()
 120:    Return reval
         Exit Function
 L0:
+250:    If tiffImage IsNot Nothing Then tiffImage.Dispose()
 260:    subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "mPDF.GetAllPagesFromTiFF")
     End Function
 
@@ -310,6 +311,7 @@ L0:
 230:    Return intCount
         Exit Function
 L0:
+240:    If document IsNot Nothing Then document.Close()
 250:    subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "mPDF.GetAttachments")
     End Function
 
@@ -860,7 +862,7 @@ L0:
 
     ''' <summary>
     ''' Called with two arguments, VB picks this overload over the one with optional parameters.
-    ''' Every failure is swallowed and leaves no file and no message.
+    ''' A failure is reported through the global error handler and may leave no file.
     ''' </summary>
     Public Sub CreateBlankPdf(ByVal outPdf As String, ByVal strContent As String)
         '//---------------------------------------------------------------------------
@@ -906,7 +908,7 @@ L0:
             intStartLine = 140
         Catch ex As Exception
             intStartLine = 150
-
+            subGlobalErrorHandler(ex.Message, Err.Number, intStartLine, "mPDF.CreateBlankPdf")
             intStartLine = 160
         End Try
     End Sub

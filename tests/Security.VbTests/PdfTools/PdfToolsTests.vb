@@ -167,6 +167,18 @@ Public Class PdfToolsTests
     End Sub
 
     <Fact>
+    Public Sub ProtectWithTheOpenPasswordOffPutsOnlyThePermissionsPassword()
+        Dim strPdf As String = objPdfs.CopyOf("Sample.pdf")
+        RunAction("OpenProtectPdf", strPdf, SetText("cboTemplates", "Private"), SetText("tbOpenPassword", "open123"), Check("chkRestrictPDF"), SetText("tbPermissionsPassword", "owner123"),
+                  Function(f)
+                      CType(f.Controls.Find("chkRequireOpenPassword", True).First(), CheckBox).Checked = False
+                      Return True
+                  End Function, Click("cmdSave"))
+
+        Assert.Contains("chapter One", PageText(strPdf, 1))
+    End Sub
+
+    <Fact>
     Public Sub UnlockRemovesThePassword()
         Dim strPdf As String = objPdfs.CopyOf("Locked.pdf")
         RunAction("OpenUnlockPdf", strPdf, Type("secret"))
