@@ -74,6 +74,11 @@ REM ============================================================================
         Exit Function
 L1:
         subGlobalErrorHandler(Err.Description, Err.Number, Erl, "mPdfConversion.GetAllPagesFromTiFF")
+        If Not objTiffImg Is Nothing Then objTiffImg.Dispose()
+        If Not objTiffStream Is Nothing Then objTiffStream.Dispose()
+        For Each strPngFile As String In listFiles
+            SafeFileDelete(strPngFile)
+        Next
     End Function
 
 #End Region
@@ -218,6 +223,7 @@ L0:
             ' unchanged, so the caller gets whatever ConvertZipFileToPdf sets.
             ConvertZipAttachmentToPdf = ConvertZipFileToPdf(strRandomPrefix, ZipFileName, strOutputFolder, blnParentPdfMerge, AttachmentSources, strNotSupportedFiles)
         End If
+        SafeFileDelete(strRandomPrefix)
 
         Exit Function
 L0:
@@ -397,6 +403,8 @@ L0:
                         mPDFMerger.EmbedAttachmentToExistingPdfFile(strParentPdfFile, Split(strOverAllBlockExtension, vbNewLine), "", "", "", False, "")
                         'update the parent pdf
                         strOverAllParentPdf = strParentPdfFile
+                    Else
+                        strNotSupportedFiles = strOverAllBlockExtension
                     End If
                 End If
 
@@ -491,12 +499,14 @@ L0:
             If Not objDocument Is Nothing Then
                 'Add -ing in the end for the file to upload
                 DocxFile = GetFileNamePathWithoutOverwriting(DocxFile)
+                Err.Clear()
                 objDocument.Save(DocxFile)
+                Dim blnDocxSaved As Boolean = (Err.Number = 0)
 
                 ReleaseCOM(objDocument, True)
                 objDocument = Nothing
 
-                SavePdfToDocx = True
+                SavePdfToDocx = blnDocxSaved
             Else
                 DisplayMessageInfo("Error reading the PDF file : " & fncGetFileName(PdfFile))
             End If
@@ -699,7 +709,7 @@ L0:
 
             If Not strErrDescriptionPdfConv = "" Then
                 'MAS 4.6 - ClearPolicy For Deficient Document Feeader and the Document is convert to pdf using word 
-                If InStr(strErrDescriptionPdfConv, "System.OutOfMemoryException" > 0) <> 0 Then
+                If InStr(strErrDescriptionPdfConv, "System.OutOfMemoryException") > 0 Then
                     Err.Clear()
                     GoTo Renders
                 End If
@@ -1165,7 +1175,7 @@ REM ============================================================================
 
             If Not strErrDescriptionSpreadsh = "" Then
                 'MAS 4.6 - ClearPolicy For Deficient Document Feeader and the Document is convert to pdf using excel
-                If InStr(strErrDescriptionSpreadsh, "System.OutOfMemoryException" > 0) <> 0 Then
+                If InStr(strErrDescriptionSpreadsh, "System.OutOfMemoryException") > 0 Then
                     Err.Clear()
                     ' Removes any partial output left by the failed save before Excel writes the
                     ' same path.
@@ -1287,7 +1297,7 @@ REM ============================================================================
 
             If Not ErrDescriptionPresentation = "" Then
                 'MAS 4.6 - ClearPolicy For Deficient Presentation Feeader and the Document is convert to pdf using PowerPoint
-                If InStr(ErrDescriptionPresentation, "System.OutOfMemoryException" > 0) <> 0 Then
+                If InStr(ErrDescriptionPresentation, "System.OutOfMemoryException") > 0 Then
                     Err.Clear()
                     GoTo Render
                 End If
