@@ -11,6 +11,7 @@ Partial Public Class DEOAddinModule
     Friend canConnect As Boolean = True
     Dim strInlineEntryID As String = ""
     Dim strInlineStoreID As String = ""
+    Private strUnsavedInlineKey As String = ""
     Private blnRibbonLoaded As Boolean = False
 
     ''' <summary>
@@ -184,9 +185,14 @@ ERROR_HANDLER:
             If Err.Number = 0 Then
                 On Error GoTo ERROR_HANDLER
 70:             If strTempEntryID = "" Then
-                    ' Without an EntryID the key is a fresh GUID, so a new entry is added every
-                    ' time such an item is activated.
-                    strTempEntryID = GenerateGUID()
+                    ' Without an EntryID one shared key is used, and its earlier sink is
+                    ' disconnected before the active item is connected again.
+                    If strUnsavedInlineKey = "" Then strUnsavedInlineKey = GenerateGUID()
+                    strTempEntryID = strUnsavedInlineKey
+                    If dicOutlookItemEvents.ContainsKey(strTempEntryID) Then
+                        dicOutlookItemEvents(strTempEntryID).RemoveConnection()
+                        dicOutlookItemEvents.Remove(strTempEntryID)
+                    End If
                 End If
 80:             If dicOutlookItemEvents.ContainsKey(strTempEntryID) = False Then
 90:                 outlookItemEvents = New OutlookItemEventsClass(Me)
