@@ -236,10 +236,10 @@ Partial Public Class DEOAddinModule
                 Dim isTask As Boolean = TypeOf objItem Is Outlook._TaskItem
                 If isMailItem = True Or isAppointmentItem = True Or isTask = True Then
                     strEntryID = objItem.EntryID
-                    ' Items with an empty EntryID get a fresh GUID as key. That key cannot match
-                    ' on a later call, so each selection of such an item adds another entry.
+                    ' Items with an empty EntryID are keyed by Subject followed by received time,
+                    ' the same rule as ConnectToInspectorItem.
                     If strEntryID = "" Then
-                        strEntryID = GenerateGUID()
+                        strEntryID = objItem.Subject & GetReceivedTimeFromItem(objItem)
                     End If
 
                     ' Only the first connection per key is kept, so selecting the same item again
@@ -316,8 +316,8 @@ ErrorHandler:
 
     ''' <summary>
     ''' Removes the events entry for the item in a closing inspector. The key is built exactly as in
-    ''' ConnectToInspectorItem. A GUID key made by ConnectToSelectedItem never equals a key built
-    ''' here.
+    ''' ConnectToInspectorItem. ConnectToSelectedItem uses the same rule for items with an empty
+    ''' EntryID.
     ''' </summary>
     Private Sub DisconnectItemFromOutlook(ByVal inspector As Object)
 10:     On Error GoTo ErrorHandler
@@ -429,6 +429,10 @@ ErrorHandler:
     Public Sub UpdateWatermarkComboBox()
 10:     On Error GoTo ErrorHandler
 
+        Dim intOldItem As Integer
+        For intOldItem = cmbDefaultWatermark.Items.Count - 1 To 0 Step -1
+            cmbDefaultWatermark.Items(intOldItem).Dispose()
+        Next
 20:     cmbDefaultWatermark.Items.Clear()
 30:     Dim strTemplatesFolder As String = GetTemplatesFolder()
 
