@@ -3,13 +3,13 @@ Imports PeldeNor.EmailToPDFHelper
 Partial Public Class fAbout
 
     Private Sub fAbout_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        LabelVersion.Text = "Build " & fncAppVersion()
 
         ' These assignments replace the designer's placeholder texts with the assembly
         ' information.
         Me.Text = LANG_ABOUT
         LabelProductName.Text = My.Application.Info.ProductName
         LabelVersion.Text = String.Format("Version {0}", My.Application.Info.Version.ToString)
+        LabelVersion.Text = "Build " & fncAppVersion()
         LabelCopyright.Text = My.Application.Info.Copyright
         TextBoxDescription.Text = My.Application.Info.Description
 
