@@ -158,7 +158,7 @@ L0:
 20:
 30:     FBD.Description = EmailToPDFHelper.mLanguages.LANG_CHOOSE_FOLDER_TO_STORE
 40:     FBD.ShowNewFolderButton = True
-50:     FBD.ShowDialog()
+50:     If FBD.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
 60:     Dim strPath As String = FBD.SelectedPath
 70:     If strPath <> "" Then
 80:         txtDestinationFolder.Text = strPath
