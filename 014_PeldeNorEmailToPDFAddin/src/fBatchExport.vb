@@ -113,7 +113,9 @@ Public Class fBatchExport
             End If
 750:
         End With
-        ReleaseCOM(objFolder, True)
+        If oufFolder Is Nothing Then
+            ReleaseCOM(objFolder, True)
+        End If
 760:
         objFolder = Nothing
 770:
@@ -170,7 +172,7 @@ L0:
         optNamingGeneric.Enabled = blnEnable
         optNamingMetadata.Enabled = blnEnable
         If blnEnable = True Then
-            If optNamingGeneric.Enabled = True Then
+            If optNamingGeneric.Checked = True Then
                 txtGenericName.Enabled = True
             End If
         End If
@@ -337,6 +339,7 @@ L0:
 760:
         End If
 770:
+        blnStopProcessing = False
         cmdProcess.Visible = False
 780:
         cmdCancel.Visible = True
@@ -350,6 +353,7 @@ L0:
         Dim objExplorer As Outlook.Explorer = Nothing
 840:
         subEnableControls(False)
+        cmdCancel.Enabled = True
 850:
         ' A supplied folder exports all of its items; otherwise the active explorer's selection is
         ' exported.
@@ -641,6 +645,16 @@ L4:
 2090:
         subGlobalErrorHandler(Err.Description, Err.Number, Erl, _
                               "fBatchExport.cmdProcess_Click")
+        Me.Cursor = Cursors.Default
+        subEnableControls(True)
+        pb.Visible = False
+        cmdProcess.Visible = True
+        ReleaseCOM(objItems, True)
+        objItems = Nothing
+        ReleaseCOM(objOutlookItem, True)
+        objOutlookItem = Nothing
+        ReleaseCOM(objExplorer, True)
+        objExplorer = Nothing
 
     End Sub
 
@@ -715,6 +729,10 @@ L0:
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
+        If cmdProcess.Visible = False Then
+            blnStopProcessing = True
+            Exit Sub
+        End If
         Me.Close()
     End Sub
 End Class
