@@ -223,6 +223,7 @@ L1:
 
 
 890:    End If
+940:    lblWarning.Text = LANG_SUCCESS_PROCESS
 ' This point is reached after a normal run and also from L1 after an error, so the cursor,
 ' progress bar and Proceed button are always restored.
 L0:
@@ -230,7 +231,6 @@ L0:
 910:    objConvertXML = Nothing
 920:    objConvertXML3 = Nothing
 930:    objConvertXML2 = Nothing
-940:    lblWarning.Text = LANG_SUCCESS_PROCESS
 
 950:    Me.Cursor = Cursors.Default
 960:    On Error Resume Next
@@ -247,6 +247,7 @@ L0:
 ' The cursor is reset before the error report, then L0 does the shared cleanup.
 L1:
 1020:   Me.Cursor = Cursors.Default
+        lblWarning.Text = ""
 
 1030:   Call subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "fBatchExport.cmdProcess_Click")
 
