@@ -264,6 +264,7 @@ L0:
         Dim strTempEpoFolder As String = ""
         Dim strTempEpoSubFolder As String = ""
         Dim objAttachments As Object = Nothing
+        Dim Ft As fBatchMerge = Nothing
 
         ' Picks the target. Forwarding uses a name entered by the user inside the temp folder.
         ' Appending uses a chosen or supplied existing PDF. Otherwise a save dialog asks for a
@@ -352,7 +353,7 @@ L0:
                     End If
 
                     If lCount > 0 Then
-                        Dim Ft As fBatchMerge = New fBatchMerge()
+                        Ft = New fBatchMerge()
                         Ft.Show()
 
                         If blnAdvancedMode Then
@@ -641,6 +642,7 @@ L0:
         Exit Sub
 L4:
         Call subGlobalErrorHandler(Err.Description, Err.Number, Erl, "Main.MergeItemsInOnePDF")
+        If Ft IsNot Nothing Then Ft.Close()
     End Sub
 
     Public Function OpenFileFromDisk(strFilter As String) As String
@@ -795,8 +797,7 @@ L0:
 
         strOID = Trim(ouiItem.EntryID)
 
-        ' Resume Next stays active for the rest of the method. A later failure is skipped silently
-        ' instead of reaching L0.
+        ' Resume Next covers only the Parent lookup. Later failures reach L0.
         On Error Resume Next
         ouiFolder = ouiItem.Parent
 
@@ -805,6 +806,9 @@ L0:
 
             Exit Sub
         End If
+
+        Err.Clear()
+        On Error GoTo L0
 
         strStoreID = ouiFolder.StoreID
 
@@ -1670,7 +1674,7 @@ L0:
         strReturn = SaveDocumentFromSpecfiedPath(ouiItem, strFileFolderPathNoExt, wdFormatPDF, True, False, False, True, False, "", objMonitoredFolder.intPDFType, False, objMonitoredFolder)
 
 
-        Call SetAutoProcessFlag(ouiItem)
+        If strReturn <> "" Then Call SetAutoProcessFlag(ouiItem)
 
         ProcessItemToDocument = strReturn
 
@@ -1703,7 +1707,7 @@ L0:
             strReturn = SaveDocumentFromSpecfiedPath(ouiItem, strFileFolderPathNoExt, wdFormatPDF, True, False, False, True, False, "", objMonitoredFolder.intPDFType, False, objMonitoredFolder)
 
 
-            Call SetAutoProcessFlag(ouiItem)
+            If strReturn <> "" Then Call SetAutoProcessFlag(ouiItem)
         End If
 
         ProcessItemToDocument = strReturn

@@ -172,6 +172,17 @@ Namespace EmailToPDFAddin
         End Sub
 
         <Fact>
+        Public Sub AnArrivingMailThatCannotBeSavedIsNotDeleted()
+            ' An encrypted mail gives no page without its key, so no PDF is made; the other mail is deleted once saved.
+            Settings("peldenor/emailtopdfhelper", "AutoMonitoredFolders", "\\store\Inbox|" & WindowsPath(Out) & "|0|0|0|Subject|||||None|None|None|None", "intDeleteAutoProcessedItems", "1")
+            File.WriteAllText(Path.Combine(Dir, "secret.eml"), "From: Alice <alice@example.org>" & vbLf & "To: Bob <bob@example.org>" & vbLf & "Subject: Secret" & vbLf & "MIME-Version: 1.0" & vbLf &
+                "Content-Type: application/pkcs7-mime; smime-type=enveloped-data; name=smime.p7m" & vbLf & "Content-Transfer-Encoding: base64" & vbLf & vbLf & "MIAGCSqGSIb3DQEHA6CAMIACAQA=" & vbLf)
+            WriteMail(Path.Combine(Dir, "invoice.eml"), "Invoice 42", 3)
+            Host("deliver " & Dir & "/secret.eml Inbox", "sleep 3000", "deliver " & Dir & "/invoice.eml Inbox", "wait """ & Store & "/Deleted Items/invoice.eml"" 240")
+            Assert.True(File.Exists(Path.Combine(Store, "Inbox", "secret.eml")))
+        End Sub
+
+        <Fact>
         Public Sub SettingsStartsTheProcessesSettingsWindow()
             Host("click cmdSettings", "sleep 5000")
             ' The settings window of this test's home waits for the user.
