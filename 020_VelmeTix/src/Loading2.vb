@@ -65,7 +65,7 @@ Public Class Loading2
             baseUrl = baseUrl.TrimEnd("/")
             Dim fileFullPath As String = baseUrl & "/" & serverFilePath.TrimStart("/")
 
-            Dim client As WebClient = New WebClient
+            Using client As WebClient = New WebClient
             client.Credentials = New System.Net.NetworkCredential(_username, _password)
 
             Dim wc As WebClient = client
@@ -84,9 +84,11 @@ Public Class Loading2
                 Dim fi As New FileInfo(saveAs)
                 fi.Delete()
             End If
+            End Using
 
         Catch ex As Exception
             Logging.WriteLogs(False, "UpdateApp/DownloadFile", serverFilePath & "->" & saveAs & ":" & ex.Message, Logging.CreateLogFile(Logging.LogType.ERROR), True)
+            Throw
         End Try
     End Sub
 
@@ -136,7 +138,10 @@ Public Class Loading2
         _stringEncrypted = _iniFile.GetKeyValue(_groupApp, "P1")
         _password = Decrypt(_stringEncrypted)
 
-        _defaultAppMain = _iniFile.GetKeyValue("protocol", "appName")
+        Dim _appName As String = _iniFile.GetKeyValue("protocol", "appName")
+        If Not String.IsNullOrWhiteSpace(_appName) Then
+            _defaultAppMain = _appName
+        End If
         If String.IsNullOrEmpty(_baseURL) Then
             _baseURL = "update_appsign.example"
             _iniFile.SetKeyValue(_groupApp, "updateURL", _baseURL)

@@ -66,6 +66,22 @@ Namespace VelmeTix
         End Sub
 
         <Fact>
+        Public Sub FailedDownloadKeepsTheOldVersionToUpdateAgain()
+            Dim port = FreePort()
+            Dim install = NewInstall("1", port, True)
+            ' The update list names update.zip, which the server fails to send.
+            Using server = TestEnv.StartServer("update.py", $"--port {port} --version 2 --zip {IO.Path.Combine(TestEnv.NewTempDir(), "update.zip")} --user updater --password s3cret", port)
+                Try
+                    Assert.Contains("MoSignature.exe started from " & install, TestEnv.Run(IO.Path.Combine(install, "VelmeTix.exe"), "", workDir:=install).Item2)
+                Finally
+                    server.Kill()
+                    server.WaitForExit()
+                End Try
+            End Using
+            Assert.Equal("1", IO.File.ReadAllText(IO.Path.Combine(install, "version.txt")))
+        End Sub
+
+        <Fact>
         Public Sub ServerDownWithoutTheProgramSaysItCannotBeDownloaded()
             Dim install = NewInstall("1", FreePort(), False)
             Dim psi As New ProcessStartInfo("mono", """" & IO.Path.Combine(install, "VelmeTix.exe") & """") With {
