@@ -60,16 +60,18 @@ Err_Handler:
         Dim iconFile As Icon = Nothing
         Dim itemX As ListViewItem = Nothing
 
+        Dim strViewFile As String = strPdfFile
+
         'Check if the correct password has been provided
         If correctPassword <> "" Then
             Dim strUnlockedPdf As String = ""
             strUnlockedPdf = fncClearEndSlash(GetWindowsTempEpoFolder()) & "\" & GenerateRandomString(6) & ".pdf"
             SaveUnlockedPdfFile(originalPdfDoc, strUnlockedPdf, correctPassword)
             blnTempPdf = True
-            strPdfFile = strUnlockedPdf
+            strViewFile = strUnlockedPdf
         End If
 
-        WebView21.Source = New Uri("file:///" & strPdfFile)
+        WebView21.Source = New Uri("file:///" & strViewFile)
         WebView21.ZoomFactor = 1
         updateZoomCaption()
 
@@ -251,6 +253,8 @@ Err_Handler:
         pdfSaveOptions.CloseOutput = False
         pdfSaveOptions.CloseInput = False
 
+        Dim savedEncryption = If(originalPdfDoc.SaveOptions IsNot Nothing, originalPdfDoc.SaveOptions.Encryption, Nothing)
+
         If originalPdfDoc.SaveOptions IsNot Nothing Then
             If originalPdfDoc.SaveOptions.Encryption IsNot Nothing Then
                 originalPdfDoc.SaveOptions.Encryption = Nothing
@@ -259,6 +263,10 @@ Err_Handler:
 
 
         originalPdfDoc.Save(outputPdf, pdfSaveOptions)
+
+        If originalPdfDoc.SaveOptions IsNot Nothing Then
+            originalPdfDoc.SaveOptions.Encryption = savedEncryption
+        End If
 
 
 Exit_Err_Handler:
@@ -316,7 +324,7 @@ Err_Handler:
     Private Sub ZoomOut()
         On Error GoTo Err_Handler
 
-        If currentZoom >= 0.25 Then
+        If currentZoom > ZOOM_INTERVAL Then
             currentZoom -= ZOOM_INTERVAL
             ZoomPdf()
         End If
@@ -427,7 +435,7 @@ Err_Handler:
                 Dim strSaveFilePath As String = ""
                 Dim blnOpenFile As Boolean = True
 
-                SFD.FileName = GetFileNameWithoutExtension(itemX.Text)
+                SFD.FileName = itemX.Text
                 SFD.Filter = "All files (*.*)|*.*"
 
                 If My.Computer.FileSystem.DirectoryExists(strLastFolderUsed) Then
@@ -466,7 +474,7 @@ Err_Handler:
 
                 End If
 
-                objUiSettings.PdfViewer_LastSaveFolderUsed = strLastFolderUsed
+                objUiSettings.PdfViewer_LastSaveFolderUsed = fncGetFolderPath(strSaveFilePath)
 
             Else
 
@@ -687,6 +695,7 @@ Err_Handler:
 
                     originalPdfDoc.PageMode = PdfPageMode.UseAttachments
                     originalPdfDoc.Save()
+                    ShowExistingFilesfromPdf()
 
                 End If
 

@@ -190,6 +190,19 @@ Public Class PdfReaderTests
     End Sub
 
     <Fact>
+    Public Sub RemovingAnAttachmentKeepsThePdfsPassword()
+        Dim strPdf As String = MakePdf("locked.pdf", "secret")
+        OpenViewer(strPdf, "secret")
+
+        SelectFirstAttachment()
+        Answer(Button("Yes"))
+        Item(frm, "cmdRemoveAttachments").PerformClick()
+        frm.Close()
+
+        Assert.Throws(Of GemBox.Pdf.Security.InvalidPdfPasswordException)(Function() PdfDocument.Load(strPdf))
+    End Sub
+
+    <Fact>
     Public Sub AboutShowsTheReaderAndItsVersion()
         PeldeNor.PdfHelper.APP_TITLE = "PeldeNor PDF Reader"
         OpenViewer(MakePdf("report.pdf"))
