@@ -12,6 +12,7 @@ Public Module mErrorHandling
 
     Public Sub subGlobalErrorHandler(strErrorDescription As String, intErrorNumber As Long, intErrorLine As Integer, strSubRoutine As String)
 
+        Dim strErrSource As String = Err.Source
 
         On Error GoTo Err_Handler
 
@@ -21,7 +22,7 @@ Public Module mErrorHandling
 
         strApp &= "At Line: " & intErrorLine & vbCrLf
         strApp &= "In Function: " & strSubRoutine & vbCrLf
-        strApp &= "Source: " & Err.Source & vbCrLf
+        strApp &= "Source: " & strErrSource & vbCrLf
         strApp &= "Exception Number: " & intErrorNumber & vbCrLf
         strApp &= "Exception Description: " & strErrorDescription & vbCrLf
 
