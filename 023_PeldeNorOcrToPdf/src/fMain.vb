@@ -57,6 +57,7 @@ ErrLabel:
                 If blnCancelLoading = True Then Exit For
                 intJ1 += 1
                 Me.pbLoadingFolder.Value = intJ1
+                Application.DoEvents()
             Next
             ' All accepted items go in with one AddRange call instead of one Add per file.
             If objListEmails.Count > 0 Then
@@ -142,6 +143,7 @@ ErrLabel:
                     ' Progress advances only for accepted files.
                     Me.pbLoadingFolder.Value = intJ
                 End If
+                Application.DoEvents()
                 If blnCancelLoading = True Then Exit For
             Next
 
