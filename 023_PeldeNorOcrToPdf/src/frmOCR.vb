@@ -80,7 +80,9 @@ L0:
 
     imgs = rasterizer_view_Page.ConvertToImages()
     ' Start and end page are equal, so exactly one image comes back.
+    Dim oldImage As Image = picPage.Image
     picPage.Image = imgs(0)
+    If oldImage IsNot Nothing Then oldImage.Dispose()
     imgs = Nothing
 
     Me.picPage.Focus()
@@ -165,6 +167,7 @@ L0:
     Exit Sub
 L0:
     subGlobalErrorHandler(Err.Description, Err.Number, Erl, "frmOCR.OcrToWord")
+    OCR_in_Process(False)
   End Sub
 
   ''' <summary>
@@ -239,6 +242,7 @@ L0:
     Exit Sub
 L0:
     subGlobalErrorHandler(Err.Description, Err.Number, Erl, "frmOCR.OcrToPdf")
+    OCR_in_Process(False)
   End Sub
 
   Private Sub cmdSaveAsTxt_Click(sender As Object, e As System.EventArgs) Handles cmdSaveAsTxt.Click
@@ -310,6 +314,7 @@ L0:
     Exit Sub
 L0:
     subGlobalErrorHandler(Err.Description, Err.Number, Erl, "frmOCR.OcrToPdf")
+    OCR_in_Process(False)
   End Sub
 
   Private Sub cmdExit_Click(sender As Object, e As System.EventArgs) Handles cmdExit.Click
