@@ -376,6 +376,7 @@ L0:
         '10:
         On Error GoTo L0
         '20:
+        gpCounter.Visible = True
         tbCounter.Text = fNZ(ReadSettingFromRegistry("", "BATES_" & PDFBates.BatesTemplateName, ""), VariantType.Integer)
         '30:
         tbDigits.Text = PDFBates.batesDigits
