@@ -312,6 +312,7 @@ errorhandler:
 100:        End If
 110:        On Error Resume Next
 120:        f.Close()
+125:        f.Dispose()
 130:        f = Nothing
 140:        Err.Clear()
 150:    End If
@@ -337,6 +338,7 @@ errorhandler:
 70:     End If
 80:     On Error Resume Next
 90:     f.Close()
+95:     f.Dispose()
 100:    f = Nothing
 110:    Err.Clear()
 
@@ -391,6 +393,7 @@ errorhandler:
 100:        End If
 110:        On Error Resume Next
 120:        f.Close()
+125:        f.Dispose()
 130:        f = Nothing
 140:        Err.Clear()
 150:    End If
@@ -412,6 +415,7 @@ errorhandler:
 70:     End If
 80:     On Error Resume Next
 90:     f.Close()
+95:     f.Dispose()
 100:    f = Nothing
 110:    Err.Clear()
 
@@ -463,15 +467,14 @@ errorhandler:
     End Sub
 
     ''' <summary>
-    ''' The open-folder box copies the subfolder box's Enabled, not its Checked state. Clearing
-    ''' Quick PDF disables both boxes. Setting it again re-enables open-folder even while the
-    ''' subfolder box is unchecked.
+    ''' The open-folder box is enabled only while the subfolder box is both enabled and checked.
+    ''' Clearing Quick PDF disables both boxes.
     ''' </summary>
     Private Sub chkShowContextMenuQuickPDF_CheckedChanged(sender As Object, e As EventArgs) Handles chkShowContextMenuQuickPDF.CheckedChanged
 
 10:     On Error GoTo errorhandler
 20:     chkZipFileToPDFSubfolder.Enabled = chkShowContextMenuQuickPDF.Checked
-30:     chkZipFileToPDFOpenFolder.Enabled = chkZipFileToPDFSubfolder.Enabled
+30:     chkZipFileToPDFOpenFolder.Enabled = chkZipFileToPDFSubfolder.Enabled AndAlso chkZipFileToPDFSubfolder.Checked
 40:     Exit Sub
 errorhandler:
 50:     subGlobalErrorHandler(Err.Description, Err.Number, Erl, "fSettings.chkShowContextMenuQuickPDF_CheckedChanged")
