@@ -433,7 +433,7 @@ Partial Class frmWatermark
         'optLIGHT_GRAY
         '
         Me.optLIGHT_GRAY.Appearance = System.Windows.Forms.Appearance.Button
-        Me.optLIGHT_GRAY.BackColor = System.Drawing.Color.LightGreen
+        Me.optLIGHT_GRAY.BackColor = System.Drawing.Color.LightGray
         Me.optLIGHT_GRAY.Location = New System.Drawing.Point(181, 2)
         Me.optLIGHT_GRAY.Margin = New System.Windows.Forms.Padding(1, 2, 0, 0)
         Me.optLIGHT_GRAY.Name = "optLIGHT_GRAY"
