@@ -464,6 +464,7 @@ L0:
                 cboTemplates.Text = Trim(objUISettings.SelectedTemplate_Watermark)
                 '400:
                 Err.Clear()
+                On Error GoTo L0
                 ' A remembered name that is no longer a profile leaves PDFWatermark at its initial
                 ' value.
                 If objGlobalSettings.Watermarks.dicList.ContainsKey(cboTemplates.Text) Then
@@ -611,6 +612,7 @@ L0:
             optCustom.Checked = True
             '1120:
         End If
+        cboAngle.Text = PDFWatermark.watermarkRotation
         '1130:
         If blnSettingsMode Then
             '1140:
