@@ -7,9 +7,9 @@ Imports System.IO
 Public Module mAttachFilesToEmail
     ''' <summary>
     ''' strFiles holds one path per line, separated by CrLf. A ".pdf.tmp" entry is looked up as
-    ''' ".pdf", and ".PASSWORD" is stripped from the path before lookup. For a folder, every file in
-    ''' it is attached and the folder is then deleted with its contents. The mail is shown only if
-    ''' at least one attachment was added, otherwise it is deleted.
+    ''' ".pdf", and ".PASSWORD" is stripped from the path before lookup. A file or folder is deleted
+    ''' only once all of it was attached. The mail is shown only if at least one attachment was
+    ''' added, otherwise it is deleted.
     ''' </summary>
     Public Sub AttachPDFsToMail(strFiles As String)
 10:     On Error GoTo L0
@@ -21,6 +21,7 @@ Public Module mAttachFilesToEmail
 50:     Dim oDir As DirectoryInfo
 60:     Dim oFile As FileInfo '+2.1.3
 70:     Dim strTempAttachmentName As String = ""
+        Dim blnAllAttached As Boolean
         ' Holds the new mail item; when no Outlook object is available it stays Nothing and
         ' nothing is done.
         Dim varCurAcc 'variant
@@ -54,19 +55,22 @@ Public Module mAttachFilesToEmail
 260:                Else
 270:                    varCurAcc.Attachments.Add(strFile, , , strTempAttachmentName)
 280:                End If
-290:                Call DeleteFileIOWithoutConfirmation(strFile)
+290:                If Err.Number = 0 Then Call DeleteFileIOWithoutConfirmation(strFile)
 300:                Call Err.Clear()
 310:            ElseIf My.Computer.FileSystem.DirectoryExists(strFile) Then
 320:                oDir = My.Computer.FileSystem.GetDirectoryInfo(strFile)
 330:                If Not oDir Is Nothing Then
+                    blnAllAttached = True
 340:                    If oDir.GetFiles.Length > 0 Then
 350:                        For Each oFile In oDir.GetFiles
 360:                            On Error Resume Next
 370:                            varCurAcc.Attachments.Add(oFile.FullName)
+                            If Err.Number <> 0 Then blnAllAttached = False
+                            Call Err.Clear()
 380:                        Next
 390:                    End If
 400:                    On Error Resume Next
-410:                    oDir.Delete(True)
+410:                    If blnAllAttached Then oDir.Delete(True)
 420:                    Call Err.Clear()
 430:                End If
 440:                oDir = Nothing

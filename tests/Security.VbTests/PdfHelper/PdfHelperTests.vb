@@ -289,4 +289,16 @@ Public Class PdfHelperTests
             End Try
         End Using
     End Sub
+
+    ''' <summary>A PDF that the mail can't take (too large for an attachment) is kept, not deleted.</summary>
+    <Fact>
+    Public Sub PdfThatCannotBeAttachedToTheMailIsKept()
+        Dim strPdf As String = IO.Path.Combine(NewTempDir(), "large.pdf")
+        Using objFile As IO.FileStream = IO.File.Create(strPdf)
+            objFile.SetLength(3L * 1024 * 1024 * 1024)
+        End Using
+        mAttachFilesToEmail.AttachPDFsToMail(strPdf)
+        Assert.True(IO.File.Exists(strPdf))
+        IO.File.Delete(strPdf)
+    End Sub
 End Class
