@@ -158,7 +158,7 @@ RetExportAsFixedFormat:
 540:					On Error Resume Next
 550:					objPowerPointDocumentPowerPoint.SaveAs(strOutputFileFinal, 32)
 560:				End If
-570:				Err.Clear()
+570:				If My.Computer.FileSystem.FileExists(strOutputFileFinal) Then Err.Clear()
 
 580:				If Not My.Computer.FileSystem.FileExists(strOutputFileFinal) Then
 590:					If Err.Number = 9105 Then
@@ -171,8 +171,8 @@ RetExportAsFixedFormat:
 740:						If Len(strPureNameOnlyX) > 8 Then
 750:							strPureNameOnlyX = Left(strPureNameOnlyX, 8)
 760:						End If
-770:						If strPureNameOnlyX <> "" Then
-780:							strOutputFile = fncClearEndSlash(strDirOnlyX) + "\" + strPureNameOnlyX
+770:						If strPureNameOnlyX <> "" And fncClearEndSlash(strDirOnlyX) + "\" + strPureNameOnlyX <> strOutputFileFinal Then
+780:							strOutputFileFinal = fncClearEndSlash(strDirOnlyX) + "\" + strPureNameOnlyX
 790:							GoTo RetExportAsFixedFormat
 800:						End If
 810:					ElseIf Err.Number <> 0 Then
