@@ -200,6 +200,7 @@ Error_Handler:
 
 110:        On Error Resume Next
 120:        f.Close()
+125:        f.Dispose()
 130:        f = Nothing
 140:        Err.Clear()
 
@@ -226,6 +227,7 @@ Error_Handler:
 
 80:     On Error Resume Next
 90:     f.Close()
+95:     f.Dispose()
 100:    f = Nothing
 110:    Err.Clear()
 120:    Exit Sub
