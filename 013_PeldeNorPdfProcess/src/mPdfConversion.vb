@@ -1495,7 +1495,7 @@ REM ============================================================================
             Case enColors.GREEN
                 oFontColor = System.Drawing.Color.Green
             Case enColors.LIGHT_GRAY
-                oFontColor = System.Drawing.Color.LightGreen
+                oFontColor = System.Drawing.Color.LightGray
             Case enColors.MAGENTA
                 oFontColor = System.Drawing.Color.Magenta
             Case enColors.ORANGE
