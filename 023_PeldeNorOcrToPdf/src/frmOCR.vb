@@ -572,6 +572,7 @@ L0:
         Else
           ' Jumps into the Else branch below, so a TIFF that cannot be converted is still
           ' previewed as a single image.
+          Me.strTempTiffPdf = ""
           GoTo L0
         End If
       Else
