@@ -209,6 +209,7 @@ err_Renamed:
 
 120:    If FrmPdfPwd IsNot Nothing Then
             FrmPdfPwd.Close()
+            FrmPdfPwd.Dispose()
         End If
 130:    FrmPdfPwd = Nothing
 
@@ -836,6 +837,7 @@ err_Renamed:
 310:            End If
 320:        End If
 
+            On Error GoTo err_Renamed
 330:        doc.Save(outputPdf)
 340:        doc.Close()
         End If
