@@ -806,7 +806,7 @@ err_Renamed:
 90:             End If
 
 100:            doc.OwnerPassword = PDFSecurity.strPermissionsPassword
-110:            doc.UserPassword = PDFSecurity.strOpenPassword
+110:            doc.UserPassword = If(PDFSecurity.blnOpenPassword, PDFSecurity.strOpenPassword, "")
 120:            doc.CanAssembleDocument = PDFSecurity.blnAllowAssembly
 130:            doc.CanCopyContent = PDFSecurity.blnAllowCopy
 140:            doc.CanEditAnnotations = PDFSecurity.blnAllowAnnotation
