@@ -40,7 +40,7 @@ Public Class PdfManipulation2
             ' needed to open the file.
             newPdf.OwnerPassword = PDFSecurity.strPermissionsPassword
 110:
-            newPdf.UserPassword = PDFSecurity.strOpenPassword
+            newPdf.UserPassword = If(PDFSecurity.blnOpenPassword, PDFSecurity.strOpenPassword, "")
 120:
             newPdf.CanAssembleDocument = PDFSecurity.blnAllowAssembly
 130:
