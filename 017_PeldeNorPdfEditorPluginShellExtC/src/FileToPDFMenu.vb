@@ -299,6 +299,13 @@ PROC_ERR:
     End Sub
 
     ''' <summary>
+    ''' Doubles trailing backslashes so the closing quote that follows stays a quote.
+    ''' </summary>
+    Private Shared Function fncDoubleEndSlash(ByVal strArg As String) As String
+        Return strArg & New String("\"c, strArg.Length - strArg.TrimEnd("\"c).Length)
+    End Function
+
+    ''' <summary>
     ''' This starts the companion with every selected path and the action number, each one
     ''' quoted and separated by spaces.
     ''' </summary>
@@ -330,10 +337,10 @@ PROC_ERR:
             ' With FeedFirstFileOnly only selectedFiles(0) is passed, so the action number is
             ' not sent.
             If FeedFirstFileOnly Then
-                strRunMode = $" { strQuote }{ selectedFiles(0) }{ strQuote } "
+                strRunMode = $" { strQuote }{ fncDoubleEndSlash(selectedFiles(0)) }{ strQuote } "
             Else
                 For intC As Integer = 0 To selectedFiles.Count - 1
-                    strRunMode &= $" { strQuote }{ selectedFiles(intC) }{ strQuote } "
+                    strRunMode &= $" { strQuote }{ fncDoubleEndSlash(selectedFiles(intC)) }{ strQuote } "
                 Next
             End If
 
@@ -872,6 +879,11 @@ PROC_ERR:
         End If
 
         Dim actionType As enActionType = enActionType.PdfNone
+
+        ' A verb string pointer has a nonzero high word and is not one of the offsets.
+        If (ici.verb.ToInt64() >> 16) <> 0 Then
+            Marshal.ThrowExceptionForHR(WinError.E_FAIL)
+        End If
 
         ' Is the command invoked using our verb?
         If LowWord(ici.verb.ToInt32()) = IDM_DISPLAY_SETTINGS Then
