@@ -224,6 +224,11 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
             }
         }
 
+        /// <summary>
+        /// Doubles trailing backslashes so the closing quote that follows stays a quote.
+        /// </summary>
+        private static string DoubleEndSlash(string arg) => arg + new string('\\', arg.Length - arg.TrimEnd('\\').Length);
+
         private void OnExecuteMenuCommand(enActionType intActionType, IntPtr hWnd)
           {
             // IContextMenu option clicked. Open all selected files in FileToPDF window.
@@ -248,7 +253,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
                 if (FeedFirstFileOnly)
                 // just the first selected file to targetApp
                 {
-                    strCmdLine = string.Format(" {0}{1}{0} ", q1, selectedFiles[0]);
+                    strCmdLine = string.Format(" {0}{1}{0} ", q1, DoubleEndSlash(selectedFiles[0]));
                 }
                 else
                 // all selected files to targetApp
@@ -256,7 +261,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
                     // Each argument is wrapped in double quotes so that paths containing spaces
                     // arrive as single arguments.
                     for (int i = 0, loopTo = selectedFiles.Count - 1; i <= loopTo; i++)
-                        strCmdLine += string.Format(" {0}{1}{0} ", q1, selectedFiles[i]);
+                        strCmdLine += string.Format(" {0}{1}{0} ", q1, DoubleEndSlash(selectedFiles[i]));
                 }
                 var psi = new System.Diagnostics.ProcessStartInfo(targetApp);
                 try
