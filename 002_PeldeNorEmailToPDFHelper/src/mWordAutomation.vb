@@ -1879,7 +1879,7 @@ L1:
                             Case Else
                                 strExtractedNewFileName = objZipEntry.Name
                         End Select
-                        strFileNameInZip = strFileName & " --- " & strExtractedNewFileName
+                        strFileNameInZip = If(objZipEntry.Name <> "", strFileName & " --- " & strExtractedNewFileName, "")
                     Else
                         strFileNameInZip = objZipEntry.Name
                     End If
