@@ -32,6 +32,8 @@ namespace GemBox.Pdf.Ocr
                 }
                 var data = options.TesseractDataPath;
                 if (!string.IsNullOrEmpty(data) && !Path.IsPathRooted(data)) data = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, data);
+                // A path written with backslashes (bin\ocr_data) names the folder with slashes for tesseract here.
+                if (Path.DirectorySeparatorChar == '/') data = data?.Replace('\\', '/');
                 var arguments = Tools.Quote(input) + " " + Tools.Quote(Path.Combine(folder, "result"))
                     + (options.Languages.Count > 0 ? " -l " + Tools.Quote(string.Join("+", options.Languages)) : "")
                     + (Directory.Exists(data) ? " --tessdata-dir " + Tools.Quote(data) : "") + " pdf";
