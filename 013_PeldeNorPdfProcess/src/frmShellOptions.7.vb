@@ -293,10 +293,11 @@ Err_Handler:
             ' Adding the shell icon can fail. In that case the blank resource is stored under the
             ' same key, so every extension key used by an item exists in ilFiles.
             On Error Resume Next
-130:        ilFiles.Images.Add(strImageKey, img)
+130:        ilFiles.Images.Add(strImageKey, img.ToBitmap())
             If Err.Number Then
                 ilFiles.Images.Add(strImageKey, My.Resources.blank)
             End If
+            If img IsNot Nothing Then img.Dispose()
             Err.Clear()
 140:    End If
 
@@ -369,11 +370,13 @@ Err_Handler:
 
 180:                If Not ilFiles.Images.ContainsKey(strImageKey) Then
 190:                    On Error Resume Next
+195:                    img = Nothing
 200:                    img = FileAssociatedIcon.GetIconForExtension(strImageKey, ShellIconSize.SmallIcon)
-210:                    ilFiles.Images.Add(strImageKey, img)
+210:                    ilFiles.Images.Add(strImageKey, img.ToBitmap())
 220:                    If Err.Number Then
 230:                        ilFiles.Images.Add(strImageKey, My.Resources.blank)
 240:                    End If
+245:                    If img IsNot Nothing Then img.Dispose()
 250:                    Err.Clear()
 260:                End If
 
