@@ -94,14 +94,15 @@ namespace FreeImageAPI
                 : extension == ".gif" ? ImageFormat.Gif
                 : extension == ".tif" || extension == ".tiff" ? ImageFormat.Tiff
                 : ImageFormat.Png;
-            bitmap.Save(filename, format);
+            // Through a file stream, so that a path written with backslashes is mapped (MONO_IOMAP).
+            using (var file = File.Create(filename)) bitmap.Save(file, format);
             return true;
         }
 
         public static bool Save(FREE_IMAGE_FORMAT type, FIBITMAP dib, string filename, FREE_IMAGE_SAVE_FLAGS flags)
         {
             if (dib.Bitmap == null || !Formats.TryGetValue(type, out var format)) return false;
-            dib.Bitmap.Save(filename, format);
+            using (var file = File.Create(filename)) dib.Bitmap.Save(file, format);
             return true;
         }
     }
