@@ -127,7 +127,8 @@ L0: Call subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmMergePDFs
                 ' the file being added.
                 On Error Resume Next
                 fileIcon = FileAssociatedIcon.GetIconForExtension(strExtension, ShellIconSize.SmallIcon)
-                ilFiles.Images.Add(strExtension, fileIcon)
+                ilFiles.Images.Add(strExtension, fileIcon.ToBitmap())
+                If fileIcon IsNot Nothing Then fileIcon.Dispose()
                 Err.Clear()
             End If
 
@@ -444,12 +445,13 @@ L0: Call subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmMergePDFs
                 If Not ilFiles.Images.ContainsKey(strExtension) Then
                     fileIcon = FileAssociatedIcon.GetIconForExtension(strExtension, ShellIconSize.SmallIcon)
                     On Error Resume Next
-                    ilFiles.Images.Add(strExtension, fileIcon)
+                    ilFiles.Images.Add(strExtension, fileIcon.ToBitmap())
                     ' If the shell icon cannot be added, a blank image is stored under the
                     ' extension so later items still find an image key.
                     If Err.Number <> 0 Then
                         ilFiles.Images.Add(strExtension, My.Resources.blank)
                     End If
+                    If fileIcon IsNot Nothing Then fileIcon.Dispose()
                     Err.Clear()
                 End If
 
@@ -576,7 +578,8 @@ L0: Call subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmMergePDFs
             If Not ilFiles.Images.ContainsKey(strExtension) Then
                 On Error Resume Next
                 fileIcon = FileAssociatedIcon.GetIconForExtension(strExtension, ShellIconSize.SmallIcon)
-                ilFiles.Images.Add(strExtension, fileIcon)
+                ilFiles.Images.Add(strExtension, fileIcon.ToBitmap())
+                If fileIcon IsNot Nothing Then fileIcon.Dispose()
                 Err.Clear()
             End If
 
