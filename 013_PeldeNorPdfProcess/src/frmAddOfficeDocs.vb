@@ -328,7 +328,8 @@ L0:
                 ' If not, add the icon corresponding to the file type
 100:            On Error Resume Next
 110:            fileIcon = FileAssociatedIcon.GetIconForExtension(strExtension, ShellIconSize.SmallIcon)
-120:            ilFiles.Images.Add(strExtension, fileIcon)
+120:            ilFiles.Images.Add(strExtension, fileIcon.ToBitmap())
+125:            If fileIcon IsNot Nothing Then fileIcon.Dispose()
 130:            Err.Clear()
 140:        End If
 
