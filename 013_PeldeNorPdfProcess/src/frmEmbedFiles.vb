@@ -179,7 +179,10 @@ L0:
         On Error Resume Next
         For Each newItem As ListViewItem In lvNewFiles.Items
             If Not ilFiles.Images.ContainsKey(newItem.ImageKey) Then
-                ilFiles.Images.Add(newItem.ImageKey, FileAssociatedIcon.GetIconForExtension(newItem.ImageKey, ShellIconSize.SmallIcon))
+                ico = Nothing
+                ico = FileAssociatedIcon.GetIconForExtension(newItem.ImageKey, ShellIconSize.SmallIcon)
+                ilFiles.Images.Add(newItem.ImageKey, ico.ToBitmap())
+                If ico IsNot Nothing Then ico.Dispose()
             End If
         Next
         Err.Clear()
@@ -207,8 +210,10 @@ L0:
                         ' with the extension as its image key.
                         On Error Resume Next
                         'Add a default icon at this position at first
+                        ico = Nothing
                         ico = FileAssociatedIcon.GetIconForExtension(strType, ShellIconSize.SmallIcon)
-                        ilFiles.Images.Add(strType, ico)
+                        ilFiles.Images.Add(strType, ico.ToBitmap())
+                        If ico IsNot Nothing Then ico.Dispose()
 
                         Err.Clear()
                         On Error GoTo L0
@@ -402,7 +407,8 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl, "
                 On Error Resume Next
                 'Add a default icon at this position at first
                 ico = FileAssociatedIcon.GetIconForExtension(strType, ShellIconSize.SmallIcon)
-                ilFiles.Images.Add(strType, ico)
+                ilFiles.Images.Add(strType, ico.ToBitmap())
+                If ico IsNot Nothing Then ico.Dispose()
 
                 Err.Clear()
 
