@@ -286,6 +286,9 @@ Partial Public Class frmShellOptions
 ' function value is never assigned on this path.
 Err_Handler:
 1700:   mErrorHandling.subGlobalErrorHandler(Err.Description, Err.Number, Erl(), strPROCEDURE)
+1710:   If My.Computer.FileSystem.DirectoryExists(strTempZipFolder) Then
+1720:       mFileHandling.DeleteFolderRobust(strTempZipFolder)
+1730:   End If
         Exit Function
 
     End Function
