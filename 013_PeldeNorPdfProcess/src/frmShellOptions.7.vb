@@ -57,6 +57,7 @@ Partial Public Class frmShellOptions
         End If
 320:    On Error Resume Next
 330:    hDlg.Close()
+335:    hDlg.Dispose()
 340:    hDlg = Nothing
 350:    Err.Clear()
 360:    Exit Sub
@@ -115,6 +116,7 @@ Err_Handler:
         End If
 370:    On Error Resume Next
 380:    hDlg.Close()
+385:    hDlg.Dispose()
 390:    hDlg = Nothing
 400:    Err.Clear()
 410:    Exit Sub
@@ -523,6 +525,7 @@ Err_Handler:
 40:     End If
 50:     On Error Resume Next
 60:     hDlg.Close()
+65:     hDlg.Dispose()
 70:     hDlg = Nothing
 80:     Err.Clear()
 100:    Exit Sub
