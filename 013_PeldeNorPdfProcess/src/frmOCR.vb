@@ -743,7 +743,7 @@ ErrHandler:
 
 
         Dim opt As New OcrReadOptions
-        opt.TesseractDataPath = fncClearEndSlash(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType).Location)) & "\ocr_data"
+        opt.TesseractDataPath = fncClearEndSlash(GetAppFolderPath()) & "\ocr_data"
 
         Dim strSelectedLangCode As String = ""
 
@@ -827,7 +827,7 @@ ErrHandler:
         Call OCR_in_Process(True)
 
         Dim opt As New GemBox.Pdf.Ocr.OcrReadOptions
-        opt.TesseractDataPath = fncClearEndSlash(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType).Location)) & "\ocr_data"
+        opt.TesseractDataPath = fncClearEndSlash(GetAppFolderPath()) & "\ocr_data"
 
         Dim strSelectedLangCode As String = ""
 
@@ -892,7 +892,7 @@ ErrHandler:
         Call OCR_in_Process(True)
 
         Dim opt As New OcrReadOptions
-        opt.TesseractDataPath = fncClearEndSlash(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType).Location)) & "\ocr_data"
+        opt.TesseractDataPath = fncClearEndSlash(GetAppFolderPath()) & "\ocr_data"
 
         Dim strSelectedLangCode As String = ""
 

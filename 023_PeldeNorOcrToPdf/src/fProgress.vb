@@ -26,7 +26,7 @@ Public Class fProgress
     Private Sub OcrFile(ByVal strFile As String)
         On Error GoTo L0
         Dim opts As New OcrReadOptions
-        opts.TesseractDataPath = fncClearEndSlash(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType()).Location)) & "\ocr_data"
+        opts.TesseractDataPath = fncClearEndSlash(GetAppFolderPath()) & "\ocr_data"
         opts.Languages.Add(GetLangCodeFromName(SelectedOcrLanguage))
 
         Dim strOutputFile As String = fncClearEndSlash(DestinationFolder) & "\" & GetFileNameWithoutExtension(strFile)

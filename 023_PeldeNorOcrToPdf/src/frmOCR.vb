@@ -126,7 +126,7 @@ L0:
     OCR_in_Process(True)
 
     Dim opts As New OcrReadOptions
-    opts.TesseractDataPath = fncClearEndSlash(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType()).Location)) & "\ocr_data"
+    opts.TesseractDataPath = fncClearEndSlash(GetAppFolderPath()) & "\ocr_data"
 
     Dim strLangCode As String = ""
     strLangCode = GetLangCodeFromName(cboLangs.SelectedItem)
@@ -213,7 +213,7 @@ L0:
 
     OCR_in_Process(True)
     Dim opts As New OcrReadOptions
-    opts.TesseractDataPath = fncClearEndSlash(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType()).Location)) & "\ocr_data"
+    opts.TesseractDataPath = fncClearEndSlash(GetAppFolderPath()) & "\ocr_data"
 
     Dim strLangCode As String = ""
     strLangCode = GetLangCodeFromName(cboLangs.SelectedItem)
@@ -278,7 +278,7 @@ L0:
     OCR_in_Process(True)
 
     Dim opts As New OcrReadOptions
-    opts.TesseractDataPath = fncClearEndSlash(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(My.Application.GetType()).Location)) & "\ocr_data"
+    opts.TesseractDataPath = fncClearEndSlash(GetAppFolderPath()) & "\ocr_data"
 
     Dim strLangCode As String = ""
     strLangCode = GetLangCodeFromName(cboLangs.SelectedItem)
