@@ -346,7 +346,7 @@ namespace MonitorSUGEF.classes
                                     // The recurring rule: a failure is retried (status 1) while
                                     // Processing is below 10, and cancelled (status 99) from then
                                     // on.
-                                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                     o_reqhdr.Resultado = $"ERR AUT: {SafeShort(mensajeBusqueda)} - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                     await o_reqhdr.SaveAsync();
                                     return o_reqhdr;
@@ -361,7 +361,7 @@ namespace MonitorSUGEF.classes
                                 if (resultadoBusqueda.Kind != CicPageResultKind.Target)
                                 {
                                     stopwatch.Stop();
-                                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                     o_reqhdr.Resultado = $"ERR AUT: No cargó sección de documentos - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                     await o_reqhdr.SaveAsync();
                                     return o_reqhdr;
@@ -602,7 +602,7 @@ namespace MonitorSUGEF.classes
                                 else
                                 {
                                     stopwatch.Stop();
-                                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                     o_reqhdr.Resultado = $"ERR AUT: AuthDocument no generado - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                     await o_reqhdr.SaveAsync();
                                     return o_reqhdr;
@@ -618,7 +618,7 @@ namespace MonitorSUGEF.classes
                                 else
                                 {
                                     stopwatch.Stop();
-                                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                     o_reqhdr.Resultado = $"ERR AUT: IdentificationDocument no generado - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                     await o_reqhdr.SaveAsync();
                                     return o_reqhdr;
@@ -644,7 +644,7 @@ namespace MonitorSUGEF.classes
                                     else
                                     {
                                         stopwatch.Stop();
-                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                         o_reqhdr.Resultado = $"ERR AUT: No existe archivo ID para upload - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                         await o_reqhdr.SaveAsync();
                                         return o_reqhdr;
@@ -665,7 +665,7 @@ namespace MonitorSUGEF.classes
                                     else
                                     {
                                         stopwatch.Stop();
-                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                         o_reqhdr.Resultado = $"ERR AUT: No existe archivo AUT para upload - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                         await o_reqhdr.SaveAsync();
                                         return o_reqhdr;
@@ -682,7 +682,7 @@ namespace MonitorSUGEF.classes
                                     {
                                         stopwatch.Stop();
                                         o_reqhdr.Resultado = $"ERR AUT: Archivo demasiado grande - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
-                                        o_reqhdr.Status = 99;
+                                        o_reqhdr.Status = (int)RequestStatus.Cancelado;
                                         await o_reqhdr.SaveAsync();
                                         return o_reqhdr;
                                     }
@@ -737,7 +737,7 @@ namespace MonitorSUGEF.classes
                                             else
                                             {
                                                 stopwatch.Stop();
-                                                o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                                o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                                 o_reqhdr.Resultado = $"ERR AUT: {SafeShort(msgAut)} - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                                 await o_reqhdr.SaveAsync();
                                                 return o_reqhdr;
@@ -746,7 +746,7 @@ namespace MonitorSUGEF.classes
                                         else
                                         {
                                             stopwatch.Stop();
-                                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                             o_reqhdr.Resultado = $"ERR AUT: Sin confirmación de éxito al guardar autorización - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                             await o_reqhdr.SaveAsync();
                                             return o_reqhdr;
@@ -755,7 +755,7 @@ namespace MonitorSUGEF.classes
                                     else
                                     {
                                         stopwatch.Stop();
-                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                         o_reqhdr.Resultado = $"ERR AUT: No se encontró botón Guardar Autorización - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                         await o_reqhdr.SaveAsync();
                                         return o_reqhdr;
@@ -764,7 +764,7 @@ namespace MonitorSUGEF.classes
                                 else
                                 {
                                     stopwatch.Stop();
-                                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                     o_reqhdr.Resultado = $"ERR AUT: No se encontraron los campos de carga de archivos - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                     await o_reqhdr.SaveAsync();
                                     return o_reqhdr;
@@ -774,7 +774,7 @@ namespace MonitorSUGEF.classes
                             if (!autorizacionOk && !yaAutorizado)
                             {
                                 stopwatch.Stop();
-                                o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                 o_reqhdr.Resultado = $"ERR AUT: La autorización no quedó confirmada - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                 await o_reqhdr.SaveAsync();
                                 return o_reqhdr;
@@ -789,7 +789,7 @@ namespace MonitorSUGEF.classes
                             var innerType = ex.InnerException?.GetType().Name ?? string.Empty;
                             var innerMsg = ex.InnerException?.Message ?? string.Empty;
 
-                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                             // The exception type name is cut at DefaultCicElementRecoverySeconds
                             // characters.
                             o_reqhdr.Resultado =
@@ -820,8 +820,8 @@ namespace MonitorSUGEF.classes
                 if (!WaitAllVisible(driver, DefaultCicElementRecoverySeconds, By.Id("TiposPersona"), By.Id("Identificacion"), By.Id("btn_Generar")))
                 {
                     stopwatch.Stop();
-                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
-                    var estado = o_reqhdr.Status == 1 ? "Reintentando" : "Cancelado";
+                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
+                    var estado = o_reqhdr.Status == (int)RequestStatus.Pendiente ? "Reintentando" : "Cancelado";
                     o_reqhdr.Resultado = $"{estado} - formulario no disponible - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                     ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "formulario reporte no disponible", o_reqhdr.Resultado);
                     await o_reqhdr.SaveAsync();
@@ -852,7 +852,7 @@ namespace MonitorSUGEF.classes
                         if (!okTipoPersonaReporte)
                         {
                             stopwatch.Stop();
-                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                             // Failing to select the option records the list of options that are
                             // available, cut to 140 characters, for diagnosis.
                             var optsTipoPersona = DescribeSelectOptions(driver, By.Id("TiposPersona"), 140);
@@ -866,7 +866,7 @@ namespace MonitorSUGEF.classes
                 catch (Exception ex)
                 {
                     stopwatch.Stop();
-                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                     o_reqhdr.Resultado = $"ERR REP: Falló selección TiposPersona - {SafeShort(ex.Message)} - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                     ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "seleccionar TiposPersona", o_reqhdr.Resultado);
                     await o_reqhdr.SaveAsync();
@@ -919,7 +919,7 @@ namespace MonitorSUGEF.classes
                         if (!okReporteTipo)
                         {
                             stopwatch.Stop();
-                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                             o_reqhdr.Resultado = $"ERR REP: No fue posible seleccionar TiposReporte={reporteTipo} - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                             ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "seleccionar TiposReporte", o_reqhdr.Resultado);
                             await o_reqhdr.SaveAsync();
@@ -930,7 +930,7 @@ namespace MonitorSUGEF.classes
                 catch (Exception ex)
                 {
                     stopwatch.Stop();
-                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                     o_reqhdr.Resultado = $"ERR REP s{step}: {SafeShort(ex.Message)} - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                     ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, $"llenar formulario reporte s{step}", o_reqhdr.Resultado);
                     await o_reqhdr.SaveAsync();
@@ -967,7 +967,7 @@ namespace MonitorSUGEF.classes
                             if (i == generateAttempts - 1)
                             {
                                 stopwatch.Stop();
-                                o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                 o_reqhdr.Resultado = $"ERR REP: No se encontró btn_Generar - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                 ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "btn_Generar no encontrado", o_reqhdr.Resultado);
                                 await o_reqhdr.SaveAsync();
@@ -998,7 +998,7 @@ namespace MonitorSUGEF.classes
                             if (i == generateAttempts - 1)
                             {
                                 stopwatch.Stop();
-                                o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                 o_reqhdr.Resultado = $"ERR REP: Sin respuesta al generar reporte - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                 ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "sin respuesta al generar reporte", o_reqhdr.Resultado);
                                 await o_reqhdr.SaveAsync();
@@ -1044,7 +1044,7 @@ namespace MonitorSUGEF.classes
                                     if (tipoReporteFallback == null)
                                     {
                                         stopwatch.Stop();
-                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                         o_reqhdr.Resultado = $"ERR REP: No se encontró TiposReporte para fallback público - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                         ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "TiposReporte fallback público no encontrado", o_reqhdr.Resultado);
                                         await o_reqhdr.SaveAsync();
@@ -1055,7 +1055,7 @@ namespace MonitorSUGEF.classes
                                     if (!okTipoPublico)
                                     {
                                         stopwatch.Stop();
-                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                         o_reqhdr.Resultado = $"ERR REP: No fue posible seleccionar fallback público - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                         ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "seleccionar fallback público", o_reqhdr.Resultado);
                                         await o_reqhdr.SaveAsync();
@@ -1073,7 +1073,7 @@ namespace MonitorSUGEF.classes
                                     if (btnBuscarFallback == null)
                                     {
                                         stopwatch.Stop();
-                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                         o_reqhdr.Resultado = $"ERR REP: No se encontró btn_Generar para fallback público - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                         ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "btn_Generar fallback público no encontrado", o_reqhdr.Resultado);
                                         await o_reqhdr.SaveAsync();
@@ -1092,7 +1092,7 @@ namespace MonitorSUGEF.classes
                                     if (contenidoFallback.Kind == CicPageResultKind.None)
                                     {
                                         stopwatch.Stop();
-                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                        o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                         o_reqhdr.Resultado = $"ERR REP: Sin respuesta en fallback público - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                         ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "sin respuesta en fallback público", o_reqhdr.Resultado);
                                         await o_reqhdr.SaveAsync();
@@ -1106,7 +1106,7 @@ namespace MonitorSUGEF.classes
 
                                     var msgFallback = contenidoFallback.Message;
                                     stopwatch.Stop();
-                                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                                     o_reqhdr.Resultado = $"ERR REP FB: {SafeShort(msgFallback)} - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                                     ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "mensaje fallback público", o_reqhdr.Resultado);
                                     await o_reqhdr.SaveAsync();
@@ -1115,7 +1115,7 @@ namespace MonitorSUGEF.classes
 
                                 stopwatch.Stop();
                                 o_reqhdr.Resultado = $"ERR: No Autorizado - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
-                                o_reqhdr.Status = 99;
+                                o_reqhdr.Status = (int)RequestStatus.Cancelado;
                                 await o_reqhdr.SaveAsync();
                                 return o_reqhdr;
                             }
@@ -1124,7 +1124,7 @@ namespace MonitorSUGEF.classes
                             {
                                 stopwatch.Stop();
                                 o_reqhdr.Resultado = $"ERR: No Existe en Padrón - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
-                                o_reqhdr.Status = 99;
+                                o_reqhdr.Status = (int)RequestStatus.Cancelado;
                                 await o_reqhdr.SaveAsync();
                                 return o_reqhdr;
                             }
@@ -1133,7 +1133,7 @@ namespace MonitorSUGEF.classes
                             o_reqhdr.Resultado = $"ERR REP: {SafeShort(msgReporte)} - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                             // An unknown site message is retried only when it is recognized as
                             // transient. Any other message is cancelled at once.
-                            o_reqhdr.Status = IsTransientSugefSiteMessage(msgReporte) && o_reqhdr.Processing < 10 ? 1 : 99;
+                            o_reqhdr.Status = IsTransientSugefSiteMessage(msgReporte) && o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                             ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "mensaje transitorio del sitio", o_reqhdr.Resultado);
                             await o_reqhdr.SaveAsync();
                             return o_reqhdr;
@@ -1142,7 +1142,7 @@ namespace MonitorSUGEF.classes
                         if (i == generateAttempts - 1)
                         {
                             stopwatch.Stop();
-                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                             o_reqhdr.Resultado = $"ERR REP: No hubo reporte ni mensaje del sitio - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                             ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "sin reporte ni mensaje del sitio", o_reqhdr.Resultado);
                             await o_reqhdr.SaveAsync();
@@ -1154,7 +1154,7 @@ namespace MonitorSUGEF.classes
                         if (i == generateAttempts - 1)
                         {
                             stopwatch.Stop();
-                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                             o_reqhdr.Resultado = $"ERR REP s{step}: {SafeShort(ex.Message)} - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                             ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, $"generar reporte s{step}", o_reqhdr.Resultado);
                             await o_reqhdr.SaveAsync();
@@ -1225,7 +1225,7 @@ namespace MonitorSUGEF.classes
                     AddPerfStage(perfStages, stageWatch, "parsear/guardar reporte");
                     TraceStage("Finaliza parsear/guardar reporte");
 
-                    o_reqhdr.Status = 5;
+                    o_reqhdr.Status = (int)RequestStatus.Finalizado;
                     o_reqhdr.Resultado = $"Exitoso - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                     await o_reqhdr.SaveAsync();
                     AddPerfStage(perfStages, stageWatch, "guardar status final");
@@ -1257,7 +1257,7 @@ namespace MonitorSUGEF.classes
                         if (tipoReporteFallback == null)
                         {
                             stopwatch.Stop();
-                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                             o_reqhdr.Resultado = $"ERR REP: No se encontró TiposReporte para fallback público desde parseo - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                             ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "TiposReporte fallback público desde parseo no encontrado", o_reqhdr.Resultado);
                             await o_reqhdr.SaveAsync();
@@ -1268,7 +1268,7 @@ namespace MonitorSUGEF.classes
                         if (!okTipoPublico)
                         {
                             stopwatch.Stop();
-                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                             o_reqhdr.Resultado = $"ERR REP: No fue posible seleccionar fallback público desde parseo - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                             ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "seleccionar fallback público desde parseo", o_reqhdr.Resultado);
                             await o_reqhdr.SaveAsync();
@@ -1279,7 +1279,7 @@ namespace MonitorSUGEF.classes
                         if (btnBuscarFallback == null)
                         {
                             stopwatch.Stop();
-                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                             o_reqhdr.Resultado = $"ERR REP: No se encontró btn_Generar para fallback público desde parseo - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                             ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "btn_Generar fallback público desde parseo no encontrado", o_reqhdr.Resultado);
                             await o_reqhdr.SaveAsync();
@@ -1304,7 +1304,7 @@ namespace MonitorSUGEF.classes
                             }
 
                             stopwatch.Stop();
-                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                             o_reqhdr.Resultado = $"ERR REP FB PARSE: {SafeShort(msgFallback)} - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                             ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "fallback público desde parseo", o_reqhdr.Resultado);
                             await o_reqhdr.SaveAsync();
@@ -1339,7 +1339,7 @@ namespace MonitorSUGEF.classes
                             // The object is built only for its parsing and saving side effects.
                             _ = new Reporte(outservFallback, pSerialNumber, (double)long.Parse(cic_codigocliente), null, ParsingMethod.CIC, reqid);
 
-                            o_reqhdr.Status = 5;
+                            o_reqhdr.Status = (int)RequestStatus.Finalizado;
                             o_reqhdr.Resultado = $"Exitoso público por fallback JobType 6 - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                             await o_reqhdr.SaveAsync();
                             // The stopwatch is stopped after saving, so the time written in
@@ -1351,7 +1351,7 @@ namespace MonitorSUGEF.classes
                         catch
                         {
                             stopwatch.Stop();
-                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                            o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                             o_reqhdr.Resultado = $"ERR PARSE FB: No se pudo parsear reporte público fallback - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
                             ApplySugefTransientCooldownIfRetry(o_reqhdr, reqid, pSerialNumber, "parseo fallback público", o_reqhdr.Resultado);
                             await o_reqhdr.SaveAsync();
@@ -1370,7 +1370,7 @@ namespace MonitorSUGEF.classes
                     stopwatch.Stop();
                     // Like the other failures, content that was not found is retried while
                     // Processing is below 10 and cancelled from then on.
-                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? 1 : 99;
+                    o_reqhdr.Status = o_reqhdr.Processing < 10 ? (int)RequestStatus.Pendiente : (int)RequestStatus.Cancelado;
                     if (!string.IsNullOrWhiteSpace(msgFinal))
                     {
                         o_reqhdr.Resultado = $"ERR PARSE: {SafeShort(msgFinal)} - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";

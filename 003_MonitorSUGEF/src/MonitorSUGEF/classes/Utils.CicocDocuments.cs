@@ -32,7 +32,7 @@ namespace MonitorSUGEF.classes
             // A legal entity (type 2) first sends its id and the representative's id, so the next
             // page holds the representative's data. Natural persons read their data from the
             // consult page instead.
-            if (cicocRequest.IdentificationType == 2)
+            if (cicocRequest.IdentificationType == (int)IdentificationType.PersonaJuridica)
             {
                 processor.SendIdNumberAndIdTypeJuridicia(cicocRequest.Identification, cicocRequest.IdentificationType, cicocRequest.RepIdentification);
             }
@@ -41,7 +41,7 @@ namespace MonitorSUGEF.classes
             var inputsOferente = MyHttpUtility4.GetInputs(processor.ConsultAndAutorizationJuridiciaPage);
 
             AddLog("Obtiene datos de persona CICOC " + cicocRequest.RequestID, pSerialNumber);
-            if (cicocRequest.IdentificationType != 2)
+            if (cicocRequest.IdentificationType != (int)IdentificationType.PersonaJuridica)
             {
                 var nombre = HttpUtility.HtmlDecode(inputsPerson.FirstOrDefault(x => x.Name == "nombrePersonaFisica")?.Value ?? "");
                 var apellido1 = HttpUtility.HtmlDecode(inputsPerson.FirstOrDefault(x => x.Name == "primerApellido")?.Value ?? "");

@@ -185,7 +185,7 @@ namespace MonitorSUGEF.classes
                     return request;
                 }
 
-                request.Status = ex is CicocNonRetryableException || request.Processing >= 10 ? 99 : 1;
+                request.Status = ex is CicocNonRetryableException || request.Processing >= 10 ? (int)RequestStatus.Cancelado : (int)RequestStatus.Pendiente;
                 request.Resultado = "ERR CICOC: " + ex.Message + " " + pSerialNumber + " " + clientConfiguration.CICLONVersion;
                 if (driver != null)
                 {

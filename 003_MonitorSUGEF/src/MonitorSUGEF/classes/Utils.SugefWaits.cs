@@ -590,7 +590,7 @@ namespace MonitorSUGEF.classes
                 : FormatSugefWait(TimeSpan.FromSeconds(Math.Max(1, TryExtractRetrySeconds(message))));
             // Status 1 puts the request back in the queue for a retry rather than marking it
             // finished.
-            cicRequest.Status = 1;
+            cicRequest.Status = (int)RequestStatus.Pendiente;
             cicRequest.Resultado = $"Reintentando - SUGEF bloqueó cuota API; espera indicada {waitText}. Mensaje: {SafeShort(message, 120)} - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
             await cicRequest.SaveAsync();
             return true;
@@ -600,7 +600,7 @@ namespace MonitorSUGEF.classes
         {
             // Applies only to requests already set back to retry (Status 1), so a failed request
             // does not pause the other threads.
-            if (!_sugefThrottleEnabled || cicRequest.Status != 1)
+            if (!_sugefThrottleEnabled || cicRequest.Status != (int)RequestStatus.Pendiente)
             {
                 return;
             }
@@ -736,7 +736,7 @@ namespace MonitorSUGEF.classes
             }
 
             stopwatch.Stop();
-            cicRequest.Status = 1;
+            cicRequest.Status = (int)RequestStatus.Pendiente;
             cicRequest.Resultado = $"Reintentando - SUGEF en espera por {FormatSugefWait(wait)} antes de {action} - {stopwatch.ElapsedMilliseconds} {pSerialNumber} {clientConfiguration.CICLONVersion}";
             TraceMonitorInfo($"Request {reqid} devuelto a cola porque SUGEF está en espera por {FormatSugefWait(wait)} antes de {action}.");
             await cicRequest.SaveAsync();
