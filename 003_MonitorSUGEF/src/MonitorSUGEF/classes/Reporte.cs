@@ -74,9 +74,9 @@ namespace MonitorSUGEF.classes
     }
 
     /// <summary>One value sent to the backend as a JSON body.</summary>
-    public class f<T>
+    public class ValueBody<T>
     {
-        public f(T value)
+        public ValueBody(T value)
         {
             Value = value;
         }

@@ -909,7 +909,7 @@ namespace MonitorSUGEF.classes
             {
                 using (HttpRequestMessage request = new HttpRequestMessage(new HttpMethod("POST"), ST_Root + "/api/report/ConvertHTML2PDF"))
                 {
-                    StringContent content = new StringContent(JsonConvert.SerializeObject(new f<string>(phtml)), Encoding.UTF8, "application/json");
+                    StringContent content = new StringContent(JsonConvert.SerializeObject(new ValueBody<string>(phtml)), Encoding.UTF8, "application/json");
                     ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls11 | SecurityProtocolType.Tls12;
 
                     HttpResponseMessage response = client.PostAsync(clientConfiguration.EndPointRoot + "/api/report/ConvertHTML2PDF", content).Result;
