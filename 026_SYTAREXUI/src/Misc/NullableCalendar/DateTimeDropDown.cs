@@ -170,15 +170,15 @@ namespace SYTAREX.UI.Misc.NullableCalendar
 
 		private void MonthChanged(object Sender)
 		{
-			int num = ((RowList)Sender).SelectedKey.ToInt(0);
+			int newMonth = ((RowList)Sender).SelectedKey.ToInt(0);
 			// The day is clamped to the target month. Example: Jan 31, 2019 becomes Feb 28, 2019.
-			DateTime dateTime = new DateTime(this.Value.Year, num, 1);
-			int num2 = this.Value.Day;
-			if (num2 > DateTime.DaysInMonth(dateTime.Year, dateTime.Month))
+			DateTime dateTime = new DateTime(this.Value.Year, newMonth, 1);
+			int day = this.Value.Day;
+			if (day > DateTime.DaysInMonth(dateTime.Year, dateTime.Month))
 			{
-				num2 = DateTime.DaysInMonth(dateTime.Year, dateTime.Month);
+				day = DateTime.DaysInMonth(dateTime.Year, dateTime.Month);
 			}
-			this.Value = new DateTime(dateTime.Year, dateTime.Month, num2, this.Value.Hour, this.Value.Minute, 0);
+			this.Value = new DateTime(dateTime.Year, dateTime.Month, day, this.Value.Hour, this.Value.Minute, 0);
 		}
 
 		protected override void OnLoad(EventArgs e)
@@ -195,12 +195,12 @@ namespace SYTAREX.UI.Misc.NullableCalendar
 				return;
 			}
 			DateTime value = new DateTime(newYear, this.Value.Month, 1);
-			int num = this.Value.Day;
-			if (num > DateTime.DaysInMonth(value.Year, value.Month))
+			int day = this.Value.Day;
+			if (day > DateTime.DaysInMonth(value.Year, value.Month))
 			{
-				num = DateTime.DaysInMonth(value.Year, value.Month);
+				day = DateTime.DaysInMonth(value.Year, value.Month);
 			}
-			this.Value = new DateTime(value.Year, value.Month, num, this.Value.Hour, this.Value.Minute, 0);
+			this.Value = new DateTime(value.Year, value.Month, day, this.Value.Hour, this.Value.Minute, 0);
 		}
 
 		private void ShowYearMenu()

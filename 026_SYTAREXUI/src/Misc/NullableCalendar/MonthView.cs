@@ -99,22 +99,22 @@ namespace SYTAREX.UI.Misc.NullableCalendar
 		/// <summary>
 		/// Rebuilds the grid in whole weeks, starting from the Sunday that PreviousSunday gives for
 		/// the first of the month. Example: February 2018 starts on Jan 28, its last row ends on
-		/// Mar 3, and num2 ends at 4, which makes five rows.
+		/// Mar 3, and row ends at 4, which makes five rows.
 		/// </summary>
 		private void RenderCalendar()
 		{
 			this.days.Clear();
-			int num = 0;
-			int num2 = 0;
+			int column = 0;
+			int row = 0;
 			DateTime date = this._dateFirstDisplayed = this._dateShow.FirstDayOfMonth().PreviousSunday();
 			for (; ; )
 			{
-				MonthViewDay item = new MonthViewDay(date, num, num2);
+				MonthViewDay item = new MonthViewDay(date, column, row);
 				this.days.Add(item);
 				date = date.AddDays(1.0);
-				num++;
+				column++;
                 // A row is finished only after seven days.
-                if (num <= 6)
+                if (column <= 6)
                 {
                     continue;
                 }
@@ -124,11 +124,11 @@ namespace SYTAREX.UI.Misc.NullableCalendar
                 {
                     break;
                 }
-                num = 0;
-                num2++;
+                column = 0;
+                row++;
             }
 			// _rows holds the index of the last row, not the row count. LayoutDays adds one.
-			this._rows = num2;
+			this._rows = row;
 			this.LayoutDays();
 			this.Invalidate();
 		}
@@ -191,24 +191,24 @@ namespace SYTAREX.UI.Misc.NullableCalendar
 					{
 						stringFormat.Alignment = StringAlignment.Center;
 						stringFormat.LineAlignment = StringAlignment.Center;
-						using (Font standardFont2 = StandardUI.GetStandardFont(FontStyle.Regular, 8f))
+						using (Font smallFont = StandardUI.GetStandardFont(FontStyle.Regular, 8f))
 						{
 							RectangleF layoutRectangle = new RectangleF(20f, 0f, this.dayWidth, 20f);
 							for (int i = 0; i < 7; i++)
 							{
-								graphics.DrawString(this.WEEK_DAYS[i], standardFont2, Brushes.Black, layoutRectangle, stringFormat);
+								graphics.DrawString(this.WEEK_DAYS[i], smallFont, Brushes.Black, layoutRectangle, stringFormat);
 								layoutRectangle.X += this.dayWidth;
 							}
 							stringFormat.Alignment = StringAlignment.Far;
 							// Week numbers count up from the week of the first of the month for
 							// six rows, whatever the row count is.
-							int num = new DateTime(this._dateShow.Year, this._dateShow.Month, 1).WeekOfYear();
+							int weekNumber = new DateTime(this._dateShow.Year, this._dateShow.Month, 1).WeekOfYear();
 							layoutRectangle = new RectangleF(-2f, 20f, 20f, this.dayHeight);
 							for (int j = 0; j < 6; j++)
 							{
-								graphics.DrawString(num.ToString(), standardFont2, Brushes.Black, layoutRectangle, stringFormat);
+								graphics.DrawString(weekNumber.ToString(), smallFont, Brushes.Black, layoutRectangle, stringFormat);
 								layoutRectangle.Y += this.dayHeight;
-								num++;
+								weekNumber++;
 							}
 						}
 						stringFormat.Alignment = StringAlignment.Center;
