@@ -47,10 +47,6 @@ namespace SYTAREX.UI.Misc.NullableCalendar
 
 		private float dayWidth;
 
-		/// <summary>
-		/// OnPaint and LayoutDays use the literal 20 directly, so changing these constants alone
-		/// moves nothing.
-		/// </summary>
 		private const int HEADING_DAY_SIZE = 20;
 
 		private const int HEADING_WEEK_SIZE = 20;
@@ -88,11 +84,11 @@ namespace SYTAREX.UI.Misc.NullableCalendar
 			{
 				return;
 			}
-			this.dayWidth = (float)((this.Width - 20) / 7);
-			this.dayHeight = (float)((this.Height - 1 - 20) / (this._rows + 1));
+			this.dayWidth = (float)((this.Width - HEADING_WEEK_SIZE) / 7);
+			this.dayHeight = (float)((this.Height - 1 - HEADING_DAY_SIZE) / (this._rows + 1));
 			foreach (MonthViewDay monthViewDay in this.days)
 			{
-				monthViewDay.Region = new RectangleF((float)monthViewDay.X * this.dayWidth + 20f, (float)monthViewDay.Y * this.dayHeight + 20f, this.dayWidth, this.dayHeight);
+				monthViewDay.Region = new RectangleF((float)monthViewDay.X * this.dayWidth + HEADING_WEEK_SIZE, (float)monthViewDay.Y * this.dayHeight + HEADING_DAY_SIZE, this.dayWidth, this.dayHeight);
 			}
 		}
 
@@ -193,7 +189,7 @@ namespace SYTAREX.UI.Misc.NullableCalendar
 						stringFormat.LineAlignment = StringAlignment.Center;
 						using (Font smallFont = StandardUI.GetStandardFont(FontStyle.Regular, 8f))
 						{
-							RectangleF layoutRectangle = new RectangleF(20f, 0f, this.dayWidth, 20f);
+							RectangleF layoutRectangle = new RectangleF(HEADING_WEEK_SIZE, 0f, this.dayWidth, HEADING_DAY_SIZE);
 							for (int i = 0; i < 7; i++)
 							{
 								graphics.DrawString(this.WEEK_DAYS[i], smallFont, Brushes.Black, layoutRectangle, stringFormat);
@@ -203,7 +199,7 @@ namespace SYTAREX.UI.Misc.NullableCalendar
 							// Week numbers count up from the week of the first of the month for
 							// six rows, whatever the row count is.
 							int weekNumber = new DateTime(this._dateShow.Year, this._dateShow.Month, 1).WeekOfYear();
-							layoutRectangle = new RectangleF(-2f, 20f, 20f, this.dayHeight);
+							layoutRectangle = new RectangleF(-2f, HEADING_DAY_SIZE, HEADING_WEEK_SIZE, this.dayHeight);
 							for (int j = 0; j < 6; j++)
 							{
 								graphics.DrawString(weekNumber.ToString(), smallFont, Brushes.Black, layoutRectangle, stringFormat);

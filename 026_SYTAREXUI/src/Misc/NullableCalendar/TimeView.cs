@@ -265,8 +265,8 @@ namespace SYTAREX.UI.Misc.NullableCalendar
         protected override void OnLayout(LayoutEventArgs e)
         {
             base.OnLayout(e);
-            _diameter = (CircButton - 6)-2;
-            _circOutter = new RectangleF(this.Width / 2 - _diameter / 2, 6, _diameter, _diameter);
+            _diameter = (CircButton - PAD_TOP)-PAD_BOTTOM;
+            _circOutter = new RectangleF(this.Width / 2 - _diameter / 2, PAD_TOP, _diameter, _diameter);
             _circHours = _circOutter;
             _circHours.Inflate(-(LANE_WIDTH), -(LANE_WIDTH));
             _circInner = _circHours;
