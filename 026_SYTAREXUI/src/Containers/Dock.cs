@@ -134,7 +134,7 @@ namespace SYTAREX.UI.Containers
 
             foreach (var iT in toolButtons.Values)
             {
-                t = (ToolButton)iT;
+                t = iT;
                 if (last is null)
                     t.Left = t.Top;
                 else

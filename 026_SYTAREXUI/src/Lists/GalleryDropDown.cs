@@ -81,7 +81,7 @@ namespace SYTAREX.UI.Lists
             }
             if (List.Region != null)
             {
-                Region = (Region)List.Region.Clone();
+                Region = List.Region.Clone();
             }
         }
 
