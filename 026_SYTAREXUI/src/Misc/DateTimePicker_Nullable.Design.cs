@@ -168,12 +168,12 @@ namespace SYTAREX.UI.Misc
 				owner = owner.Parent;
 				if (owner.GetType().IsSubclassOf(typeof(System.Windows.Forms.UserControl)))
 				{
-					((System.Windows.Forms.UserControl)owner).Load += new System.EventHandler(this.UltraDateTimePicker_Load);
+					((System.Windows.Forms.UserControl)owner).Load += new System.EventHandler(this.owner_Load);
 					foundOwner = true;
 				}
 				else if (owner.GetType().IsSubclassOf(typeof(System.Windows.Forms.Form)))
 				{
-					((System.Windows.Forms.Form)owner).Load += new System.EventHandler(this.UltraDateTimePicker_Load);
+					((System.Windows.Forms.Form)owner).Load += new System.EventHandler(this.owner_Load);
 					foundOwner = true;
 				}
 			}
@@ -181,7 +181,7 @@ namespace SYTAREX.UI.Misc
 
 		}
 
-		private void UltraDateTimePicker_Load(object sender, System.EventArgs e)
+		private void owner_Load(object sender, System.EventArgs e)
 		{
 			setVisibility();
 		}
