@@ -115,7 +115,7 @@ namespace SYTAREX.Services
       }
 
       // If no character is present, total is 0 and the float division gives NaN.
-      float Weigth1 = (float)res / (float)total;
+      float Weight1 = (float)res / (float)total;
       res = 0;
       total = 0;
       foreach (var Key in comparTo.Keys)
@@ -128,8 +128,8 @@ namespace SYTAREX.Services
         }
       }
 
-      float Weigth2 = (float)res / (float)total;
-      return (Weigth1 + Weigth2) / 2f;
+      float Weight2 = (float)res / (float)total;
+      return (Weight1 + Weight2) / 2f;
     }
 
     public float Weight_(CharFrequency comparTo)
