@@ -4,9 +4,9 @@ namespace Mimerex.GenerateNodeRelationshipDiagram
 	{
 		public CmdLine()
 		{
-			AddParam("conn", 0);
-			AddParam("nodeid", 1);
-			AddParam("mode", 2);
+			AddParam("conn", (int)CmdParam.Conn);
+			AddParam("nodeid", (int)CmdParam.NodeId);
+			AddParam("mode", (int)CmdParam.Mode);
 		}
 
 		/// <summary>
