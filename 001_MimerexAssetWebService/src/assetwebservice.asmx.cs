@@ -552,7 +552,7 @@ namespace Mimerex.AssetWebService
         private int GetDetectionId()
         {
             log.Trace("");
-            int uploadKindId = 0;
+            int detectionId = 0;
             using (SqlConnection conn = new SqlConnection(ConnectionStringHelper.ConnectionString))
             {
                 conn.Open();
@@ -590,7 +590,7 @@ where D.dteCreated is null
                             }
                             else
                             {
-                                uploadKindId = result;
+                                detectionId = result;
                             }
                         }
                         else
@@ -599,7 +599,7 @@ where D.dteCreated is null
                         }
                     }
 
-                    return uploadKindId;
+                    return detectionId;
                 }
                 catch (Exception e)
                 {
