@@ -205,16 +205,16 @@ namespace STATUS.Processors
 
             // Both lists are ordered by key, so header cells and value cells come out in the same
             // column order. The header loops and value loops must keep iterating the same lists.
-            var list = data.BatchResults.PODThresholds.OrderBy(kv => kv.Key).ToList();
-            var list2 = data.BatchResults.CLThresholds.OrderBy(kv => kv.Key).ToList();
+            var podThresholds = data.BatchResults.PODThresholds.OrderBy(kv => kv.Key).ToList();
+            var clThresholds = data.BatchResults.CLThresholds.OrderBy(kv => kv.Key).ToList();
 
 
 
-            foreach (var kv in list)
+            foreach (var kv in podThresholds)
             {
                 reportBuilder.TableCell("", "<B>" + ReportBuilder.Makeaxx(kv.Key) + "</B>");
             }
-            foreach (var kv in list2)
+            foreach (var kv in clThresholds)
             {
                 reportBuilder.TableCell("", "<B>" + ReportBuilder.Makeaxxyy(kv.Key, dataOptions.Gama / 100.0) + "</B>");
             }
@@ -253,9 +253,9 @@ namespace STATUS.Processors
             };
 
 
-            foreach (var kv in list)
+            foreach (var kv in podThresholds)
                 cellDouble(kv.Value);
-            foreach (var kv in list2)
+            foreach (var kv in clThresholds)
                 cellDouble(kv.Value);
 
             reportBuilder.TableCell("", "{0:0.000}", DParams.b0);
@@ -338,21 +338,21 @@ namespace STATUS.Processors
 
 
 
-            List<double> _list1 = new List<double>();
-            List<double> _list2 = new List<double>();
-            List<double> _list3 = new List<double>();
-            List<double> _list4 = new List<double>();
-            List<List<double>> _list5 = new List<List<double>>();
+            List<double> thresholds = new List<double>();
+            List<double> a50s = new List<double>();
+            List<double> a90s = new List<double>();
+            List<double> amodels = new List<double>();
+            List<List<double>> podCurves = new List<List<double>>();
 
             // The ROC points are split into parallel lists that share one index per threshold.
-            // _list5 holds each threshold's POD curve for the overlay chart.
+            // podCurves holds each threshold's POD curve for the overlay chart.
             foreach (ROCdata rocp in batchResults._ROCPoints)
             {
-                _list1.Add(rocp.Threshold);
-                _list2.Add(rocp.a50);
-                _list3.Add(rocp.a90);
-                _list4.Add(rocp.amodel);
-                _list5.Add(rocp.PODs);
+                thresholds.Add(rocp.Threshold);
+                a50s.Add(rocp.a50);
+                a90s.Add(rocp.a90);
+                amodels.Add(rocp.amodel);
+                podCurves.Add(rocp.PODs);
             }
 
             reportBuilder.Table();
@@ -360,7 +360,7 @@ namespace STATUS.Processors
             reportBuilder.TableCell("width='1%'");
             AddPlotDescription(reportBuilder, data, "POD - Threshold Optimization Plot");
 
-            reportBuilder.InitPODThresholdsChart(data.Result._PODCL_intervals, _list5, batchResults.Thresholds);
+            reportBuilder.InitPODThresholdsChart(data.Result._PODCL_intervals, podCurves, batchResults.Thresholds);
 
             reportBuilder.ChartToHTML(500, 430);
             if (data.DisplayOptions.ShowChartDescription)
@@ -377,13 +377,13 @@ namespace STATUS.Processors
 
             // When every value is NaN, no threshold produced this size, so a notice replaces the
             // chart.
-            if (_list2.All(d => double.IsNaN(d)))
+            if (a50s.All(d => double.IsNaN(d)))
             {
                 reportBuilder.P("class=`chart_description`", $"No a50 ({ dataOptions.Datatype }) data is available whitin the threshold range!");
             }
             else
             {
-                reportBuilder.InitathChart(batchResults.Thresholds, _list2.ToArray(), "a50 (" + dataOptions.Datatype + ")");
+                reportBuilder.InitathChart(batchResults.Thresholds, a50s.ToArray(), "a50 (" + dataOptions.Datatype + ")");
                 reportBuilder.ChartToHTML(500, 430);
                 if (display.ShowChartDescription)
                 {
@@ -403,13 +403,13 @@ namespace STATUS.Processors
 
             reportBuilder.TableCell("width='1%'");
             AddPlotDescription2(reportBuilder, data, "a90", dataModelType + "Threshold Optimization Plot", dataOptions.Datatype);
-            if (_list3.All(d => double.IsNaN(d)))
+            if (a90s.All(d => double.IsNaN(d)))
             {
                 reportBuilder.P("class=`chart_description`", $"No a90 ({ dataOptions.Datatype }) data is available whitin the threshold range!");
             }
             else
             {
-                reportBuilder.InitathChart(batchResults.Thresholds, _list3.ToArray(), "a90 (" + dataOptions.Datatype + ")");
+                reportBuilder.InitathChart(batchResults.Thresholds, a90s.ToArray(), "a90 (" + dataOptions.Datatype + ")");
                 reportBuilder.ChartToHTML(500, 430);
                 if (display.ShowChartDescription)
                 {
@@ -431,13 +431,13 @@ namespace STATUS.Processors
             // values collected from the ROC points.
             string aLbl = "a90/" + dataOptions.Gama.ToString();
             AddPlotDescription2(reportBuilder, data, aLbl, dataModelType + "Threshold Optimization Plot", dataOptions.Datatype);
-            if (_list4.All(d => double.IsNaN(d)))
+            if (amodels.All(d => double.IsNaN(d)))
             {
                 reportBuilder.P("class=`chart_description`", $"No { aLbl }({ dataOptions.Datatype }) data is available whitin the threshold range!");
             }
             else
             {
-                reportBuilder.InitathChart(batchResults.Thresholds, _list4.ToArray(), aLbl + " (" + dataOptions.Datatype + ")");
+                reportBuilder.InitathChart(batchResults.Thresholds, amodels.ToArray(), aLbl + " (" + dataOptions.Datatype + ")");
                 reportBuilder.ChartToHTML(500, 430);
                 if (display.ShowChartDescription)
                 {
