@@ -589,9 +589,9 @@ Copyright (c) 2020 MIMEREX, spol. s r.o.
                     where = CmdLine[CmdParam.@where].Value;
                 }
                 Console.WriteLine("Executing SQL query");
-                DataTable dt2 = Db.GetData(csvProps, notEmptyKindId, classes, where);
+                DataTable dt = Db.GetData(csvProps, notEmptyKindId, classes, where);
                 // An empty result is treated as failure, and no file is written.
-                if (dt2.Rows.Count == 0)
+                if (dt.Rows.Count == 0)
                 {
                     WriteRedLine("Error: DB contains no suitable object to export.");
                     return 1;
@@ -601,12 +601,12 @@ Copyright (c) 2020 MIMEREX, spol. s r.o.
                 {
                     int record = 0;
                     var properties = new List<string>();
-                    foreach (DataColumn p in dt2.Columns)
+                    foreach (DataColumn p in dt.Columns)
                     {
                         properties.Add(p.ColumnName);
                     }
                     writer.WriteHeaders(properties);
-                    foreach (DataRow row in dt2.Rows)
+                    foreach (DataRow row in dt.Rows)
                     {
                         record++;
                         var cells = new List<string>();
