@@ -615,8 +615,7 @@ Copyright (c) 2020 MIMEREX, spol. s r.o.
                         {
                             // DBNull turns into an empty string, so a missing property and an
                             // empty value are indistinguishable in the CSV.
-                            string tmp = item.ToString();
-                            cells.Add(tmp);
+                            cells.Add(item.ToString());
                         }
                         writer.WriteCells(cells);
 

@@ -179,7 +179,7 @@ Parameters:
                     // with code 1.
                     if (keyField.Trim() == "nodeid" && keyFields.Length > 1)
                     {
-                        WriteRedLine(String.Format("  Error: Parameter –keyfields with column NodeId cannot be used with any other column'"));
+                        WriteRedLine("  Error: Parameter –keyfields with column NodeId cannot be used with any other column'");
                         ShowHelp();
                         return 1;
                     }

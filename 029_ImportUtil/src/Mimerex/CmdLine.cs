@@ -30,7 +30,7 @@ namespace Mimerex
             foreach (KeyValuePair<int, CmdLineParameter> pair in _cmdLineParams)
             {
                 // if not, throw an exc.
-                CmdLineParameter sttParam = (CmdLineParameter)pair.Value;
+                CmdLineParameter sttParam = pair.Value;
                 // Both the numeric id and the name must be unique; reusing either throws before
                 // anything is stored, so the dictionary never holds a half-registered entry.
                 if (pair.Key.Equals(cmd) || sttParam.Name.CompareTo(param) == 0)
