@@ -57,16 +57,16 @@ namespace STATUS.Processors
                     var ncDataOptions = all.DataOptions.Clone();
                     ncDataOptions.Threshold = val;
 
-                    var rxx = this.CalcCCC(all.DisplayOptions, ncDataOptions, all.SourceData, all.Calculations);
+                    var thresholdResults = this.CalcCCC(all.DisplayOptions, ncDataOptions, all.SourceData, all.Calculations);
 
                     var roc = new ROCdata(val);
-                    roc.a50 = rxx.PODCalc(0.5);
-                    roc.a90 = rxx.PODCalc(0.9);
-                    roc.amodel = rxx.CLCalc(0.9, all.DataOptions.Gama);
-                    roc.PODs = rxx._POD.ToList();
+                    roc.a50 = thresholdResults.PODCalc(0.5);
+                    roc.a90 = thresholdResults.PODCalc(0.9);
+                    roc.amodel = thresholdResults.CLCalc(0.9, all.DataOptions.Gama);
+                    roc.PODs = thresholdResults._POD.ToList();
 
                     batchResults._ROCPoints.Add(roc);
-                    batchResults.Results.Add(rxx);
+                    batchResults.Results.Add(thresholdResults);
                 }
                 // After the threshold sweep the fit is repeated with the untouched options, so
                 // FinalResults matches the user's own threshold.
@@ -143,76 +143,76 @@ namespace STATUS.Processors
 
             // Starting values come from a straight-line fit of Y on X, plus the sample spread of Y
             // as the third parameter when the model has one.
-            ProcessorIteration eee = new ProcessorIteration(dataOptions.ThetaDim);
+            ProcessorIteration startIteration = new ProcessorIteration(dataOptions.ThetaDim);
 
-            eee.Theta[0] = ESstatsmath.LregressionIntercept(Model.X, Model.Y);
-            eee.Theta[1] = ESstatsmath.LregressionSlope(Model.X, Model.Y);
-            if (eee.Dim > 2)
+            startIteration.Theta[0] = ESstatsmath.LregressionIntercept(Model.X, Model.Y);
+            startIteration.Theta[1] = ESstatsmath.LregressionSlope(Model.X, Model.Y);
+            if (startIteration.Dim > 2)
             {
-                eee.Theta[2] = ESstatsmath.StdDevSample(Model.Y);
+                startIteration.Theta[2] = ESstatsmath.StdDevSample(Model.Y);
             }
-            results.Iterations.Add(eee);
+            results.Iterations.Add(startIteration);
 
             for (int i = 0; i < N; i++)
             {
                 // The start likelihood is a product over all points, which can underflow to zero
                 // or go NaN for large N; BIC and AIC below only guard against NaN.
-                eee.Likelihood *= calcs.Likelihood(dataOptions, eee.Theta, Model.X[i], Model.Y[i], Model.YCensored[i]);
+                startIteration.Likelihood *= calcs.Likelihood(dataOptions, startIteration.Theta, Model.X[i], Model.Y[i], Model.YCensored[i]);
             }
 
-            ProcessorIteration js;
-            ProcessorIteration ngg = eee;
+            ProcessorIteration priorIteration;
+            ProcessorIteration latestIteration = startIteration;
             bool last = false;
-            ProcessorIteration represent_eee = eee;
+            ProcessorIteration baseIteration = startIteration;
 
             // The "|| last" keeps the loop running one pass past MaxIterations once convergence
             // was flagged, so the final iteration is always computed with IsFinalIteration set
             // before the break below.
             for (int kk = 0; kk < dataOptions.MaxIterations || last; kk++)
             {
-                js = represent_eee;
+                priorIteration = baseIteration;
 
-                ngg = new ProcessorIteration(js.Dim);
-                ngg.IsFinalIteration = last;
+                latestIteration = new ProcessorIteration(priorIteration.Dim);
+                latestIteration.IsFinalIteration = last;
 
                 if (calcs.PrepareIteration != null)
-                    calcs.PrepareIteration(dataOptions, js, ngg);
+                    calcs.PrepareIteration(dataOptions, priorIteration, latestIteration);
 
                 for (int i = 0; i < N; i++)
                 {
-                    calcs.UpdateIteration(dataOptions, js, ngg, Model.X[i], Model.Y[i], Model.YCensored[i]);
+                    calcs.UpdateIteration(dataOptions, priorIteration, latestIteration, Model.X[i], Model.Y[i], Model.YCensored[i]);
                 }
 
-                calcs.IterationFinished(js, ngg);
+                calcs.IterationFinished(priorIteration, latestIteration);
                 //store prior iterations
 
-                ngg.Theta = js.Theta + ngg.DeltaTheta;
-                results.Iterations.Add(ngg);
+                latestIteration.Theta = priorIteration.Theta + latestIteration.DeltaTheta;
+                results.Iterations.Add(latestIteration);
 
                 if (last)
                     break;
 
                 // Convergence is judged on the largest single parameter step, so one slow-moving
                 // parameter keeps the loop going even if the others have settled.
-                if (ngg.DeltaTheta.AbsoluteMaximum() < dataOptions.IterationThreshold)
+                if (latestIteration.DeltaTheta.AbsoluteMaximum() < dataOptions.IterationThreshold)
                 {
                     last = true;
                 }
 
                 // Each pass builds the next estimate from the one just stored, so the seed from
                 // the regression only feeds the first pass.
-                represent_eee = ngg;
+                baseIteration = latestIteration;
             }
 
 
             // BIC charges ThetaDim parameters at ln(N) each, so with N = 50 and three parameters
             // the penalty is 3 * ln 50, about 11.7; a NaN likelihood is reported as -1 rather than
             // propagated.
-            results.BIC = double.IsNaN(ngg.Likelihood) ? -1 : (-2 * Math.Log(ngg.Likelihood) + dataOptions.ThetaDim * Math.Log((double)N));
+            results.BIC = double.IsNaN(latestIteration.Likelihood) ? -1 : (-2 * Math.Log(latestIteration.Likelihood) + dataOptions.ThetaDim * Math.Log((double)N));
             // AIC charges two per parameter regardless of N; a NaN likelihood is reported as 0.
-            results.AIC = double.IsNaN(ngg.Likelihood) ? 0 : (-2 * Math.Log(ngg.Likelihood) + dataOptions.ThetaDim * 2);
+            results.AIC = double.IsNaN(latestIteration.Likelihood) ? 0 : (-2 * Math.Log(latestIteration.Likelihood) + dataOptions.ThetaDim * 2);
 
-            var DParams = results.DParams = calcs.CalcDistributionParams(dataOptions, ngg);
+            var DParams = results.DParams = calcs.CalcDistributionParams(dataOptions, latestIteration);
 
             double p = 1.0f - ((1.0f - (Grid.Controls.Model.Gama) / 100.0));
 
@@ -221,7 +221,7 @@ namespace STATUS.Processors
             DParams.N = N;
             // Only the upper triangle of the Hessian is filled by the iterations, so it is cloned
             // and mirrored before inverting; the original iteration matrix is left untouched.
-            DParams.H = ngg.H_Upper.Clone();
+            DParams.H = latestIteration.H_Upper.Clone();
             this.CopyUpperToLower(DParams.H);
 
             DParams.HInv = DParams.H.Inverse();
@@ -243,7 +243,7 @@ namespace STATUS.Processors
             // Scaling by 1/b1 squared converts the variance from response units into size units.
             DParams.Vcov =  (1.0 / (DParams.b1 * DParams.b1)) * cDelxh * DParams.HInv * cDelxh.Transpose();
 
-            var intservals = results._PODCL_intervals = ESstatsmath.Intervalarray(Model.Depths.Min(), Model.Depths.Max(), 1000, 0.1);
+            var intervals = results._PODCL_intervals = ESstatsmath.Intervalarray(Model.Depths.Min(), Model.Depths.Max(), 1000, 0.1);
 
 
             Func<double, double> Calc_aToZhat = calcs.Calc_aToZhat(DParams);
@@ -253,13 +253,13 @@ namespace STATUS.Processors
             var calc_CL = calcs.BuildConfidence(DParams);
 
             // The upper bound is taken at the last point of the size grid.
-            zhatmin = Calc_aToZhat(intservals[0]);
-            zhatmax = Calc_aToZhat(intservals[intservals.Length - 1]);
+            zhatmin = Calc_aToZhat(intervals[0]);
+            zhatmax = Calc_aToZhat(intervals[intervals.Length - 1]);
 
             // For each point, the bound is either shifted in zhat by h, keeping a, or kept in zhat
             // with the bound's own a; sizes are mapped back with exp when the model works in
             // ln(a).
-            var ppp = new Action<double, double>((a, zhat) =>
+            var addConfidencePoint = new Action<double, double>((a, zhat) =>
             {
                 var xp = calc_CL(a, zhat);
                 if (xp.ConfidenceInA == false)
@@ -292,20 +292,20 @@ namespace STATUS.Processors
                 var zhat = Calc_aToZhat(a);
                 var pod = Calc_ZhatToPod(zhat);
                 results._POD.Add(pod);
-                ppp(a, zhat);
+                addConfidencePoint(a, zhat);
             }
 
             //Accurate Confidence Curve
-            var zzz = ESstatsmath.Intervalarray(-8, 8, 1000, 0.1);
-            foreach(var zhat in zzz)
+            var zhatGrid = ESstatsmath.Intervalarray(-8, 8, 1000, 0.1);
+            foreach(var zhat in zhatGrid)
             {
                 var a = Calc_ZhatToa(zhat);
-                ppp(a, zhat);
+                addConfidencePoint(a, zhat);
             }
 
             // An extra point at the chosen confidence z-score makes the curve pass exactly through
             // that level.
-            ppp(Calc_ZhatToa(DParams.zScore), DParams.zScore);
+            addConfidencePoint(Calc_ZhatToa(DParams.zScore), DParams.zScore);
 
             results.PODCalc = (pod) =>
             {
