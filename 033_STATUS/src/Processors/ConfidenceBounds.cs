@@ -155,7 +155,7 @@ namespace STATUS.Processors {
                     var si = (zhat - Generic.zhatmin) / temp3 * dparams.N;
                     if ( si > dparams.N)
                     { si = dparams.N; }
-                    var siRound = Generic.iii;
+                    var siRound = Generic.intervalIndex;
 
                     var betaprob = BB(21, 30, 1 - dparams.alpha / 2);
                     try

@@ -16,7 +16,7 @@ namespace STATUS.Processors
     {
         public static double zhatmin;
         public static double zhatmax;
-        public static int iii;
+        public static int intervalIndex;
 
         public Generic()
         {
@@ -286,7 +286,7 @@ namespace STATUS.Processors
             });
             for (int i = 0; i < results._PODCL_intervals.Length; i++)
             {
-                iii = i;
+                intervalIndex = i;
                 var a = results._PODCL_intervals[i];
                 if(dataOptions.lna) a = Math.Log(a);
                 var zhat = Calc_aToZhat(a);
