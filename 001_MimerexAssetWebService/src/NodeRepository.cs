@@ -194,9 +194,9 @@ where n.lintClassId=@classId",
         {
             using (var cmd = new SqlCommand("select iPropertyValue from tProperty where sProperty = 'AM.DefaultComputerClass'", con, trans))
             {
-                var intNodeId = cmd.ExecuteScalar() as int?;
+                var classId = cmd.ExecuteScalar() as int?;
                 // When the setting is missing or not an int, the class id falls back to 5.
-                return intNodeId ?? 5;
+                return classId ?? 5;
             }
         }
 
