@@ -159,7 +159,7 @@ Partial Public Class frmShellOptions
 1300:               File.OutputFile = strNewFilePath
 
 1310:               If isZipMsgEml Then
-1320:                   File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, CType(-1, mGlobal.enPDFExportMode), False, "")
+1320:                   File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, mGlobal.enPDFExportMode.None, False, "")
 1360:               End If
 1370:           Next
 
@@ -187,7 +187,7 @@ Partial Public Class frmShellOptions
 1570:               File.OutputFile = strNewFilePath
 
 1580:               If isZipMsgEml Then
-1590:                   File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, CType(-1, mGlobal.enPDFExportMode), False, "")
+1590:                   File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, mGlobal.enPDFExportMode.None, False, "")
 1630:               End If
 1640:           Next
 
@@ -229,7 +229,7 @@ Partial Public Class frmShellOptions
 1930:                   File.OutputFile = strNewFilePath
 
 1940:                   If isZipMsgEml Then
-1950:                       File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, CType(-1, mGlobal.enPDFExportMode), False, "")
+1950:                       File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, mGlobal.enPDFExportMode.None, False, "")
 1990:                   End If
 2000:               Next
 2010:           Else
@@ -260,7 +260,7 @@ Partial Public Class frmShellOptions
 
 2230:               File.OutputFile = strNewFilePath
 2240:               If isZipMsgEml Then
-2250:                   File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, CType(-1, mGlobal.enPDFExportMode), False, "")
+2250:                   File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, mGlobal.enPDFExportMode.None, False, "")
 2290:               End If
 
 2300:           Next
@@ -297,7 +297,7 @@ Partial Public Class frmShellOptions
 2540:                   File.OutputFile = strNewFilePath
 
 2550:                   If isZipMsgEml Then
-2560:                       File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, CType(-1, mGlobal.enPDFExportMode), False, "")
+2560:                       File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, mGlobal.enPDFExportMode.None, False, "")
 2600:                   End If
 2610:               End If
 2620:           Next
@@ -332,7 +332,7 @@ Partial Public Class frmShellOptions
 2860:                   File.OutputFile = strNewFilePath
 
 2870:                   If isZipMsgEml Then
-2880:                       File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, CType(-1, mGlobal.enPDFExportMode), False, "")
+2880:                       File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, mGlobal.enPDFExportMode.None, False, "")
 2920:                   End If
 2930:               End If
 2940:           Next
@@ -370,7 +370,7 @@ Partial Public Class frmShellOptions
 3220:                       File.OutputFile = strNewFilePath
 
 3230:                       If isZipMsgEml Then
-3240:                           File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, CType(-1, mGlobal.enPDFExportMode), False, "")
+3240:                           File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, mGlobal.enPDFExportMode.None, False, "")
 3280:                       End If
 3290:                   End If
 3300:               Next
@@ -407,7 +407,7 @@ Partial Public Class frmShellOptions
 3570:                   File.OutputFile = strNewFilePath
 
 3580:                   If isZipMsgEml Then
-3590:                       File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, CType(-1, mGlobal.enPDFExportMode), False, "")
+3590:                       File.AttachmentsFolder = ExtractFilesFromZIP(strPrevFilePath, mSettings.PDFParameters.PDFExportMode, mGlobal.enPDFExportMode.None, False, "")
 3630:                   End If
 3640:               End If
 3650:           Next

@@ -53,7 +53,7 @@ Partial Public Class frmShellOptions
 260:        en_exportMode = mGlobal.enPDFExportMode.MergeAll
 270:    End If
 
-280:    mMsgEml.ExtractZipFile(strZipFile, strTempZipFolder, en_exportMode, False, CType(-1, mGlobal.enPDFExportMode), False, "")
+280:    mMsgEml.ExtractZipFile(strZipFile, strTempZipFolder, en_exportMode, False, mGlobal.enPDFExportMode.None, False, "")
 
 290:    If My.Computer.FileSystem.DirectoryExists(strTempZipFolder) Then
 300:        dir = My.Computer.FileSystem.GetDirectoryInfo(strTempZipFolder)

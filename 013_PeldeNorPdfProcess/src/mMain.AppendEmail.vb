@@ -325,7 +325,7 @@ ErrorHandler:
     ''' slash. It returns "" when the source is not a zip, so callers can test AttachmentsFolder
     ''' against "". blnProcessInnerFile is passed on to ExtractZipFile.
     ''' </summary>
-    Public Function ExtractFilesFromZIP2(ByVal strSourceFile As String, Optional intPDFType As enPDFExportMode = -1, Optional intLocalPDFExportMode As enPDFExportMode = -1, Optional blnProcessInnerFile As Boolean = False, Optional blnRootCall As Boolean = False) As String
+    Public Function ExtractFilesFromZIP2(ByVal strSourceFile As String, Optional intPDFType As enPDFExportMode = enPDFExportMode.None, Optional intLocalPDFExportMode As enPDFExportMode = enPDFExportMode.None, Optional blnProcessInnerFile As Boolean = False, Optional blnRootCall As Boolean = False) As String
 10:     On Error GoTo ErrorHandler
 20:     Dim strZipSubFolder As String = ""
 
@@ -347,7 +347,7 @@ ErrorHandler:
     ''' Same contract as ExtractFilesFromZIP2, but it extracts through ExtractZipFile3 and passes
     ''' strParentFolderNamePrefix on.
     ''' </summary>
-    Public Function ExtractFilesFromZIP(ByVal strSourceFile As String, Optional intPDFType As enPDFExportMode = -1, Optional intLocalPDFExportMode As enPDFExportMode = -1, Optional blnRootCall As Boolean = False, Optional strParentFolderNamePrefix As String = "") As String
+    Public Function ExtractFilesFromZIP(ByVal strSourceFile As String, Optional intPDFType As enPDFExportMode = enPDFExportMode.None, Optional intLocalPDFExportMode As enPDFExportMode = enPDFExportMode.None, Optional blnRootCall As Boolean = False, Optional strParentFolderNamePrefix As String = "") As String
 10:     On Error GoTo ErrorHandler
 20:     Dim strZipSubFolder As String = ""
 
@@ -439,7 +439,7 @@ ErrorHandler:
 340:            End If
 
 350:            strTmp = fncClearEndSlash(GetWindowsTempEpoSubFolder())
-360:            ExtractZipFile(strSourceFile, strTmp, PDFParameters.PDFExportMode, False, -1, False, "")
+360:            ExtractZipFile(strSourceFile, strTmp, PDFParameters.PDFExportMode, False, enPDFExportMode.None, False, "")
 370:            objInputFile.AttachmentsFolder = strTmp
 380:        End If
 
@@ -459,7 +459,7 @@ ErrorHandler:
 740:                strOutputFile = fncClearEndSlash(tmpOutputFolder) & "\" & PdfNameOf(strSourceFile) & ".pdf.tmp"
 750:                objInputFile = PDFParameters.dicFiles.Item(strSourceFile)
 810:                objInputFile.OutputFile = strOutputFile
-820:                objInputFile.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, PDFParameters.PDFExportMode, -1, False, "")
+820:                objInputFile.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, PDFParameters.PDFExportMode, enPDFExportMode.None, False, "")
 860:            Next
 870:        ElseIf objGlobalSettings.intEmailChoice = 1 Then
 880:            PDFParameters.PDFExportMode = enPDFExportMode.MergeAll
@@ -475,7 +475,7 @@ ErrorHandler:
 960:                objInputFile = PDFParameters.dicFiles.Item(strSourceFile)
 970:                If (objInputFile IsNot Nothing) Then
 1030:                   objInputFile.OutputFile = strOutputFile
-1040:                   objInputFile.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, PDFParameters.PDFExportMode, -1, False, "")
+1040:                   objInputFile.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, PDFParameters.PDFExportMode, enPDFExportMode.None, False, "")
 1080:               End If
 1090:           Next
 1100:       Else

@@ -67,11 +67,11 @@ Public Module mMsgEml
     ''' nested zip after unpacking and passes -1 as the local export mode, so the next level can
     ''' recurse again.
     ''' </summary>
-    Private Sub ExtractFilesFromMsgEmlZipAttachment(strAttachmentName As String, strAttachmentPath As String, strAttachmentFolderPath As String, Optional intPDFType As mGlobal.enPDFExportMode = -1, Optional blnInnerChildFile As Boolean = False, Optional ParentRelativeFolderPath As String = "")
+    Private Sub ExtractFilesFromMsgEmlZipAttachment(strAttachmentName As String, strAttachmentPath As String, strAttachmentFolderPath As String, Optional intPDFType As mGlobal.enPDFExportMode = mGlobal.enPDFExportMode.None, Optional blnInnerChildFile As Boolean = False, Optional ParentRelativeFolderPath As String = "")
 10:     On Error GoTo errHandler
 
 140:    If mWordAutomation.IsZipFile(strAttachmentName) Then
-190:        ExtractZipFile(strAttachmentPath, strAttachmentFolderPath, intPDFType, True, -1, blnInnerChildFile, ParentRelativeFolderPath)
+190:        ExtractZipFile(strAttachmentPath, strAttachmentFolderPath, intPDFType, True, enPDFExportMode.None, blnInnerChildFile, ParentRelativeFolderPath)
 210:    End If
 
 
@@ -82,11 +82,11 @@ errHandler:
     ''' <summary>
     ''' Same zip check as above, but it hands off to ExtractZipFile3, which registers nothing.
     ''' </summary>
-    Private Sub ExtractFilesFromMsgEmlZipAttachment3(strAttachmentName As String, strAttachmentPath As String, strAttachmentFolderPath As String, Optional intPDFType As mGlobal.enPDFExportMode = -1)
+    Private Sub ExtractFilesFromMsgEmlZipAttachment3(strAttachmentName As String, strAttachmentPath As String, strAttachmentFolderPath As String, Optional intPDFType As mGlobal.enPDFExportMode = mGlobal.enPDFExportMode.None)
 10:     On Error GoTo errHandler
 
 140:    If mWordAutomation.IsZipFile(strAttachmentName) Then
-190:        ExtractZipFile3(strAttachmentPath, strAttachmentFolderPath, intPDFType, True, -1)
+190:        ExtractZipFile3(strAttachmentPath, strAttachmentFolderPath, intPDFType, True, enPDFExportMode.None)
 210:    End If
 
 
@@ -99,8 +99,8 @@ errHandler:
     ''' with the same name clash, and because overwrite is False the second raises an error that
     ''' ends the loop.
     ''' </summary>
-    Public Sub ExtractZipFile(strZipFile As String, strOutputFolder As String, Optional intPDFType As mGlobal.enPDFExportMode = -1, Optional blnDeleteParentFile As Boolean = False,
-                              Optional intLocalPDFExportMode As mGlobal.enPDFExportMode = -1, Optional blnInnerChildFile As Boolean = False, Optional ParentRelativeFolderPath As String = "")
+    Public Sub ExtractZipFile(strZipFile As String, strOutputFolder As String, Optional intPDFType As mGlobal.enPDFExportMode = mGlobal.enPDFExportMode.None, Optional blnDeleteParentFile As Boolean = False,
+                              Optional intLocalPDFExportMode As mGlobal.enPDFExportMode = mGlobal.enPDFExportMode.None, Optional blnInnerChildFile As Boolean = False, Optional ParentRelativeFolderPath As String = "")
 10:     On Error GoTo errHandler
 
 20:     Dim strOutputFileName As String = ""
@@ -157,7 +157,7 @@ errHandler:
                         ' SourceFolder is the folder of the zip itself, not the extraction folder.
                         objFileDetails.SourceFolder = fncClearEndSlash(mFileHandling.fncGetFolderPath(strZipFile))
 
-350:                    If intPDFType = enPDFExportMode.IndividualPDF Or intPDFType = -1 Then
+350:                    If intPDFType = enPDFExportMode.IndividualPDF Or intPDFType = enPDFExportMode.None Then
 360:                        If ParentRelativeFolderPath <> "" Then
 370:                            objFileDetails.OutputFile = ParentRelativeFolderPath
 380:                        Else
@@ -240,8 +240,8 @@ errHandler:
     ''' registers nothing. Nested zips are unpacked into the same folder and then deleted, unless
     ''' the local mode is SinglePDF.
     ''' </summary>
-    Public Sub ExtractZipFile3(strZipFile As String, strOutputFolder As String, Optional intPDFType As mGlobal.enPDFExportMode = -1, Optional blnDeleteParentFile As Boolean = False,
-                              Optional intLocalPDFExportMode As mGlobal.enPDFExportMode = -1, Optional strParentFolderNamePrefix As String = "")
+    Public Sub ExtractZipFile3(strZipFile As String, strOutputFolder As String, Optional intPDFType As mGlobal.enPDFExportMode = mGlobal.enPDFExportMode.None, Optional blnDeleteParentFile As Boolean = False,
+                              Optional intLocalPDFExportMode As mGlobal.enPDFExportMode = mGlobal.enPDFExportMode.None, Optional strParentFolderNamePrefix As String = "")
 10:     On Error GoTo errHandler
 
 20:     Dim strOutputFileName As String = ""

@@ -318,7 +318,7 @@ ErrorHandler:
 
 190:    strZIPTempExtractFolder = fncClearEndSlash(GetWindowsTempEpoSubFolder())
 
-200:    ExtractZipFile(strZipFile, strZIPTempExtractFolder, -1, False, intLocalPdfExport, False, "")
+200:    ExtractZipFile(strZipFile, strZIPTempExtractFolder, enPDFExportMode.None, False, intLocalPdfExport, False, "")
 
 210:    lngFileCount = PDFParameters.dicFiles.Count
 

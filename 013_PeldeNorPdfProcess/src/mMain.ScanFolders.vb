@@ -378,7 +378,7 @@ L0:
 
 
 120:    If mSettings.ActionType = mSettings.enActionType.PdfQuick Then
-130:        enPdfExportMode = -1
+130:        enPdfExportMode = mGlobal.enPDFExportMode.None
 150:        strOutputFile = GetOutputFileName(strSourceFile, "", strParentFolderNamePrefix)
 
 160:        If IsTiffFile(strSourceFile) Then
@@ -412,7 +412,7 @@ L0:
 
 520:    ElseIf mSettings.ActionType = mSettings.enActionType.PdfAutomation Then
 
-530:        enPdfExportMode = -1
+530:        enPdfExportMode = mGlobal.enPDFExportMode.None
 
 540:        Dim strOutputFileName = mFileHandling.fncGetFileName(strSourceFile)
 550:        Dim strSourceFolder = fncClearEndSlash(mFileHandling.fncGetFolderPath(strSourceFile))
@@ -452,7 +452,7 @@ L0:
 830:        If Not mSettings.PDFParameters.PDFExportMode = mGlobal.enPDFExportMode.Portfolio Then
 850:            strOutputFile = GetOutputFileName(strSourceFile, fncClearEndSlash(strTempFolder), strParentFolderNamePrefix)
 910:            FileInfo.OutputFile = strOutputFile
-920:            FileInfo.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, mGlobal.enPDFExportMode.MergeAll, -1, True)
+920:            FileInfo.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, mGlobal.enPDFExportMode.MergeAll, mGlobal.enPDFExportMode.None, True)
 960:        End If
 
 970:    ElseIf mSettings.ActionType = mSettings.enActionType.PdfEmail Then
@@ -461,7 +461,7 @@ L0:
 1000:           strOutputFile = GetOutputFileName(strSourceFile, fncClearEndSlash(strOutputFolder), strParentFolderNamePrefix)
 
 1060:           FileInfo.OutputFile = strOutputFile
-1070:           FileInfo.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, PDFParameters.PDFExportMode, -1, True)
+1070:           FileInfo.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, PDFParameters.PDFExportMode, mGlobal.enPDFExportMode.None, True)
 
 1110:       End If
 
@@ -471,7 +471,7 @@ L0:
 
 1160:           If Not FileInfo Is Nothing Then
 1220:               FileInfo.OutputFile = strOutputFile
-1230:               FileInfo.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, mSettings.PDFParameters.PDFExportMode, -1, True, strParentFolderNamePrefix)
+1230:               FileInfo.AttachmentsFolder = ExtractFilesFromZIP(strSourceFile, mSettings.PDFParameters.PDFExportMode, mGlobal.enPDFExportMode.None, True, strParentFolderNamePrefix)
 1270:           End If
 1280:       End If
 1290:   End If
