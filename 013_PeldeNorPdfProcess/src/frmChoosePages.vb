@@ -381,7 +381,7 @@ L4:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 110:    'and the upper item for switching
 120:    'Only do this process if the selected index is not equal to Zero
 
-140:    Dim bottom As ListViewItem = CType(lvFiles.Items(selectedIndex - 1), ListViewItem)
+140:    Dim bottom As ListViewItem = lvFiles.Items(selectedIndex - 1)
 150:    Dim bottomName As String = bottom.Name
 160:    Dim topName As String = lvFiles.Items(selectedIndex).Name
 170:    lvFiles.Items.Item(selectedIndex - 1) = CType(lvFiles.Items(selectedIndex).Clone, ListViewItem)
@@ -408,7 +408,7 @@ L0:     mErrorHandling.subGlobalErrorHandler(Err().Description, Err().Number, Er
 70:     Dim selectedIndex As Integer = lvFiles.SelectedIndices(0)
 80:     If selectedIndex = lvFiles.Items.Count - 1 Then Exit Sub
 
-140:    Dim bottom As ListViewItem = CType(lvFiles.Items(selectedIndex + 1), ListViewItem)
+140:    Dim bottom As ListViewItem = lvFiles.Items(selectedIndex + 1)
 150:    Dim bottomName As String = bottom.Name
 160:    Dim topName As String = lvFiles.Items(selectedIndex).Name
 170:    lvFiles.Items.Item(selectedIndex + 1) = CType(lvFiles.Items(selectedIndex).Clone, ListViewItem)

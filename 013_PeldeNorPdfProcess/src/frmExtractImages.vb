@@ -481,7 +481,7 @@ ErrHandler:
 30:         With DirectCast(e.UserState, mFileHandling.ProgressDialogUpdate)
 40:             pb.Maximum = .Maximum
 50:             pb.Value = e.ProgressPercentage
-60:             lblTitle.Text = .Text & " (" & (CType((CType(pb.Value, Double) / CType(pb.Maximum, Double)) * 100, Integer)) & " %)"
+60:             lblTitle.Text = .Text & " (" & (CType((pb.Value / pb.Maximum) * 100, Integer)) & " %)"
             End With
 80:     End If
 
@@ -527,7 +527,7 @@ ErrHandler:
 60:         For index2 As Integer = 0 To document.Pages.Count - 1
 
 70:             intImagesCountPerPage = 0
-80:             Dim page As GemBox.Pdf.PdfPage = DirectCast(document.Pages(index2), GemBox.Pdf.PdfPage)
+80:             Dim page As GemBox.Pdf.PdfPage = document.Pages(index2)
 
 90:             For Each element In page.Content.Elements.All(page.Transform)
 

@@ -393,7 +393,7 @@ L0:     On Error GoTo L2
             For Each itm As System.Windows.Forms.ListViewItem In resultItems
                 strName = itm.Name
                 ' Clone the item and insert it.
-                lvi = CType(lview.Items.Insert(hitItem.Index, CType(itm.Clone(), System.Windows.Forms.ListViewItem)), System.Windows.Forms.ListViewItem)
+                lvi = lview.Items.Insert(hitItem.Index, CType(itm.Clone(), System.Windows.Forms.ListViewItem))
                 lvi.Name = strName
             Next
         End If

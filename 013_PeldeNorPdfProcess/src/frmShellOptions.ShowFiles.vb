@@ -74,7 +74,7 @@ Partial Public Class frmShellOptions
 
 ' Erl reports the numbered label of the failing line, so keep the line numbers when editing.
 EH:
-330:    subGlobalErrorHandler(Err.Description, CLng(Err.Number), Erl, "frmShellOptions.ShowFiles")
+330:    subGlobalErrorHandler(Err.Description, Err.Number, Erl, "frmShellOptions.ShowFiles")
     End Sub
 
 #End Region
