@@ -786,13 +786,13 @@ L0:
 580:                strOutputFileExtn = ".tiff"
 590:        End Select
 
-600:        Dim understrPdfFilenameWOExtn = GetFileNameWithoutExtension(PdfFile)
+600:        Dim strPdfFileNameWithoutExtn = GetFileNameWithoutExtension(PdfFile)
 610:        Dim strOutputFile As String = ""
 620:        For Each image In images
 630:            If tempFolderPath = "" Then
-640:                strOutputFile = fncClearEndSlash(strFolder) & "\" & understrPdfFilenameWOExtn & " - Page " & pageItem.Index + 1 & strOutputFileExtn
+640:                strOutputFile = fncClearEndSlash(strFolder) & "\" & strPdfFileNameWithoutExtn & " - Page " & pageItem.Index + 1 & strOutputFileExtn
 650:            Else
-660:                strOutputFile = fncClearEndSlash(tempFolderPath) & "\" & understrPdfFilenameWOExtn & " - " & pageItem.Index + 1 & strOutputFileExtn
+660:                strOutputFile = fncClearEndSlash(tempFolderPath) & "\" & strPdfFileNameWithoutExtn & " - " & pageItem.Index + 1 & strOutputFileExtn
 670:                tifFilesCollection.Add(strOutputFile)
 680:            End If
 690:            strOutputFile = GetFileNamePathWithoutOverwriting(strOutputFile)

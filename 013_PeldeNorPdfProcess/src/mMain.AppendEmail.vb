@@ -57,7 +57,7 @@ Partial Public Module mMain
 130:    Dim strLogFile As String = ""
 140:    Dim strFileNames As String = ""
 150:    Dim strTmpZIPPDF As String = ""
-160:    Dim tmpFile As String = ""
+160:    Dim strPassword As String = ""
 
 170:    strOutputFile = PDFParameters.ExistingPDFFile
 180:    strExistingPDFPasswordFile = strOutputFile & ".PASSWORD"
@@ -264,7 +264,7 @@ Partial Public Module mMain
                     ' portfolio cover note is written first so there is a PDF to embed into.
                     strOriginalContentFileList = Replace(strOriginalContentFileList, "|", "")
 
-1740:               If PerformPDFMerger(strInputFileList, strOriginalContentFileList, strOutputFile, True, objGlobalSettings.intAppendPDFOption, tmpFile) Then
+1740:               If PerformPDFMerger(strInputFileList, strOriginalContentFileList, strOutputFile, True, objGlobalSettings.intAppendPDFOption, strPassword) Then
 
 1760:                   If strTmpZipSubFolder <> "" Then
 1770:                       Dim pieces As String() = Split(strTmpZipSubFolder, vbCrLf)
@@ -280,10 +280,10 @@ Partial Public Module mMain
 1840:                       If My.Computer.FileSystem.FileExists(strOutputFile) = False Then
 1850:                           WriteCoverNotePdfPortfolio(strOutputFile, "", pieces, "")
 1860:                       End If
-1870:                       EmbedAttachmentToExistingPdfFile(strOutputFile, pieces, "", "", "", CType(tmpFile, Boolean), "")
+1870:                       EmbedAttachmentToExistingPdfFile(strOutputFile, pieces, "", "", "", CType(strPassword, Boolean), "")
 1880:                   End If
 
-1890:                   strOutputFile = ProcessPasswordAction(strOutputFile, False, tmpFile)
+1890:                   strOutputFile = ProcessPasswordAction(strOutputFile, False, strPassword)
 
 1900:                   For Each objInputFile In PDFParameters.dicFiles.Values
                             'Delete zip sub-folder as not needed.
