@@ -1,4 +1,0 @@
-Partial Class fSettings
-    Inherits System.Windows.Forms.Form
-
-End Class
