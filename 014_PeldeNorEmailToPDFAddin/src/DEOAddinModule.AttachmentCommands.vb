@@ -9,11 +9,11 @@ Partial Public Class DEOAddinModule
     ''' <param name="pressed">Passed  by the ribbon button</param>
     Private Sub cmdSaveAsPdfOriginalAttachments_I_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdSaveAsPdfOriginalAttachments_I.OnClick
         ' Same call as the _E handler, so any change to the arguments must be made in both.
-        Call subSaveToFile(17, enPDFExportMode.enPDF_PdfWithOriginalAttachments, False)
+        Call subSaveToFile(wdFormatPDF, enPDFExportMode.enPDF_PdfWithOriginalAttachments, False)
     End Sub
 
     Private Sub cmdSaveAsPdfOriginalAttachments_E_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdSaveAsPdfOriginalAttachments_E.OnClick
-        Call subSaveToFile(17, enPDFExportMode.enPDF_PdfWithOriginalAttachments, False)
+        Call subSaveToFile(wdFormatPDF, enPDFExportMode.enPDF_PdfWithOriginalAttachments, False)
     End Sub
 
     ''' <summary>
@@ -143,15 +143,15 @@ EH:
     ''' _I button below calls subAttachAndForward with the same arguments.
     ''' </summary>
     Private Sub cmdForwardAsPDFWithOriginalAttachments_OnClick(ByVal sender As System.Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardAsPDFWithOriginalAttachments.OnClick
-        Call AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.enPDF_PdfWithOriginalAttachments, False)
+        Call AttachAndForwardSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.enPDF_PdfWithOriginalAttachments, False)
     End Sub
 
     Private Sub cmdForwardAsPDFWithOriginalAttachments_I_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardAsPDFWithOriginalAttachments_I.OnClick
-        Call subAttachAndForward(17, enPDFExportMode.enPDF_PdfWithOriginalAttachments, False)
+        Call subAttachAndForward(wdFormatPDF, enPDFExportMode.enPDF_PdfWithOriginalAttachments, False)
     End Sub
 
     Private Sub cmdForwardAsPDFWithOriginalAttachments_C_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardAsPDFWithOriginalAttachments_C.OnClick
-        Call AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.enPDF_PdfWithOriginalAttachments, False)
+        Call AttachAndForwardSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.enPDF_PdfWithOriginalAttachments, False)
     End Sub
 
     Private Sub kb15_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles kb15.OnClick
@@ -168,43 +168,43 @@ EH:
     ''' the export mode its caption names.
     ''' </summary>
     Private Sub cmdSaveAsSeparatePDFs_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdSaveAsSeparatePDFs.OnClick, cmdSaveAsSeparatePDFs_C.OnClick
-        ExportSelectedItemsSingleMode(17, enPDFExportMode.SeparatePDF, False)
+        ExportSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.SeparatePDF, False)
     End Sub
 
     Private Sub cmdCombineAttachmentsIntoOnePDF_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdCombineAttachmentsIntoOnePDF.OnClick, cmdCombineAttachmentsIntoOnePDF_C.OnClick
-        ExportSelectedItemsSingleMode(17, enPDFExportMode.MergedAttachments2, False)
+        ExportSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.MergedAttachments2, False)
     End Sub
 
     Private Sub cmdCombineAllIntoOnePDF_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdCombineAllIntoOnePDF.OnClick, cmdCombineAllIntoOnePDF_C.OnClick
-        ExportSelectedItemsSingleMode(17, enPDFExportMode.MergedEmailAttachments2, False)
+        ExportSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.MergedEmailAttachments2, False)
     End Sub
 
     Private Sub cmdForwardAsSeparatePDFs_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardAsSeparatePDFs.OnClick, cmdForwardAsSeparatePDFs_C.OnClick
-        AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.SeparatePDF, False)
+        AttachAndForwardSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.SeparatePDF, False)
     End Sub
 
     Private Sub cmdSaveAsSeparatePDFs_I_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdSaveAsSeparatePDFs_I.OnClick, cmdSaveAsSeparatePDFs_E.OnClick
-        subSaveToFile(17, enPDFExportMode.SeparatePDF, False)
+        subSaveToFile(wdFormatPDF, enPDFExportMode.SeparatePDF, False)
     End Sub
 
     Private Sub cmdCombineAttachmentsIntoOnePDF_I_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdCombineAttachmentsIntoOnePDF_I.OnClick, cmdCombineAttachmentsIntoOnePDF_E.OnClick
-        subSaveToFile(17, enPDFExportMode.MergedAttachments2, False)
+        subSaveToFile(wdFormatPDF, enPDFExportMode.MergedAttachments2, False)
     End Sub
 
     Private Sub cmdCombineAllIntoOnePDF_I_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdCombineAllIntoOnePDF_I.OnClick, cmdCombineAllIntoOnePDF_E.OnClick
-        subSaveToFile(17, enPDFExportMode.MergedEmailAttachments2, False)
+        subSaveToFile(wdFormatPDF, enPDFExportMode.MergedEmailAttachments2, False)
     End Sub
 
     Private Sub cmdForwardAsSeparatePDFs_I_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardAsSeparatePDFs_I.OnClick
-        subAttachAndForward(17, enPDFExportMode.SeparatePDF, False)
+        subAttachAndForward(wdFormatPDF, enPDFExportMode.SeparatePDF, False)
     End Sub
 
     Private Sub cmdForwardCombineAttachmentsIntoOnePDF_I_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardCombineAttachmentsIntoOnePDF_I.OnClick
-        subAttachAndForward(17, enPDFExportMode.MergedAttachments2, False)
+        subAttachAndForward(wdFormatPDF, enPDFExportMode.MergedAttachments2, False)
     End Sub
 
     Private Sub cmdForwardCombineAllIntoOnePDF_I_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardCombineAllIntoOnePDF_I.OnClick
-        subAttachAndForward(17, enPDFExportMode.MergedEmailAttachments2, False)
+        subAttachAndForward(wdFormatPDF, enPDFExportMode.MergedEmailAttachments2, False)
     End Sub
 
 End Class

@@ -18,10 +18,10 @@ Partial Public Class DEOAddinModule
     ''' call with True.
     ''' </summary>
     Private Sub cmdForwardContextPDF_MergedAttachments_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardCombineAttachmentsIntoOnePDF_C.OnClick, cmdForwardCombineAttachmentsIntoOnePDF.OnClick
-        AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.MergedAttachments2, False)
+        AttachAndForwardSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.MergedAttachments2, False)
     End Sub
     Private Sub cmdForwardContextPDF_MergedEmailAttachments_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardCombineAllIntoOnePDF_C.OnClick, cmdForwardCombineAllIntoOnePDF.OnClick
-        AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.MergedEmailAttachments2, False)
+        AttachAndForwardSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.MergedEmailAttachments2, False)
     End Sub
 
     ''' <summary>
@@ -33,7 +33,7 @@ Partial Public Class DEOAddinModule
     End Sub
 
     Private Sub dnExportPopupAttachments1_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles dnExportPopupAttachments1.OnClick
-        subSaveToFile(17, enPDFExportMode.NotSet, False)
+        subSaveToFile(wdFormatPDF, enPDFExportMode.NotSet, False)
     End Sub
 
     Private Sub cmdCheckNewVersion_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCheckNewVersion.OnClick
@@ -41,26 +41,26 @@ Partial Public Class DEOAddinModule
     End Sub
 
     Private Sub cmdExportRibbonPDF_MergedAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCombineAttachmentsIntoOnePDFA.OnClick
-        ExportSelectedItemsSingleMode(17, enPDFExportMode.MergedAttachments2, True)
+        ExportSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.MergedAttachments2, True)
     End Sub
 
     Private Sub cmdExportRibbonPDF_MergedEmailAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCombineAllIntoOnePDFA.OnClick
-        ExportSelectedItemsSingleMode(17, enPDFExportMode.MergedEmailAttachments2, True)
+        ExportSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.MergedEmailAttachments2, True)
     End Sub
 
     Private Sub cmdExportInspectorPDF_MergedAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCombineAttachmentsIntoOnePDF_IA.OnClick
-        subSaveToFile(17, enPDFExportMode.MergedAttachments2, True)
+        subSaveToFile(wdFormatPDF, enPDFExportMode.MergedAttachments2, True)
     End Sub
 
     Private Sub cmdExportInspectorPDF_MergedEmailAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdCombineAllIntoOnePDF_IA.OnClick
-        subSaveToFile(17, enPDFExportMode.MergedEmailAttachments2, True)
+        subSaveToFile(wdFormatPDF, enPDFExportMode.MergedEmailAttachments2, True)
     End Sub
 
     Private Sub cmdExportContextPDF_MergedAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As System.Boolean) Handles cmdCombineAttachmentsIntoOnePDF_CA.OnClick
-        ExportSelectedItemsSingleMode(17, enPDFExportMode.MergedAttachments2, True)
+        ExportSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.MergedAttachments2, True)
     End Sub
     Private Sub cmdExportContextPDF_MergedEmailAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As System.Boolean) Handles cmdCombineAllIntoOnePDF_CA.OnClick
-        ExportSelectedItemsSingleMode(17, enPDFExportMode.MergedEmailAttachments2, True)
+        ExportSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.MergedEmailAttachments2, True)
     End Sub
 
     ''' <summary>
@@ -68,7 +68,7 @@ Partial Public Class DEOAddinModule
     ''' cmdCombineAttachmentsIntoOnePDF_EA.
     ''' </summary>
     Private Sub cmdExportAttachmentsPDF_MergedAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As System.Boolean) Handles cmdCombineAttachmentsIntoOnePDF_EA.OnClick
-        subSaveToFile(17, enPDFExportMode.MergedAttachments2, True)
+        subSaveToFile(wdFormatPDF, enPDFExportMode.MergedAttachments2, True)
     End Sub
 
 
@@ -76,7 +76,7 @@ Partial Public Class DEOAddinModule
     ''' The Handles clause ties this method to cmdCombineAllIntoOnePDF_EA, whatever its name says.
     ''' </summary>
     Private Sub cmdExportAttachmentsPDF_MergedEmailAttachments2_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As System.Boolean) Handles cmdCombineAllIntoOnePDF_EA.OnClick
-        subSaveToFile(17, enPDFExportMode.MergedEmailAttachments2, True)
+        subSaveToFile(wdFormatPDF, enPDFExportMode.MergedEmailAttachments2, True)
     End Sub
 
     ''' <summary>
@@ -143,11 +143,11 @@ ErrorHandler:
     End Sub
 
     Private Sub cmdSaveAsPDFPortfolio_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdSaveAsPDFPortfolio.OnClick
-        ExportSelectedItemsSingleMode(17, enPDFExportMode.Collection, False)
+        ExportSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.Collection, False)
     End Sub
 
     Private Sub cmdForwardAsPDFPortfolio_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardAsPDFPortfolio.OnClick
-        AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.Collection, False)
+        AttachAndForwardSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.Collection, False)
     End Sub
 
 #End Region
@@ -181,7 +181,7 @@ ErrorHandler:
 #Region "Inspector Code"
 
     Private Sub cmdSaveAsPDFPortfolio_E_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdSaveAsPDFPortfolio_E.OnClick
-        subSaveToFile(17, enPDFExportMode.Collection, False)
+        subSaveToFile(wdFormatPDF, enPDFExportMode.Collection, False)
     End Sub
 
 
@@ -192,7 +192,7 @@ ErrorHandler:
     Private Sub cmdSaveAsPDFPortfolio_C_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdSaveAsPDFPortfolio_C.OnClick
 10:     On Error GoTo ErrorHandler
 
-20:     ExportSelectedItemsSingleMode(17, enPDFExportMode.Collection, False)
+20:     ExportSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.Collection, False)
 
 30:     Exit Sub
 ErrorHandler:
@@ -201,7 +201,7 @@ ErrorHandler:
     End Sub
 
     Private Sub cmdForwardAsPDFPortfolio_C_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardAsPDFPortfolio_C.OnClick
-        AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.Collection, False)
+        AttachAndForwardSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.Collection, False)
     End Sub
 
     Private Sub cmdAddAsAttachmentPdfFile_C_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdAddAsAttachmentPdfFile_C.OnClick
@@ -221,13 +221,13 @@ ErrorHandler:
 #Region "Item and Attachment Save code"
 
     Private Sub cmdSaveAsPDFPortfolio_I_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdSaveAsPDFPortfolio_I.OnClick
-        subSaveToFile(17, enPDFExportMode.Collection, False)
+        subSaveToFile(wdFormatPDF, enPDFExportMode.Collection, False)
     End Sub
 
     Private Sub cmdForwardAsPDFPortfolio_I_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardAsPDFPortfolio_I.OnClick
         ' The _I buttons go through subAttachAndForward and subSaveToFile. The explorer and
         ' context buttons use the SelectedItems routines instead.
-        subAttachAndForward(17, enPDFExportMode.Collection, False)
+        subAttachAndForward(wdFormatPDF, enPDFExportMode.Collection, False)
     End Sub
 
     Private Sub cmdAddAsAttachmentPdfFile_I_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdAddAsAttachmentPdfFile_I.OnClick
@@ -256,11 +256,11 @@ ErrorHandler:
     End Sub
 
     Private Sub cmdForwardCombineAttachmentsIntoOnePDFA_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardCombineAttachmentsIntoOnePDFA.OnClick
-        AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.MergedAttachments2, True)
+        AttachAndForwardSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.MergedAttachments2, True)
     End Sub
 
     Private Sub cmdForwardCombineAllIntoOnePDFA_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardCombineAllIntoOnePDFA.OnClick
-        AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.MergedEmailAttachments2, True)
+        AttachAndForwardSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.MergedEmailAttachments2, True)
     End Sub
 
     Private Sub cmdForwardCombineSelectedItemsIntoOnePDFA_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardCombineSelectedItemsIntoOnePDFA.OnClick
@@ -268,19 +268,19 @@ ErrorHandler:
     End Sub
 
     Private Sub cmdForwardCombineAttachmentsIntoOnePDF_CA_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardCombineAttachmentsIntoOnePDF_CA.OnClick
-        AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.MergedAttachments2, True)
+        AttachAndForwardSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.MergedAttachments2, True)
     End Sub
 
     Private Sub cmdForwardCombineAllIntoOnePDF_CA_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardCombineAllIntoOnePDF_CA.OnClick
-        AttachAndForwardSelectedItemsSingleMode(17, enPDFExportMode.MergedEmailAttachments2, True)
+        AttachAndForwardSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.MergedEmailAttachments2, True)
     End Sub
 
     Private Sub cmdForwardCombineAttachmentsIntoOnePDF_IA_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardCombineAttachmentsIntoOnePDF_IA.OnClick
-        subAttachAndForward(17, enPDFExportMode.MergedAttachments2, True)
+        subAttachAndForward(wdFormatPDF, enPDFExportMode.MergedAttachments2, True)
     End Sub
 
     Private Sub cmdForwardCombineAllIntoOnePDF_IA_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdForwardCombineAllIntoOnePDF_IA.OnClick
-        subAttachAndForward(17, enPDFExportMode.MergedEmailAttachments2, True)
+        subAttachAndForward(wdFormatPDF, enPDFExportMode.MergedEmailAttachments2, True)
     End Sub
 
 
@@ -639,11 +639,11 @@ ErrorHandler:
 
 
     Private Sub cmdSaveAsPdfOriginalAttachments_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdSaveAsPdfOriginalAttachments.OnClick
-        ExportSelectedItemsSingleMode(17, enPDFExportMode.AttachmentsAsPdf, False)
+        ExportSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.AttachmentsAsPdf, False)
     End Sub
 
     Private Sub cmdSaveAsPdfOriginalAttachments_C_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles cmdSaveAsPdfOriginalAttachments_C.OnClick
-        ExportSelectedItemsSingleMode(17, enPDFExportMode.AttachmentsAsPdf, False)
+        ExportSelectedItemsSingleMode(wdFormatPDF, enPDFExportMode.AttachmentsAsPdf, False)
     End Sub
 
 #End Region

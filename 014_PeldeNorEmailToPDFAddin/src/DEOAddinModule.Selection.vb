@@ -374,10 +374,10 @@ ErrorHandler:
     End Sub
 
     Private Sub dnExportPopup_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdSaveAsPDF.OnClick
-        ExportSelectedItemsSingleMode(17, CType(-1, mGlobal.enPDFExportMode), False)
+        ExportSelectedItemsSingleMode(wdFormatPDF, mGlobal.enPDFExportMode.NotSet, False)
     End Sub
     Private Sub dnForwardPopup_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardAsPDF.OnClick
-        AttachAndForwardSelectedItemsSingleMode(17, CType(-1, mGlobal.enPDFExportMode), False)
+        AttachAndForwardSelectedItemsSingleMode(wdFormatPDF, mGlobal.enPDFExportMode.NotSet, False)
     End Sub
 
 
@@ -410,15 +410,15 @@ ErrorHandler:
     End Sub
 
     Private Sub cmdExportPopupInspector_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdSaveAsPDF_I.OnClick
-        subSaveToFile(17, CType(-1, mGlobal.enPDFExportMode), False)
+        subSaveToFile(wdFormatPDF, mGlobal.enPDFExportMode.NotSet, False)
     End Sub
 
     Private Sub cmdPopupForwardInspector_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdForwardAsPDF_I.OnClick
-        subAttachAndForward(17, CType(-1, mGlobal.enPDFExportMode), False)
+        subAttachAndForward(wdFormatPDF, mGlobal.enPDFExportMode.NotSet, False)
     End Sub
 
     Private Sub cmdAppendInspectorPDF_OnClick(sender As Object, control As AddinExpress.MSO.IRibbonControl, pressed As Boolean) Handles cmdAddAsPdfPages_I.OnClick
-        AddToExistingPdfFile(CType(2, mGlobal.enPDFExportMode))
+        AddToExistingPdfFile(mGlobal.enPDFExportMode.MergedEmailAttachments2)
     End Sub
 
     ''' <summary>
