@@ -59,7 +59,7 @@ Partial Module mMain
         If blnExportPDFs = True Then
 
             'file is only processed if OutputFileType is PDF
-            If strAttachmentsTempFolderPath <> "" And intFileFormat = 17 Then
+            If strAttachmentsTempFolderPath <> "" And intFileFormat = typExportToFile.wdFormatPDF Then
 
                 If My.Computer.FileSystem.DirectoryExists(strAttachmentsTempFolderPath) = True Then
 

@@ -397,11 +397,11 @@ ErrorHandler:
 210:            End If
 
 220:            If mFileFormats.IsExcelDocs(objFile.Name) Then
-230:                strReturnValue = mExcelAutomation.fncConvertExcelDocumentsToPDF(objFile.FullName, strReturnValue, 17, False)
+230:                strReturnValue = mExcelAutomation.fncConvertExcelDocumentsToPDF(objFile.FullName, strReturnValue, typExportToFile.wdFormatPDF, False)
 
 240:            ElseIf mFileFormats.IsPowerPointDocs(objFile.Name) Then
 
-250:                strReturnValue = mPowerPointAutomation.fncConvertPowerPointDocumentsToPDF(objFile.FullName, strReturnValue, 17, False)
+250:                strReturnValue = mPowerPointAutomation.fncConvertPowerPointDocumentsToPDF(objFile.FullName, strReturnValue, typExportToFile.wdFormatPDF, False)
 
 260:            ElseIf mFileFormats.IsImageDocs(objFile.Name) Then
 

@@ -44,9 +44,9 @@ Partial Module mMain
 				strOutputFile = strOutputFile & ".pdf"
 
 				If IsExcelDocs(objFile.Name) Then
-					strOutputFile = fncConvertExcelDocumentsToPDF(objFile.FullName, strOutputFile, 17, True)
+					strOutputFile = fncConvertExcelDocumentsToPDF(objFile.FullName, strOutputFile, typExportToFile.wdFormatPDF, True)
 				ElseIf IsPowerPointDocs(objFile.Name) Then
-					strOutputFile = fncConvertPowerPointDocumentsToPDF(objFile.FullName, strOutputFile, 17, True)
+					strOutputFile = fncConvertPowerPointDocumentsToPDF(objFile.FullName, strOutputFile, typExportToFile.wdFormatPDF, True)
 				ElseIf IsImageDocs(objFile.Name) Then
 					strOutputFile = fncConvertImageToPDF(objFile.Name, objFile.FullName, strOutputFile, False)
 				Else
@@ -65,7 +65,7 @@ Partial Module mMain
 							Err.Clear()
 						End If
 					End If
-					strOutputFile = fncConvertRTF2WordDocuments(objFile.FullName, strOutputFile, 17, False, True, 0, 0, False)
+					strOutputFile = fncConvertRTF2WordDocuments(objFile.FullName, strOutputFile, typExportToFile.wdFormatPDF, False, True, 0, 0, False)
 				End If
 			End If
 
@@ -209,7 +209,7 @@ ProcError:
 			If My.Computer.FileSystem.FileExists(strOutputHTMLPath) Then
 				'2016.02.14 set paper size explicit definition on parameters set.
 				'   To address print issue for file with landscape movement type on it.
-				strOutputPDFPath = fncConvertRTF2WordDocuments(strOutputHTMLPath, strOutputFile, 17, False, False, bestFitWidth, bestFitHeight, blnAdvancedMode)
+				strOutputPDFPath = fncConvertRTF2WordDocuments(strOutputHTMLPath, strOutputFile, typExportToFile.wdFormatPDF, False, False, bestFitWidth, bestFitHeight, blnAdvancedMode)
 			End If
 		End If
 

@@ -179,9 +179,9 @@ L0:
                                 End If
 
                                 If IsExcelDocs(attachmentFile.Name) = True Then
-                                    strSourceFilePathCopy = fncConvertExcelDocumentsToPDF(attachmentFile.FullName, strSourceFilePathCopy, 17, False)
+                                    strSourceFilePathCopy = fncConvertExcelDocumentsToPDF(attachmentFile.FullName, strSourceFilePathCopy, typExportToFile.wdFormatPDF, False)
                                 ElseIf IsPowerPointDocs(attachmentFile.Name) = True Then
-                                    strSourceFilePathCopy = fncConvertPowerPointDocumentsToPDF(attachmentFile.FullName, strSourceFilePathCopy, 17, False)
+                                    strSourceFilePathCopy = fncConvertPowerPointDocumentsToPDF(attachmentFile.FullName, strSourceFilePathCopy, typExportToFile.wdFormatPDF, False)
                                 ElseIf IsImageDocs(attachmentFile.Name) = True Then
                                     strSourceFilePathCopy = fncConvertImageToPDF(attachmentFile.Name, attachmentFile.FullName, strSourceFilePathCopy, False)
                                 Else
@@ -311,7 +311,7 @@ L0:
         ElseIf intChosenPDFStickyFile = mGlobal.enPDFExportMode.WholeEmailAndAttachmentsPDF Then
             ' The email PDF is renamed so its name carries the attachment count in brackets. That
             ' renamed name is the merge target.
-            newTempFile = GetFilePathWithoutExtension(strEmailPDFFilePath, 17) & "(" & intEmbedCounter & ").pdf"
+            newTempFile = GetFilePathWithoutExtension(strEmailPDFFilePath, typExportToFile.wdFormatPDF) & "(" & intEmbedCounter & ").pdf"
             newTempFile = mFileHandling.GetTruncatedFullFilePath(newTempFile)
 
             SafeFileRename(strEmailPDFFilePath, mFileHandling.fncGetFileName(newTempFile))
