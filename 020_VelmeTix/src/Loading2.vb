@@ -68,11 +68,9 @@ Public Class Loading2
             Using client As WebClient = New WebClient
             client.Credentials = New System.Net.NetworkCredential(_username, _password)
 
-            Dim wc As WebClient = client
-
             Dim saveFileTemp As String = saveAs & "_temp"
 
-            wc.DownloadFile(New Uri(fileFullPath), saveFileTemp)
+            client.DownloadFile(New Uri(fileFullPath), saveFileTemp)
 
             If IO.File.Exists(saveFileTemp) Then
                 IO.File.Copy(saveFileTemp, saveAs, True)
