@@ -7,7 +7,7 @@ Module Logging
         [INFO]
         [DEBUG]
         [ERROR]
-        [WRANING]
+        [WARNING]
     End Enum
 
     ' Kiểm tra xem có cho phép hiển thị nhật ký debug
@@ -59,7 +59,7 @@ Module Logging
                 If Not AllowDebugLog() Then
                     Return Nothing
                 End If
-            Case LogType.WRANING
+            Case LogType.WARNING
                 levelName = "warning"
         End Select
         ' This path is relative to the current working directory. There is one file per level per
