@@ -52,15 +52,15 @@ Partial Public Class fSettings
 350:    objGlobalSettings.intEmailAtEnd = chkEmailAtEnd.Checked
 
 360:    If optSaveAsSeparatePDFs.Checked Then
-370:        objGlobalSettings.intAttachmentsPDF = 0
+370:        objGlobalSettings.intAttachmentsPDF = mGlobal.enPDFExportMode.SeparatePDF
 380:    ElseIf optSaveAsPdfOriginalAttachments.Checked Then
-390:        objGlobalSettings.intAttachmentsPDF = 4
+390:        objGlobalSettings.intAttachmentsPDF = mGlobal.enPDFExportMode.OriginalPDFAttachments
 400:    ElseIf optCombineAttachmentsIntoOnePDF.Checked Then
-410:        objGlobalSettings.intAttachmentsPDF = 1
+410:        objGlobalSettings.intAttachmentsPDF = mGlobal.enPDFExportMode.OnePDF
 420:    ElseIf optCombineEmailAttachmentsIntoOnePDF.Checked Then
-430:        objGlobalSettings.intAttachmentsPDF = 2
+430:        objGlobalSettings.intAttachmentsPDF = mGlobal.enPDFExportMode.EmailPDF
 440:    ElseIf optSaveAsPDFPortfolio.Checked Then
-450:        objGlobalSettings.intAttachmentsPDF = 3
+450:        objGlobalSettings.intAttachmentsPDF = mGlobal.enPDFExportMode.Portfolio
 460:    End If
 
 470:    If OptionAppendExisting.Checked Then

@@ -115,10 +115,10 @@ Partial Module mMain
                         intChosenPDFExportFile = fNZ(vCommand(2), VariantType.Integer)
                         ' A value of -1 means the caller did not send an export mode, so auto mode
                         ' forces 0 and interactive mode falls back to the saved setting.
-                        If intChosenPDFExportFile = -1 Then
+                        If intChosenPDFExportFile = mGlobal.enPDFExportMode.None Then
                             'the setting was not sent as a parameter so set it here
                             If blnAutoMode Then
-                                intChosenPDFExportFile = 0
+                                intChosenPDFExportFile = mGlobal.enPDFExportMode.SeparatePDF
                             Else
                                 intChosenPDFExportFile = objGlobalSettings.intAttachmentsPDF
                             End If
