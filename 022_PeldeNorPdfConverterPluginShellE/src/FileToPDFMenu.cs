@@ -380,7 +380,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
 
             const short CF_HDROP = 15;
             var fe = default(System.Runtime.InteropServices.ComTypes.FORMATETC);
-            fe.cfFormat = Convert.ToInt16(CF_HDROP);
+            fe.cfFormat = CF_HDROP;
             fe.ptd = IntPtr.Zero;
             fe.dwAspect = System.Runtime.InteropServices.ComTypes.DVASPECT.DVASPECT_CONTENT;
             fe.lindex = -1;
@@ -554,7 +554,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
                 // pushes the earlier ones down. The visible order is therefore the reverse of the
                 // insertion order: separator, quick, combine, advanced, append, email, Word,
                 // settings, separator.
-                if (!NativeMethods.InsertMenuItem(hMenu, Convert.ToUInt32(iMenu), true, ref mii))
+                if (!NativeMethods.InsertMenuItem(hMenu, iMenu, true, ref mii))
                     return Marshal.GetHRForLastWin32Error();
                 iPos += 1u;
 
@@ -740,14 +740,14 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
                     fType = MFT.MFT_SEPARATOR
                 };
 
-                if (!NativeMethods.InsertMenuItem(hMenu, Convert.ToUInt32(iMenu), true, ref mii))
+                if (!NativeMethods.InsertMenuItem(hMenu, iMenu, true, ref mii))
                     return Marshal.GetHRForLastWin32Error();
 
 
                 // Return an HRESULT value with the severity set to SEVERITY_SUCCESS. 
                 // Set the code value to the offset of the largest command identifier 
                 // that was assigned, plus one (1).
-                res = WinError.MAKE_HRESULT(WinError.SEVERITY_SUCCESS, 0, Convert.ToUInt32(iPos + 1u));
+                res = WinError.MAKE_HRESULT(WinError.SEVERITY_SUCCESS, 0, iPos + 1u);
             }
             return res;
         }
@@ -774,7 +774,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
             // lpVerb carries either a pointer to a verb string or a command offset in its low
             // word. A nonzero high word means it is a string. The Unicode verb is only read when
             // cbSize matches the EX structure and CMIC_MASK_UNICODE is set.
-            if (!InvokeIsUnicode && (((IntPtr)iciBase.verb).ToInt64() >> 16) != 0)
+            if (!InvokeIsUnicode && (iciBase.verb.ToInt64() >> 16) != 0)
             {
                 // Only the canonical verb "openfiletopdf" is recognised by name, and it maps to
                 // the advanced save. Any other string verb fails with E_FAIL so the shell can try
@@ -788,7 +788,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
                 Marshal.ThrowExceptionForHR(WinError.E_FAIL);
             }
             else
-            if (InvokeIsUnicode && (((IntPtr)iciEx.verbW).ToInt64() >> 16) != 0)
+            if (InvokeIsUnicode && (iciEx.verbW.ToInt64() >> 16) != 0)
             {
                 bool flag1 = Operators.CompareString(Marshal.PtrToStringUni(iciEx.verbW), verbConvertToPDF, false) == 0;
                 if (flag1)
@@ -798,31 +798,31 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
                 }
                 Marshal.ThrowExceptionForHR(WinError.E_FAIL);
             }
-            else if (NativeMethods.LowWord(((IntPtr)iciBase.verb).ToInt32()) == IDM_DISPLAY_CONVERT)
+            else if (NativeMethods.LowWord(iciBase.verb.ToInt32()) == IDM_DISPLAY_CONVERT)
             {
                 OnExecuteMenuCommand(enActionType.PdfSaveAdvanced, iciBase.hwnd);
             }
-            else if (NativeMethods.LowWord(((IntPtr)iciBase.verb).ToInt32()) == IDM_DISPLAY_COMBINE)
+            else if (NativeMethods.LowWord(iciBase.verb.ToInt32()) == IDM_DISPLAY_COMBINE)
             {
                 OnExecuteMenuCommand(enActionType.PdfCombine, iciBase.hwnd);
             }
-            else if (NativeMethods.LowWord(((IntPtr)iciBase.verb).ToInt32()) == IDM_DISPLAY_APPEND)
+            else if (NativeMethods.LowWord(iciBase.verb.ToInt32()) == IDM_DISPLAY_APPEND)
             {
                 OnExecuteMenuCommand(enActionType.PdfAppend, iciBase.hwnd);
             }
-            else if (NativeMethods.LowWord(((IntPtr)iciBase.verb).ToInt32()) == IDM_DISPLAY_EMAIL)
+            else if (NativeMethods.LowWord(iciBase.verb.ToInt32()) == IDM_DISPLAY_EMAIL)
             {
                 OnExecuteMenuCommand(enActionType.PdfEmail, iciBase.hwnd);
             }
-            else if (NativeMethods.LowWord(((IntPtr)iciBase.verb).ToInt32()) == IDM_DISPLAY_SETTINGS)
+            else if (NativeMethods.LowWord(iciBase.verb.ToInt32()) == IDM_DISPLAY_SETTINGS)
             {
                 OnExecuteMenuCommand(enActionType.PdfSettings, iciBase.hwnd);
             }
-            else if (NativeMethods.LowWord(((IntPtr)iciBase.verb).ToInt32()) == IDM_DISPLAY_QUICK)
+            else if (NativeMethods.LowWord(iciBase.verb.ToInt32()) == IDM_DISPLAY_QUICK)
             {
                 OnExecuteMenuCommand(enActionType.PdfQuick, iciBase.hwnd);
             }
-            else if (NativeMethods.LowWord(((IntPtr)iciBase.verb).ToInt32()) == IDM_DISPLAY_PDF_TO_DOCX)
+            else if (NativeMethods.LowWord(iciBase.verb.ToInt32()) == IDM_DISPLAY_PDF_TO_DOCX)
             {
                 OnExecuteMenuCommand(enActionType.PdfToDocx, iciBase.hwnd);
             }
