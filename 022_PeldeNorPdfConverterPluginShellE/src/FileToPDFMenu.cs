@@ -779,8 +779,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
                 // Only the canonical verb "openfiletopdf" is recognised by name, and it maps to
                 // the advanced save. Any other string verb fails with E_FAIL so the shell can try
                 // other handlers.
-                bool flag1 = Operators.CompareString(Marshal.PtrToStringAnsi(iciBase.verb), verbConvertToPDF, false) == 0;
-                if (flag1)
+                if (Operators.CompareString(Marshal.PtrToStringAnsi(iciBase.verb), verbConvertToPDF, false) == 0)
                 {
                     OnExecuteMenuCommand(enActionType.PdfSaveAdvanced, iciBase.hwnd);
                     return;
@@ -790,8 +789,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
             else
             if (InvokeIsUnicode && (iciEx.verbW.ToInt64() >> 16) != 0)
             {
-                bool flag1 = Operators.CompareString(Marshal.PtrToStringUni(iciEx.verbW), verbConvertToPDF, false) == 0;
-                if (flag1)
+                if (Operators.CompareString(Marshal.PtrToStringUni(iciEx.verbW), verbConvertToPDF, false) == 0)
                 {
                     OnExecuteMenuCommand(enActionType.PdfSaveAdvanced, iciBase.hwnd);
                     return;
