@@ -685,7 +685,7 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
                 {
 
                     iPos += 1u; IDM_DISPLAY_QUICK = iPos;
-                    var mii1 = new MENUITEMINFO
+                    var miiQuick = new MENUITEMINFO
                     {
                         cbSize = Convert.ToUInt32(Marshal.SizeOf(typeof(MENUITEMINFO))),
                         fMask = MIIM.MIIM_STATE | MIIM.MIIM_ID | MIIM.MIIM_STRING | MIIM.MIIM_BITMAP | MIIM.MIIM_FTYPE,
@@ -721,13 +721,13 @@ namespace PeldeNor.PdfConverterPlugin.ShellExtContextMenuHandler
                         menuQuickPdf = Strings.Replace(GENERATE_FILE_PDF, "<FileName>", SelectedFileName + @"\" + SelectedFileName, 1, -1, CompareMethod.Binary);
 
 
-                    mii1.dwTypeData = menuQuickPdf;
-                    mii1.fState = MFS.MFS_ENABLED;
+                    miiQuick.dwTypeData = menuQuickPdf;
+                    miiQuick.fState = MFS.MFS_ENABLED;
 
-                    mii1.hbmpItem = menuQuickPdf_Ptr;
+                    miiQuick.hbmpItem = menuQuickPdf_Ptr;
 
 
-                    if (!NativeMethods.InsertMenuItem(hMenu, iMenu, true, ref mii1))
+                    if (!NativeMethods.InsertMenuItem(hMenu, iMenu, true, ref miiQuick))
                         return Marshal.GetHRForLastWin32Error();
                 }
 
