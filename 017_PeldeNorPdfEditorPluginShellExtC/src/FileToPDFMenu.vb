@@ -965,7 +965,7 @@ PROC_ERR:
                         ' of cchMax is kept for the null terminator. For example,
                         ' verbCanonicalName has 15 characters and needs a cchMax of at least
                         ' 16.
-                        Marshal.ThrowExceptionForHR(&H8007007A)
+                        Marshal.ThrowExceptionForHR(WinError.STRSAFE_E_INSUFFICIENT_BUFFER)
                     Else
                         pszName.Clear()
                         pszName.Append(verbCanonicalName)
@@ -975,7 +975,7 @@ PROC_ERR:
                 Case GCS.GCS_HELPTEXTW
 
                     If verbHelpText.Length > (cchMax - 1) Then
-                        Marshal.ThrowExceptionForHR(&H8007007A)
+                        Marshal.ThrowExceptionForHR(WinError.STRSAFE_E_INSUFFICIENT_BUFFER)
                     Else
                         pszName.Clear()
                         pszName.Append(verbHelpText)
