@@ -474,7 +474,7 @@ PROC_ERR:
                     Dim filenameBuffer As New StringBuilder(260)
                     ' A zero return means no characters were copied, and the selection is then
                     ' refused with E_FAIL.
-                    If (DragQueryFile(pDropFiles, uiFile, filenameBuffer, CInt(filenameBuffer.Capacity)) = 0) Then
+                    If (DragQueryFile(pDropFiles, uiFile, filenameBuffer, filenameBuffer.Capacity) = 0) Then
                         Marshal.ThrowExceptionForHR(WinError.E_FAIL)
                     End If
 
@@ -535,7 +535,7 @@ PROC_ERR:
         ' Every item is inserted with fByPosition True at the same index iMenu, so each insert
         ' pushes the earlier ones down. The menu therefore shows the items in reverse of the
         ' order in this code, and this first separator ends up at the bottom of the block.
-        If Not NativeMethods.InsertMenuItem(hMenu, Convert.ToUInt32(iMenu), True, sep_menuItem) Then
+        If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, sep_menuItem) Then
             Return Marshal.GetHRForLastWin32Error()
         End If
 
@@ -582,7 +582,7 @@ PROC_ERR:
         sep_menuItem.fMask = MIIM.MIIM_TYPE
         sep_menuItem.fType = MFT.MFT_SEPARATOR
 
-        If Not NativeMethods.InsertMenuItem(hMenu, Convert.ToUInt32(iMenu), True, sep_menuItem) Then
+        If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, sep_menuItem) Then
             Return Marshal.GetHRForLastWin32Error()
         End If
 
@@ -662,7 +662,7 @@ PROC_ERR:
             sep_menuItem.fMask = MIIM.MIIM_TYPE
             sep_menuItem.fType = MFT.MFT_SEPARATOR
 
-            If Not NativeMethods.InsertMenuItem(hMenu, Convert.ToUInt32(iMenu), True, sep_menuItem) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, sep_menuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
@@ -846,7 +846,7 @@ PROC_ERR:
             sep_menuItem.fMask = MIIM.MIIM_TYPE
             sep_menuItem.fType = MFT.MFT_SEPARATOR
 
-            If Not NativeMethods.InsertMenuItem(hMenu, Convert.ToUInt32(iMenu), True, sep_menuItem) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, sep_menuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
         End If
