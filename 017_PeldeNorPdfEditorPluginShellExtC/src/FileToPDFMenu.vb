@@ -310,18 +310,18 @@ PROC_ERR:
     ''' quoted and separated by spaces.
     ''' </summary>
     Private Sub OnExecuteMenuCommand(ByVal intActionType As enActionType, ByVal hWnd As IntPtr)
-        Dim strRunMode As String = "", strQuote As String = """"
+        Dim strArguments As String = "", strQuote As String = """"
 
-        Dim masterRegistry As String = Path.GetDirectoryName(Assembly.GetAssembly(Me.GetType()).Location)
+        Dim strAppFolder As String = Path.GetDirectoryName(Assembly.GetAssembly(Me.GetType()).Location)
 
         ' The viewer action starts the reader, and every other action starts the process tool.
         ' Both are looked for in the folder this assembly was loaded from.
         If intActionType = enActionType.PdfViewer Then
             ' fncClearEndSlash drops a trailing slash so the join does not double the
             ' separator: "C:\Tools\" becomes "C:\Tools".
-            targetApp = fncClearEndSlash(masterRegistry) & Path.DirectorySeparatorChar & AppReaderName
+            targetApp = fncClearEndSlash(strAppFolder) & Path.DirectorySeparatorChar & AppReaderName
         Else
-            targetApp = fncClearEndSlash(masterRegistry) & Path.DirectorySeparatorChar & AppProcessName
+            targetApp = fncClearEndSlash(strAppFolder) & Path.DirectorySeparatorChar & AppProcessName
         End If
         If String.IsNullOrEmpty(targetApp) Then
             Throw New FileNotFoundException("cannot find targetApp", targetApp)
@@ -337,16 +337,16 @@ PROC_ERR:
             ' With FeedFirstFileOnly only selectedFiles(0) is passed, so the action number is
             ' not sent.
             If FeedFirstFileOnly Then
-                strRunMode = $" { strQuote }{ fncDoubleEndSlash(selectedFiles(0)) }{ strQuote } "
+                strArguments = $" { strQuote }{ fncDoubleEndSlash(selectedFiles(0)) }{ strQuote } "
             Else
                 For intC As Integer = 0 To selectedFiles.Count - 1
-                    strRunMode &= $" { strQuote }{ fncDoubleEndSlash(selectedFiles(intC)) }{ strQuote } "
+                    strArguments &= $" { strQuote }{ fncDoubleEndSlash(selectedFiles(intC)) }{ strQuote } "
                 Next
             End If
 
             Dim psInfo As New ProcessStartInfo(targetApp)
             Try
-                psInfo.Arguments = strRunMode
+                psInfo.Arguments = strArguments
                 ' The companion runs with its own folder as the working directory, not
                 ' Explorer's.
                 psInfo.WorkingDirectory = Path.GetDirectoryName(targetApp)
