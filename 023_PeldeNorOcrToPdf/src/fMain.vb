@@ -8,16 +8,16 @@ Public Class fMain
 
     Private Sub cmdOpen_Click(sender As Object, e As EventArgs) Handles cmdAddFiles.Click
         On Error GoTo ErrLabel
-        Dim strPSTFiles() As String = Nothing
+        Dim strFiles() As String = Nothing
         Dim strFolder As String = ""
         Dim strFilter As String = ""
 
         strFilter = "Supported Files (PDF, PNG, JPG, TIF, BMP, GIF)|*.pdf;*.png;*.jpg;*.jpeg;*.tiff;*.tif;*.bmp;*.gif"
-        strPSTFiles = OpenFileFromDisk(strFilter)
-        If Not strPSTFiles Is Nothing Then
+        strFiles = OpenFileFromDisk(strFilter)
+        If Not strFiles Is Nothing Then
             ' The user cancelled or chose nothing.
-            If strPSTFiles.Count = 0 Then Exit Sub
-            ListEmailsInLV(strPSTFiles)
+            If strFiles.Count = 0 Then Exit Sub
+            ListFilesInLV(strFiles)
             Me.lblFolderName.Text = "List of scanned PDF or Image files to be OCR-ed to PDF (" & Me.lvFiles.Items.Count & ")"
             Me.lblPSTsOpened.Text = "Files in Queue List : " & Me.lvFiles.Items.Count
         End If
@@ -25,13 +25,13 @@ Public Class fMain
 ErrLabel:
         subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "FileOI.cmdOpen_Click")
     End Sub
-    Private Sub ListEmailsInLV(strPSTFiles() As String)
+    Private Sub ListFilesInLV(strFiles() As String)
         On Error GoTo ErrLabel
         ' The flag is reset at the start of each load. cbCancelLoading_ButtonClick sets it.
         blnCancelLoading = False
         Dim intCount As Integer = 0
         Dim intLvCount As Integer = Me.lvFiles.Items.Count
-        intCount = strPSTFiles.Count
+        intCount = strFiles.Count
 
         If intCount > 0 Then
             Me.pbLoadingFolder.Maximum = intCount
@@ -42,14 +42,14 @@ ErrLabel:
             Dim intJ1 As Integer = 0
 
             Dim objItem As ListViewItem = Nothing
-            Dim objListEmails As New List(Of ListViewItem)
+            Dim objListItems As New List(Of ListViewItem)
             Dim intNotScannedPdf As Integer = 0
 
-            For Each strMailBox As String In strPSTFiles
+            For Each strFile As String In strFiles
 
-                objItem = AddFileToList(strMailBox, intNotScannedPdf)
+                objItem = AddFileToList(strFile, intNotScannedPdf)
                 If Not objItem Is Nothing Then
-                    objListEmails.Add(objItem)
+                    objListItems.Add(objItem)
                     intLvCount += 1
                 End If
                 ' The flag is checked after the current file, so that file is kept. Items
@@ -60,10 +60,10 @@ ErrLabel:
                 Application.DoEvents()
             Next
             ' All accepted items go in with one AddRange call instead of one Add per file.
-            If objListEmails.Count > 0 Then
-                Me.lvFiles.Items.AddRange(objListEmails.ToArray)
-                objListEmails.Clear()
-                objListEmails = Nothing
+            If objListItems.Count > 0 Then
+                Me.lvFiles.Items.AddRange(objListItems.ToArray)
+                objListItems.Clear()
+                objListItems = Nothing
             End If
 
             Me.pbLoadingFolder.Visible = False
@@ -132,13 +132,13 @@ ErrLabel:
             Dim intN As Integer = 0
             Dim intJ As Integer = 0
 
-            Dim objListEmails As New List(Of ListViewItem)
+            Dim objListItems As New List(Of ListViewItem)
             Dim objItem As ListViewItem = Nothing
             For Each strFile As String In arrFiles
                 intLvCount += 1
                 objItem = AddFileToList(strFile, intN)
                 If Not objItem Is Nothing Then
-                    objListEmails.Add(objItem)
+                    objListItems.Add(objItem)
                     intJ += 1
                     ' Progress advances only for accepted files.
                     Me.pbLoadingFolder.Value = intJ
@@ -147,12 +147,12 @@ ErrLabel:
                 If blnCancelLoading = True Then Exit For
             Next
 
-            If objListEmails.Count > 0 Then
-                Me.lvFiles.Items.AddRange(objListEmails.ToArray)
+            If objListItems.Count > 0 Then
+                Me.lvFiles.Items.AddRange(objListItems.ToArray)
             End If
 
-            objListEmails.Clear()
-            objListEmails = Nothing
+            objListItems.Clear()
+            objListItems = Nothing
 
             Me.pbLoadingFolder.Visible = False
             Me.lblLoadingFolder.Visible = False
@@ -356,28 +356,28 @@ ErrLabel:
 
 
         Dim intFile As Integer = objUISettings.Col_File
-        Dim intSubjects As Integer = objUISettings.Col_Type
-        Dim intProperty As Integer = objUISettings.Col_Created
-        Dim intNotes As Integer = objUISettings.Col_Modified
-        Dim intCategories As Integer = objUISettings.Col_Size
+        Dim intType As Integer = objUISettings.Col_Type
+        Dim intCreated As Integer = objUISettings.Col_Created
+        Dim intModified As Integer = objUISettings.Col_Modified
+        Dim intSize As Integer = objUISettings.Col_Size
         Dim intFolder As Integer = objUISettings.Col_Folder
 
         ' For an Integer, "= Nothing" means zero, so an unset width falls back to a default. For
         ' example, a stored Col_File of 0 becomes 200.
         If intFile = Nothing Then intFile = 200
-        If intProperty = Nothing Then intProperty = 150
-        If intNotes = Nothing Then intNotes = 150
+        If intCreated = Nothing Then intCreated = 150
+        If intModified = Nothing Then intModified = 150
         If intFolder = Nothing Then intFolder = 200
-        If intCategories = Nothing Then intCategories = 100
-        If intSubjects = Nothing Then intSubjects = 100
+        If intSize = Nothing Then intSize = 100
+        If intType = Nothing Then intType = 100
         ' Columns are created here, not in the designer. fMain_Load must call ReadUISettings
         ' before looking up the saved sorting column by name.
         With lvFiles
             .Columns.Add("Col_File", "File Name", intFile).Tag = "Col_File"
-            .Columns.Add("Col_Size", "Size", intCategories).Tag = "Col_Size"
-            .Columns.Add("Col_Type", "Type", intSubjects).Tag = "Col_Type"
-            .Columns.Add("Col_Created", "Created", intProperty).Tag = "Col_Created"
-            .Columns.Add("Col_Modified", "Modified", intNotes).Tag = "Col_Modified"
+            .Columns.Add("Col_Size", "Size", intSize).Tag = "Col_Size"
+            .Columns.Add("Col_Type", "Type", intType).Tag = "Col_Type"
+            .Columns.Add("Col_Created", "Created", intCreated).Tag = "Col_Created"
+            .Columns.Add("Col_Modified", "Modified", intModified).Tag = "Col_Modified"
             .Columns.Add("Col_Folder", "Folder", intFolder).Tag = "Col_Folder"
         End With
 
@@ -467,8 +467,8 @@ ErrLabel:
                 ' The main form stays hidden while fProgress runs modally. It is shown again
                 ' whatever the dialog result.
                 Me.Hide()
-                frmOutlookAlert = New fProgress
-                objDialogResult = frmOutlookAlert.ShowDialog(Me)
+                frmOcrProgress = New fProgress
+                objDialogResult = frmOcrProgress.ShowDialog(Me)
                 If objDialogResult = Windows.Forms.DialogResult.OK Then
                     Me.lblFolderName.Text = "OCR to PDF files completed on " & Now()
                 End If
@@ -541,7 +541,7 @@ ErrLabel:
     Private Sub HelpManualToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HelpManualToolStripMenuItem.Click
         OpenHelpPDFFile()
     End Sub
-    Private Sub lvEmails_KeyDown(sender As Object, e As KeyEventArgs) Handles lvFiles.KeyDown
+    Private Sub lvFiles_KeyDown(sender As Object, e As KeyEventArgs) Handles lvFiles.KeyDown
         On Error GoTo ErrLabel
 
         ' Ctrl+A selects all, Ctrl+Z deselects all, and Delete removes the selection.
@@ -630,7 +630,7 @@ ErrLabel:
         Dim intTotal As Integer = Me.lvFiles.Items.Count
         Dim intNotScannedPdf As Integer = 0
         Dim itm As ListViewItem = Nothing
-        Dim objListEmails As New List(Of ListViewItem)
+        Dim objListItems As New List(Of ListViewItem)
 
         ' Folders go through AddFolder, which shows its own rejection message. Only PDF files are
         ' taken directly from a drop. Dropped images are ignored unless they are inside a dropped
@@ -644,15 +644,15 @@ ErrLabel:
                     intTotal += 1
                     itm = AddFileToList(strFile, intNotScannedPdf)
                     If Not itm Is Nothing Then
-                        objListEmails.Add(itm)
+                        objListItems.Add(itm)
                     End If
                 End If
             End If
         Next
-        If objListEmails.Count > 0 Then
-            Me.lvFiles.Items.AddRange(objListEmails.ToArray)
-            objListEmails.Clear()
-            objListEmails = Nothing
+        If objListItems.Count > 0 Then
+            Me.lvFiles.Items.AddRange(objListItems.ToArray)
+            objListItems.Clear()
+            objListItems = Nothing
         End If
 
         UpdateCount()

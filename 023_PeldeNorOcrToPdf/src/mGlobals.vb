@@ -22,7 +22,7 @@ Public Module mGlobals
     ''' The output file of the queue's file at work.
     ''' </summary>
     Public strDestinationPdfaFile As String = ""
-    Public frmOutlookAlert As fProgress
+    Public frmOcrProgress As fProgress
     Public objUISettings As New cUISettings
 
     ''' <summary>
