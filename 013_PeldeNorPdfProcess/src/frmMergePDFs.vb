@@ -330,7 +330,7 @@ L0: Call subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmMergePDFs
 
     Private Sub lvFiles_ColumnClick(sender As Object, e As ColumnClickEventArgs) Handles lvFiles.ColumnClick
         ' Get the new sorting column.
-        mListViewFunctions.lvwBooks_ColumnClick(lvFiles, m_SortingColumn, e.Column)
+        mListViewFunctions.SortListViewByColumn(lvFiles, m_SortingColumn, e.Column)
     End Sub
 #End Region
 

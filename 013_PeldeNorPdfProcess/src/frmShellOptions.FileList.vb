@@ -326,7 +326,7 @@ Err_Handler:
     ''' </summary>
     Private Sub lvFiles_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles lvFiles.ColumnClick
         ' Call the sort routine.
-        Call lvwBooks_ColumnClick(lvFiles, m_SortingColumn, e.Column)
+        Call SortListViewByColumn(lvFiles, m_SortingColumn, e.Column)
     End Sub
 
     ''' <summary>

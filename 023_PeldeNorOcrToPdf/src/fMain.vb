@@ -72,7 +72,7 @@ ErrLabel:
 
             ' Re-applies the current sort so newly added rows take their place in the order.
             If m_SortingColumn IsNot Nothing Then
-                lvwBooks_ColumnClick(Me.lvFiles, m_SortingColumn, m_SortingColumn.Index)
+                SortListViewByColumn(Me.lvFiles, m_SortingColumn, m_SortingColumn.Index)
             End If
             UpdateCount()
             If intNotScannedPdf > 0 Then
@@ -158,7 +158,7 @@ ErrLabel:
             Me.lblLoadingFolder.Visible = False
             Me.cbCancelLoading.Visible = False
             If m_SortingColumn IsNot Nothing Then
-                lvwBooks_ColumnClick(Me.lvFiles, m_SortingColumn, m_SortingColumn.Index)
+                SortListViewByColumn(Me.lvFiles, m_SortingColumn, m_SortingColumn.Index)
             End If
             UpdateCount()
             If intN > 0 Then
@@ -723,7 +723,7 @@ err_:
     Private Sub lvFiles_ColumnClick(sender As Object, e As ColumnClickEventArgs) Handles lvFiles.ColumnClick
         On Error GoTo ErrLabel
 
-        lvwBooks_ColumnClick(Me.lvFiles, m_SortingColumn, e.Column)
+        SortListViewByColumn(Me.lvFiles, m_SortingColumn, e.Column)
         Exit Sub
 ErrLabel:
         subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "MSOffice.lvEmails_ColumnClick")

@@ -8,7 +8,7 @@ Public Module mListViewFunctions
     ''' other order. The header of the sort column shows "&gt; " for ascending and "&lt; " for
     ''' descending; objSortingColumn holds the sort column.
     ''' </summary>
-    Public Sub lvwBooks_ColumnClick(ByVal lvList As ListView, ByRef objSortingColumn As ColumnHeader, ByVal intColumn As Integer)
+    Public Sub SortListViewByColumn(ByVal lvList As ListView, ByRef objSortingColumn As ColumnHeader, ByVal intColumn As Integer)
         Dim objNewColumn As ColumnHeader = lvList.Columns(intColumn)
         Dim enOrder As SortOrder = SortOrder.Ascending
         If objSortingColumn IsNot Nothing Then
