@@ -291,7 +291,7 @@ L0:
 
     Private Sub cmdExplorerMode_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdExplorerMode.Click
         On Error GoTo L0
-        startAppp(enumStartApps.startExplorer)
+        startApp(enumStartApps.startExplorer)
 50:
         Exit Sub
 L0:
@@ -301,7 +301,7 @@ L0:
 
     Private Sub cmdOutputSettings_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOutputSettings.Click
         On Error GoTo L0
-        startAppp(enumStartApps.startSetOutputOptions)
+        startApp(enumStartApps.startSetOutputOptions)
 50:
         Exit Sub
 L0:
@@ -311,7 +311,7 @@ L0:
 
     Private Sub cmdLicense_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdLicense.Click
         On Error GoTo L0
-        startAppp(enumStartApps.startLicense)
+        startApp(enumStartApps.startLicense)
 50:
         Exit Sub
 L0:
@@ -321,7 +321,7 @@ L0:
 
     Private Sub cmdAbout_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdAbout.Click
         On Error GoTo L0
-        startAppp(enumStartApps.startAbout)
+        startApp(enumStartApps.startAbout)
 50:
         Exit Sub
 L0:

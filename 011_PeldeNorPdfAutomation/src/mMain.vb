@@ -77,7 +77,7 @@ L0:
     ''' <summary>
     ''' Starts the PDF process on the screen the menu item names.
     ''' </summary>
-    Public Sub startAppp(ByVal enStartApp As enumStartApps)
+    Public Sub startApp(ByVal enStartApp As enumStartApps)
         Select Case enStartApp
             Case enumStartApps.startExplorer
                 subExecute("PeldeNor.PdfProcess", "", "")

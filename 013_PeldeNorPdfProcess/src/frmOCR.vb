@@ -727,7 +727,7 @@ ErrHandler:
 
         If SFD.ShowDialog() = Windows.Forms.DialogResult.OK Then
             If SFD.FileName <> "" Then
-                strDocxFile = mFileHandling.EnsureFileFExtension(SFD.FileName, ".docx")
+                strDocxFile = mFileHandling.EnsureFileExtension(SFD.FileName, ".docx")
             Else
                 blnGoAhead = False
             End If
@@ -879,7 +879,7 @@ ErrHandler:
 
         If SFD.ShowDialog() = Windows.Forms.DialogResult.OK Then
             If SFD.FileName <> "" Then
-                strSaveAsTextFile = mFileHandling.EnsureFileFExtension(SFD.FileName, ".txt")
+                strSaveAsTextFile = mFileHandling.EnsureFileExtension(SFD.FileName, ".txt")
             Else
                 blnGoAhead = False
             End If

@@ -110,7 +110,7 @@ L0:
 
     If Me.SFD.ShowDialog() = DialogResult.OK Then
       If Me.SFD.FileName <> "" Then
-        strFullOutputFile = EnsureFileFExtension(Me.SFD.FileName, ".docx")
+        strFullOutputFile = EnsureFileExtension(Me.SFD.FileName, ".docx")
 
         objUISettings.FolderDestinationFolder = fncGetFolderPath(strFullOutputFile)
         objUISettings.SaveUICommon()
@@ -262,7 +262,7 @@ L0:
 
     If Me.SFD.ShowDialog() = DialogResult.OK Then
       If Me.SFD.FileName <> "" Then
-        strFullOutputFile = EnsureFileFExtension(Me.SFD.FileName, ".txt")
+        strFullOutputFile = EnsureFileExtension(Me.SFD.FileName, ".txt")
 
         objUISettings.FolderDestinationFolder = fncGetFolderPath(strFullOutputFile)
         objUISettings.SaveUICommon()

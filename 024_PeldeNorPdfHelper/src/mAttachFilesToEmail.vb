@@ -44,7 +44,7 @@ Public Module mAttachFilesToEmail
 170:            strTempAttachmentName = ""
 180:            If InStr(strFile, ".PASSWORD") > 0 Then
 190:                strFile = Replace(strFile, ".PASSWORD", "")
-200:                strTempAttachmentName = GetFileNameWithoutRandonNumberSuffix(fncGetFileName(strFile))
+200:                strTempAttachmentName = GetFileNameWithoutRandomNumberSuffix(fncGetFileName(strFile))
 210:            End If
 
 220:            If My.Computer.FileSystem.FileExists(strFile) Then
@@ -102,7 +102,7 @@ L0:
     ''' "Report.pdf" while "Report_12.pdf" stays as is. Every "_123" in the name is removed, not
     ''' only the last one.
     ''' </summary>
-    Private Function GetFileNameWithoutRandonNumberSuffix(ByVal strRawName As String) As String
+    Private Function GetFileNameWithoutRandomNumberSuffix(ByVal strRawName As String) As String
 10:     On Error GoTo L0
 
         'check if filename is _999.xxx then remove the _999 from the name
@@ -123,7 +123,7 @@ L0:
 130:        strName = strName & "." & strExtension
 140:    End If
 
-150:    GetFileNameWithoutRandonNumberSuffix = strName
+150:    GetFileNameWithoutRandomNumberSuffix = strName
 160:    Exit Function
 ' On error the result is Nothing, which the caller treats as equal to "" and so attaches under the
 ' file's own name.

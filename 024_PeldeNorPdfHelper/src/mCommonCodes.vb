@@ -42,8 +42,8 @@ Public Module mCommonCodes
 220:                If IsDate(varValue) Then
 230:                    varReturnValue = CType(varValue, Date)
 240:                Else
-                        ' Values that IsDate rejects are left to GetCuluturedDate to parse.
-                        varReturnValue = GetCuluturedDate(varValue)
+                        ' Values that IsDate rejects are left to GetCulturedDate to parse.
+                        varReturnValue = GetCulturedDate(varValue)
 260:                End If
 
 270:            End If

@@ -13,13 +13,13 @@ Partial Public Module mFileHandling
     ''' <summary>
     ''' strFile with strExtension (given with its dot) added when it doesn't end with it already.
     ''' </summary>
-    Public Function EnsureFileFExtension(ByVal strFile As String, ByVal strExtension As String) As String
+    Public Function EnsureFileExtension(ByVal strFile As String, ByVal strExtension As String) As String
         If LCase(Right(strFile, Len(strExtension))) = LCase(strExtension) Then Return strFile
         Return strFile & strExtension
     End Function
 
     Public Function EnsurePDFExtension(ByVal strName As String) As String
-        Return EnsureFileFExtension(Trim(strName), CONST_PDF_EXTENSION)
+        Return EnsureFileExtension(Trim(strName), CONST_PDF_EXTENSION)
     End Function
 
     Public Function EnsurePDFExtensionInFileNameOrPath(ByVal strNameOrPath As String) As String

@@ -32,7 +32,7 @@ Partial Public Module mFunctions
     ''' Reads a date written in this computer's culture or in the invariant one; Nothing when it is
     ''' neither.
     ''' </summary>
-    Public Function GetCuluturedDate(ByVal varValue As Object) As Date
+    Public Function GetCulturedDate(ByVal varValue As Object) As Date
         Dim dteResult As Date
         If Date.TryParse(CStr(varValue), CultureInfo.CurrentCulture, DateTimeStyles.None, dteResult) OrElse
            Date.TryParse(CStr(varValue), CultureInfo.InvariantCulture, DateTimeStyles.None, dteResult) Then Return dteResult

@@ -152,10 +152,10 @@ Public Class PdfAutomationTests
 
     <Fact>
     Public Sub MenuItemsStartTheScreensOfThePdfProcess()
-        startAppp(enumStartApps.startExplorer)
-        startAppp(enumStartApps.startSetOutputOptions)
-        startAppp(enumStartApps.startLicense)
-        startAppp(enumStartApps.startAbout)
+        startApp(enumStartApps.startExplorer)
+        startApp(enumStartApps.startSetOutputOptions)
+        startApp(enumStartApps.startLicense)
+        startApp(enumStartApps.startAbout)
         Wait(1000)
 
         Dim dicStarted As Dictionary(Of Integer, String) = StartedPrograms()
