@@ -82,7 +82,7 @@ Err_Handler:
         If oua IsNot Nothing Then
 
             ' 0 is the Outlook item type for a mail item.
-            oMail = oua.CreateItem(0)
+            oMail = oua.CreateItem(mOutlookCode.olMailItem)
 
             With oMail
 
