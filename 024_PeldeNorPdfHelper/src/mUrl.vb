@@ -45,13 +45,11 @@ Public Module mUrl
   ''' This page and the company page are the same for every edition.
   ''' </summary>
   Public Sub OcrUrl()
-    Dim sLink As String = "https://www.peldenor.com/support/ocr/"
-    mFileHandling.ExecuteShell(sLink, "")
+    mFileHandling.ExecuteShell("https://www.peldenor.com/support/ocr/", "")
   End Sub
 
   Public Sub CompanyUrl()
-    Dim sLink As String = "https://www.peldenor.com/"
-    mFileHandling.ExecuteShell(sLink, "")
+    mFileHandling.ExecuteShell("https://www.peldenor.com/", "")
   End Sub
 
   Public Sub DownloadUrl()
