@@ -544,20 +544,20 @@ PROC_ERR:
         If blnIsSelectedFileImage Or blnIsSelectedFilePDF Then
             ' OCR
             currentIDM += 1 : IDM_DISPLAY_OCR = currentIDM
-            Dim behaviorMenuItem As New MENUITEMINFO()
-            behaviorMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            Dim ocrMenuItem As New MENUITEMINFO()
+            ocrMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
             ' The MIIM flags tell InsertMenuItem which fields to read. A zero hbmpItem under
             ' MIIM_BITMAP means the item has no icon.
-            behaviorMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            ocrMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
             ' wID is idCmdFirst plus the offset. InvokeCommand gets only the offset back and
             ' matches it against the same IDM field.
-            behaviorMenuItem.wID = idCmdFirst + IDM_DISPLAY_OCR
-            behaviorMenuItem.fType = MFT.MFT_STRING
-            behaviorMenuItem.dwTypeData = menuOcr
-            behaviorMenuItem.fState = MFS.MFS_ENABLED
-            behaviorMenuItem.hbmpItem = menuOcr_Ptr
+            ocrMenuItem.wID = idCmdFirst + IDM_DISPLAY_OCR
+            ocrMenuItem.fType = MFT.MFT_STRING
+            ocrMenuItem.dwTypeData = menuOcr
+            ocrMenuItem.fState = MFS.MFS_ENABLED
+            ocrMenuItem.hbmpItem = menuOcr_Ptr
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, ocrMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
         End If
@@ -591,31 +591,31 @@ PROC_ERR:
         If (Not blnIsMultipleFilesSelected) And blnIsSelectedFilePDF Then
             ' Convert Pdf Pages to Text
             currentIDM += 1 : IDM_DISPLAY_PDF_TO_TEXT = currentIDM
-            Dim behaviorMenuItem As New MENUITEMINFO()
-            behaviorMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem.wID = idCmdFirst + IDM_DISPLAY_PDF_TO_TEXT
-            behaviorMenuItem.fType = MFT.MFT_STRING
-            behaviorMenuItem.dwTypeData = menuPdfToText
-            behaviorMenuItem.fState = MFS.MFS_ENABLED
-            behaviorMenuItem.hbmpItem = menuPdfToText_Ptr
+            Dim pdfToTextMenuItem As New MENUITEMINFO()
+            pdfToTextMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            pdfToTextMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            pdfToTextMenuItem.wID = idCmdFirst + IDM_DISPLAY_PDF_TO_TEXT
+            pdfToTextMenuItem.fType = MFT.MFT_STRING
+            pdfToTextMenuItem.dwTypeData = menuPdfToText
+            pdfToTextMenuItem.fState = MFS.MFS_ENABLED
+            pdfToTextMenuItem.hbmpItem = menuPdfToText_Ptr
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, pdfToTextMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
             ' Convert Pdf Pages to Images
             currentIDM += 1 : IDM_DISPLAY_PDF_TO_IMAGE = currentIDM
-            Dim behaviorMenuItem1 As New MENUITEMINFO()
-            behaviorMenuItem1.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem1.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem1.wID = idCmdFirst + IDM_DISPLAY_PDF_TO_IMAGE
-            behaviorMenuItem1.fType = MFT.MFT_STRING
-            behaviorMenuItem1.dwTypeData = menuPdfToImage
-            behaviorMenuItem1.fState = MFS.MFS_ENABLED
-            behaviorMenuItem1.hbmpItem = menuPdfToImage_Ptr
+            Dim pdfToImageMenuItem As New MENUITEMINFO()
+            pdfToImageMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            pdfToImageMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            pdfToImageMenuItem.wID = idCmdFirst + IDM_DISPLAY_PDF_TO_IMAGE
+            pdfToImageMenuItem.fType = MFT.MFT_STRING
+            pdfToImageMenuItem.dwTypeData = menuPdfToImage
+            pdfToImageMenuItem.fState = MFS.MFS_ENABLED
+            pdfToImageMenuItem.hbmpItem = menuPdfToImage_Ptr
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem1) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, pdfToImageMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
@@ -627,32 +627,32 @@ PROC_ERR:
             End If
 
             currentIDM += 1 : IDM_DISPLAY_PDF_TO_DOCX = currentIDM
-            Dim behaviorMenuItem3 As New MENUITEMINFO()
-            behaviorMenuItem3.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem3.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem3.wID = idCmdFirst + IDM_DISPLAY_PDF_TO_DOCX
-            behaviorMenuItem3.fType = MFT.MFT_STRING
-            behaviorMenuItem3.dwTypeData = menuPdfToDocx
-            behaviorMenuItem3.fState = MFS.MFS_ENABLED
-            behaviorMenuItem3.hbmpItem = menuPdfToDocx_Ptr
+            Dim pdfToDocxMenuItem As New MENUITEMINFO()
+            pdfToDocxMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            pdfToDocxMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            pdfToDocxMenuItem.wID = idCmdFirst + IDM_DISPLAY_PDF_TO_DOCX
+            pdfToDocxMenuItem.fType = MFT.MFT_STRING
+            pdfToDocxMenuItem.dwTypeData = menuPdfToDocx
+            pdfToDocxMenuItem.fState = MFS.MFS_ENABLED
+            pdfToDocxMenuItem.hbmpItem = menuPdfToDocx_Ptr
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem3) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, pdfToDocxMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
             ' Extract Images
             currentIDM += 1 : IDM_DISPLAY_EXTRACT_IMAGES = currentIDM
-            Dim behaviorMenuItem4 As New MENUITEMINFO()
-            behaviorMenuItem4.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem4.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem4.wID = idCmdFirst + IDM_DISPLAY_EXTRACT_IMAGES
-            behaviorMenuItem4.fType = MFT.MFT_STRING
+            Dim extractImagesMenuItem As New MENUITEMINFO()
+            extractImagesMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            extractImagesMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            extractImagesMenuItem.wID = idCmdFirst + IDM_DISPLAY_EXTRACT_IMAGES
+            extractImagesMenuItem.fType = MFT.MFT_STRING
             ' No hbmpItem is set here, so with MIIM_BITMAP the zero handle shows no icon. The
             ' Unlock item below is built the same way.
-            behaviorMenuItem4.dwTypeData = menuPdfExtractImages
-            behaviorMenuItem4.fState = MFS.MFS_ENABLED
+            extractImagesMenuItem.dwTypeData = menuPdfExtractImages
+            extractImagesMenuItem.fState = MFS.MFS_ENABLED
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem4) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, extractImagesMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
@@ -667,147 +667,147 @@ PROC_ERR:
             End If
 
             currentIDM += 1 : IDM_DISPLAY_UNLOCK = currentIDM
-            Dim behaviorMenuItem11 As New MENUITEMINFO()
-            behaviorMenuItem11.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem11.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem11.wID = idCmdFirst + IDM_DISPLAY_UNLOCK
-            behaviorMenuItem11.fType = MFT.MFT_STRING
-            behaviorMenuItem11.dwTypeData = menuPdfUnlock
-            behaviorMenuItem11.fState = MFS.MFS_ENABLED
+            Dim unlockMenuItem As New MENUITEMINFO()
+            unlockMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            unlockMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            unlockMenuItem.wID = idCmdFirst + IDM_DISPLAY_UNLOCK
+            unlockMenuItem.fType = MFT.MFT_STRING
+            unlockMenuItem.dwTypeData = menuPdfUnlock
+            unlockMenuItem.fState = MFS.MFS_ENABLED
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem11) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, unlockMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
             ' Lock
             currentIDM += 1 : IDM_DISPLAY_LOCK = currentIDM
-            Dim behaviorMenuItem10 As New MENUITEMINFO()
-            behaviorMenuItem10.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem10.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem10.wID = idCmdFirst + IDM_DISPLAY_LOCK
-            behaviorMenuItem10.fType = MFT.MFT_STRING
-            behaviorMenuItem10.dwTypeData = menuPdfLock
-            behaviorMenuItem10.fState = MFS.MFS_ENABLED
-            behaviorMenuItem10.hbmpItem = menuPdfLock_Ptr
+            Dim lockMenuItem As New MENUITEMINFO()
+            lockMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            lockMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            lockMenuItem.wID = idCmdFirst + IDM_DISPLAY_LOCK
+            lockMenuItem.fType = MFT.MFT_STRING
+            lockMenuItem.dwTypeData = menuPdfLock
+            lockMenuItem.fState = MFS.MFS_ENABLED
+            lockMenuItem.hbmpItem = menuPdfLock_Ptr
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem10) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, lockMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
             currentIDM += 1 : IDM_DISPLAY_SIGN = currentIDM
-            Dim behaviorMenuItem9 As New MENUITEMINFO()
-            behaviorMenuItem9.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem9.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem9.wID = idCmdFirst + IDM_DISPLAY_SIGN
-            behaviorMenuItem9.fType = MFT.MFT_STRING
-            behaviorMenuItem9.dwTypeData = menuPdfSign
-            behaviorMenuItem9.fState = MFS.MFS_ENABLED
-            behaviorMenuItem9.hbmpItem = menuPdfSign_Ptr
+            Dim signMenuItem As New MENUITEMINFO()
+            signMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            signMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            signMenuItem.wID = idCmdFirst + IDM_DISPLAY_SIGN
+            signMenuItem.fType = MFT.MFT_STRING
+            signMenuItem.dwTypeData = menuPdfSign
+            signMenuItem.fState = MFS.MFS_ENABLED
+            signMenuItem.hbmpItem = menuPdfSign_Ptr
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem9) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, signMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
             currentIDM += 1 : IDM_DISPLAY_STAMP = currentIDM
-            Dim behaviorMenuItem8 As New MENUITEMINFO()
-            behaviorMenuItem8.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem8.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem8.wID = idCmdFirst + IDM_DISPLAY_STAMP
-            behaviorMenuItem8.fType = MFT.MFT_STRING
-            behaviorMenuItem8.dwTypeData = menuPdfStamp
-            behaviorMenuItem8.fState = MFS.MFS_ENABLED
-            behaviorMenuItem8.hbmpItem = menuPdfStamp_Ptr
+            Dim stampMenuItem As New MENUITEMINFO()
+            stampMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            stampMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            stampMenuItem.wID = idCmdFirst + IDM_DISPLAY_STAMP
+            stampMenuItem.fType = MFT.MFT_STRING
+            stampMenuItem.dwTypeData = menuPdfStamp
+            stampMenuItem.fState = MFS.MFS_ENABLED
+            stampMenuItem.hbmpItem = menuPdfStamp_Ptr
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem8) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, stampMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
             currentIDM += 1 : IDM_DISPLAY_NUMBERING = currentIDM
-            Dim behaviorMenuItem7 As New MENUITEMINFO()
-            behaviorMenuItem7.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem7.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem7.wID = idCmdFirst + IDM_DISPLAY_NUMBERING
-            behaviorMenuItem7.fType = MFT.MFT_STRING
-            behaviorMenuItem7.dwTypeData = menuPdfNumbering
-            behaviorMenuItem7.fState = MFS.MFS_ENABLED
-            behaviorMenuItem7.hbmpItem = menuPdfNumbering_Ptr
+            Dim numberingMenuItem As New MENUITEMINFO()
+            numberingMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            numberingMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            numberingMenuItem.wID = idCmdFirst + IDM_DISPLAY_NUMBERING
+            numberingMenuItem.fType = MFT.MFT_STRING
+            numberingMenuItem.dwTypeData = menuPdfNumbering
+            numberingMenuItem.fState = MFS.MFS_ENABLED
+            numberingMenuItem.hbmpItem = menuPdfNumbering_Ptr
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem7) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, numberingMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
             ' Bates
             currentIDM += 1 : IDM_DISPLAY_BATES = currentIDM
-            Dim behaviorMenuItem12 As New MENUITEMINFO()
-            behaviorMenuItem12.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem12.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem12.wID = idCmdFirst + IDM_DISPLAY_BATES
-            behaviorMenuItem12.fType = MFT.MFT_STRING
-            behaviorMenuItem12.dwTypeData = menuPdfBates
-            behaviorMenuItem12.fState = MFS.MFS_ENABLED
-            behaviorMenuItem12.hbmpItem = menuPdfBates_Ptr
+            Dim batesMenuItem As New MENUITEMINFO()
+            batesMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            batesMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            batesMenuItem.wID = idCmdFirst + IDM_DISPLAY_BATES
+            batesMenuItem.fType = MFT.MFT_STRING
+            batesMenuItem.dwTypeData = menuPdfBates
+            batesMenuItem.fState = MFS.MFS_ENABLED
+            batesMenuItem.hbmpItem = menuPdfBates_Ptr
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem12) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, batesMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
             ' Embed files
             currentIDM += 1 : IDM_DISPLAY_EMBED = currentIDM
-            Dim behaviorMenuItem2 As New MENUITEMINFO()
-            behaviorMenuItem2.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem2.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem2.wID = idCmdFirst + IDM_DISPLAY_EMBED
-            behaviorMenuItem2.fType = MFT.MFT_STRING
-            behaviorMenuItem2.dwTypeData = menuPdfEmbed
-            behaviorMenuItem2.fState = MFS.MFS_ENABLED
-            behaviorMenuItem2.hbmpItem = menuPdfEmbed_Ptr
+            Dim embedMenuItem As New MENUITEMINFO()
+            embedMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            embedMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            embedMenuItem.wID = idCmdFirst + IDM_DISPLAY_EMBED
+            embedMenuItem.fType = MFT.MFT_STRING
+            embedMenuItem.dwTypeData = menuPdfEmbed
+            embedMenuItem.fState = MFS.MFS_ENABLED
+            embedMenuItem.hbmpItem = menuPdfEmbed_Ptr
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem2) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, embedMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
             ' Insert, Rotate, Organize pages
             currentIDM += 1 : IDM_DISPLAY_ORGANIZE = currentIDM
-            Dim behaviorMenuItem6 As New MENUITEMINFO()
-            behaviorMenuItem6.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem6.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem6.wID = idCmdFirst + IDM_DISPLAY_ORGANIZE
-            behaviorMenuItem6.fType = MFT.MFT_STRING
-            behaviorMenuItem6.dwTypeData = menuPdfOrganize
-            behaviorMenuItem6.fState = MFS.MFS_ENABLED
-            behaviorMenuItem6.hbmpItem = menuPdfOrganize_Ptr
+            Dim organizeMenuItem As New MENUITEMINFO()
+            organizeMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            organizeMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            organizeMenuItem.wID = idCmdFirst + IDM_DISPLAY_ORGANIZE
+            organizeMenuItem.fType = MFT.MFT_STRING
+            organizeMenuItem.dwTypeData = menuPdfOrganize
+            organizeMenuItem.fState = MFS.MFS_ENABLED
+            organizeMenuItem.hbmpItem = menuPdfOrganize_Ptr
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem6) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, organizeMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
             ' Merge
             currentIDM += 1 : IDM_DISPLAY_MERGE = currentIDM
-            Dim behaviorMenuItem5 As New MENUITEMINFO()
-            behaviorMenuItem5.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem5.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem5.wID = idCmdFirst + IDM_DISPLAY_MERGE
-            behaviorMenuItem5.fType = MFT.MFT_STRING
-            behaviorMenuItem5.dwTypeData = menuPdfMerge
-            behaviorMenuItem5.fState = MFS.MFS_ENABLED
-            behaviorMenuItem5.hbmpItem = menuPdfMerge_Ptr
+            Dim mergeMenuItem As New MENUITEMINFO()
+            mergeMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            mergeMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            mergeMenuItem.wID = idCmdFirst + IDM_DISPLAY_MERGE
+            mergeMenuItem.fType = MFT.MFT_STRING
+            mergeMenuItem.dwTypeData = menuPdfMerge
+            mergeMenuItem.fState = MFS.MFS_ENABLED
+            mergeMenuItem.hbmpItem = menuPdfMerge_Ptr
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem5) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, mergeMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
             ' Split
             currentIDM += 1 : IDM_DISPLAY_SPLIT = currentIDM
-            Dim behaviorMenuItem6a As New MENUITEMINFO()
-            behaviorMenuItem6a.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
-            behaviorMenuItem6a.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
-            behaviorMenuItem6a.wID = idCmdFirst + IDM_DISPLAY_SPLIT
-            behaviorMenuItem6a.fType = MFT.MFT_STRING
-            behaviorMenuItem6a.dwTypeData = menuPdfSplit
-            behaviorMenuItem6a.fState = MFS.MFS_ENABLED
-            behaviorMenuItem6a.hbmpItem = menuPdfSplit_Ptr
+            Dim splitMenuItem As New MENUITEMINFO()
+            splitMenuItem.cbSize = Convert.ToUInt32(Marshal.SizeOf(GetType(MENUITEMINFO)))
+            splitMenuItem.fMask = MIIM.MIIM_STATE Or MIIM.MIIM_ID Or MIIM.MIIM_STRING Or MIIM.MIIM_BITMAP Or MIIM.MIIM_FTYPE
+            splitMenuItem.wID = idCmdFirst + IDM_DISPLAY_SPLIT
+            splitMenuItem.fType = MFT.MFT_STRING
+            splitMenuItem.dwTypeData = menuPdfSplit
+            splitMenuItem.fState = MFS.MFS_ENABLED
+            splitMenuItem.hbmpItem = menuPdfSplit_Ptr
 
-            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, behaviorMenuItem6a) Then
+            If Not NativeMethods.InsertMenuItem(hMenu, iMenu, True, splitMenuItem) Then
                 Return Marshal.GetHRForLastWin32Error()
             End If
 
