@@ -129,14 +129,14 @@ ErrLabel:
             Me.cbCancelLoading.Visible = True
 
             Dim intLvCount As Integer = Me.lvFiles.Items.Count
-            Dim intN As Integer = 0
+            Dim intNotScannedPdf As Integer = 0
             Dim intJ As Integer = 0
 
             Dim objListItems As New List(Of ListViewItem)
             Dim objItem As ListViewItem = Nothing
             For Each strFile As String In arrFiles
                 intLvCount += 1
-                objItem = AddFileToList(strFile, intN)
+                objItem = AddFileToList(strFile, intNotScannedPdf)
                 If Not objItem Is Nothing Then
                     objListItems.Add(objItem)
                     intJ += 1
@@ -161,8 +161,8 @@ ErrLabel:
                 SortListViewByColumn(Me.lvFiles, m_SortingColumn, m_SortingColumn.Index)
             End If
             UpdateCount()
-            If intN > 0 Then
-                MsgBox("Some PDF files (" & intN & ") are not added as they don't appear to be scanned document or are password protected ", vbInformation, Nothing)
+            If intNotScannedPdf > 0 Then
+                MsgBox("Some PDF files (" & intNotScannedPdf & ") are not added as they don't appear to be scanned document or are password protected ", vbInformation, Nothing)
             End If
 
         End If
