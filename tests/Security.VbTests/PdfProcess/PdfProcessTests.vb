@@ -23,7 +23,11 @@ Public Class PdfProcessTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each p As Process In lstStarted.Where(Function(objProcess) Not objProcess.HasExited)
-            p.Kill()
+            Try
+                p.Kill()
+            Catch ex As ComponentModel.Win32Exception
+                ' It ended on its own after HasExited was read.
+            End Try
             p.WaitForExit(10000)
         Next
         lstStarted.Clear()
