@@ -91,9 +91,9 @@ internal sealed class ByteReader3
         return result;
     }
 
-    public int ReadInt64BigEndian()
+    public long ReadInt64BigEndian()
     {
-        int result = 0;
+        long result = 0;
         int value = 0;
         for (int i = 0; i < 8; i++)
         {
@@ -102,7 +102,7 @@ internal sealed class ByteReader3
             {
                 value = 256 + value;
             }
-            result += value << 8 * (7 - i);
+            result += (long)value << 8 * (7 - i);
             SetPosition(GetPosition() + 1);
         }
         return result;

@@ -1067,16 +1067,16 @@ internal sealed class OpenTypeFontReader
     /// <summary>
     /// Reads eight bytes from readPosition and advances it by eight.
     /// </summary>
-    public int ReadInt64()
+    public long ReadInt64()
     {
-        int a = 0;
+        long a = 0;
         int c = 0;
         for (int i = 0; i < 8; i++)
         {
             c = (int)(FontData[readPosition]);
             if (c < 0)
                 c = (int)(256 + c);
-            a += c << (8 * (7 - i));
+            a += (long)c << (8 * (7 - i));
             readPosition++;
         }
         return a;
