@@ -45,7 +45,8 @@ internal sealed class CertificateValidator
                 throw new ArgumentException(StringResolver.Decode(-75586074));
             }
             string l = string.Empty;
-            string a = hashAlgorithm.Identifier().Id();
+            // Without tag 0 the parameters take their default hash, the Key03 algorithm.
+            string a = hashAlgorithm != null ? hashAlgorithm.Identifier().Id() : KeyRegistry.Key03.Id();
             if (KeyRegistry.Key03.Id().Equals(a))
             {
                 l = StringResolver.Decode(-75933326);
