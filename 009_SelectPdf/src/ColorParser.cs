@@ -47,7 +47,7 @@ internal abstract class ColorParser
         return name == StringResolver.Decode(-75501138)
             || name == StringResolver.Decode(-75501238)
             || name == StringResolver.Decode(-75501999)
-            || name == StringResolver.Decode(-75573315)
+            || name == StringResolver.Decode(-75501989)
             || name == StringResolver.Decode(-75500659)
             || name == StringResolver.Decode(-75501209)
             || name == StringResolver.Decode(-75622437)
