@@ -747,9 +747,9 @@ internal sealed class DataMatrixEncoder : DrawableElement3
             }
             int num7 = 0;
             // Start offset for this block's check codewords is j + blockCount × num7. From block 8
-            // onward, an explicitly requested 144×144 size uses DataCodeWordsCount / blockCount;
-            // otherwise ErrorCodeWordsCount is used.
-            if (j >= 8 && GetSymbolSize() == SymbolSize.Size144x144)
+            // onward, the 144×144 size, requested or chosen by Auto, uses DataCodeWordsCount /
+            // blockCount; otherwise ErrorCodeWordsCount is used.
+            if (j >= 8 && selectedsize.Rows == 144)
             {
                 num7 = selectedsize.DataCodeWordsCount / blockCount;
             }
