@@ -41,7 +41,7 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
     }
 
     [SecuritySafeCritical]
-    private void PaintText(string text, Font2 font, RenderContext2 state)
+    private void PaintText(ref string text, Font2 font, RenderContext2 state)
     {
         if (text == null)
         {
@@ -71,7 +71,7 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
 
         ArrayList runs = SplitIntoRuns(text, charTypes);
 
-        BuildRunText(text, runs);
+        BuildRunText(ref text, runs);
     }
 
     /// <summary>
@@ -80,7 +80,7 @@ internal sealed partial class DocumentLayout : IGraphicsContext, ITextRenderer2
     /// spaces that followed run i-1 in the source. Example: runs "ab" with 1 space and "cd" with 0
     /// give "cd" + " " + "ab".
     /// </summary>
-    private void BuildRunText(string text, ArrayList runs)
+    private void BuildRunText(ref string text, ArrayList runs)
     {
         PageKey lastRun = null;
 
