@@ -391,9 +391,10 @@ internal sealed class DocumentReader
                     dictionary.MarkDirty();
                     return;
                 }
-                // Names, arrays, streams and dictionaries are wrapped after their own contents are
-                // resolved; any other entry type leaves both the dictionary and the registry
-                // unchanged.
+                // Names, arrays, streams and dictionaries are wrapped, and the wrapper is stored in
+                // _root before their own contents are resolved, so a reference back to this key
+                // from inside them takes the reuse path above; any other entry type leaves both
+                // the dictionary and the registry unchanged.
                 ValueReference wrapped = null;
                 if (entry is PdfName)
                 {
@@ -401,18 +402,18 @@ internal sealed class DocumentReader
                 }
                 else if (entry is ObjectArray2)
                 {
+                    entries[key] = wrapped = new ValueReference(entry);
                     ResolveArray(entry as ObjectArray2);
-                    wrapped = new ValueReference(entry);
                 }
                 else if (entry is PdfStream2)
                 {
+                    entries[key] = wrapped = new ValueReference(entry);
                     ResolveDictionary((PropertyBag3)entry);
-                    wrapped = new ValueReference(entry);
                 }
                 else if (entry is PropertyBag3)
                 {
+                    entries[key] = wrapped = new ValueReference(entry);
                     ResolveDictionary(entry as PropertyBag3);
-                    wrapped = new ValueReference(entry);
                 }
                 if (wrapped != null)
                 {
