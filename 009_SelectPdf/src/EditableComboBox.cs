@@ -1,8 +1,8 @@
 /*
  * Combo box form field whose text may be typed in when the Edit flag is set. Construction sets the
  * Combo flag. WriteFieldData takes the first item as the field's value and caption, paints a frame
- * or outline, writes the item list under "Opt" and, when overridden, draws the chosen text inset
- * into the bounds.
+ * or outline, writes the default appearance (color and font) as LabelRenderer does and, when
+ * overridden, draws the chosen text inset into the bounds.
  */
 using System;
 using System.Drawing;
@@ -57,10 +57,10 @@ internal sealed class EditableComboBox : ItemListControl, IEditable, ILineSource
         var fontResource = app.GetTransform();
         app.WriteCellPlain(fontResource, PaintStyle().GetFormat(), items);
         app.WriteElementContent(DataSource(), items);
-        AddNamedItem("Opt", new TextString(items.ToString()));
+        AddNamedItem(StringResolver.Decode(-75519733), new TextString(items.ToString()));
 
         // System.Collections.Comparer.Default compares strings using the current culture. This
-        // sort runs after the value was chosen and "Opt" was written.
+        // sort runs after the value was chosen, and before RebuildContent writes the options.
         if (Sort()) Array.Sort(Items(), System.Collections.Comparer.Default);
 
         if (HasOverride())
