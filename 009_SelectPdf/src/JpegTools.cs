@@ -17,16 +17,17 @@ internal sealed class ToolDefinition
 
     public async Task<CallResult> InvokeAsync(object input)
     {
-        var invocationId = await WebMcp.yac(this, input ?? new SentinelToken()).ConfigureAwait(false);
+        var invocationId = new TaskCompletionSource<string>(TaskCreationOptions.RunContinuationsAsynchronously);
 
         var tcs =  new TaskCompletionSource<CallResult>(TaskCreationOptions.RunContinuationsAsynchronously);
         EventHandler<CallResult> handler = null;
         handler = (_, response) =>
         {
-            tcs.TrySetResult(response);
+            invocationId.Task.ContinueWith(id => { if (response.Id == id.Result) tcs.TrySetResult(response); }, TaskContinuationOptions.OnlyOnRanToCompletion);
         };
 
         WebMcp.yac(handler);
+        invocationId.TrySetResult(await WebMcp.yac(this, input ?? new SentinelToken()).ConfigureAwait(false));
 
         return await tcs.Task.ConfigureAwait(false);
     }
