@@ -3,7 +3,7 @@
  * display name that falls back to the name when it is null. Changing either value rewrites the
  * owning field's option array: the matching pair is replaced by a new pair, the stored value is
  * updated and the field is marked dirty. The setters use owner and document, which only the
- * four-argument constructor assigns.
+ * four-argument constructor assigns; an item without an owner changes only its own values.
  */
 using System;
 
@@ -74,8 +74,8 @@ internal sealed class NamedItem
         // Setting the current value again changes nothing, and the field is not marked dirty.
         if (this.name != textvalue)
         {
-            PropertyBag3 optiarrayObj = this.owner.GetProperties();
-            if (optiarrayObj.ContainsKey2(StringResolver.Decode(-75578241)))
+            PropertyBag3 optiarrayObj = this.owner?.GetProperties();
+            if (optiarrayObj != null && optiarrayObj.ContainsKey2(StringResolver.Decode(-75578241)))
             {
                 ObjectArray2 optiarr = this.document.WriteObject(optiarrayObj.GetValue(StringResolver.Decode(-75578241))) as ObjectArray2;
                 // The replacement pair keeps the current display name first and puts the new name
@@ -120,8 +120,8 @@ internal sealed class NamedItem
         // display name, and the replacement pair is [new text, name].
         if (this.displayName != text)
         {
-            PropertyBag3 optiarrayObj = this.owner.GetProperties();
-            if (optiarrayObj.ContainsKey2(StringResolver.Decode(-75578241)))
+            PropertyBag3 optiarrayObj = this.owner?.GetProperties();
+            if (optiarrayObj != null && optiarrayObj.ContainsKey2(StringResolver.Decode(-75578241)))
             {
                 ObjectArray2 optiarr = this.document.WriteObject(optiarrayObj.GetValue(StringResolver.Decode(-75578241))) as ObjectArray2;
                 ObjectArray2 parentopti = new ObjectArray2();
