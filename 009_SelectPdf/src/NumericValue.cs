@@ -86,9 +86,10 @@ internal sealed class NumericValue : PdfObject2
 
 	public void SetFloatValue(float value)
 	{
-		// longValue and isLong are left unchanged. The int copy truncates toward zero, so 2.7
-		// gives 2 and -2.7 gives -2.
+		// longValue is left unchanged. The int copy truncates toward zero, so 2.7 gives 2 and -2.7
+		// gives -2.
 		isInt = false;
+		isLong = false;
 		floatValue = value;
 		intValue = (int)value;
 	}
