@@ -26,7 +26,7 @@ namespace SYTAREX.Services
         protected int _intSMTPPort = 25;
         protected string _strSMTPUsername = "notifications@company.example";
         protected string _strSMTPPassword = "<SMTP_PASSWORD>";
-        protected bool _blnSMTPSSL = false;
+        protected bool _blnSMTPSSL = true;
 
         private bool _blnSendAsync = true;
         private bool _blnTryAgianOnFailure = true;

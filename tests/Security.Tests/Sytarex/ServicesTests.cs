@@ -136,6 +136,29 @@ namespace Security.Tests.Sytarex
         }
 
         [Fact]
+        public void MailWithTheDefaultSettingsSendsNoLoginOverAPlainConnection()
+        {
+            var listener = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+            listener.Start();
+            var lines = new List<string>();
+            var server = System.Threading.Tasks.Task.Run(() =>
+            {
+                using (var client = listener.AcceptTcpClient())
+                using (var reader = new System.IO.StreamReader(client.GetStream()))
+                using (var writer = new System.IO.StreamWriter(client.GetStream()) { AutoFlush = true, NewLine = "\r\n" })
+                {
+                    writer.WriteLine("220 mail");
+                    for (string line; (line = reader.ReadLine()) != null; lines.Add(line))
+                        writer.WriteLine(line.StartsWith("EHLO") ? "250-mail\r\n250 AUTH PLAIN" : "502 no");
+                }
+            });
+            new SMTPMail { SMTPServer = "127.0.0.1", SMTPPort = ((System.Net.IPEndPoint)listener.LocalEndpoint).Port, SendAsync = false, MailTo = "inspector@company.example" }.Send();
+            server.Wait(10000);
+            listener.Stop();
+            Assert.DoesNotContain(lines, line => line.StartsWith("AUTH"));
+        }
+
+        [Fact]
         public void RecentFilesAreKeptWithoutAMenu()
         {
             var list = new RecentFileList();
