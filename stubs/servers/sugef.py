@@ -12,7 +12,8 @@ the entities of CICOC come from --datos, a JSON file:
                                  "operaciones": [{"entidad": "BANCO UNO", "tipo": "Consumo",
                                                   "moneda": "Colones", "saldo": 1500000, "atraso": 0}],
                                  "mensaje": "optional: a message the portal shows instead of the report"}},
-     "entidades": {"3101123456": "FINANCIERA EJEMPLO S.A."}}
+     "entidades": {"3101123456": "FINANCIERA EJEMPLO S.A."},
+     "cargasRechazadas": "optional: how many good CICOC document uploads are refused first"}
 
     python3 sugef.py --port 8443 --bccr-port 8444 --datos datos.json
 """
@@ -329,6 +330,9 @@ class Handler(BaseHTTPRequestHandler):
         if ruta == "/cicoc/autorizaciones/cargardocumento":
             archivo = form.get("archivo") or b""
             ok = archivo.startswith(b"%PDF") and len(archivo) <= 3 * 1024 * 1024
+            if ok and datos.get("cargasRechazadas", 0) > 0:
+                datos["cargasRechazadas"] -= 1
+                ok = False
             return self.json({"Ok": ok, "Consecutivo": uuid.uuid4().int % 100000} if ok else {"Ok": False, "Mensaje": "No se ha podido cargar el documento."})
         if ruta == "/cicoc/autorizaciones/validarprimerpaso":
             faltan = [k for k in ("telefono", "correo", "monto", "tasaEfectiva", "tasaNominal", "plazo") if not str(form.get(k, "")).strip()]

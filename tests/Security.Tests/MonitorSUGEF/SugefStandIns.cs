@@ -26,7 +26,7 @@ namespace Security.Tests.MonitorSUGEF
         private readonly List<Process> servers = new List<Process>();
         private static readonly HttpClient client = new HttpClient();
 
-        public SugefStandIns(string personMessage = null)
+        public SugefStandIns(string personMessage = null, int refusedUploads = 0)
         {
             int portal = TestEnv.FreePort(), bccr = TestEnv.FreePort(), backend = TestEnv.FreePort();
             BackendUrl = "http://127.0.0.1:" + backend;
@@ -37,7 +37,8 @@ namespace Security.Tests.MonitorSUGEF
                     [Person] = new { nombre = "ANA", apellido1 = "MORA", apellido2 = "SOTO", mensaje = personMessage,
                                      operaciones = new[] { new { entidad = "BANCO UNO", tipo = "Consumo", moneda = "Colones", saldo = 1500000, atraso = 0 } } }
                 },
-                entidades = new Dictionary<string, string> { ["3101123456"] = "FINANCIERA EJEMPLO S.A." }
+                entidades = new Dictionary<string, string> { ["3101123456"] = "FINANCIERA EJEMPLO S.A." },
+                cargasRechazadas = refusedUploads
             };
             File.WriteAllText(Path.Combine(Folder, "datos.json"), JsonConvert.SerializeObject(datos));
             servers.Add(TestEnv.StartServer("bccr.py", $"--port {bccr}", bccr));

@@ -37,10 +37,10 @@ namespace Security.Tests.MonitorSUGEF
             }
         }
 
-        [Fact]
-        public void CicocFlowSignsInAuthorizesSignsTheDeclarationAndSavesTheReport()
+        [Theory, InlineData(0), InlineData(1)]
+        public void CicocFlowSignsInAuthorizesSignsTheDeclarationAndSavesTheReport(int refusedUploads)
         {
-            using (var standIns = new SugefStandIns())
+            using (var standIns = new SugefStandIns(refusedUploads: refusedUploads))
             {
                 string reqid = (string)standIns.Api(HttpMethod.Post, "/api/request/cicoc", new
                 {

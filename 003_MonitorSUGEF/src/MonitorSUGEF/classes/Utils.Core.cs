@@ -163,7 +163,7 @@ namespace MonitorSUGEF.classes
                 GeneraDocumentoAutorizacionCicoc(request, cicocId, clientConfiguration.TipoAutorizado, clientConfiguration.NombreAutorizado, pSerialNumber);
                 GuardarArchivosCicoc(request, pSerialNumber);
                 string rutaArchivos = ValidarRuta(clientConfiguration.RutaReporteAlmacenamiento);
-                CicocUploadIdentification(driver, Path.Combine(rutaArchivos, request.Identification + "-identificacion.pdf"), pSerialNumber);
+                CicocUploadIdentification(driver, request, Path.Combine(rutaArchivos, request.Identification + "-identificacion.pdf"), pSerialNumber);
                 CicocFillCreditData(driver, request, pSerialNumber);
                 CicocUploadAuthorization(driver, Path.Combine(rutaArchivos, request.Identification + "-autorizacion.pdf"), pSerialNumber);
                 CicocSignAuthorization(driver, pPinValue, pSerialNumber);

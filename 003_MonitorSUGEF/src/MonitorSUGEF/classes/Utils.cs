@@ -529,7 +529,7 @@ internal partial class Utils
         AddLog("CICOC Selenium: representante legal encontrado " + request.RepName, serialNumber);
     }
 
-    private static void CicocUploadIdentification(IWebDriver driver, string filePath, string serialNumber)
+    private static void CicocUploadIdentification(IWebDriver driver, CICOCRequest request, string filePath, string serialNumber)
     {
         AddLog("CICOC Selenium V2: subiendo identificacion", serialNumber);
         if (!File.Exists(filePath))
@@ -567,10 +567,11 @@ internal partial class Utils
                 {
                 }
 
-                // The reload drops the person already searched for. The upload field is retried on
-                // this fresh form, so the caller gets back a form without the earlier search data.
+                // The reload drops the person already searched for, so the person is searched
+                // again before the upload field is retried.
                 driver.Navigate().GoToUrl("https://cic.sugef.fi.cr/CICOC/Autorizaciones/IncluirNuevaAutorizacion");
                 CicocWaitAnyVisible(driver, 10, By.Id("IdentificacionID"), By.Id("IdTipoPersona"));
+                CicocSearchPerson(driver, request, serialNumber);
             }
             catch (NoSuchElementException)
             {
