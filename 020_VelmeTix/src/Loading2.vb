@@ -207,7 +207,7 @@ Public Class Loading2
         Dim data As New NameValueCollection()
         data.Add("action", action)
         If Not _baseURL.StartsWith("http://") And Not _baseURL.StartsWith("https://") Then
-            _baseURL = "http://" & _baseURL
+            _baseURL = "https://" & _baseURL
         End If
         Dim response As Byte() = client.UploadValues(_baseURL, "POST", data)
         Dim respStr As String = System.Text.Encoding.UTF8.GetString(response)

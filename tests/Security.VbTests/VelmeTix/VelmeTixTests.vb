@@ -82,6 +82,23 @@ Namespace VelmeTix
         End Sub
 
         <Fact>
+        Public Sub UpdateUrlWithoutSchemeIsNotAskedOverPlainHttp()
+            Dim port = FreePort()
+            Dim install = NewInstall("1", port, True)
+            Dim ini = IO.Path.Combine(install, "bin", "app.ini")
+            IO.File.WriteAllText(ini, IO.File.ReadAllText(ini).Replace("http://", ""))
+            Using server = TestEnv.StartServer("update.py", $"--port {port} --version 2 --zip {IO.Path.Combine(TestEnv.NewTempDir(), "update.zip")} --user updater --password s3cret", port)
+                Try
+                    Assert.Contains("MoSignature.exe started from " & install, TestEnv.Run(IO.Path.Combine(install, "VelmeTix.exe"), "", workDir:=install).Item2)
+                Finally
+                    server.Kill()
+                    server.WaitForExit()
+                End Try
+            End Using
+            Assert.False(IO.File.Exists(IO.Path.Combine(install, "listUpdate.cfg")))
+        End Sub
+
+        <Fact>
         Public Sub ServerDownWithoutTheProgramSaysItCannotBeDownloaded()
             Dim install = NewInstall("1", FreePort(), False)
             Dim psi As New ProcessStartInfo("mono", """" & IO.Path.Combine(install, "VelmeTix.exe") & """") With {
