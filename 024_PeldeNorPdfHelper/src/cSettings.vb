@@ -134,7 +134,7 @@ Public Class cSettings
 40:         If strValue IsNot Nothing Then objField.SetValue(Me, CTypeDynamic(strValue, objField.FieldType))
 45:     Next
 50:     Watermarks.FromText(ReadSettingFromRegistry("", "WatermarkTemplates", ""))
-60:     Securitys.FromText(ReadSettingFromRegistry("", "SecurityTemplates", ""))
+60:     Securitys.FromText(UnprotectSetting(ReadSettingFromRegistry("", "SecurityTemplates", "")))
 70:     Bates.FromText(ReadSettingFromRegistry("", "BatesTemplates", ""))
 80:     objAutomationList.FromText(ReadSettingFromRegistry("", "AutomationFolders", ""))
 90:     dicBofList.FromString(ReadSettingFromRegistry("", "BofList", ""), vbNewLine)
@@ -165,7 +165,7 @@ L0:
     End Sub
 
     Public Sub SaveSecurityTemplates()
-        WriteSettingToRegistry("", "SecurityTemplates", Securitys.ToText)
+        WriteSettingToRegistry("", "SecurityTemplates", ProtectSetting(Securitys.ToText))
     End Sub
 
     Public Sub SaveBatesTemplates()

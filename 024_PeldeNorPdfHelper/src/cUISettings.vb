@@ -1035,11 +1035,11 @@ Err_Handler:
 
 150:        .blnOpenPassword = ReadSettingFromRegistry("Security", "blnOpenPassword", "0")
 
-160:        .strOpenPassword = ReadSettingFromRegistry("Security", "strOpenPassword", "")
+160:        .strOpenPassword = UnprotectSetting(ReadSettingFromRegistry("Security", "strOpenPassword", ""))
 
 170:        .blnPermissionsPassword = ReadSettingFromRegistry("Security", "blnPermissionsPassword", "0")
 
-180:        .strPermissionsPassword = ReadSettingFromRegistry("Security", "strPermissionsPassword", "")
+180:        .strPermissionsPassword = UnprotectSetting(ReadSettingFromRegistry("Security", "strPermissionsPassword", ""))
 
 190:        .blnAllowAccessibility = ReadSettingFromRegistry("Security", "blnAllowAccessibility", "0")
 
@@ -1143,11 +1143,11 @@ Err_Handler:
 
 150:            WriteSettingToRegistry("Security", "blnOpenPassword", CInt(.blnOpenPassword))
 
-160:            WriteSettingToRegistry("Security", "strOpenPassword", .strOpenPassword)
+160:            WriteSettingToRegistry("Security", "strOpenPassword", ProtectSetting(.strOpenPassword))
 
 170:            WriteSettingToRegistry("Security", "blnPermissionsPassword", CInt(.blnPermissionsPassword))
 
-180:            WriteSettingToRegistry("Security", "strPermissionsPassword", .strPermissionsPassword)
+180:            WriteSettingToRegistry("Security", "strPermissionsPassword", ProtectSetting(.strPermissionsPassword))
 
 190:            WriteSettingToRegistry("Security", "blnAllowAccessibility", CInt(.blnAllowAccessibility))
 

@@ -231,4 +231,23 @@ Done:
 
 	End Function
 
+	''' <summary>
+	''' A value holding passwords, as the settings store it: encrypted for the current user (DPAPI), in Base64.
+	''' </summary>
+	Public Function ProtectSetting(ByVal strValue As String) As String
+		Return Convert.ToBase64String(ProtectedData.Protect(Encoding.UTF8.GetBytes(strValue & ""), Nothing, DataProtectionScope.CurrentUser))
+	End Function
+
+	''' <summary>
+	''' The value that ProtectSetting stored; a value it did not store (plain text saved by an earlier
+	''' version, or none) is returned as it is.
+	''' </summary>
+	Public Function UnprotectSetting(ByVal strValue As String) As String
+		Try
+			Return Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(strValue), Nothing, DataProtectionScope.CurrentUser))
+		Catch
+			Return strValue
+		End Try
+	End Function
+
 End Module

@@ -100,6 +100,7 @@ Public Class PdfHelperTests
             Assert.Equal(DialogResult.OK, frm.DialogResult)
         End Using
 
+        Assert.DoesNotContain("open-secret", CStr(Registry.CurrentUser.OpenSubKey("Software\PeldeNor\PdfHelper").GetValue("SecurityTemplates")))
         objGlobalSettings = ReadSavedSettings()
         Dim objTemplate As cSecurity = objGlobalSettings.Securitys.dicList("Confidential")
         Assert.Equal("owner-secret", objTemplate.strPermissionsPassword)
@@ -112,6 +113,17 @@ Public Class PdfHelperTests
             Assert.True(Find(Of CheckBox)(frm, "chkRestrictPDF").Checked)
             Assert.False(Find(Of CheckBox)(frm, "chkAllowCopy").Checked)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub SharedSecurityPasswordIsKeptButNotStoredAsPlainText()
+        Dim objUI As New cUISettings
+        objUI.ReadUISingleFile()
+        objUI.PDFSecurity.strOpenPassword = "open-secret"
+        objUI.SaveUISingleFile()
+        Assert.NotEqual("open-secret", CStr(Registry.CurrentUser.OpenSubKey("Software\PeldeNor\PdfHelper\Security").GetValue("strOpenPassword")))
+        objUI.ReadUISingleFile()
+        Assert.Equal("open-secret", objUI.PDFSecurity.strOpenPassword)
     End Sub
 
     <Fact>
