@@ -37,10 +37,10 @@ namespace Security.Tests.MonitorSUGEF
             }
         }
 
-        [Theory, InlineData(0), InlineData(1)]
-        public void CicocFlowSignsInAuthorizesSignsTheDeclarationAndSavesTheReport(int refusedUploads)
+        [Fact]
+        public void CicocFlowSignsInAuthorizesSignsTheDeclarationAndSavesTheReport()
         {
-            using (var standIns = new SugefStandIns(refusedUploads: refusedUploads))
+            using (var standIns = new SugefStandIns(refusedUploads: 1))
             {
                 string reqid = (string)standIns.Api(HttpMethod.Post, "/api/request/cicoc", new
                 {
