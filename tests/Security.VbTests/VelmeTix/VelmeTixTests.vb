@@ -39,16 +39,24 @@ Namespace VelmeTix
                 zip.AddEntry("bin/notes.txt", "new")
                 zip.Save(zipPath)
             End Using
+            RunUpdater(install, port, zipPath)
+            Return install
+        End Function
+
+        ''' <summary>
+        ''' Runs the updater of install against update.py on port, serving version 2 with zipPath, and checks
+        ''' that it started the program.
+        ''' </summary>
+        Private Shared Sub RunUpdater(install As String, port As Integer, zipPath As String)
             Using server = TestEnv.StartServer("update.py", $"--port {port} --version 2 --zip {zipPath} --user updater --password s3cret", port)
                 Try
                     Assert.Contains("MoSignature.exe started from " & install, TestEnv.Run(IO.Path.Combine(install, "VelmeTix.exe"), "", workDir:=install).Item2)
-                    Return install
                 Finally
                     server.Kill()
                     server.WaitForExit()
                 End Try
             End Using
-        End Function
+        End Sub
 
         <Fact>
         Public Sub OlderVersionIsUpdatedThenTheProgramStarts()
@@ -70,14 +78,7 @@ Namespace VelmeTix
             Dim port = FreePort()
             Dim install = NewInstall("1", port, True)
             ' The update list names update.zip, which the server fails to send.
-            Using server = TestEnv.StartServer("update.py", $"--port {port} --version 2 --zip {IO.Path.Combine(TestEnv.NewTempDir(), "update.zip")} --user updater --password s3cret", port)
-                Try
-                    Assert.Contains("MoSignature.exe started from " & install, TestEnv.Run(IO.Path.Combine(install, "VelmeTix.exe"), "", workDir:=install).Item2)
-                Finally
-                    server.Kill()
-                    server.WaitForExit()
-                End Try
-            End Using
+            RunUpdater(install, port, IO.Path.Combine(TestEnv.NewTempDir(), "update.zip"))
             Assert.Equal("1", IO.File.ReadAllText(IO.Path.Combine(install, "version.txt")))
         End Sub
 
@@ -87,14 +88,7 @@ Namespace VelmeTix
             Dim install = NewInstall("1", port, True)
             Dim ini = IO.Path.Combine(install, "bin", "app.ini")
             IO.File.WriteAllText(ini, IO.File.ReadAllText(ini).Replace("http://", ""))
-            Using server = TestEnv.StartServer("update.py", $"--port {port} --version 2 --zip {IO.Path.Combine(TestEnv.NewTempDir(), "update.zip")} --user updater --password s3cret", port)
-                Try
-                    Assert.Contains("MoSignature.exe started from " & install, TestEnv.Run(IO.Path.Combine(install, "VelmeTix.exe"), "", workDir:=install).Item2)
-                Finally
-                    server.Kill()
-                    server.WaitForExit()
-                End Try
-            End Using
+            RunUpdater(install, port, IO.Path.Combine(TestEnv.NewTempDir(), "update.zip"))
             Assert.False(IO.File.Exists(IO.Path.Combine(install, "listUpdate.cfg")))
         End Sub
 
