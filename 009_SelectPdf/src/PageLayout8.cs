@@ -1,8 +1,8 @@
 /*
  * Lays out one page of a drawing into a PDF page and carries leftover items to the next page.
- * ComputeBounds trims the page height against row breaks and then shape breaks. It then places
- * every label, annotation and form field whose Y falls inside the page, and a field that would
- * pass the clip height cuts the page just above itself instead. AdjustItemsY then moves the
+ * ComputeBounds trims the page height against row breaks and then shape breaks, and a form field
+ * that would pass the clip height cuts the page just above itself. It then places every label,
+ * annotation and form field whose Y falls inside the cut page. AdjustItemsY then moves the
  * remaining labels up by the page height. Radio groups are tracked in instance fields across
  * calls, so one group can span several pages.
  */
@@ -212,6 +212,22 @@ internal sealed class PageLayout8 : PageLayoutEngine2
 					{
 						rectangleF.Height = shapeHeight;
 					}
+				}
+			}
+		}
+		// A form field that reaches past the clip height ends the page just above itself: 0.01
+		// above for layers and fonts, exactly at its Y for brushes. Every such cut is taken here,
+		// before anything is placed, so labels, annotations and fields below the lowest cut wait
+		// for the next page, and the loops below cut no further.
+		SizeF fieldClip = page.GetCurrentRecord().GetClipSize();
+		foreach (ArrayList fields in new ArrayList[] { GetOwner().Layers(), GetOwner().Fonts(), GetOwner().Brushes() })
+		{
+			foreach (ChartElement field in fields ?? new ArrayList())
+			{
+				RectangleF fieldArea = field.GetBounds();
+				if (position.Y <= fieldArea.Y && rectangleF.Height + position.Y >= fieldArea.Y && fieldArea.Y + fieldArea.Height > fieldClip.Height + position.Y)
+				{
+					rectangleF.Height = fieldArea.Y - ((fields == GetOwner().Brushes()) ? 0f : 0.01f) - position.Y;
 				}
 			}
 		}
