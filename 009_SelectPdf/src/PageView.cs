@@ -208,8 +208,10 @@ if (targetPage == null)
 {
 throw new Exception(StringResolver.Decode(-75901179));
 }
-// Page, region source and builder page are updated together so all three refer to the same page.
+// Page, region source and builder page are updated together so all three refer to the same page,
+// and the region takes the given bounds on it.
 this.page = targetPage;
+this.region.SetBounds(bounds);
 this.region.AttachSource(targetPage);
 this.region.GetBuilder().AttachPage(targetPage);
 }
