@@ -184,15 +184,14 @@ internal struct AffineMatrix2
       return result*Math.Max(dia1, dia2);
     }
 
-    public Point Transform(Point point) {
+    public PointD Transform(PointD point) {
       double b, a = point.X;
       double c, d = point.Y;
 
       b = a*M11() + d*M21() + OffsetX();
       c = a*M12() + d*M22() + OffsetY();
 
-      // Casting truncates toward zero, so 2.7 becomes 2 and -2.7 becomes -2.
-      return new Point((int)b, (int)c);
+      return new PointD(b, c);
     }
 
     /// <summary>Returns the hash code for this instance.</summary>

@@ -82,9 +82,8 @@ internal sealed class ElementSet2
 
     internal void ApplyTo(AffineMatrix2 matrix)
     {
-        // The settings are converted to Point, transformed, and converted back to PointD. Each
-        // item is then visited with the same matrix.
-        SetSettings((PointD)matrix.Transform((Point)GetSettings()));
+        // The settings are transformed, then each item is visited with the same matrix.
+        SetSettings(matrix.Transform(GetSettings()));
         checked
         {
             foreach (PathItem item in GetItems())

@@ -64,14 +64,13 @@ internal sealed class PointTriple : PathItem
   }
 
   /// <summary>
-  /// Transforms in place, each point independently, through a conversion to System.Drawing.Point
-  /// and back to PointD. The stored points change and no new item is made, so clone first to keep
-  /// the original.
+  /// Transforms in place, each point independently. The stored points change and no new item is
+  /// made, so clone first to keep the original.
   /// </summary>
   public override void Visit(AffineMatrix2 matrix)
   {
-    this.SetStartPoint((PointD) matrix.Transform((Point) this.GetStartPoint()));
-    this.SetMidPoint((PointD) matrix.Transform((Point) this.GetMidPoint()));
-    this.SetEndPoint((PointD) matrix.Transform((Point) this.GetEndPoint()));
+    this.SetStartPoint(matrix.Transform(this.GetStartPoint()));
+    this.SetMidPoint(matrix.Transform(this.GetMidPoint()));
+    this.SetEndPoint(matrix.Transform(this.GetEndPoint()));
   }
 }

@@ -37,8 +37,8 @@ internal sealed class PointPair : PathItem {
     /// clone it first if the untransformed points are still needed.
     /// </summary>
     public override void Visit(AffineMatrix2 matrix) {
-        this.Start((PointD)matrix.Transform((System.Drawing.Point)this.Start()));
-        this.End((PointD)matrix.Transform((System.Drawing.Point)this.End()));
+        this.Start(matrix.Transform(this.Start()));
+        this.End(matrix.Transform(this.End()));
     }
     private PointD start;
     private PointD end;
