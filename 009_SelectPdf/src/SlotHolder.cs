@@ -27,6 +27,6 @@ internal sealed class SlotHolder : PathItem
 
     public override void Visit(AffineMatrix2 matrix)
     {
-        SetSlot((PointD)matrix.Transform((Point)GetSlot()));
+        SetSlot(matrix.Transform(GetSlot()));
     }
 }
