@@ -17,9 +17,8 @@ internal sealed class RowTransformSource : LayoutItem
 	private static LayoutSlot TransformSlot(AffineMatrix2 a, LayoutSlot c)
 	{
 		LayoutSlot slot = new LayoutSlot(c.Level());
-		// The new slot gets only the source slot's level and its transformed position, which
-		// passes through Point on the way.
-		slot.Bounds((PointD)a.Transform((Point)c.Bounds()));
+		// The new slot gets only the source slot's level and its transformed position.
+		slot.Bounds(a.Transform(c.Bounds()));
 		return slot;
 	}
 
