@@ -1087,8 +1087,15 @@ internal sealed partial class RasterOps
 			GetValue(tcd.GetCompressor().GetClassIds(), k, ref tileIndex);
 			if (list[tileIndex] == 1 && !flag)
 			{
-				List<int> collection2 = new List<int>();
-				tcd.GetChains().Add(value, new List<int>(collection2) { tileIndex });
+				if (tcd.GetChains().ContainsKey(value))
+				{
+					tcd.GetChains()[value].Add(tileIndex);
+				}
+				else
+				{
+					List<int> collection2 = new List<int>();
+					tcd.GetChains().Add(value, new List<int>(collection2) { tileIndex });
+				}
 			}
 		}
 		PrepareBlock(tcd.GetCompressor());
