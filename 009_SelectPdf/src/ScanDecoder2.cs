@@ -348,10 +348,10 @@ internal sealed class ScanDecoder2 : ArrangementBase
 		int contextRetained = this.flags.GetValue(StringResolver.Decode(-75931522));
 		if (!huffman && contextRetained == 1)
 		{
-			this.genericContext = this.genericContext.aqlz();
+			this.genericContext = aghr.IsMatchModel().aqlz();
 			if (refinementAggregate == 1)
 			{
-				this.refinementContext = this.refinementContext.aqlz();
+				this.refinementContext = aghr.IsRepModel().aqlz();
 			}
 		}
 		aght.FinishReading();
