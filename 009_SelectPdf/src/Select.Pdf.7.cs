@@ -1377,8 +1377,8 @@ public sealed partial class FormDataManager : ScriptSession
                                         if (part != StringResolver.Decode(-75684059) && part != StringResolver.Decode(-75670783) && part != StringResolver.Decode(-75671065))
                                             token = token + StringResolver.Decode(-75665965) + part;
                                     }
-                                    items.Add(token);
                                 }
+                                items.Add(token);
                             }
                         }
                     }
