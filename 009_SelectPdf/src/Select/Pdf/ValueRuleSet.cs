@@ -53,11 +53,11 @@ namespace Select.Pdf
 					}
 					else if (register.IsFourthFlagSet())
 					{
-						firstX += (double)delta;
+						firstX = delta;
 					}
 					else
 					{
-						firstX = delta;
+						firstX += (double)delta;
 					}
 					continue;
 				}
