@@ -148,8 +148,8 @@ namespace SelectPdf
                 // The shorter overloads pass RectangleF.Empty, which is handed to the builder
                 // unchanged. pageIndex still chooses the page the signature is attached to.
                 signature.SetBounds(bounds);
-                signature.SetLocation(reason);
-                signature.SetReason(location);
+                signature.SetLocation(location);
+                signature.SetReason(reason);
                 signature.SetSignerName(contactInfo);
                 if (timeStampAuthority != null)
                 {
