@@ -1112,20 +1112,19 @@ internal sealed class TextRunFormatter
                     value = (char)Convert.ToInt32(StringResolver.Decode(-75520415), 16);
                     handledText += value.ToString();
                     break;
-                // Any character not listed arrives here. The check uses the whole input text as
-                // the key of the font's name-to-code map, which for MeasureWidth's one-character
-                // calls is that character. When the key is found, the result is set to the text
-                // itself; otherwise it is set to one fallback code.
+                // Any character not listed arrives here. The character is the key of the font's
+                // name-to-code map. When the key is found, the character itself is appended;
+                // otherwise one fallback code is appended.
                 default:
-                    if (font.GetNameToCodeMap().ContainsKey(text))
+                    if (font.GetNameToCodeMap().ContainsKey(character.ToString()))
                     {
-                        handledText = text;
+                        handledText += character.ToString();
                     }
                     else
                     {
                         // The fallback parses the same decoded hex string as the U+2708 case.
                         value = (char)Convert.ToInt32(StringResolver.Decode(-75511587), 16);
-                        handledText = value.ToString();
+                        handledText += value.ToString();
                     }
 
                     break;
