@@ -430,7 +430,7 @@ internal sealed class TextShaper2 {
             if (Environment.Version.Major == 2)
             {
                 hr = IntPtr.Size == 8
-                    ? UniscribeNative2.ScriptItemize(text, text.Length, maxItems, ref control, ref state, items[0], ref count)
+                    ? UniscribeNative2.ScriptItemize(text, text.Length, maxItems, ref control, ref state, items, ref count)
                     : UniscribeNative2.ScriptItemize(text, text.Length, maxItems, ref control, ref state, ref items[0], ref count);
             }
             else

@@ -35,7 +35,7 @@ internal sealed class UniscribeNative2 {
         int cMaxItems,
         ref ScriptDirection psControl,
         ref ScriptStateBits psState,
-        ScriptItem pItems,
+        [In, Out] ScriptItem[] pItems,
         ref int pcItems
     );
 
