@@ -403,7 +403,7 @@ internal abstract class WidgetAnnotation : PropertyNode
             dchtAppearance.GetProperties().SetEntry(StringResolver.Decode(-75685735), new ValueReference(dchtField));
 
             // Update the list of the field's appearances.
-            dchtAppearanceArray.Remove((PdfObject2)new ValueReference(dchtAppearance));
+            dchtAppearanceArray.Add((PdfObject2)new ValueReference(dchtAppearance));
             
             // Add the list as a new entry.
             dchtField.GetDocumentNode().SetEntry(StringResolver.Decode(-75575491), (PdfObject2)dchtAppearanceArray);
