@@ -412,8 +412,8 @@ internal abstract class WidgetAnnotation : PropertyNode
 
 	/// <summary>
 	/// On a page this removes the model from the annotation list. On a field it follows the same
-	/// dictionary steps as AttachAnnotation: it writes the link to the field, appends a reference
-	/// to the model to the field's array, and stores the array.
+	/// dictionary steps as AttachAnnotation: it writes the link to the field, removes the reference
+	/// to the model from the field's array, and stores the array.
 	/// </summary>
 	internal void DetachAnnotation(DocumentCanvas dchtDocument, ContentElement dchtAppearance) {
         if (dchtDocument is PdfPage4)
@@ -437,7 +437,7 @@ internal abstract class WidgetAnnotation : PropertyNode
             dchtAppearance.GetProperties().SetEntry(StringResolver.Decode(-75685735), new ValueReference(dchtField));
 
             // Update the list of the field's appearances.
-            dchtAppearanceArray.Add((PdfObject2)new ValueReference(dchtAppearance));
+            dchtAppearanceArray.Remove((PdfObject2)new ValueReference(dchtAppearance));
 
             // Add the list as a new entry.
             dchtField.GetDocumentNode().SetEntry(StringResolver.Decode(-75575491), (PdfObject2)dchtAppearanceArray);
