@@ -688,15 +688,15 @@ internal struct ColorValue
     }
 
     /// <summary>
-    /// Channels go in as 0–255 numbers, not as the 0–1 fractions used in the operator strings.
+    /// Channels go in as the same 0–1 fractions used in the operator strings.
     /// </summary>
     internal PdfArray ToComponents()
     {
         PdfArray components = new PdfArray();
 
-        components.AddItem(new DoubleOperand((double)GetRedByte()));
-        components.AddItem(new DoubleOperand((double)GetGreenByte()));
-        components.AddItem(new DoubleOperand((double)GetBlueByte()));
+        components.AddItem(new DoubleOperand(GetRedByte() / 255.0));
+        components.AddItem(new DoubleOperand(GetGreenByte() / 255.0));
+        components.AddItem(new DoubleOperand(GetBlueByte() / 255.0));
         return components;
     }
 

@@ -165,8 +165,8 @@ internal sealed class DeferredNode : DocumentNode
             {
                 return result;
             }
-            // Each component is truncated toward zero before the byte cast, so 200.7 becomes 200.
-            result = new ColorValue((byte)(float)red, (byte)(float)green, (byte)(float)blue);
+            // Each 0-1 component is scaled by 255 and truncated toward zero, so 0.5 becomes 127.
+            result = new ColorValue((byte)((float)red * 255f), (byte)((float)green * 255f), (byte)((float)blue * 255f));
         }
         return result;
     }
@@ -190,12 +190,12 @@ internal sealed class DeferredNode : DocumentNode
 
     private void WriteColor(ColorValue value)
     {
-        // Writes the colour back as a three-integer array under the same key ReadColor reads.
-        PdfArray components = new PdfArray(new int[]
+        // Writes the colour back as a three-number 0-1 array under the same key ReadColor reads.
+        PdfArray components = new PdfArray(new float[]
         {
-            value.GetRedByte(),
-            value.GetGreenByte(),
-            value.GetBlueByte()
+            value.GetRedByte() / 255f,
+            value.GetGreenByte() / 255f,
+            value.GetBlueByte() / 255f
         });
         this.ToBase()[StringResolver.Decode(-75684922)] = components;
     }
