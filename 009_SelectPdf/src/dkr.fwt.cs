@@ -1,10 +1,10 @@
 /*
  * Builds the array that ChartPlot connects to itself: a leading decoded name, then the title or a
  * default name, then an entry chosen by the type of source, and, when axis is set, a reference to
- * the axis curve after its dictionary is filled with fixed entries. The constructor and every
- * setter call ApplyParameters, which holds a shared lock while it reuses a cached link target or
- * builds a new array and connects it. Separately, the stream replaces its content with
- * BuildPayload's bytes whenever it raises a change.
+ * the axis curve after its dictionary is filled with fixed entries, or else to the stream. The
+ * constructor and every setter call ApplyParameters, which holds a shared lock while it reuses a
+ * cached link target or builds a new array and connects it. Separately, the stream replaces its
+ * content with BuildPayload's bytes whenever it raises a change.
  */
 using System;
 
@@ -323,14 +323,14 @@ internal sealed class ChartPlot : DevToolsSessionBase, ISource
 			}
 			else
 			{
-				// Without an axis, no curve reference is added and the array ends after the source
-				// entry. The stream instead gets the numeric 4 entry, a {0, 1} array and four
-				// 0-to-1 pairs.
+				// Without an axis, the stream takes the curve's place: it gets the numeric 4 entry,
+				// a {0, 1} array and four 0-to-1 pairs, and a reference to it ends the array.
 				float[] dec1 = new float[] { 0f, 1f };
 				float[] dec4 = new float[] { 0f, 1f, 0f, 1f, 0f, 1f, 0f, 1f };
 				stream.SetEntry(StringResolver.Decode(-75501956), new NumericValue(4));
 				stream.SetEntry(StringResolver.Decode(-75502077), new ObjectArray2(dec1));
 				stream.SetEntry(StringResolver.Decode(-75501205), new ObjectArray2(dec4));
+				clz.Add(new ValueReference(stream));
 			}
 		}
 		return clz;
