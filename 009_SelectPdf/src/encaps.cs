@@ -669,9 +669,10 @@ internal class BufferedPayload : NamedObjectTable, PdfOwnedObject, IDisposable, 
 
 	/// <summary>
 	/// Walks the codecs from last added to first, skipping nulls and codecs whose CompressionFormat
-	/// is 0. Each remaining codec compresses the previous output, and its filter name is recorded
-	/// in that order, so codecs [A, B] compress with B, then A, and record [B, A]. If every codec
-	/// is skipped, an empty array is still stored.
+	/// is 0. Each remaining codec compresses the previous output, and its filter name is put in
+	/// front of those recorded so far, so codecs [A, B] compress with B, then A, and record [A, B],
+	/// the order in which a reader decodes them. If every codec is skipped, an empty array is still
+	/// stored.
 	/// </summary>
 	private byte[] EncodeWithCodecs(byte[] a)
 	{
@@ -684,7 +685,7 @@ internal class BufferedPayload : NamedObjectTable, PdfOwnedObject, IDisposable, 
 				CodecBase codec = this.GetItems()[i];
 				if (codec != null && codec.CompressionFormat() != 0)
 				{
-					filters.AddItem(this.ToKey(codec.FilterName()));
+					filters.InsertItem(0, this.ToKey(codec.FilterName()));
 					array = codec.CompressBytes(array);
 				}
 			}
