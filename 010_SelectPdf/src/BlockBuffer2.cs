@@ -57,9 +57,9 @@ internal sealed class BlockBuffer2
 		// kept, leaving bufferPos at 8.
 		int gapLength = buffer.Length - bufferPos;
 
-		// The comparison is strict, so input that exactly fills the gap stays buffered, and the
-		// next call, finding a gap of zero, flushes it first.
-		if (length > gapLength)
+		// Input that exactly fills the gap is encoded at once, so the buffer is never left full
+		// and PutByte always has room for its byte.
+		if (length >= gapLength)
 		{
 			Array.Copy(input, inOffset, buffer, bufferPos, gapLength);
 
