@@ -288,7 +288,7 @@ namespace SYTAREX.Services
             {
                 return (DateTimeOffset)DateFromValue(SafeDataCaster.ToInt(Value, 0));
             }
-            return (DateTimeOffset)System.DateTime.MinValue;
+            return DateTimeOffset.MinValue;
         }
 
 

@@ -28,6 +28,24 @@ namespace Security.Tests.Sytarex
             Assert.Equal(new DateTime(2024, 3, 5), SafeDataCaster.ToDate(new DateTime(2024, 3, 5, 14, 30, 0)).DateTime);
         }
 
+        [Fact]
+        public void NoDateGivesTheMinimumOffsetInAZoneAheadOfUtc()
+        {
+            var tz = Environment.GetEnvironmentVariable("TZ");
+            Environment.SetEnvironmentVariable("TZ", "Asia/Tokyo");
+            TimeZoneInfo.ClearCachedData();
+            try
+            {
+                Assert.Equal(DateTimeOffset.MinValue, SafeDataCaster.ToDateTimeOffset(null));
+                Assert.Equal(DateTimeOffset.MinValue, SafeDataCaster.ToDateTimeOffset("2024-03-05"));
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("TZ", tz);
+                TimeZoneInfo.ClearCachedData();
+            }
+        }
+
         public class Sample
         {
             public int Count { get; set; }
