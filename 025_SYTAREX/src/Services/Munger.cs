@@ -283,7 +283,7 @@ namespace SYTAREX.Services {
 
           pairKeys.Add(key);
         } else
-          outputPattern = outputPattern + part;
+          outputPattern = outputPattern + Regex.Escape(part);
       }
 
       var m = Regex.Match(_input, outputPattern);

@@ -220,5 +220,14 @@ namespace Security.Tests.Sytarex
             // NotIn drops repeats, CSV leads with a comma.
             Assert.Equal(",b,a", new UUIDList("b", "a", "b", "c").NotIn(new UUIDList("c")).CSV());
         }
+
+        [Fact]
+        public void PatternTextBetweenKeysIsMatchedLiterally()
+        {
+            var parts = new PatternMatcherDictionary("{name} ({size}).{ext}", "Weld 7 (2 mm).csv");
+            Assert.Equal("Weld 7", parts["name"]);
+            Assert.Equal("2 mm", parts["size"]);
+            Assert.Equal("csv", parts["ext"]);
+        }
     }
 }
