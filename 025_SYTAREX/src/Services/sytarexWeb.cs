@@ -85,7 +85,7 @@ namespace SYTAREX.Services
             try
             {
                 var URL = "http://translate.google.com/translate_t?text=" +
-                          SourceString +
+                          Uri.EscapeDataString(SourceString) +
                           "&langpair=" +
                           LangPairConst(langPair);
 

@@ -209,6 +209,38 @@ namespace Security.Tests.Sytarex
         }
 
         [Fact]
+        public void TranslationSendsTheWholeTextInTheQuery()
+        {
+            // A local listener stands in as the web proxy, so no request leaves the machine.
+            var listener = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+            listener.Start();
+            string requestLine = null;
+            var proxy = System.Threading.Tasks.Task.Run(() =>
+            {
+                using (var client = listener.AcceptTcpClient())
+                using (var reader = new System.IO.StreamReader(client.GetStream()))
+                {
+                    requestLine = reader.ReadLine();
+                    var reply = System.Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK\r\nContent-Length: 0\r\nConnection: close\r\n\r\n");
+                    client.GetStream().Write(reply, 0, reply.Length);
+                }
+            });
+            var defaultProxy = System.Net.WebRequest.DefaultWebProxy;
+            System.Net.WebRequest.DefaultWebProxy = new System.Net.WebProxy("127.0.0.1", ((System.Net.IPEndPoint)listener.LocalEndpoint).Port);
+            try
+            {
+                sytarexWeb.Translate("Weld #7 & crack + pit", sytarexWeb.LangPair.EnglishToGerman);
+                proxy.Wait(10000);
+            }
+            finally
+            {
+                System.Net.WebRequest.DefaultWebProxy = defaultProxy;
+                listener.Stop();
+            }
+            Assert.Contains("?text=Weld%20%237%20%26%20crack%20%2B%20pit&langpair=en%7Cde ", requestLine);
+        }
+
+        [Fact]
         public void CsvLinesSplitAtTheFirstCommaAndTrim()
         {
             var dictionary = new Dictionary<string, string>();
