@@ -1,7 +1,7 @@
 /// <summary>
 /// Multiplies a point by a scalar using signed digits, each packing a signed value in the upper 16
 /// bits and a doubling count in the lower 16. The digits run from most significant down, each
-/// combining the result with the normalized point or its Copy, then doubling.
+/// combining the result with the normalized point or its negation, then doubling.
 /// </summary>
 internal sealed class SignedWindowMultiplier : InterpolatorBase
 {
@@ -9,7 +9,7 @@ internal sealed class SignedWindowMultiplier : InterpolatorBase
 	{
 		int[] digits = MathUtil.ToSignedDigits(k);
 		FieldElement2 positive = point.Normalize();
-		FieldElement2 negative = positive.Copy();
+		FieldElement2 negative = positive.Negate();
 		FieldElement2 result = point.GetCurve().GetInfinity();
 		int i = digits.Length;
 		while ((i = i - 1) >= 0)
