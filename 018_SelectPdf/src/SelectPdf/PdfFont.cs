@@ -75,7 +75,7 @@ namespace SelectPdf
             }
             set
             {
-                this.nativeFont.SetWordWrap(value);
+                this.nativeFont.SetUnderline(value);
             }
         }
 
