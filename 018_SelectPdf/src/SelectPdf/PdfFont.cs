@@ -87,7 +87,7 @@ namespace SelectPdf
             }
             set
             {
-                this.nativeFont.SetBold(value);
+                this.nativeFont.SetStrikethrough(value);
             }
         }
 
