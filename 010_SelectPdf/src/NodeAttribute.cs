@@ -22,7 +22,7 @@ internal sealed class NodeAttribute : ElementBuilder
 	public NodeAttribute SetHint(TextValue value)
 	{
 		NodeAttribute self = this;
-		AttributeKey key = AttributeKey.afjl;
+		AttributeKey key = AttributeKey.afjm;
 		TextValue entry = value;
 		// The cast needs fuj to return a NodeAttribute, which lets setters chain; any other return
 		// type throws InvalidCastException.
@@ -40,7 +40,7 @@ internal sealed class NodeAttribute : ElementBuilder
 	public NodeAttribute SetLabel(TextValue value)
 	{
 		NodeAttribute self = this;
-		AttributeKey key = AttributeKey.afjm;
+		AttributeKey key = AttributeKey.afjl;
 		TextValue entry = value;
 		NodeAttribute result = (NodeAttribute)self.fuj(key, entry);
 		return result;
