@@ -88,14 +88,14 @@ internal sealed class ConfigurationBuilder : FluentBuilderBase
     }
 
     /// <summary>
-    /// Null styles are ignored. A positive index is passed to Extensions.InsertItem; 0 or a
+    /// Null styles are ignored. An index of 0 or more is passed to Extensions.InsertItem; a
     /// negative index appends, which is how SetLabelStyle's -1 adds to the end.
     /// </summary>
     public override FluentBuilderBase SetLabelStyleAt(int index, PropertyBag style)
     {
         if (style != null)
         {
-            if (index > 0)
+            if (index >= 0)
             {
                 Extensions.InsertItem<PropertyBag>(entries, index, style);
             }
