@@ -21,8 +21,8 @@ using System.IO;
 internal sealed class DataMatrixEncoder : DrawableElement3
 {
     /// <summary>
-    /// Requested encoding mode. DataEncoded overwrites Auto with the mode it detects, so after one
-    /// encode this field holds a concrete mode.
+    /// Requested encoding mode. DataEncoded detects a concrete mode for each encode and keeps this
+    /// field as requested.
     /// </summary>
     private EncodingMode2 barcodeevaluationmode;
 
@@ -873,8 +873,9 @@ internal sealed class DataMatrixEncoder : DrawableElement3
     private byte[] DataEncoded(byte[] datatoencode)
     {
         // In Auto or ASCIINumeric mode the bytes are scanned first. All digits, which includes
-        // empty input, selects ASCIINumeric; anything else selects ASCII. The choice is stored as
-        // the encoding mode.
+        // empty input, selects ASCIINumeric; anything else selects ASCII. The choice is used for
+        // this encode only.
+        EncodingMode2 encodingMode = this.GetEncodingMode();
         if (this.GetEncodingMode() == EncodingMode2.Auto || this.GetEncodingMode() == EncodingMode2.ASCIINumeric)
         {
             var array = datatoencode;
@@ -912,10 +913,10 @@ internal sealed class DataMatrixEncoder : DrawableElement3
             {
                 throw new EncodingException(StringResolver.Decode(-75512738));
             }
-            this.SetEncodingMode(mode);
+            encodingMode = mode;
         }
         byte[] result = null;
-        switch (this.GetEncodingMode())
+        switch (encodingMode)
         {
             case EncodingMode2.ASCII:
                 // ASCII still pairs runs of digits itself, so mixed text keeps the compact
