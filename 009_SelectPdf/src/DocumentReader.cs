@@ -283,9 +283,10 @@ internal sealed class DocumentReader
     /// <summary>
     /// Scans from the start in 1024-byte chunks, decoded with Encoding.Default, and returns the
     /// offset 8 characters after the marker's first occurrence. After the first chunk, each read
-    /// begins 5 bytes before the previous read ended, and chunkStart records where the current
-    /// chunk began. Example: the first read covers bytes 0 to 1023 without a hit, so chunkStart
-    /// becomes 1019. A hit at index 10 in the next read gives 1029, which is returned as 1037.
+    /// begins markerLength bytes before the previous read ended, so a marker across two chunks is
+    /// whole in the second, and chunkStart records where the current chunk began. Example: the
+    /// first read covers bytes 0 to 1023 without a hit, so chunkStart becomes 1016. A hit at index
+    /// 10 in the next read gives 1026, which is returned as 1034.
     /// Throws when no chunk contains the marker, and rewinds the stream to 0 otherwise.
     /// </summary>
     private long FindXrefOffset()
@@ -298,9 +299,9 @@ internal sealed class DocumentReader
         while (index < 0L && position < _stream.Length - 1L)
         {
             buffer = new byte[1024];
-            if (position - 5L > 0L)
+            if (position - markerLength > 0L)
             {
-                position -= 5L;
+                position -= markerLength;
             }
             _stream.Position = position;
             _stream.Read(buffer, 0, buffer.Length);
@@ -308,7 +309,7 @@ internal sealed class DocumentReader
             position = _stream.Position;
             if (index < 0L)
             {
-                chunkStart = position - 5L;
+                chunkStart = position - markerLength;
             }
             else
             {
