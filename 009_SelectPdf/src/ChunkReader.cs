@@ -75,11 +75,11 @@ internal sealed class ChunkReader
 				}
 				int type = this.reader.ReadInt32();
 				// A length of 0 means the box runs to the end. Its length is recomputed from the
-				// current position, and the scan stops after it.
+				// box start, and the scan stops after it.
 				if (length == 0)
 				{
 					done = true;
-					length = this.reader.ReadAll() - this.reader.GetPosition();
+					length = this.reader.ReadAll() - position;
 				}
 				else
 				{
@@ -162,8 +162,8 @@ internal sealed class ChunkReader
 	public bool RecordChunk(long a, int c, long e)
 	{
 		// The recorded offset is the reader position after length and type, which is where the
-		// content starts, not the box start a. For example, a box at 40 is recorded as 48, while
-		// the size keeps the full length c.
+		// content starts, not the box start a. For example, a box at 40 with length 25 is recorded
+		// as 48 with size 17, the content that follows the header.
 		int value = this.reader.GetPosition();
 		if (this.offsets == null)
 		{
@@ -174,7 +174,7 @@ internal sealed class ChunkReader
 		{
 			this.sizes = new List<object>(10);
 		}
-		this.sizes.Add(c);
+		this.sizes.Add((int)a + c - value);
 		return true;
 	}
 
