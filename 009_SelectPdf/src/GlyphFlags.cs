@@ -35,7 +35,6 @@ internal sealed class GlyphFlags {
 		// Only the low six bits are kept, so the code unit is 0–63; symbol 85 gives 21.
 		this.codeUnit = symbol & 63;
 		this.isItalic = ((symbol & 64) == 64);
-		// Mask 80 is bits 64 and 16, so underline implies italic; 85 & 80 is 80, which sets both.
-		isUnderline = ((symbol & 80) == 80);
+		isUnderline = ((symbol & 128) == 128);
 	}
 }
