@@ -414,12 +414,13 @@ internal sealed class LineAnnotation : Annotation3
                 if (borderDictionary.ContainsKey2(StringResolver.Decode(-75684883)))
                 {
                     ObjectArray2 dashArray = borderDictionary.GetValue(StringResolver.Decode(-75684883)) as ObjectArray2;
-                    // Only the first dash value is kept. The stored array is rewritten in place to
-                    // hold it twice, so a stored [3 5] becomes [3 3] and the dash length is 3.
+                    // The stored array is refilled with its first two values (a lone value is
+                    // repeated), so a stored [3 5] stays [3 5] and the dash length is 3.
                     int dashLength = ((NumericValue)dashArray[0]).IntValue();
+                    int gapLength = dashArray.GetCount() > 1 ? ((NumericValue)dashArray[1]).IntValue() : dashLength;
                     dashArray.Clear();
                     dashArray.Insert(0, new NumericValue(dashLength));
-                    dashArray.Insert(1, new NumericValue(dashLength));
+                    dashArray.Insert(1, new NumericValue(gapLength));
                     result.SetDashLength(dashLength);
                 }
             }
