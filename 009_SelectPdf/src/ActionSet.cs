@@ -172,9 +172,9 @@ public sealed class ActionSet
         // checked again on their own.
         if (GetLeftBorder() != null && GetRightBorder() != null)
         {
-            // Starts from the cached black pen and replaces it with a pen in the border's own
+            // Starts from a new black pen and replaces it with a pen in the border's own
             // color when that color is not empty.
-            Pen2 pen = ColorBrushCache2.BlackBrush();
+            Pen2 pen = new Pen2(new DeviceColor(Color.Black));
             if (GetLeftBorder().Visibility() != Visibility.Hidden)
             {
                 if (!GetLeftBorder().Color().IsEmpty())
@@ -197,7 +197,7 @@ public sealed class ActionSet
             }
             if (GetRightBorder().Visibility() != Visibility.Hidden)
             {
-                pen = ColorBrushCache2.BlackBrush();
+                pen = new Pen2(new DeviceColor(Color.Black));
                 if (!GetRightBorder().Color().IsEmpty())
                 {
                     pen = new Pen2(GetRightBorder().Color());
@@ -214,7 +214,7 @@ public sealed class ActionSet
             }
             if (GetTopBorder() != null && GetTopBorder().Visibility() != Visibility.Hidden)
             {
-                pen = ColorBrushCache2.BlackBrush();
+                pen = new Pen2(new DeviceColor(Color.Black));
                 if (!GetTopBorder().Color().IsEmpty())
                 {
                     pen = new Pen2(GetTopBorder().Color());
@@ -234,7 +234,7 @@ public sealed class ActionSet
             {
                 // As for the other sides, the bottom pen falls back to black when the bottom
                 // border's color is empty.
-                pen = ColorBrushCache2.BlackBrush();
+                pen = new Pen2(new DeviceColor(Color.Black));
                 if (!GetBottomBorder().Color().IsEmpty())
                 {
                     pen = new Pen2(GetBottomBorder().Color());

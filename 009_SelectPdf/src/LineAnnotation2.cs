@@ -75,9 +75,8 @@ internal sealed class LineAnnotation2 : TextElement3
     internal void Draw(PdfPage4 page, RectangleF bounds)
     {
         Pen2 pen = null;
-        // With no border color a shared black pen from the cache is used; otherwise a new pen in
-        // the border color is made.
-        pen = ((Border() == DeviceColor.GetEmpty()) ? ColorBrushCache2.BlackBrush() : new Pen2(Border()));
+        // With no border color a new black pen is made; otherwise a new pen in the border color.
+        pen = ((Border() == DeviceColor.GetEmpty()) ? new Pen2(new DeviceColor(Color.Black)) : new Pen2(Border()));
         pen.DashScale(LineWidth());
         page.GetCurrentRecord().aonl(pen, bounds.Location, new PointF(bounds.Width + bounds.X, bounds.Height + bounds.Y));
     }
