@@ -139,13 +139,13 @@ internal sealed class Margins2 : ICloneable
     }
 
     /// <summary>
-    /// Returns true as soon as any single side is 0, e.g. (5,0,5,5) counts as zero.
+    /// Returns true only when all four sides are 0, e.g. (5,0,5,5) does not count as zero.
     /// </summary>
     public bool IsZero()
     {
-        if (this.Top() == 0f) return true;
-        if (this.Left() == 0f) return true;
-        if (this.Right() == 0f) return true;
+        if (this.Top() != 0f) return false;
+        if (this.Left() != 0f) return false;
+        if (this.Right() != 0f) return false;
         return this.Bottom() == 0f;
     }
 
