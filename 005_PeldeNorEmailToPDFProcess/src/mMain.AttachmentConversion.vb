@@ -291,7 +291,7 @@ PROC_ERR:
 
                 ' The index holds one line: result path|EntryID|StoreID|. The message sent carries
                 ' only the path of that index file.
-                strXMLIndexContent = strProcessedFile & "|" & EmailEntryID & "|" & EmailStoreID & "|"
+                strXMLIndexContent = EncodeFriendlyCommandParameter(strProcessedFile) & "|" & EmailEntryID & "|" & EmailStoreID & "|"
 
                 ' A random 7-character name in the temp folder keeps parallel runs from sharing an
                 ' index file.
@@ -331,7 +331,7 @@ PROC_ERR:
                 strXMLIndexContent = strEmailStorageFolder & "|" & EmailEntryID & "|" & EmailStoreID & "|"
             Else
                 If My.Computer.FileSystem.FileExists(strResultFile) Then
-                    strXMLIndexContent = strResultFile & "|" & EmailEntryID & "|" & EmailStoreID & "|"
+                    strXMLIndexContent = EncodeFriendlyCommandParameter(strResultFile) & "|" & EmailEntryID & "|" & EmailStoreID & "|"
                 Else
                     blnPdfAttachmentCreated = False
                 End If

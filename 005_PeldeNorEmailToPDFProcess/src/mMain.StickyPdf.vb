@@ -45,7 +45,7 @@ Partial Module mMain
         If intChosenPDFStickyFile = mGlobal.enPDFExportMode.IndividualFilesConversionToPDF Then
             ' Index fields are separated by pipes: the produced PDF paths (one per line), entry
             ' ID, store ID, raw attachment names (one per line), then a fixed 0.
-            strXMLIndexContent = strMainPDFEmbeddedResult & "|" & EmailEntryID & "|" & EmailStoreID & "|" & strRawAttachments & "|0|"
+            strXMLIndexContent = EncodeFriendlyCommandParameter(strMainPDFEmbeddedResult) & "|" & EmailEntryID & "|" & EmailStoreID & "|" & EncodeFriendlyCommandParameter(strRawAttachments) & "|0|"
             strXMLIndexFile = fncClearEndSlash(GetWindowsTempEpoFolder()) & "\" & GenerateRandomString(7) & ".xml"
             My.Computer.FileSystem.WriteAllText(strXMLIndexFile, strXMLIndexContent, False)
 

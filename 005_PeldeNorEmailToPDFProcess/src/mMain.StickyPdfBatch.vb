@@ -125,9 +125,9 @@ Partial Module mMain
 
                         If intChosenPDFStickyFile = enPDFExportMode.SaveAsSingleFile Then
 
-                            ' Pipe-delimited record; a value that contains "|" shifts every later
-                            ' field for the reader of this file.
-                            strXMLIndexContent = strNewAttachmentPath & "|" & strFileNameMapiMail & "|" & strBodyPop3Mail & "|" & strOutput & "|1|"
+                            ' Pipe-delimited record; the file lists are encoded as command
+                            ' parameters, so a "|" in a file name does not shift the later fields.
+                            strXMLIndexContent = EncodeFriendlyCommandParameter(strNewAttachmentPath) & "|" & strFileNameMapiMail & "|" & strBodyPop3Mail & "|" & EncodeFriendlyCommandParameter(strOutput) & "|1|"
 
                             ' Each e-mail gets its own randomly named index file, so several
                             ' records never share one file.

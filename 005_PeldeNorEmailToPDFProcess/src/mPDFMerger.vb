@@ -305,7 +305,7 @@ Public Module mPDFMerger
                     ' The command file holds pipe-separated text despite its .xml extension.
                     ' CInt(True) is -1, so the delete flag field is "-1" or "0".
                     strCommandToRead = strDestinationPdf & "|" & strNamesListsToEmbed & "|" & strFilesListsToEmbed & "|" & _
-                                strUnsupportedItemsFiles & "|" & CInt(blnDeleteNewPdfFiles) & "|"
+                                EncodeFriendlyCommandParameter(strUnsupportedItemsFiles) & "|" & CInt(blnDeleteNewPdfFiles) & "|"
 
                     ' Each command file gets a random seven-character name in %TEMP%\EPO, and only
                     ' its path travels in the message.

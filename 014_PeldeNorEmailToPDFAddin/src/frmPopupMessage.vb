@@ -38,9 +38,9 @@ Public Class frmPopupMessage
     ''' DOC_GENERATED|format|file| and PDF_GENERATED|file| tell what was saved. The ATTACH_ messages
     ''' name an index file of "|"-joined fields: to forward, the PDF, its attachment PDFs (one a line)
     ''' and maybe the subject, EntryID and StoreID of the mail; for a new mail, files one a line; for
-    ''' the original mail, its files (one a line), EntryID, StoreID, and the flag that the files are
-    ''' removed once attached in the fifth field. UPDATE_SETTINGS follows saved settings. Any other
-    ''' text is shown to the user.
+    ''' the original mail, its files (one a line, encoded as command parameters), EntryID, StoreID,
+    ''' and the flag that the files are removed once attached in the fifth field. UPDATE_SETTINGS
+    ''' follows saved settings. Any other text is shown to the user.
     ''' </summary>
     Private Sub ProcessMessage(ByVal strMessage As String)
 10:     On Error GoTo L0
@@ -92,7 +92,7 @@ L0:
     Private Sub AttachFilesToOriginalMail(ByVal arrIndex() As String)
         Dim ouiItem As Object = ounCurrNameSpace.GetItemFromID(arrIndex(1), arrIndex(2))
         Dim lstFiles As New List(Of String)
-        For Each strFile As String In Split(Replace(arrIndex(0), vbCr, ""), vbLf)
+        For Each strFile As String In Split(Replace(DecodeFriendlyCommandParameter(arrIndex(0)), vbCr, ""), vbLf)
             If strFile <> "" AndAlso File.Exists(strFile) Then
                 ouiItem.Attachments.Add(strFile, 1, , CONST_STICKY_PDF_DISPLAY_NAME & fncGetFileName(strFile))
                 lstFiles.Add(strFile)

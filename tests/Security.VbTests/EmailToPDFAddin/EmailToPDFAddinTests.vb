@@ -141,6 +141,14 @@ Namespace EmailToPDFAddin
         End Sub
 
         <Fact>
+        Public Sub EmbeddingSeveralMailsAttachesThePdfOfAnAttachmentWithAPipeInItsName()
+            Dim strMail = Path.Combine(Store, "Inbox", "01 Quarterly report.eml")
+            File.WriteAllText(strMail, File.ReadAllText(strMail).Replace("figures1.txt", "figures|1.txt"))
+            Host("folder Inbox", "select 1,2", "answer fBatchStickyPDF press=cmdProcess", "click cmdStickyPDFRibbon_Individual", "wait """ & Path.Combine(Store, "Inbox", "02 Meeting notes.eml") & """ 240 application/pdf")
+            Assert.Contains("Figures of the Quarterly report", PdfText(AttachedPdfs(strMail).Single()))
+        End Sub
+
+        <Fact>
         Public Sub BatchExportOfAFolderSavesEachMail()
             Host("folder Inbox", "answer Batch txtDestinationFolder=" & WindowsPath(Out) & " optNamingMetadata=true press=cmdProcess", "click cmdSaveAsSeparatePDFs_F",
                  "wait """ & Out & "/Quarterly report_PDFs/Quarterly report.pdf"" 300", "wait """ & Out & "/Meeting notes_PDFs/Meeting notes.pdf"" 300")
