@@ -601,7 +601,7 @@ internal sealed partial class RasterOps
 			uint value2 = BitHelpers.ToBits(tcd.GetChains()[tileno].Count);
 			tccp_header.Total2(value2);
 			tccp_header.Total1(value2);
-			comment_info.Stamp((uint)(byte)(ComputeCost(cstr_info2) + Marshal.SizeOf(tccp_header)));
+			comment_info.Stamp((uint)(ComputeCost(cstr_info2) + Marshal.SizeOf(tccp_header)));
 		}
 		// Symbol indices cover the global classes (mode) plus the page-local ones; Classify turns
 		// the total into a bit width, e.g. 5 symbols need 3 bits.
