@@ -3,9 +3,9 @@
  * values, child handles or a release request. Every remote call goes through the connection
  * reached via the realm's environment, so the realm must be set before anything else runs.
  * AwaitValueAsync and DisposeAsync both stop early once the handle is disposed or ConsumeMoved
- * reports true. LoadAllAsync runs a script function on the object and wraps each result entry in a
- * new handle that shares this realm. DisposeAsync runs the optional dispose action first and then
- * releases the remote object.
+ * reports true. LoadAllAsync runs a script function on the object to list its own property names
+ * and fetches each named property as a handle in this realm. DisposeAsync runs the optional
+ * dispose action first and then releases the remote object.
  */
 using System;
 using System.Collections.Generic;
@@ -114,7 +114,7 @@ internal sealed class RemoteObjectHandle : ScriptBase, IRemoteObject, IScriptObj
         {
             results.Add(
                 item.Key,
-                new RemoteObjectHandle((IRemoteSession)Realm, new RemoteObjectInfo() { ObjectId = item.Value }));
+                await RunAsync(item.Key).ConfigureAwait(false));
         }
 
         return results;
