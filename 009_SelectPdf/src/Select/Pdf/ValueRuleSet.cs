@@ -149,11 +149,11 @@ namespace Select.Pdf
 		internal override void ReadElements(BinaryPacketReader reader)
 		{
 			ushort count = reader.ReadUInt16();
+			registers = new List<StatusRegister>(count);
 			if (count <= 0)
 			{
 				return;
 			}
-			registers = new List<StatusRegister>(count);
 			for (int i = 0; i < count; i++)
 			{
 				registers.Add(StatusRegister.ReadLeaf(GetOwner(), reader));
