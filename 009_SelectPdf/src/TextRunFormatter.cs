@@ -256,9 +256,9 @@ internal sealed class TextRunFormatter
                 // MeasureWidth and a decoded suffix.
                 if (chunk.Key.Contains(StringResolver.Decode(-75685821)))
                 {
-                    // float.ToString() with no arguments formats with the current culture's number
-                    // format.
-                    handled = handled + StringResolver.Decode(-75586352) + this.MeasureWidth(handledCollection[chunk.Key], f).ToString() + StringResolver.Decode(-75665965);
+                    // The width is formatted with the invariant culture, so it is written with a
+                    // point as PDF number syntax requires, whatever the current culture.
+                    handled = handled + StringResolver.Decode(-75586352) + this.MeasureWidth(handledCollection[chunk.Key], f).ToString(System.Globalization.CultureInfo.InvariantCulture) + StringResolver.Decode(-75665965);
                 }
             }
 
