@@ -55,11 +55,11 @@ public sealed class SettingsProvider : ISource
 
     public void Set(string key, string value)
     {
-        // Existing keys are never overwritten: a key already in either store leaves both
-        // unchanged.
-        if (!values.ContainsKey(key) && !properties.ContainsKey2(key))
+        // A new key is added to both stores and a key already in both is updated in both; a key
+        // that only the dictionary holds, such as the reserved entry, is left unchanged.
+        if (values.ContainsKey(key) || !properties.ContainsKey2(key))
         {
-            values.Add(key, value);
+            values[key] = value;
             properties.SetEntry(key, new TextValue(value));
         }
     }
