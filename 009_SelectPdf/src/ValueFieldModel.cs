@@ -35,7 +35,7 @@ internal sealed class ValueFieldModel : CachedXmlPart
 
     public void Offset(float value)
     {
-        GetCachedChild(StringResolver.Decode(-75592173)).SetFloatValue(value);
+        GetCachedChild(StringResolver.Decode(-75624202)).SetFloatValue(value);
     }
 
     public string Value()
