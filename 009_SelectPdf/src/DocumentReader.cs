@@ -281,7 +281,8 @@ internal sealed class DocumentReader
     }
 
     /// <summary>
-    /// Scans from the start in 1024-byte chunks, decoded with Encoding.Default, and returns the
+    /// Scans from the start in 1024-byte chunks, decoded with Encoding.ASCII (one character per
+    /// byte, so an index in the text is a byte offset in the chunk), and returns the
     /// offset 8 characters after the marker's first occurrence. After the first chunk, each read
     /// begins markerLength bytes before the previous read ended, so a marker across two chunks is
     /// whole in the second, and chunkStart records where the current chunk began. Example: the
@@ -305,7 +306,7 @@ internal sealed class DocumentReader
             }
             _stream.Position = position;
             _stream.Read(buffer, 0, buffer.Length);
-            index = Encoding.Default.GetString(buffer).IndexOf(StringResolver.Decode(-75566630));
+            index = Encoding.ASCII.GetString(buffer).IndexOf(StringResolver.Decode(-75566630));
             position = _stream.Position;
             if (index < 0L)
             {

@@ -798,7 +798,7 @@ internal sealed class PdfReader
                 count = (int) (this.stream.Length - offset);
             }
             this.stream.Read(buffer, 0, count);
-            index = Encoding.Default.GetString(buffer).IndexOf(StringResolver.Decode(-75618364));
+            index = Encoding.ASCII.GetString(buffer).IndexOf(StringResolver.Decode(-75618364));
             if (index >= 0)
             {
                 index += (int) offset;
