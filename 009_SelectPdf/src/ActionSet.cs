@@ -876,8 +876,8 @@ public sealed class ActionSet
             }
         }
         // With any per-side border set, the existing border children are updated in place. Left
-        // goes to the first, right to the second or a new element, bottom to the third and top to
-        // the fourth.
+        // goes to the first, right to the second or a new element, top to the third and bottom to
+        // the fourth, the order in which ReadXml fills them.
         if (this.GetLeftBorder() != null || GetRightBorder() != null || GetBottomBorder() != null || GetTopBorder() != null)
         {
             List<System.Xml.XmlNode> borderNodes = new List<System.Xml.XmlNode>();
@@ -907,10 +907,10 @@ public sealed class ActionSet
                         AppendBorderNode(node, GetRightBorder());
                     }
                 }
-                // With no third entry, the bottom border is appended. When there are fewer than
+                // With no third entry, the top border is appended. When there are fewer than
                 // two entries and no right border, an empty right border is appended first to fill
                 // that position.
-                if (GetBottomBorder() != null)
+                if (GetTopBorder() != null)
                 {
                     borderNodes.Clear();
                     foreach (object child in node.ChildNodes)
@@ -922,11 +922,11 @@ public sealed class ActionSet
                     }
                     if (borderNodes.Count > 2)
                     {
-                        GetBottomBorder().WriteTo(borderNodes[2]);
+                        GetTopBorder().WriteTo(borderNodes[2]);
                     }
                     else if (borderNodes.Count > 1)
                     {
-                        AppendBorderNode(node, GetBottomBorder());
+                        AppendBorderNode(node, GetTopBorder());
                     }
                     else
                     {
@@ -935,12 +935,12 @@ public sealed class ActionSet
                             BorderFormat emptyRight = new BorderFormat();
                             AppendBorderNode(node, emptyRight);
                         }
-                        AppendBorderNode(node, GetBottomBorder());
+                        AppendBorderNode(node, GetTopBorder());
                     }
                 }
-                // With no fourth entry, the top border is appended, preceded by empty right and
-                // bottom border elements for whichever of those is not set.
-                if (GetTopBorder() != null)
+                // With no fourth entry, the bottom border is appended, preceded by empty right and
+                // top border elements for whichever of those is not set.
+                if (GetBottomBorder() != null)
                 {
                     borderNodes.Clear();
                     foreach (object child in node.ChildNodes)
@@ -952,7 +952,7 @@ public sealed class ActionSet
                     }
                     if (borderNodes.Count > 3)
                     {
-                        GetTopBorder().WriteTo(borderNodes[3]);
+                        GetBottomBorder().WriteTo(borderNodes[3]);
                     }
                     else
                     {
@@ -961,12 +961,12 @@ public sealed class ActionSet
                             BorderFormat emptyRight = new BorderFormat();
                             AppendBorderNode(node, emptyRight);
                         }
-                        if (GetBottomBorder() == null)
+                        if (GetTopBorder() == null)
                         {
-                            BorderFormat emptyBottom = new BorderFormat();
-                            AppendBorderNode(node, emptyBottom);
+                            BorderFormat emptyTop = new BorderFormat();
+                            AppendBorderNode(node, emptyTop);
                         }
-                        AppendBorderNode(node, GetTopBorder());
+                        AppendBorderNode(node, GetBottomBorder());
                     }
                 }
             }
