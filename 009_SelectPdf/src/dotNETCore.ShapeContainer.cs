@@ -846,8 +846,8 @@ public sealed partial class ShapeContainer : ISource, IEnumerable
             else
             {
                 // For each property, the inherited value is taken when the current value equals it
-                // and differs from the original; otherwise the original is kept. Example: original
-                // Scale 1 and inherited 2 give 2 when current is 2, and 1 when current is 3.
+                // and differs from the original; otherwise the current value is kept. Example:
+                // original Scale 1 and inherited 2 give 2 when current is 2, and 3 when current is 3.
                 this.resolvedFormat = new StyleSettings2();
                 StyleSettings2 original = this.originalFormat.PrintSettings();
                 StyleSettings2 inherited = this.GetParentLayout().GetPageSize().PrintSettings();
@@ -855,31 +855,31 @@ public sealed partial class ShapeContainer : ISource, IEnumerable
 
                 bool ownSame = original.Offset() == current.Offset();
                 bool inheritedSame = inherited.Offset() == current.Offset();
-                this.resolvedFormat.Offset(inheritedSame && !ownSame ? inherited.Offset() : original.Offset());
+                this.resolvedFormat.Offset(inheritedSame && !ownSame ? inherited.Offset() : current.Offset());
 
                 ownSame = original.Alignment() == current.Alignment();
                 inheritedSame = inherited.Alignment() == current.Alignment();
-                this.resolvedFormat.Alignment(inheritedSame && !ownSame ? inherited.Alignment() : original.Alignment());
+                this.resolvedFormat.Alignment(inheritedSame && !ownSame ? inherited.Alignment() : current.Alignment());
 
                 ownSame = original.Layout() == current.Layout();
                 inheritedSame = inherited.Layout() == current.Layout();
-                this.resolvedFormat.Layout(inheritedSame && !ownSame ? inherited.Layout() : original.Layout());
+                this.resolvedFormat.Layout(inheritedSame && !ownSame ? inherited.Layout() : current.Layout());
 
                 ownSame = original.Direction() == current.Direction();
                 inheritedSame = inherited.Direction() == current.Direction();
-                this.resolvedFormat.Direction(inheritedSame && !ownSame ? inherited.Direction() : original.Direction());
+                this.resolvedFormat.Direction(inheritedSame && !ownSame ? inherited.Direction() : current.Direction());
 
                 ownSame = original.Spacing() == current.Spacing();
                 inheritedSame = inherited.Spacing() == current.Spacing();
-                this.resolvedFormat.Spacing(inheritedSame && !ownSame ? inherited.Spacing() : original.Spacing());
+                this.resolvedFormat.Spacing(inheritedSame && !ownSame ? inherited.Spacing() : current.Spacing());
 
                 ownSame = original.BlendMode() == current.BlendMode();
                 inheritedSame = inherited.BlendMode() == current.BlendMode();
-                this.resolvedFormat.BlendMode(inheritedSame && !ownSame ? inherited.BlendMode() : original.BlendMode());
+                this.resolvedFormat.BlendMode(inheritedSame && !ownSame ? inherited.BlendMode() : current.BlendMode());
 
                 ownSame = original.Scale() == current.Scale();
                 inheritedSame = inherited.Scale() == current.Scale();
-                this.resolvedFormat.Scale(inheritedSame && !ownSame ? inherited.Scale() : original.Scale());
+                this.resolvedFormat.Scale(inheritedSame && !ownSame ? inherited.Scale() : current.Scale());
             }
         }
 
