@@ -1191,9 +1191,9 @@ internal sealed class FontSubsetter2
 			glyph.GlyphId = reader.ReadUInt16();
 			glyph.Cluster = GetGlyphWidth(glyph.GlyphId);
 			glyph.Flags = i + header.FirstCode;
-			GetByteCodeMap()[i] = glyph;
+			GetByteCodeMap()[glyph.Flags] = glyph;
 			AddGlyphById(glyph, encoding);
-			maxByteCode = Math.Max(i, maxByteCode);
+			maxByteCode = Math.Max(glyph.Flags, maxByteCode);
 		}
 	}
 
