@@ -453,12 +453,11 @@ internal sealed class XamlCanvasRenderer : IDisposable
                                 component = null;
                             }
                         }
-                        else if (indices[index].Length > 0 && indices[index].Contains(":") && indices[index].Split(',')[1] == string.Empty)
+                        else if (indices[index].Length > 0 && indices[index].Contains(":") && (!indices[index].Contains(",") || indices[index].Split(',')[1] == string.Empty))
                         {
-                            // An entry with ':' and nothing after its first comma marks the run as
-                            // having an empty advance, which later forces the joined-string
-                            // DrawString route. Such an entry must contain a comma, or
-                            // Split(',')[1] throws.
+                            // An entry with ':' and nothing after its first comma, or with no
+                            // comma at all, marks the run as having an empty advance, which later
+                            // forces the joined-string DrawString route.
                             hasEmptyAdvance = true;
                         }
                     }
@@ -3101,12 +3100,12 @@ internal sealed class XamlCanvasRenderer : IDisposable
                 componentIndex++;
             }
             // An entry with ':' is overwritten in the caller's array by its text after the first
-            // comma. The advance is that value truncated to an integer, times the em size over
-            // 100, then passed through ToPoints. With ",50" and em size 16 the advance is 8 before
-            // conversion.
+            // comma, or by an empty string when it has no comma. The advance is that value
+            // truncated to an integer, times the em size over 100, then passed through ToPoints.
+            // With ",50" and em size 16 the advance is 8 before conversion.
             if (indices[index].Length > 0 && indices[index].Contains(":"))
             {
-                indices[index] = indices[index].Split(',')[1];
+                indices[index] = indices[index].Contains(",") ? indices[index].Split(',')[1] : string.Empty;
                 if (indices[index] != string.Empty)
                 {
                     advance = (float)((int)float.Parse(indices[index], CultureInfo.InvariantCulture) * glyphs.FontRenderingEmSize / 100.0);
