@@ -242,11 +242,12 @@ internal sealed class PdfStream : PropertyBag3, IFlagSource
 		{
 			if (item is PdfName)
 			{
-				this.WriteRawBytes(this.DecodeWithFilter(this.ToByteArray(), ((PdfName)item).GetName()));
+				this.WriteRawBytes(this.DecodeWithFilter(this.ToByteArray(), ((PdfName)item).GetName(), 0));
 			}
 			else if (item is ObjectArray2)
 			{
 				string str = null;
+				int position = 0;
 				foreach (object obj in ((ObjectArray2)item))
 				{
 					str = ((PdfName)((PdfObject2)obj)).GetName();
@@ -254,7 +255,7 @@ internal sealed class PdfStream : PropertyBag3, IFlagSource
 					{
 						throw new LayoutException(StringResolver.Decode(-75618656));
 					}
-					this.WriteRawBytes(this.DecodeWithFilter(this.ToByteArray(), str));
+					this.WriteRawBytes(this.DecodeWithFilter(this.ToByteArray(), str, position++));
 				}
 			}
 			else
@@ -361,9 +362,9 @@ internal sealed class PdfStream : PropertyBag3, IFlagSource
 
 	/// <summary>
 	/// Empty input is returned without building a filter, so even an unknown name does not throw
-	/// for empty data.
+	/// for empty data. d is the filter's position in the filter entry.
 	/// </summary>
-	private byte[] DecodeWithFilter(byte[] a, string c)
+	private byte[] DecodeWithFilter(byte[] a, string c, int d)
 	{
 		if (a == null)
 		{
@@ -375,7 +376,7 @@ internal sealed class PdfStream : PropertyBag3, IFlagSource
 		}
 		if ((int)a.Length != 0)
 		{
-			return this.ApplyPredictor(this.CreateFilter(c).Decode(a), c);
+			return this.ApplyPredictor(this.CreateFilter(c).Decode(a), c, d);
 		}
 		return a;
 	}
@@ -403,16 +404,30 @@ internal sealed class PdfStream : PropertyBag3, IFlagSource
 	/// <summary>
 	/// Only the first codec's name reads predictor parameters; every other filter returns its input
 	/// unchanged. A missing parameter entry also leaves the data unchanged, and a non-dictionary
-	/// one throws. A value of 1 passes through, and 2 throws. Values 3 to 15 use PngFilter.acip
-	/// with the product of two optional numbers, each defaulting to 1, so 3 and 8 give 24. Any
-	/// other value throws with the value in the message.
+	/// one throws; a reference is followed, and an array gives its element at the filter's
+	/// position d, used only when it is a dictionary. A value of 1 passes through, and 2 throws.
+	/// Values 3 to 15 use PngFilter.acip with the product of two optional numbers, each defaulting
+	/// to 1, so 3 and 8 give 24. Any other value throws with the value in the message.
 	/// </summary>
-	private byte[] ApplyPredictor(byte[] a, string c)
+	private byte[] ApplyPredictor(byte[] a, string c, int d)
 	{
 		PropertyBag3 parameters;
 		if (c == StringResolver.Decode(-75501101))
 		{
 			PdfObject2 value = this.GetValue(StringResolver.Decode(-75600998));
+			if (value is ValueReference)
+			{
+				value = ((ValueReference)value).GetValue();
+			}
+			if (value is ObjectArray2)
+			{
+				value = ((ObjectArray2)value)[d];
+				if (value is ValueReference)
+				{
+					value = ((ValueReference)value).GetValue();
+				}
+				value = value as PropertyBag3;
+			}
 			if (value == null)
 			{
 				return a;

@@ -321,10 +321,11 @@ internal class BufferedPayload : NamedObjectTable, PdfOwnedObject, IDisposable, 
 			if (filter is ObjectUri)
 			{
 				ObjectUri name = filter as ObjectUri;
-				this.LoadBytes(this.DecodeFilter(this.ToBytes(), name.GetPath()));
+				this.LoadBytes(this.DecodeFilter(this.ToBytes(), name.GetPath(), 0));
 			}
 			else if (filter is PdfArray)
 			{
+				int position = 0;
 				foreach (object obj in filter as PdfArray)
 				{
 					string text = ((PdfObject)obj as ObjectUri).GetPath();
@@ -332,7 +333,7 @@ internal class BufferedPayload : NamedObjectTable, PdfOwnedObject, IDisposable, 
 					{
 						throw new Exception(StringResolver.Decode(-75892597));
 					}
-					this.LoadBytes(this.DecodeFilter(this.ToBytes(), text));
+					this.LoadBytes(this.DecodeFilter(this.ToBytes(), text, position++));
 				}
 			}
 			else
@@ -480,9 +481,9 @@ internal class BufferedPayload : NamedObjectTable, PdfOwnedObject, IDisposable, 
 	/// Empty input returns unchanged before any name check, so even an unknown name does not throw
 	/// for it. One name is accepted only when IsIdentityCrypt allows it; every other name goes
 	/// through CreateCodec, which throws on names it does not know, and then through
-	/// ApplyPredictor.
+	/// ApplyPredictor with d, the filter's position in the filter entry.
 	/// </summary>
-	private byte[] DecodeFilter(byte[] a, string c)
+	private byte[] DecodeFilter(byte[] a, string c, int d)
 	{
 		if (a == null)
 		{
@@ -507,7 +508,7 @@ internal class BufferedPayload : NamedObjectTable, PdfOwnedObject, IDisposable, 
 		else
 		{
 			CodecBase codec = this.CreateCodec(c);
-			return this.ApplyPredictor(codec.DecompressBytes(a), c);
+			return this.ApplyPredictor(codec.DecompressBytes(a), c, d);
 		}
 	}
 
@@ -584,17 +585,31 @@ internal class BufferedPayload : NamedObjectTable, PdfOwnedObject, IDisposable, 
 
 	/// <summary>
 	/// Runs only for the name that CreateCodec maps to FlateCompressor, and only when the
-	/// parameters entry is present and is a table. A missing predictor or 1 returns the bytes
+	/// parameters entry is present and is a table, or is an array whose element at the filter's
+	/// position d is a table; references are followed. A missing predictor or 1 returns the bytes
 	/// unchanged, and 2 throws. Values 3 through 15 pass colors times columns to PngRowFilters.qiw,
 	/// so 3 colors and 100 columns give 300. Any other value throws.
 	/// </summary>
-	private byte[] ApplyPredictor(byte[] a, string c)
+	private byte[] ApplyPredictor(byte[] a, string c, int d)
 	{
 		if (c != StringResolver.Decode(-75501101))
 		{
 			return a;
 		}
 		PdfObject entry = this.GetItem(StringResolver.Decode(-75600998));
+		if (entry is WrappedSource)
+		{
+			entry = (entry as WrappedSource).Inner();
+		}
+		if (entry is PdfArray)
+		{
+			entry = (entry as PdfArray)[d];
+			if (entry is WrappedSource)
+			{
+				entry = (entry as WrappedSource).Inner();
+			}
+			entry = entry as NamedObjectTable;
+		}
 		if (entry == null)
 		{
 			return a;
