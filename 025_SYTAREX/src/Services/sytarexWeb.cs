@@ -118,11 +118,12 @@ namespace SYTAREX.Services
             reqGet.Proxy = WebRequest.DefaultWebProxy;
             reqGet.Proxy.Credentials = CredentialCache.DefaultCredentials;
 
-            var respGet = (HttpWebResponse)reqGet.GetResponse();
-            var output = respGet.GetResponseStream();
-            var reader = new StreamReader(output, Encoding.UTF8);
-
-            return reader.ReadToEnd();
+            using (var respGet = (HttpWebResponse)reqGet.GetResponse())
+            using (var output = respGet.GetResponseStream())
+            using (var reader = new StreamReader(output, Encoding.UTF8))
+            {
+                return reader.ReadToEnd();
+            }
         }
 
         public static string Translate(string SourceString, LangPair langPair)

@@ -241,6 +241,42 @@ namespace Security.Tests.Sytarex
         }
 
         [Fact]
+        public void PagesDownloadOneAfterAnotherOnAKeptAliveConnection()
+        {
+            // A local listener stands in as the web proxy and keeps each connection open after its reply.
+            var listener = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+            listener.Start();
+            System.Threading.Tasks.Task.Run(() =>
+            {
+                while (true)
+                {
+                    var client = listener.AcceptTcpClient();
+                    System.Threading.Tasks.Task.Run(() =>
+                    {
+                        var reader = new System.IO.StreamReader(client.GetStream());
+                        var reply = System.Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK\r\nContent-Length: 6\r\n\r\nWeld 7");
+                        for (string line; (line = reader.ReadLine()) != null; )
+                            if (line == "")
+                                client.GetStream().Write(reply, 0, reply.Length);
+                    });
+                }
+            });
+            var defaultProxy = System.Net.WebRequest.DefaultWebProxy;
+            System.Net.WebRequest.DefaultWebProxy = new System.Net.WebProxy("127.0.0.1", ((System.Net.IPEndPoint)listener.LocalEndpoint).Port);
+            try
+            {
+                var downloads = System.Threading.Tasks.Task.Run(() => sytarexWeb.DownloadURL("http://weld.example/a") + sytarexWeb.DownloadURL("http://weld.example/b") + sytarexWeb.DownloadURL("http://weld.example/c"));
+                Assert.True(downloads.Wait(10000));
+                Assert.Equal("Weld 7Weld 7Weld 7", downloads.Result);
+            }
+            finally
+            {
+                System.Net.WebRequest.DefaultWebProxy = defaultProxy;
+                listener.Stop();
+            }
+        }
+
+        [Fact]
         public void CsvLinesSplitAtTheFirstCommaAndTrim()
         {
             var dictionary = new Dictionary<string, string>();
