@@ -27,6 +27,10 @@ namespace SYTAREX.Services
         private const string DEFAULT_IP = "127.0.0.1";
         private const int DEFAULT_PORT = 750;
         private const int TIMEOUT = 2000;
+        /// <summary>
+        /// A reply counts as complete once no more bytes have come for this many milliseconds.
+        /// </summary>
+        private const int REPLY_GAP = 100;
 
         private StringBuilder _currentData;
         private DataReceivedCallback _receivedCallback;
@@ -260,10 +264,10 @@ namespace SYTAREX.Services
                     string s = ASCIIEncoding.ASCII.GetString(socketPacket.Buffer, 0, bytesExtracted);
                     _currentData.Append(s);
 
-                    // More bytes are waiting, so another read is queued and the text keeps
-                    // building in _currentData. The callback and the signal happen only once
-                    // nothing is left.
-                    if (_socket.Available > 0)
+                    // More bytes are waiting or come within REPLY_GAP, so another read is queued
+                    // and the text keeps building in _currentData. The callback and the signal
+                    // happen only once nothing more has come for that long.
+                    if (_socket.Poll(REPLY_GAP * 1000, SelectMode.SelectRead) && _socket.Available > 0)
                     {
                         ReceiveData();
                     }

@@ -277,6 +277,42 @@ namespace Security.Tests.Sytarex
         }
 
         [Fact]
+        public void ReplySentInTwoPiecesIsReadWhole()
+        {
+            // The service listens on its fixed local port.
+            var listener = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 750);
+            listener.Start();
+            var server = System.Threading.Tasks.Task.Run(() =>
+            {
+                using (var client = listener.AcceptTcpClient())
+                {
+                    var stream = client.GetStream();
+                    var buffer = new byte[256];
+                    stream.Read(buffer, 0, buffer.Length);
+                    stream.Write(System.Text.Encoding.ASCII.GetBytes("{Weld = 7,"), 0, 10);
+                    Thread.Sleep(20);
+                    stream.Write(System.Text.Encoding.ASCII.GetBytes(" Depth = 2}"), 0, 11);
+                    while (stream.Read(buffer, 0, buffer.Length) > 0) { }
+                }
+            });
+            var service = new SocketService();
+            try
+            {
+                Assert.True(service.Connect());
+                service.Send(null, "{Get Weld, Depth}");
+                service.Receive();
+                service.Wait();
+                Assert.Equal("{Weld = 7, Depth = 2}", service.GetCurrentData());
+            }
+            finally
+            {
+                service.Disconnect();
+                server.Wait(10000);
+                listener.Stop();
+            }
+        }
+
+        [Fact]
         public void CsvLinesSplitAtTheFirstCommaAndTrim()
         {
             var dictionary = new Dictionary<string, string>();
