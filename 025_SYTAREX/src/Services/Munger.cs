@@ -123,9 +123,9 @@ namespace SYTAREX.Services {
 
       // A property and a field with the same name are both set, property first.
       if (rProperty != null) {
-        // A null value throws on GetType here; a type with no matching branch is left unchanged
-        // without any error.
-        if (rProperty.PropertyType == value.GetType()) {
+        // A null value is set as it is (a value type takes its default); a type with no matching
+        // branch is left unchanged without any error.
+        if (value == null || rProperty.PropertyType == value.GetType()) {
           rProperty.SetValue(target, value);
         } else if (rProperty.PropertyType.IsFloat()) {
           rProperty.SetValue(target, value.ToFloat());
@@ -151,7 +151,7 @@ namespace SYTAREX.Services {
       // *** Then try for a field
       FieldInfo fieldInfo = type.GetField(aspectName, BindingFlags.Instance | BindingFlags.Public | BindingFlags.SetField | BindingFlags.SetProperty | BindingFlags.NonPublic);
       if (fieldInfo != null) {
-        if (fieldInfo.FieldType == value.GetType()) {
+        if (value == null || fieldInfo.FieldType == value.GetType()) {
           fieldInfo.SetValue(target, value);
         } else if (fieldInfo.FieldType.IsFloat()) {
           fieldInfo.SetValue(target, value.ToFloat());

@@ -313,6 +313,16 @@ namespace Security.Tests.Sytarex
         }
 
         [Fact]
+        public void SafeSetterTakesANull()
+        {
+            var sample = new Sample { Name = "weld", Count = 7 };
+            Munger.SetPropertySafe(sample, "Name", null);
+            Munger.SetPropertySafe(sample, "Count", null);
+            Assert.Null(sample.Name);
+            Assert.Equal(0, sample.Count);
+        }
+
+        [Fact]
         public void CsvLinesSplitAtTheFirstCommaAndTrim()
         {
             var dictionary = new Dictionary<string, string>();
