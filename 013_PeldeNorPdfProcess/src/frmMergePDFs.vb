@@ -213,9 +213,9 @@ L0: Call subGlobalErrorHandler(Err.Description, Err.Number, Erl(), "frmMergePDFs
         ' first non-PDF file is reached.
         strTempFolder = fncClearEndSlash(mFileHandling.fncGetTempPath()) & "\" & mFileHandling.GenerateRandomString(7)
 
-        ' Loop through the files one by one
-        For Each item As ListViewItem In lvFiles.Items
-            strFile = item.Name
+        ' Loop through the files one by one, as cmdSave_Click queued them in dicFiles on the UI
+        ' thread; the list itself is left to that thread, where it may change meanwhile.
+        For Each strFile In dicFiles.Keys.ToArray()
             iCount += 1
             strDisplayText = "Processing " & mFileHandling.fncGetFileName(strFile) & "..."
             ' Progress is the 1-based item count, not a percentage. The maximum sent with it is
