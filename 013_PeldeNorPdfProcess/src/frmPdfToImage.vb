@@ -376,10 +376,10 @@ L0:
     End Function
 
     ''' <summary>
-    ''' Converts a page range with the user's format, DPI and colour space. cboStartPage.Text is
-    ''' read even when All Pages is checked; Load preselects page 1 there. A blank End Page passes
-    ''' 0, the case the warning label describes as running to the last page. A custom resolution
-    ''' that is blank or under 10 is rejected before anything is rasterized.
+    ''' Converts a page range with the user's format, DPI and colour space. The page combos are
+    ''' read only when Custom is checked; All Pages runs from page 1 to the last. A blank End
+    ''' Page passes 0, the case the warning label describes as running to the last page. A custom
+    ''' resolution that is blank or under 10 is rejected before anything is rasterized.
     ''' </summary>
     Private Sub cmdSave_Click(sender As Object, e As EventArgs) Handles cmdSave.Click
 10:     On Error GoTo L0
@@ -424,9 +424,9 @@ L0:
 
         'proceed with export of PDF to image in output folder
 280:    Dim fileFormat As String
-290:    Dim iStartPage As Integer = CInt(cboStartPage.Text)
+290:    Dim iStartPage As Integer = If(optCustom.Checked, CInt(cboStartPage.Text), 1)
 300:    Dim iEndPage As Integer = 0
-310:    If cboEndPage.Text <> "" Then
+310:    If optCustom.Checked AndAlso cboEndPage.Text <> "" Then
 320:        iEndPage = CInt(cboEndPage.Text)
 330:    End If
 

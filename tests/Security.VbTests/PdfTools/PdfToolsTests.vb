@@ -201,6 +201,17 @@ Public Class PdfToolsTests
     End Sub
 
     <Fact>
+    Public Sub PdfToImagesOfAllPagesAfterACustomRangeWritesEveryPage()
+        Dim strPdf As String = objPdfs.CopyOf("Sample.pdf")
+        Dim strFolder As String = NewTempDir()
+        objUISettings.PdfToImage_Folder = strFolder
+        objUISettings.SaveUIPdfToImage()
+        RunAction("OpenPdfToImage", strPdf, Check("optCustom"), SetText("cboStartPage", "2"), SetText("cboEndPage", "3"), Check("optAllPages"), Click("cmdSave"), Accept(), Click("cmdExit"))
+
+        Assert.Equal(4, Directory.GetFiles(strFolder, "Sample - *.jpg").Length)
+    End Sub
+
+    <Fact>
     Public Sub PdfToTextSavesOneTextFilePerPage()
         Dim strPdf As String = objPdfs.CopyOf("Locked.pdf")
         RunAction("OpenPdfToText", strPdf, Type("secret"), Check("optFilePerPage"), Click("cmdConvert"), Click("cmdExit"))
