@@ -208,6 +208,22 @@ namespace Security.Tests.Sytarex
                 sytarexWeb.Text("<html><body><h1>Depth &gt; 2 mm &amp; &ldquo;Crack&rdquo; &ndash; found&hellip;</h1><script>x()</script></body></html>"));
         }
 
+        // Points the web proxy at the local listener while run runs, then puts it back and stops the listener.
+        static void ThroughLocalProxy(System.Net.Sockets.TcpListener listener, Action run)
+        {
+            var defaultProxy = System.Net.WebRequest.DefaultWebProxy;
+            System.Net.WebRequest.DefaultWebProxy = new System.Net.WebProxy("127.0.0.1", ((System.Net.IPEndPoint)listener.LocalEndpoint).Port);
+            try
+            {
+                run();
+            }
+            finally
+            {
+                System.Net.WebRequest.DefaultWebProxy = defaultProxy;
+                listener.Stop();
+            }
+        }
+
         [Fact]
         public void TranslationSendsTheWholeTextInTheQuery()
         {
@@ -225,18 +241,11 @@ namespace Security.Tests.Sytarex
                     client.GetStream().Write(reply, 0, reply.Length);
                 }
             });
-            var defaultProxy = System.Net.WebRequest.DefaultWebProxy;
-            System.Net.WebRequest.DefaultWebProxy = new System.Net.WebProxy("127.0.0.1", ((System.Net.IPEndPoint)listener.LocalEndpoint).Port);
-            try
+            ThroughLocalProxy(listener, () =>
             {
                 sytarexWeb.Translate("Weld #7 & crack + pit", sytarexWeb.LangPair.EnglishToGerman);
                 proxy.Wait(10000);
-            }
-            finally
-            {
-                System.Net.WebRequest.DefaultWebProxy = defaultProxy;
-                listener.Stop();
-            }
+            });
             Assert.Contains("?text=Weld%20%237%20%26%20crack%20%2B%20pit&langpair=en%7Cde ", requestLine);
         }
 
@@ -261,19 +270,12 @@ namespace Security.Tests.Sytarex
                     });
                 }
             });
-            var defaultProxy = System.Net.WebRequest.DefaultWebProxy;
-            System.Net.WebRequest.DefaultWebProxy = new System.Net.WebProxy("127.0.0.1", ((System.Net.IPEndPoint)listener.LocalEndpoint).Port);
-            try
+            ThroughLocalProxy(listener, () =>
             {
                 var downloads = System.Threading.Tasks.Task.Run(() => sytarexWeb.DownloadURL("http://weld.example/a") + sytarexWeb.DownloadURL("http://weld.example/b") + sytarexWeb.DownloadURL("http://weld.example/c"));
                 Assert.True(downloads.Wait(10000));
                 Assert.Equal("Weld 7Weld 7Weld 7", downloads.Result);
-            }
-            finally
-            {
-                System.Net.WebRequest.DefaultWebProxy = defaultProxy;
-                listener.Stop();
-            }
+            });
         }
 
         [Fact]
