@@ -174,7 +174,7 @@ public sealed class ActionSet
         {
             // Starts from a new black pen and replaces it with a pen in the border's own
             // color when that color is not empty.
-            Pen2 pen = new Pen2(new DeviceColor(Color.Black));
+            Pen2 pen = new Pen2(Color.Black);
             if (GetLeftBorder().Visibility() != Visibility.Hidden)
             {
                 if (!GetLeftBorder().Color().IsEmpty())
@@ -197,7 +197,7 @@ public sealed class ActionSet
             }
             if (GetRightBorder().Visibility() != Visibility.Hidden)
             {
-                pen = new Pen2(new DeviceColor(Color.Black));
+                pen = new Pen2(Color.Black);
                 if (!GetRightBorder().Color().IsEmpty())
                 {
                     pen = new Pen2(GetRightBorder().Color());
@@ -214,7 +214,7 @@ public sealed class ActionSet
             }
             if (GetTopBorder() != null && GetTopBorder().Visibility() != Visibility.Hidden)
             {
-                pen = new Pen2(new DeviceColor(Color.Black));
+                pen = new Pen2(Color.Black);
                 if (!GetTopBorder().Color().IsEmpty())
                 {
                     pen = new Pen2(GetTopBorder().Color());
@@ -234,7 +234,7 @@ public sealed class ActionSet
             {
                 // As for the other sides, the bottom pen falls back to black when the bottom
                 // border's color is empty.
-                pen = new Pen2(new DeviceColor(Color.Black));
+                pen = new Pen2(Color.Black);
                 if (!GetBottomBorder().Color().IsEmpty())
                 {
                     pen = new Pen2(GetBottomBorder().Color());

@@ -76,7 +76,7 @@ internal sealed class LineAnnotation2 : TextElement3
     {
         Pen2 pen = null;
         // With no border color a new black pen is made; otherwise a new pen in the border color.
-        pen = ((Border() == DeviceColor.GetEmpty()) ? new Pen2(new DeviceColor(Color.Black)) : new Pen2(Border()));
+        pen = ((Border() == DeviceColor.GetEmpty()) ? new Pen2(Color.Black) : new Pen2(Border()));
         pen.DashScale(LineWidth());
         page.GetCurrentRecord().aonl(pen, bounds.Location, new PointF(bounds.Width + bounds.X, bounds.Height + bounds.Y));
     }
