@@ -414,19 +414,10 @@ internal sealed class PdfStream : PropertyBag3, IFlagSource
 		PropertyBag3 parameters;
 		if (c == StringResolver.Decode(-75501101))
 		{
-			PdfObject2 value = this.GetValue(StringResolver.Decode(-75600998));
-			if (value is ValueReference)
-			{
-				value = ((ValueReference)value).GetValue();
-			}
+			PdfObject2 value = DocumentWriter2.UnwrapIndirect(this.GetValue(StringResolver.Decode(-75600998)));
 			if (value is ObjectArray2)
 			{
-				value = ((ObjectArray2)value)[d];
-				if (value is ValueReference)
-				{
-					value = ((ValueReference)value).GetValue();
-				}
-				value = value as PropertyBag3;
+				value = DocumentWriter2.UnwrapIndirect(((ObjectArray2)value)[d]) as PropertyBag3;
 			}
 			if (value == null)
 			{

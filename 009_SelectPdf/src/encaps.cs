@@ -596,19 +596,10 @@ internal class BufferedPayload : NamedObjectTable, PdfOwnedObject, IDisposable, 
 		{
 			return a;
 		}
-		PdfObject entry = this.GetItem(StringResolver.Decode(-75600998));
-		if (entry is WrappedSource)
-		{
-			entry = (entry as WrappedSource).Inner();
-		}
+		PdfObject entry = PdfWriter.ResolveIndirect(this.GetItem(StringResolver.Decode(-75600998)));
 		if (entry is PdfArray)
 		{
-			entry = (entry as PdfArray)[d];
-			if (entry is WrappedSource)
-			{
-				entry = (entry as WrappedSource).Inner();
-			}
-			entry = entry as NamedObjectTable;
+			entry = PdfWriter.ResolveIndirect((entry as PdfArray)[d]) as NamedObjectTable;
 		}
 		if (entry == null)
 		{
